@@ -1,0 +1,10 @@
+using System.Windows.Forms;
+
+using System.Security;
+using System.Security.Permissions;
+
+using System.Xml.Serialization;
+
+namespace DevComponents.DotNetBar.SuperGrid
+{
+}

@@ -1,0 +1,2 @@
+Namespace Cad
+End Namespace

@@ -1,0 +1,19 @@
+''' <summary>
+''' Values count up from 0 in declaration order, so C_CONTAINS is 12. Inserting a member
+''' renumbers every later one, which changes what any stored or compared numeric value means.
+''' </summary>
+Public Enum Comparation
+    C_EQUAL = 0
+    C_FIRST_LESS
+    C_FIRST_LESS_OR_EQUAL
+    C_LESS
+    C_LESS_OR_EQUAL
+    C_FIRST_GREATER
+    C_FIRST_GREATER_OR_EQUAL
+    C_GREATER
+    C_GREATER_OR_EQUAL
+    C_UNEQUAL
+    C_LIKE
+    C_EMPTY
+    C_CONTAINS
+End Enum

@@ -1,0 +1,5 @@
+Imports AlleVia.Common
+Imports AlleVia.Common.Streams
+
+Namespace Controls
+End Namespace

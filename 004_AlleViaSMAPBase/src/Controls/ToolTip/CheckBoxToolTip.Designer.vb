@@ -1,0 +1,29 @@
+Namespace Controls.ToolTip
+Partial Class CheckBox
+	Inherits AlleVia.Common.UserInterfaces.Controls.CheckBoxC
+
+    'Overrides dispose to clean up the component list.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+	
+	'NOTE: The following procedure is required by the Windows Form Designer
+	'It can be modified using the Windows Form Designer.
+	'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Me.myToolTip = New System.Windows.Forms.ToolTip(Me.components)
+    End Sub
+    Friend WithEvents myToolTip As System.Windows.Forms.ToolTip
+
+End Class
+End Namespace

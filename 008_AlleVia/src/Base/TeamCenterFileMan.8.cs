@@ -1,0 +1,39 @@
+using CORE.Base.VB39Kit;
+using CORE.Base.VB39Kit.Tools;
+using SolidEdge.PropAuto.Interop;
+using System;
+
+#nullable disable
+namespace AlleVia.Base;
+
+public partial class TeamCenterFileMan : ManagedFileMan
+{
+  /// <summary>
+  /// Maps each identifying field to the property set, property ID and display name where this file
+  /// type stores it; any field without a case throws NotSupportedException carrying the field name.
+  /// </summary>
+  protected override ManagedFileMan.PROP_ID GetPropertyStorage(
+    ManagedFileMan.UID_FIELD uif)
+  {
+    switch (uif)
+    {
+      case ManagedFileMan.UID_FIELD.ItemType:
+        // Custom properties are addressed by name, so the ID is passed as "0" for all three.
+        return new ManagedFileMan.PROP_ID("Custom", (object) "0", "Teamcenter Item Type");
+      case ManagedFileMan.UID_FIELD.ItemIdPattern:
+        return new ManagedFileMan.PROP_ID("Custom", (object) "0", "Item ID Pattern");
+      case ManagedFileMan.UID_FIELD.RevisionPattern:
+        return new ManagedFileMan.PROP_ID("Custom", (object) "0", "Revision Pattern");
+      case ManagedFileMan.UID_FIELD.ProjectName:
+        // Project information fields reuse the summary-information IDs shown rather than IDs of
+        // their own.
+        return new ManagedFileMan.PROP_ID("ProjectInformation", (object) PropertyIDs.igSumInfoAuthor, "Project Name");
+      case ManagedFileMan.UID_FIELD.DocumentNumber:
+        return new ManagedFileMan.PROP_ID("ProjectInformation", (object) PropertyIDs.igSumInfoTitle, "Document Number");
+      case ManagedFileMan.UID_FIELD.Revision:
+        return new ManagedFileMan.PROP_ID("ProjectInformation", (object) PropertyIDs.igSumInfoSubject, "Revision");
+      default:
+        throw new NotSupportedException(uif.ToString());
+    }
+  }
+}
