@@ -1,4 +1,4 @@
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Framework.Interop;
 using System;
 using System.Collections;
 using System.Runtime.InteropServices;
@@ -23,7 +23,7 @@ namespace AlleVia
         {
             try
             {
-                if (versionMajor == 0 && int.TryParse(new AlleVia.SolidEdge.InstallData.Interop.SEInstallDataClass().GetVersion().Split('.')[0], out int sVersion))
+                if (versionMajor == 0 && int.TryParse(new global::SolidEdge.InstallData.Interop.SEInstallDataClass().GetVersion().Split('.')[0], out int sVersion))
                    versionMajor = sVersion;
             }
             catch (Exception)

@@ -521,7 +521,7 @@ namespace AlleVia.SMAP.Utilities
 							I_Value ivNew = new ValueDef();
 							ivNew.StrVal = objNew.ToString();
 							ivNew.ID_Prop = ID_Prop;
-							ivNew.ValFormat = VAL_FORMAT.TEXT;
+							ivNew.ValFormat = VAL_FORMAT.STRING;
 							ivNew.ID_Doc = fileDoc.ID;
 							fileDoc.Properties.Add(ivNew);
 							this.CheckMaterialUpdate(fileDoc, ivNew.ID_Prop);

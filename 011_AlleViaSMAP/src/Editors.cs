@@ -53,7 +53,7 @@ namespace AlleVia.SMAP
             if (srcLang == destLang)
                 return false;
             #region 'Part Name and Files Names
-            if (si.nStreamType == STREAM_TYPE.SMART_STREAM)
+            if (si.nStreamType == STREAM_TYPE.SINGLE_STREAM)
             {
                 LangData ld = si.ss.LD(destLang);
                 if (ld.strPartName.Length == 0)

@@ -387,11 +387,11 @@ namespace AlleVia.SMAP.PartFinderLib
 				sfdAsm.Title = LocalLRS.GetStr("strSaveASM", null);
 				sfdAsm.DefaultExt = CadServer.CADMan.GetFileExtension(CAD_Doc_Type.ASSEMBY);
 				sfdAsm.AddExtension = true;
-				if (Unicad.CADMaster.CADType == CAD_TYPE.SOLIDWORKS)
+				if (Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
 				{
 					sfdAsm.Filter = Singleton<LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSwAssembly", "#<strSwAssembly>"];
 				}
-				else if (Unicad.CADMaster.CADType == CAD_TYPE.INVENTOR)
+				else if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_INVENTOR)
 				{
 					sfdAsm.Filter = Singleton<LRS>.Instance["AlleVia.PartsManagement.Global.Inventor", "strInvAssembly", "#<strInvAssembly>"];
 				}
@@ -888,7 +888,7 @@ namespace AlleVia.SMAP.PartFinderLib
 					((DBDocument)doc2).DB_ReadAll(true);
 					foreach (PropValTwin tw in ((I_Document)doc2).Properties)
 					{
-						if (tw.SmapTyp == PROP_CLASS.VARIABLE)
+						if (tw.SmapTyp == PROP_CLASS.SMAPVAR)
 						{
 							// Variable properties get their current CAD value converted from SI
 							// into the property's unit and format. Any failure keeps the empty

@@ -98,7 +98,7 @@ namespace AlleVia.SMAP.PartFinderLib
             // 
             // langRes1
             // 
-            this.langRes1.SetLRSable(this.vlValidator, AlleVia.Common.LRSOption.Lrsable);
+            this.langRes1.SetLRSable(this.vlValidator, AlleVia.Common.LRSOption.LRSable);
             this.langRes1.ControlClass = "EditVariant";
             this.langRes1.Namespace = "";
             this.langRes1.Parent = this;
@@ -123,7 +123,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.btnOK.ColorTable = DevComponents.DotNetBar.eButtonColor.OrangeWithBackground;
             this.btnOK.Font = new System.Drawing.Font("Tahoma", 8.25F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)238));
             this.btnOK.Location = new System.Drawing.Point(99, 10);
-            this.langRes1.SetLRSable(this.btnOK, AlleVia.Common.LRSOption.Lrsable);
+            this.langRes1.SetLRSable(this.btnOK, AlleVia.Common.LRSOption.LRSable);
             this.btnOK.Name = "btnOK";
             this.btnOK.Size = new System.Drawing.Size(128, 28);
             this.btnOK.Style = DevComponents.DotNetBar.eDotNetBarStyle.Windows7;
@@ -138,7 +138,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.pnlMain.Dock = System.Windows.Forms.DockStyle.Fill;
             this.pnlMain.Font = new System.Drawing.Font("Tahoma", 8.25F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)238));
             this.pnlMain.Location = new System.Drawing.Point(5, 29);
-            this.langRes1.SetLRSable(this.pnlMain, AlleVia.Common.LRSOption.Lrsable);
+            this.langRes1.SetLRSable(this.pnlMain, AlleVia.Common.LRSOption.LRSable);
             this.pnlMain.Name = "pnlMain";
             this.pnlMain.Size = new System.Drawing.Size(240, 121);
             this.pnlMain.TabIndex = 0;
@@ -175,7 +175,7 @@ namespace AlleVia.SMAP.PartFinderLib
             // 
             this.evsVariant.DataSetName = "EditVariantSet";
             this.evsVariant.Locale = new System.Globalization.CultureInfo("en-US");
-            this.langRes1.SetLRSable(this.evsVariant, AlleVia.Common.LRSOption.Lrsable);
+            this.langRes1.SetLRSable(this.evsVariant, AlleVia.Common.LRSOption.LRSable);
             this.evsVariant.SchemaSerializationMode = System.Data.SchemaSerializationMode.IncludeSchema;
             // 
             // RibbonMainC1
@@ -219,7 +219,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.btnHelp.ButtonStyle = DevComponents.DotNetBar.eButtonStyle.ImageAndText;
             this.btnHelp.ImageFixedSize = new System.Drawing.Size(16, 16);
             this.btnHelp.ItemAlignment = DevComponents.DotNetBar.eItemAlignment.Far;
-            this.langRes1.SetLRSable(this.btnHelp, AlleVia.Common.LRSOption.Lrsable);
+            this.langRes1.SetLRSable(this.btnHelp, AlleVia.Common.LRSOption.LRSable);
             this.btnHelp.Name = "btnHelp";
             this.btnHelp.Shortcuts.Add(DevComponents.DotNetBar.eShortcut.F1);
             this.btnHelp.Tooltip = "Open the help file";
@@ -234,7 +234,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow;
             this.FormType = Common.UserInterfaces.Controls.FormC.eFormType.Tool;
             this.HelpKeyword = "PartFinder_Overview.htm";
-            this.langRes1.SetLRSable(this, AlleVia.Common.LRSOption.Lrsable);
+            this.langRes1.SetLRSable(this, AlleVia.Common.LRSOption.LRSable);
             this.MaximizeBox = false;
             this.MaximumSize = new System.Drawing.Size(1000, 800);
             this.MinimumSize = new System.Drawing.Size(250, 155);
@@ -277,7 +277,7 @@ namespace AlleVia.SMAP.PartFinderLib
                 var L = new List<(int ID, string Prop, string Val, string Unit)>();
                 // Only VAR_CHAR properties become rows. A null doc throws here.
                 foreach (Base.PropValTwin V in doc.Properties)
-                    if (V.SmapTyp == Common.Streams.PROP_CLASS.VAR_CHAR)
+                    if (V.SmapTyp == Common.Streams.PROP_CLASS.SMAPVAR)
                     {
                         var PD = (Document.SMAPPropDef)SMAP.Document.DBCache.CatProp[doc.ID_Cat, V.Id_prop];
                         string Unit = PD.GetStrUnit();

@@ -1800,11 +1800,11 @@ namespace AlleVia.SMAP.PartFinderLib
             Language lng = vpm.CategoryContainer.GetDefaultLanguage();
             // The default language comes from the category, then from the part, and finally from
             // the UI language.
-            if (lng == Language.NotDefined)
+            if (lng == Language.Default)
             {
                 lng = vpm.PartContainer.GetDefaultLanguage();
             }
-            if (lng == Language.NotDefined)
+            if (lng == Language.Default)
             {
                 lng = LocalLRS.Lang;
             }

@@ -1609,7 +1609,7 @@ namespace AlleVia.SMAP.PFCOM
                     Convert.ToString(v.numVal[0], CultureInfo.InvariantCulture),
                     Convert.ToString(v.numVal[1], CultureInfo.InvariantCulture),
                     Convert.ToString((int)v.SmapTyp, CultureInfo.InvariantCulture),
-                    (v.SmapTyp == PROP_CLASS.UserDef) ? DBCache.CatProp[doc.ID_Cat, v.Id_prop].Variable : string.Empty
+                    (v.SmapTyp == PROP_CLASS.SMAPVAR) ? DBCache.CatProp[doc.ID_Cat, v.Id_prop].Variable : string.Empty
                 };
                 propAll.Add(props);
             }
@@ -1648,7 +1648,7 @@ namespace AlleVia.SMAP.PFCOM
             try
             {
                 info.Read(FileServer.DownloadForRead( path), true, false, false);
-                if (info.nStreamType != STREAM_TYPE.SMAP_STREAM_TYPE_SINGLE)
+                if (info.nStreamType != STREAM_TYPE.SINGLE_STREAM)
                     return TC_RESULT.NO_STREAM;
             }
             catch(Exception ex)
@@ -1712,9 +1712,9 @@ namespace AlleVia.SMAP.PFCOM
                 info.Read(FileServer.DownloadForRead(FullFilePath), true, true, false);
                 switch (info.nStreamType)
                 {
-                    case STREAM_TYPE.SMAP_STREAM_TYPE_SINGLE:
+                    case STREAM_TYPE.SINGLE_STREAM:
                         return SP_RESULT.GENERATED_PART;
-                    case STREAM_TYPE.SMAP_STREAM_TYPE_MULTI:
+                    case STREAM_TYPE.MULTI:
                         return SP_RESULT.MULTI_PART;
                     default:
                         return SP_RESULT.NOT_STANDARD;
@@ -1794,7 +1794,7 @@ namespace AlleVia.SMAP.PFCOM
                                    ref string guidCustom)
         {
             EnsureDBConnection();
-            return DataGuide.dg.AssignPropGUID(strName, PROP_CLASS.Custom, ref guidCustom);
+            return DataGuide.dg.AssignPropGUID(strName, PROP_CLASS.CUSTOM, ref guidCustom);
         }
 
         /// <summary>

@@ -116,9 +116,9 @@ namespace AlleVia.StdParts.QuickDBLoader
 							errorMsg = LocalLRS.GetStr("dblLanguageArgumentParse", "#Language argument cannot be parsed.");
 							return (int)ID_QDBLOADER_CLASS_START_ERROR_DETAILS.LANGUAGE_PARSE;
 						}
-						// Accepts only the inclusive range from ENGLISH to SLOVENIAN, so it
+						// Accepts only the inclusive range from English to SLOVENIAN, so it
 						// depends on the numeric order of Language.
-						if(langVal < (int)Language.ENGLISH || langVal > (int)Language.SLOVENIAN)
+						if(langVal < (int)Language.English || langVal > (int)Language.SLOVENIAN)
 						{
 							errorMsg = string.Format(LocalLRS.GetStr("dblLanguageArgumentValue", "#Provided language command line argument value '{0}' is not valid."), langVal);
 							return (int)ID_QDBLOADER_CLASS_START_ERROR_DETAILS.LANGUAGE_VALUE;

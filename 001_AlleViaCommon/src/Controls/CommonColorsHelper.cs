@@ -6,7 +6,6 @@ namespace AlleVia.Common.Controls
     using System.Collections.Generic;
     using System.Drawing;
     using System.Linq;
-    using AlleVia.Controls;
 
     /// <summary>
     /// Lazily built lookup tables for named colours; every public member calls Load first, so the

@@ -46,7 +46,7 @@ namespace AlleVia.SMAP.Base
 				// name makes Add throw.
 				for (i = 1; i <= PDMCad.CADMaster.GetCadIDMaximum() - 1; i++)
 				{
-					xList.Add(GetCadName((CAD_ID)i, Language.enu).ToUpper(), (CAD_ID)i);
+					xList.Add(GetCadName((CAD_ID)i, Language.English).ToUpper(), (CAD_ID)i);
 				}
 				return xList;
 			}
@@ -58,7 +58,7 @@ namespace AlleVia.SMAP.Base
 				// FILE_ID values 1 to 8 are listed; the same bound is used in GetStdPropIDByName.
 				for (i = 1; i <= 8; i++)
 				{
-					xList.Add(GetStdName((FILE_ID)i, Language.enu).ToUpper(), (FILE_ID)i);
+					xList.Add(GetStdName((FILE_ID)i, Language.English).ToUpper(), (FILE_ID)i);
 				}
 				return xList;
 			}
@@ -69,7 +69,7 @@ namespace AlleVia.SMAP.Base
 				{
 					// On any lookup failure the enum member name itself is returned, so callers
 					// always get a non-null string.
-					return LocalLRS.GetStr(fid.ToString(), null, Language.lrm);
+					return LocalLRS.GetStr(fid.ToString(), null, Language.Default);
 				}
 				catch
 				{
@@ -93,7 +93,7 @@ namespace AlleVia.SMAP.Base
 			{
 				try
 				{
-					return LocalLRS.GetStr(cid.ToString(), null, Language.lrm);
+					return LocalLRS.GetStr(cid.ToString(), null, Language.Default);
 				}
 				catch
 				{

@@ -182,8 +182,8 @@ namespace AlleVia.SMAP.Controls {
             /// </summary>
             public PropInfoEventArgs (int row) {
                 this.mRow = row;
-                mKey.UnitClass = UNIT_CLASS.UC_NONE;
-                mKey.Unit = UNIT.UN_NONE;
+                mKey.UnitClass = UNIT_CLASS.uccNone;
+                mKey.Unit = UNIT.NONE;
             }
 
             public int Row => mRow;

@@ -773,7 +773,7 @@ namespace AlleVia.SMAP.Controls
 				{
 					mDocChars.Add( doc.ID, new Dictionary<string, string>(StringComparer.InvariantCultureIgnoreCase) );
 					foreach (PropValTwin pvt in doc.Properties)
-						if (pvt.SmapTyp == Common.Streams.PROP_CLASS.Text_Char)
+						if (pvt.SmapTyp == Common.Streams.PROP_CLASS.TEXT)
 							mDocChars[doc.ID].Add(pvt.Name, pvt.strVal);
 				}
 			}

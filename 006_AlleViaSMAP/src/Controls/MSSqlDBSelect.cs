@@ -419,12 +419,12 @@ namespace AlleVia.SMAP.Controls
 						// English becomes the default.
 						var lang = new ArrSupportedLanguages();
 						lang.Add((Language)BaseSettings.Language);
-						if (!lang.Contains(Language.LANGUAGE_ENGLISH))
+						if (!lang.Contains(Language.English))
 						{
-							lang.Add(Language.LANGUAGE_ENGLISH);
+							lang.Add(Language.English);
 						}
 						// set selectable languages:
-						Settings.DefaultLanguage = Language.LANGUAGE_ENGLISH;
+						Settings.DefaultLanguage = Language.English;
 						Settings.SupportedLanguages = lang;
 						SetLanguages(lang, Settings.DefaultLanguage);
 					}

@@ -65,7 +65,7 @@ namespace AlleVia.SMAP.Controls
 			//
 			this.lblDbs.BackgroundStyle.CornerType = DevComponents.DotNetBar.eCornerType.Square;
 			this.lblDbs.Location = new System.Drawing.Point(16, 210);
-			this.langRes1.SetLRSable(this.lblDbs, AlleVia.Common.LRSOption.ALL);
+			this.langRes1.SetLRSable(this.lblDbs, AlleVia.Common.LRSOption.All);
 			this.lblDbs.Size = new System.Drawing.Size(46, 16);
 			this.lblDbs.TabIndex = 10;
 			this.lblDbs.Text = "Schemas";
@@ -74,7 +74,7 @@ namespace AlleVia.SMAP.Controls
 			//flexDbs
 			//
 			this.flexDbs.Location = new System.Drawing.Point(12, 227);
-			this.langRes1.SetLRSable(this.flexDbs, AlleVia.Common.LRSOption.ALL);
+			this.langRes1.SetLRSable(this.flexDbs, AlleVia.Common.LRSOption.All);
 			this.flexDbs.Rows.Count = 10;
 			this.flexDbs.Rows.DefaultSize = 20;
 			this.flexDbs.Rows.Fixed = 0;
@@ -85,7 +85,7 @@ namespace AlleVia.SMAP.Controls
 			//
 			//tlbMain
 			//
-			this.langRes1.SetLRSable(this.tlbMain, AlleVia.Common.LRSOption.ALL);
+			this.langRes1.SetLRSable(this.tlbMain, AlleVia.Common.LRSOption.All);
 			this.tlbMain.Size = new System.Drawing.Size(380, 26);
 			
 			//
@@ -111,13 +111,13 @@ namespace AlleVia.SMAP.Controls
 			//
 			this.txtDB.Border.Class = "TextBoxBorder";
 			this.txtDB.Border.CornerType = DevComponents.DotNetBar.eCornerType.Square;
-			this.langRes1.SetLRSable(this.txtDB, AlleVia.Common.LRSOption.ALL);
+			this.langRes1.SetLRSable(this.txtDB, AlleVia.Common.LRSOption.All);
 			
 			//
 			//lblWorkingDB
 			//
 			this.lblWorkingDB.BackgroundStyle.CornerType = DevComponents.DotNetBar.eCornerType.Square;
-			this.langRes1.SetLRSable(this.lblWorkingDB, AlleVia.Common.LRSOption.ALL);
+			this.langRes1.SetLRSable(this.lblWorkingDB, AlleVia.Common.LRSOption.All);
 			this.lblWorkingDB.Size = new System.Drawing.Size(83, 16);
 			this.lblWorkingDB.Text = "Working schema";
 			
@@ -131,7 +131,7 @@ namespace AlleVia.SMAP.Controls
 			//
 			//brpUGS
 			//
-			this.langRes1.SetLRSable(this.brpUGS, AlleVia.Common.LRSOption.ALL);
+			this.langRes1.SetLRSable(this.brpUGS, AlleVia.Common.LRSOption.All);
 			this.brpUGS.TabIndex = 7;
 			// 
 			// langRes1

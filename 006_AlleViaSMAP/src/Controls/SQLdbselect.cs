@@ -432,7 +432,7 @@ namespace AlleVia.SMAP.Controls
 			string stPw = null;
 
 			fr.Icon = FindForm().Icon;
-			fr.Description = string.Format(LocalLRS.GetStr("dbCannotConnectSrv2", null, AlleVia.Common.Language.SystemMessage), "\r\n\r\n");
+			fr.Description = string.Format(LocalLRS.GetStr("dbCannotConnectSrv2", null, AlleVia.Common.Language.Default), "\r\n\r\n");
 
 			if (fr.ShowDialog() == DialogResult.OK)
 			{

@@ -202,7 +202,7 @@ namespace AlleVia.SMAP.Controls
                                 else
                                 { // нету такого добавить
 
-                                    tn = new CatNode(aStr[j], "", -1, "", NORM_ID.Main, CATALOG_ID.Main, 0);
+                                    tn = new CatNode(aStr[j], "", -1, "", NORM_ID.EMPTY, CATALOG_ID.Main, 0);
                                     tn.TopBranch = BMK.CatBmk[k].UpPath;
 
                                     // добавить и сохранить
@@ -258,7 +258,7 @@ namespace AlleVia.SMAP.Controls
 
                             }
 
-                            tn1 = new CatNode(CatVerAlias.GetVersionNodeText(rw.aGUID, (int)rw.SortVersion, true), "", -1, "", NORM_ID.Main, CATALOG_ID.Main, 0);
+                            tn1 = new CatNode(CatVerAlias.GetVersionNodeText(rw.aGUID, (int)rw.SortVersion, true), "", -1, "", NORM_ID.EMPTY, CATALOG_ID.Main, 0);
                             ptn1.Nodes.Add(tn1);
                             tn1.TopBranch = BMK.CatBmk[k].UpPath;
                             m_PC.Add(tn1.Key, tn1);

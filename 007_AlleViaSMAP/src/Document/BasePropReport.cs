@@ -402,7 +402,7 @@ namespace AlleVia.SMAP.Document
                             }
                         }
                         // Enum Nesmi mit decimalni cast
-                        else if (P.SmapType == PROP_CLASS.PROP_CLASS_ENUMERIC || P.SmapType == PROP_CLASS.PROP_CLASS_AUTODIST || P.SmapType == PROP_CLASS.PROP_CLASS_AUTOINT)
+                        else if (P.SmapType == PROP_CLASS.COMBO || P.SmapType == PROP_CLASS.PROP_CLASS_AUTODIST || P.SmapType == PROP_CLASS.PROP_CLASS_AUTOINT)
                         {
                             if (P.UnitClass == UNIT_CLASS.UNIT_CLASS_ENUM)
                             {
@@ -428,12 +428,12 @@ namespace AlleVia.SMAP.Document
         /// </summary>
         public static bool IsNumericProp(I_Property P)
         {
-            return P.SmapType == PROP_CLASS.PROP_CLASS_FLOAT || P.SmapType == PROP_CLASS.PROP_CLASS_INTEGER || P.SmapType == PROP_CLASS.PROP_CLASS_HEX || ((P.SmapType == PROP_CLASS.PROP_CLASS_AUTOINT | P.SmapType == PROP_CLASS.PROP_CLASS_AUTODIST) && P.UnitClass == UNIT_CLASS.UNIT_CLASS_RAW);
+            return P.SmapType == PROP_CLASS.PC_DOUBLE || P.SmapType == PROP_CLASS.PC_INTEGER || P.SmapType == PROP_CLASS.PROP_CLASS_HEX || ((P.SmapType == PROP_CLASS.PROP_CLASS_AUTOINT | P.SmapType == PROP_CLASS.PROP_CLASS_AUTODIST) && P.UnitClass == UNIT_CLASS.uccNone);
         }
 
         public static bool IsIntervalProp(I_Property P)
         {
-            return P.SmapType == PROP_CLASS.PROP_CLASS_FLOAT;
+            return P.SmapType == PROP_CLASS.PC_DOUBLE;
         }
         #endregion
 

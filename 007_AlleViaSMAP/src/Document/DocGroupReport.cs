@@ -370,7 +370,7 @@ namespace AlleVia.SMAP.Document
                         if (bpr.DisplayUnits)
                         {
                             // ED 22.2.07 urceni zda je prop display s jednotkama ci ne
-                            if (PVT.SmapTyp == PROP_CLASS.PROP_CLASS_HEX || PVT.SmapTyp == PROP_CLASS.PROP_CLASS_FLOAT || PVT.SmapTyp == PROP_CLASS.PROP_CLASS_INTEGER || PVT.SmapTyp == PROP_CLASS.PROP_CLASS_AUTOINT && PVT.unitclass == UNIT_CLASS.UNIT_CLASS_RAW)
+                            if (PVT.SmapTyp == PROP_CLASS.PROP_CLASS_HEX || PVT.SmapTyp == PROP_CLASS.PC_DOUBLE || PVT.SmapTyp == PROP_CLASS.PC_INTEGER || PVT.SmapTyp == PROP_CLASS.PROP_CLASS_AUTOINT && PVT.unitclass == UNIT_CLASS.uccNone)
                             {
                                 R[bpr.DataNoUnitColumn(PVT.Id_prop)] = PVT.strValForm;
                                 if (bpr.ContainsColName(GetNoUnitColName(PVT.Id_prop)))
@@ -384,10 +384,10 @@ namespace AlleVia.SMAP.Document
                                         // bare number.
                                         if (!UnitMan.IsNumStr(PVT.strValForm))
                                         {
-                                            if (P.Unit == UNIT.UNIT_USER_DEFINED)
+                                            if (P.Unit == UNIT.USER_UNIT)
                                                 unitStr = P.CustomUnit;
                                             else
-                                                unitStr = UnitMan.UnitToString(((I_Property)P).UnitClass, P.Unit, Language.LANGUAGE_CZECH);
+                                                unitStr = UnitMan.UnitToString(((I_Property)P).UnitClass, P.Unit, Language.Czech);
                                         }
 
                                         // An empty unit string gives false in the numeric flag

@@ -240,7 +240,7 @@ namespace AlleVia.SMAP.Document
 			try
 			{
 				// Try to split SMAPInfo
-				if (si.nStreamType == STREAM_TYPE.SMAP3D)
+				if (si.nStreamType == STREAM_TYPE.MULTI)
 				{
 					try
 					{
@@ -450,7 +450,7 @@ namespace AlleVia.SMAP.Document
 							var docNumber = "";
 							try
 							{
-								docNumber = pm.GetCad(CAD_ID.DOCUMENT_NUMBER);
+								docNumber = pm.GetCad(CAD_ID.CID_DOCNUM_CAD);
 							}
 							catch (Exception )
 							{
@@ -459,7 +459,7 @@ namespace AlleVia.SMAP.Document
 							var revNumber = "";
 							try
 							{
-								revNumber = pm.GetCad(CAD_ID.REVISION_NUMBER);
+								revNumber = pm.GetCad(CAD_ID.CID_DES_REVIS);
 							}
 							catch (Exception )
 							{
@@ -470,9 +470,9 @@ namespace AlleVia.SMAP.Document
 							if (cm.g_AssignDocNumRev(ref docNumber, ref revNumber))
 							{
 								if (docNumber != null)
-									pm.SetCad(CAD_ID.DOCUMENT_NUMBER, docNumber);
+									pm.SetCad(CAD_ID.CID_DOCNUM_CAD, docNumber);
 								if (revNumber != null)
-									pm.SetCad(CAD_ID.REVISION_NUMBER, revNumber);
+									pm.SetCad(CAD_ID.CID_DES_REVIS, revNumber);
 							}
 
 							// Copy File

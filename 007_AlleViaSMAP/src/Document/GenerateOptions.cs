@@ -32,7 +32,7 @@ namespace AlleVia.SMAP.Document
         /// <summary>
         /// Kept as a string so it serializes as text; cadType converts it back to CAD_TYPE.
         /// </summary>
-        private string m_cadName = CadServer.CadToString(CAD_TYPE.CAD_SolidEdge);
+        private string m_cadName = CadServer.CadToString(CAD_TYPE.UCCT_SOLIDEDGE);
 
         private bool m_fileOverwriteMulti;
         private string m_fileMultiNumberSeparator = "_";
@@ -162,7 +162,7 @@ namespace AlleVia.SMAP.Document
             }
         }
         /// <summary>
-        /// String term of CAD name, defaults to CadServer.CadToString(CAD_TYPE.CAD_SolidEdge)
+        /// String term of CAD name, defaults to CadServer.CadToString(CAD_TYPE.UCCT_SOLIDEDGE)
         /// 
         /// </summary>
         [Category("CAD")]

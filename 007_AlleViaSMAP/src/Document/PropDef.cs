@@ -301,9 +301,9 @@ namespace AlleVia.SMAP.Document
         #region Constructors
         public SMAPPropDef()
         {
-			m_Unit = UNIT.GEN_NO_UNIT;
+			m_Unit = UNIT.NONE;
 
-			m_UnitClass = UNIT_CLASS.DNONE;
+			m_UnitClass = UNIT_CLASS.uccNone;
 			Variable	= "#";
             					
 			id_cat		= -2;
@@ -356,10 +356,10 @@ namespace AlleVia.SMAP.Document
         public string GetStrUnit()
         {
             //maneja la unidad customizada
-            if(this.UnitClass == AlleVia.Common.Streams.UNIT_CLASS.CUSTOM )
+            if(this.UnitClass == AlleVia.Common.Streams.UNIT_CLASS.UC_USER )
 				return CustomUnit;
             else
-				return UnitMan.UnitToString(this.UnitClass , this.Unit, Language.DEFAULT);
+				return UnitMan.UnitToString(this.UnitClass , this.Unit, Language.Default);
         }
 
         /// <summary>

@@ -94,7 +94,7 @@ namespace AlleVia.SMAP.Document
                         // receive a row.
                         pv.Name = "[" + pv.Id_prop.ToString() + "]";
                         pv.SmapTyp = 0;
-                        pv.unitclass = Common.Streams.UNIT_CLASS.U_UNKNOWN;
+                        pv.unitclass = Common.Streams.UNIT_CLASS.UC_UNDEFINED;
                     }
                     if( pv.SmapTyp == SClass.SMAP_DOCUMENT_DATE
                         | pv.SmapTyp == SClass.SMAP_DOCUMENT_TIME )
@@ -398,7 +398,7 @@ namespace AlleVia.SMAP.Document
         {
             switch (ct)
             {
-                case CAD_TYPE.CAD_SOLID_EDGE:
+                case CAD_TYPE.UCCT_SOLIDEDGE:
                     return SolidEdgeProps;
                 case CAD_TYPE.CAD_INVENTOR:
                     return InventorProps;
@@ -412,7 +412,7 @@ namespace AlleVia.SMAP.Document
         {
             switch (ct)
             {
-                case CAD_TYPE.CAD_SOLID_EDGE:
+                case CAD_TYPE.UCCT_SOLIDEDGE:
                     return SolidEdgeCount;
                 case CAD_TYPE.CAD_INVENTOR:
                     return InventorCount;
@@ -478,12 +478,12 @@ namespace AlleVia.SMAP.Document
             switch (cid)
             {
                 case CAD_ID.CID_NONE:
-                    return CAD_TYPE.CAD_TYPE_NONE;
+                    return CAD_TYPE.UCCT_EMPTY;
                 case CAD_ID.CID_DOCNUM_CAD:
                 case CAD_ID.CID_NAME1:
                 case CAD_ID.CID_DES_REVIS:
                 case CAD_ID.CID_PART_NUM1:
-                    return CAD_TYPE.CAD_SOLID_EDGE;
+                    return CAD_TYPE.UCCT_SOLIDEDGE;
                 default:
                     // Only the four CAD IDs listed above are recognised; every other ID throws,
                     // including the extra IDs used for Inventor.

@@ -214,7 +214,7 @@ namespace AlleVia.SMAP.Document
         {
             // Zero or negative unit classes count as general, so such properties match and save
             // the same way.
-            return prop.UnitClass <= 0 ? UNIT_CLASS.UC_GENERAL : prop.UnitClass;
+            return prop.UnitClass <= 0 ? UNIT_CLASS.LENTEXT : prop.UnitClass;
         }
 
         public static string GetPropCustomUnit(I_SMAPProperty prop)

@@ -73,7 +73,7 @@ namespace AlleVia.SMAP.Document
 			// Fixed columns that carry the tree position which the enumerator reports for each
 			// row.
 			this.AddFixedCol(COLUMN_LEVEL_NAME, typeof(int)).Caption =
-				LocalLRS.GetStr("strLevel", null, AlleVia.Common.Language.LANG_DEFAULT);
+				LocalLRS.GetStr("strLevel", null, AlleVia.Common.Language.Default);
 			this.AddFixedCol(COLUMN_BRANCH_KEY_NAME, typeof(string));
 			this.AddFixedCol(COLUMN_HAS_INTERPART_LINK_NAME, typeof(bool));
 			this.AddFixedCol(COLUMN_PIP_TYPE_NAME, typeof(int));

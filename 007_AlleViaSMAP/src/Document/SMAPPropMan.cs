@@ -57,7 +57,7 @@ namespace AlleVia.SMAP.Document
 			{
 				case PROP_CLASS.PC_INTEGER:
 				case PROP_CLASS.PC_DOUBLE:
-				case PROP_CLASS.PC_INTERVAL:
+				case PROP_CLASS.PROP_PARM:
 				case PROP_CLASS.PC_SMAP_GENERAL:
 				case PROP_CLASS.PC_SMAP_TIMESTAMP:
 				case PROP_CLASS.PC_MANAG_SMAP:

@@ -15,7 +15,7 @@ namespace AlleVia.SMAP.Document
 		/// A loadable SMAP value that carries its property class, unit class and unit. Display text
 		/// is parsed and formatted through UnitMan.
 		/// </summary>
-		public PROP_CLASS PropClass = PROP_CLASS.PC_UNDEFINED;
+		public PROP_CLASS PropClass = PROP_CLASS.PROP_NONE;
 		public UNIT_CLASS UnitClass = UNIT_CLASS.UC_UNDEFINED;
 		public UNIT Unit;
 		public string CustomUnit = "";
@@ -74,7 +74,7 @@ namespace AlleVia.SMAP.Document
 				else if (value == "-")
 				{
 					// "-" means a unitless count, stored as an integer number of pieces.
-					UnitClass = UNIT_CLASS.UC_INTEGER;
+					UnitClass = UNIT_CLASS.COUNTER;
 					Unit = UNIT.PIECE;
 				}
 				else
@@ -87,7 +87,7 @@ namespace AlleVia.SMAP.Document
 					{
 						{
 							Unit = UNIT.USER_UNIT;
-							UnitClass = UNIT_CLASS.UC_DEFINED_BY_USER;
+							UnitClass = UNIT_CLASS.UC_USER;
 						}
 					}
 
@@ -102,7 +102,7 @@ namespace AlleVia.SMAP.Document
 			}
 			get
 			{
-				if (UnitClass == UNIT_CLASS.UC_DEFINED_BY_USER)
+				if (UnitClass == UNIT_CLASS.UC_USER)
 				{
 					return CustomUnit;
 				}
@@ -143,7 +143,7 @@ namespace AlleVia.SMAP.Document
 							StrVal = value;
 						}
 						break;
-					case PROP_CLASS.PC_INTERVAL:
+					case PROP_CLASS.PROP_PARM:
 						var o = new SmapInterval(value);
 						// Comparing with NaN using == is always false, so this check never throws.
 						if (o.LBound == double.NaN | o.UBound == double.NaN)
@@ -161,7 +161,7 @@ namespace AlleVia.SMAP.Document
 			{
 				switch (PropClass)
 				{
-					case PROP_CLASS.PC_UNDEFINED:
+					case PROP_CLASS.PROP_NONE:
 						return "";
 					case PROP_CLASS.PC_INTEGER:
 					case PROP_CLASS.PC_DOUBLE:
@@ -187,7 +187,7 @@ namespace AlleVia.SMAP.Document
 						{
 							return UnitMan.ValueToString(objValue, UnitClass, Unit, ValFormat);
 						}
-					case PROP_CLASS.PC_INTERVAL:
+					case PROP_CLASS.PROP_PARM:
 						// Interval text of three or more characters is shown as stored. Shorter
 						// text is rebuilt from the two stored bounds in the current unit.
 						if (Strings.Len(StrVal) >= 3)
@@ -301,13 +301,13 @@ namespace AlleVia.SMAP.Document
 				VAR_TYPE vt = VarType;
 				switch (vt)
 				{
-					case VAR_TYPE.DOUBLE:
+					case VAR_TYPE.VT_R4:
 						return DBL;
-					case VAR_TYPE.STRING:
+					case VAR_TYPE.VT_BSTR:
 						return STR;
 					case VAR_TYPE.BOOLEAN:
 						return BOOL;
-					case VAR_TYPE.DATE:
+					case VAR_TYPE.VT_DATE:
 						return DAT;
 					default:
 						return null;
@@ -323,16 +323,16 @@ namespace AlleVia.SMAP.Document
 					vt = VarType;
 					switch (vt)
 					{
-						case VAR_TYPE.DOUBLE:
+						case VAR_TYPE.VT_R4:
 							DBL = Convert.ToDouble(value);
 							break;
-						case VAR_TYPE.STRING:
+						case VAR_TYPE.VT_BSTR:
 							STR = Convert.ToString(value);
 							break;
 						case VAR_TYPE.BOOLEAN:
 							BOOL = Convert.ToBoolean(value);
 							break;
-						case VAR_TYPE.DATE:
+						case VAR_TYPE.VT_DATE:
 							DAT = Convert.ToDateTime(value);
 							break;
 						default:

@@ -246,7 +246,7 @@ namespace AlleVia.SMAP.Document
 				}
 
 			}
-			smapInfo.nStreamType = STREAM_TYPE.Doc;
+			smapInfo.nStreamType = STREAM_TYPE.SINGLE_STREAM;
 			smapInfo.strStreamFilePath = this.FilePath;
 			smapInfo.ss.SD.nPriority = PriorityID;
 			smapInfo.ss.SD.guidPart = this.GUIDVer.GUID;
@@ -277,9 +277,9 @@ namespace AlleVia.SMAP.Document
 				index = -1;
 				switch (itemprop.SmapTyp)
 				{
-					case PROP_CLASS.String:
-					case PROP_CLASS.Numeric:
-					case PROP_CLASS.Interval:
+					case PROP_CLASS.TEXT:
+					case PROP_CLASS.PC_DOUBLE:
+					case PROP_CLASS.PROP_PARM:
 
 						//search sotred index smaller chance of mestmatch
 						for (int index2 = 0; index2 <= smapInfo.pm.pds.Type.Count - 1; index2++)
@@ -317,7 +317,7 @@ namespace AlleVia.SMAP.Document
 							}
 
 							// An interval keeps its second bound in value slot 1.
-							if (itemprop.SmapTyp == PROP_CLASS.Interval)
+							if (itemprop.SmapTyp == PROP_CLASS.PROP_PARM)
 							{
 								smapInfo.pm.AddVal(0, index, 1, itemprop.numVal[1], itemprop.strVal, itemprop.ValFormat);
 							}

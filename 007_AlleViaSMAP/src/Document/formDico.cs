@@ -988,8 +988,8 @@ namespace AlleVia.SMAP.Document
                         int Iterator = 0;
                         foreach (PropValTwin p in sd.Properties)
                         {
-                            if ((p.SmapTyp == PROP_CLASS.propDefined || (p.SmapTyp == PROP_CLASS.propCustom)) ||
-                                (p.SmapTyp == PROP_CLASS.propCommon))
+                            if ((p.SmapTyp == PROP_CLASS.STANDARD || (p.SmapTyp == PROP_CLASS.CUSTOM)) ||
+                                (p.SmapTyp == PROP_CLASS.CAD))
                             {
                                 bool update = true;
 
@@ -1006,7 +1006,7 @@ namespace AlleVia.SMAP.Document
                                 {
                                     switch (p.SmapTyp)
                                     {
-                                        case PROP_CLASS.propDefined:
+                                        case PROP_CLASS.STANDARD:
                                             Info_temp.gs.gds.Props.AddPropsRow(
                                                 Iterator,
                                                 sd.iVariant,
@@ -1015,7 +1015,7 @@ namespace AlleVia.SMAP.Document
                                                 "",
                                                 p.strVal);
                                             break;
-                                        case PROP_CLASS.propCustom:
+                                        case PROP_CLASS.CUSTOM:
                                             Info_temp.gs.gds.Props.AddPropsRow(
                                                 Iterator,
                                                 sd.iVariant,
@@ -1024,7 +1024,7 @@ namespace AlleVia.SMAP.Document
                                                 p.Name,
                                                 p.strVal);
                                             break;
-                                        case PROP_CLASS.propCommon:
+                                        case PROP_CLASS.CAD:
                                             // Common CAD properties are stored in the file with an
                                             // offset relative to CADPropsStartID, so the database
                                             // ID is converted back before writing.

@@ -454,7 +454,7 @@ namespace AlleVia.SMAP.GUIDS
 			if(ga == null)
 				return false;
 
-			return ga.AssignPropGUID(strName, PROP_CLASS.PROP_CUSTOM, ref guidCustom);
+			return ga.AssignPropGUID(strName, PROP_CLASS.CUSTOM, ref guidCustom);
 		}
 
 		public bool AssignDocGUID(string strPath, ref string guidDoc)
@@ -481,7 +481,7 @@ namespace AlleVia.SMAP.GUIDS
 		{
 			if(ga == null)
 				return false;
-			if(nPropClass == PROP_CLASS.PROP_PROC)
+			if(nPropClass == PROP_CLASS.PROCESS)
 			{
 				if(htProcProp.Contains(strName))
 				{

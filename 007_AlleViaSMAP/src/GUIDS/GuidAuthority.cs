@@ -222,7 +222,7 @@ namespace AlleVia.SMAP.GUIDS
 				si.stream.SH.guidCat=tempGUID;
 				switch(si.nStreamType)
 				{
-					case STREAM_TYPE.SINGLE:
+					case STREAM_TYPE.SINGLE_STREAM:
 					{
 						tempGUID=si.ss.SD.guidPart;
 						GeneralBase.CheckGuid(ref tempGUID);
@@ -254,7 +254,7 @@ namespace AlleVia.SMAP.GUIDS
 			{
 				// Errors and fatal messages propagate to the caller. Lesser ones are logged and
 				// end the run with false, leaving any GUIDs already written in place.
-				if(gee.Severity == MSG.Type.ERR || gee.Severity == MSG.Type.FATAL) throw gee;
+				if(gee.Severity == MSG.Type.Error || gee.Severity == MSG.Type.FATAL) throw gee;
 				else 
 				{
 					DataGuide.lm.Log(gee, LogMan.LOG_MODE.ALL_INVOLVED);
@@ -282,13 +282,13 @@ namespace AlleVia.SMAP.GUIDS
 
 			if(GeneralBase.IsEmptyGuid(og))
 			{
-				if(gt != GUID_TYPE.DOC)
+				if(gt != GUID_TYPE.DOCUMENT)
 					DataGuide.lm.Log(new NewGuidException(gt, ng + "; " + err), LogMan.LOG_MODE.ALL_INVOLVED);
 			}
 			else
 			{
 				GuidMismatchException gm = new GuidMismatchException(gt, og + " " + LocalLRS.GetStr("guidChangedTo") + " " + ng + "; " + err);
-				if(gt != GUID_TYPE.DOC)
+				if(gt != GUID_TYPE.DOCUMENT)
 					DataGuide.lm.Log(gm, LogMan.LOG_MODE.ALL_INVOLVED);
 			}
 

@@ -117,7 +117,7 @@ namespace AlleVia.SMAP.GUIDS
         public NewGuidException(GUID_TYPE t, string det)
             : base(General.GUIDTypeToString(t) + ": " + det)
         {
-            Severity = MSG.Type.Info;
+            Severity = MSG.Type.Information;
         }
     } // class NewGuidException
 

@@ -130,7 +130,7 @@ namespace AlleVia.SMAP.GUIDS
             // Args[4] now holds either the assigned GUID or an error reply, which CheckEx
             // interprets.
             guidCat = Args[4].ToString();
-            return CheckEx(ret, guidCat, GUID_TYPE.Category);
+            return CheckEx(ret, guidCat, GUID_TYPE.CATEGORY);
         }
 
         public override bool AssignCharGUID(PropertyDataSet.LangDataTable lang, int iProp, PROP_CLASS nPropClass, UNIT_CLASS nUnitClass, ref string guidChar)
@@ -152,7 +152,7 @@ namespace AlleVia.SMAP.GUIDS
             object[] Args = { arStr, arInt, nPropClass, nUnitClass, guidChar };
             ret = pfc.GetType().InvokeMember("AssignCharGUID", BindingFlags.InvokeMethod, null, pfc, Args,new[] { ParameterModifier1 }, null, null);
             guidChar = Args[4].ToString();
-            return CheckEx(ret, guidChar, GUID_TYPE.CharacteristicGuid);
+            return CheckEx(ret, guidChar, GUID_TYPE.CHARACTERISTIC);
         }
 
         public override bool AssignPropGUID(string strName, PROP_CLASS nPropClass, ref string guidProp)
@@ -167,7 +167,7 @@ namespace AlleVia.SMAP.GUIDS
             ret = pfc.GetType().InvokeMember("AssignPropGUID", System.Reflection.BindingFlags.InvokeMethod, null, pfc, Args,new[] { ParameterModifier1 }, null, null);
             guidProp = Args[2].ToString();
 
-            return CheckEx(ret, guidProp, GUID_TYPE.PropGuid);
+            return CheckEx(ret, guidProp, GUID_TYPE.PROPERTY);
         }
 
         public override bool AssignPartGUID(string guidCat, SmapVersion partVer, ref string guidPart)
@@ -183,7 +183,7 @@ namespace AlleVia.SMAP.GUIDS
             ret = pfc.GetType().InvokeMember("AssignPartGUID", System.Reflection.BindingFlags.InvokeMethod, null, pfc, Args,new[] { ParameterModifier1 }, null, null);
             guidPart = Args[2].ToString();
 
-            return CheckEx(ret, guidPart, GUID_TYPE.PartGuid);
+            return CheckEx(ret, guidPart, GUID_TYPE.PART);
         }
 
         public override bool AssignDocGUID(string strPath, ref string guidDoc)

@@ -12,7 +12,7 @@ using AlleVia.Common;
 using AlleVia.Common.UI;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Framework.Interop;
 
 namespace AlleVia.Base
 {

@@ -1,6 +1,6 @@
 using System;
 using System.Collections;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Framework.Interop;
 
 
 namespace AlleVia.Base

@@ -1,7 +1,7 @@
 using AlleVia.SMAP.Base;
 
 
-using SolidEdgeFramework;
+using SolidEdge.Framework.Interop;
 using System.Diagnostics;
 using System;
 using static System.Convert;

@@ -1,4 +1,4 @@
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Framework.Interop;
 using AlleVia.SMAP.Base;
 using System;
 using System.Data;
@@ -8,7 +8,7 @@ using System.Text;
 using System.Windows.Forms;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.Common;
-using Application = AlleVia.SolidEdge.Framework.Interop.Application;
+using Application = SolidEdge.Framework.Interop.Application;
 
 namespace AlleVia.Base
 {

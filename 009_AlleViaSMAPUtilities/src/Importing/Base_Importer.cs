@@ -196,7 +196,7 @@ namespace AlleVia.SMAP.Utilities.Importing
 				
 				// For CAD_TYPE_ACAD, names beginning with "~$" are left out. Other CAD types take
 				// every file the scan returns.
-				if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_TYPE_ACAD) {
+				if (Unicad.CADMaster.CADType == CAD_TYPE.AUTOCAD) {
                     foreach (string @file in recurseFls.Values) {
                         if (!FileServer.GetFileName(@file).StartsWith("~$") && !fls.ContainsKey(file)) {
                             fls.Add(file, file);

@@ -1083,7 +1083,7 @@ namespace AlleVia.SMAP.Utilities.Importing
                     bAssignedGUID = false;
                 }
 
-                if (s1.nStreamType == STREAM_TYPE.MULTI_PART)
+                if (s1.nStreamType == STREAM_TYPE.MULTI)
                 {//found multi part std file - we need to import it as
                     Category tAenc = null;
                     tAenc = this.RegisterCat(d.DisplayPath(), false, true,false);

@@ -982,7 +982,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			if (this.Report.CheckMyCatVer() == false)
 				return;
 			UpdateReport(false);
-			int idProp = this.er.DataSource.AddChar(UnitMan.UnitClassToString(UNIT_CLASS.characteristic), UnitMan.UnitToString(UNIT_CLASS.characteristic, UNIT.uid_Char, Language.English), "", false).idProp;
+			int idProp = this.er.DataSource.AddChar(UnitMan.UnitClassToString(UNIT_CLASS.uccDistance), UnitMan.UnitToString(UNIT_CLASS.uccDistance, UNIT.MM, Language.English), "", false).idProp;
 			this.RebindReport();
 			// Remove stays disabled until a property is selected again after the rebind.
 			this.cmdRemove.Enabled=false;
@@ -1122,11 +1122,11 @@ namespace AlleVia.SMAP.BulkPartAdder
 			switch (nPropClass)
 			{
 				// These are the removable classes. Any other selection disables Remove.
-				case PROP_CLASS.customOut:
-				case PROP_CLASS.customIn:
-				case PROP_CLASS.characteristicOut:
-				case PROP_CLASS.characteristic:
-				case PROP_CLASS.custom:
+				case PROP_CLASS.VARIABLE:
+				case PROP_CLASS.SMAPINT:
+				case PROP_CLASS.SMAPVAR:
+				case PROP_CLASS.SMAP:
+				case PROP_CLASS.CUSTOM:
 					this.cmdRemove.Enabled = true;
 					break;
 				default:
@@ -1142,10 +1142,10 @@ namespace AlleVia.SMAP.BulkPartAdder
 			// plain custom property does not.
 			switch ((PROP_CLASS)(short)this.fxgProps.SelectedProp._nPropClass)
 			{
-				case PROP_CLASS.customOut:
-				case PROP_CLASS.customIn:
-				case PROP_CLASS.characteristicOut:
-				case PROP_CLASS.characteristic:
+				case PROP_CLASS.VARIABLE:
+				case PROP_CLASS.SMAPINT:
+				case PROP_CLASS.SMAPVAR:
+				case PROP_CLASS.SMAP:
 					if (this.Report.CheckMyCatVer() == false)
 						return;
 					break;

@@ -175,7 +175,7 @@ public class EditPartGrid : C1FlexGrid, I_SingleLangConsumer
 				{
 					try
 					{
-						PROP_CLASS nPropClass = PROP_CLASS.UNKNOWN;
+						PROP_CLASS nPropClass = PROP_CLASS.PROP_NONE;
 						SingleLangEditSet.PropsRow p = er.FindPropByName(c.Name);
 						if (null == p) nPropClass = SingleLangEditReport.GetPropClass(c.Name);
 						else nPropClass = (PROP_CLASS)p._nPropClass;
@@ -200,7 +200,7 @@ public class EditPartGrid : C1FlexGrid, I_SingleLangConsumer
 					if (c.Visible)
 					{
 						c.Caption = LocalLRS.GetStr(c.Name);
-						c.Style = Styles[PROP_CLASS.UNKNOWN.ToString().ToUpper()];
+						c.Style = Styles[PROP_CLASS.PROP_NONE.ToString().ToUpper()];
 					}
 				}
 			}

@@ -73,11 +73,11 @@ namespace AlleVia.SMAP.BulkPartAdder {
 				switch (pSmapType) {
 					case PROP_CLASS.PROP_NONE:
 					case PROP_CLASS.PROP_SAP:
-					case PROP_CLASS.PROP_USER: {
+					case PROP_CLASS.SMAP: {
 						sKey += " (" + pUnitClass + ")";
 						break;
 					}
-					case PROP_CLASS.PROP_INFO: {
+					case PROP_CLASS.SMAPVAR: {
 						sKey += " (" + pUnitClass + ", " + LocalLRS.GetStr("strVariable") + ")";
 						break;
 					}
@@ -114,8 +114,8 @@ namespace AlleVia.SMAP.BulkPartAdder {
 				SortedList colList = new SortedList();
 				foreach (DictionaryEntry de in charsFromFile) {
 					I_Property p = (I_Property) de.Value;
-					if (p.SmapType == PROP_CLASS.PROP_USER || p.SmapType == PROP_CLASS.PROP_PARM
-						|| p.SmapType == PROP_CLASS.PROP_INFO) {
+					if (p.SmapType == PROP_CLASS.SMAP || p.SmapType == PROP_CLASS.PROP_PARM
+						|| p.SmapType == PROP_CLASS.SMAPVAR) {
 						((I_MultiLang)p).Lang = lang;
 						string sKey = GetCharKey(p);
 						// When two properties give the same key, the first one enumerated is kept.
@@ -188,8 +188,8 @@ namespace AlleVia.SMAP.BulkPartAdder {
 			try{
 				PROP_CLASS nPropClass = (PROP_CLASS)((short)this.SelectedProp._nPropClass);
 				switch (nPropClass) {
-					case PROP_CLASS.PROP_USER:
-					case PROP_CLASS.PROP_INFO:
+					case PROP_CLASS.SMAP:
+					case PROP_CLASS.SMAPVAR:
 					case PROP_CLASS.PROP_PARM: {
 						Cols["strUnitClass"].ComboList = UnitMan.AllUnitClassStrings();
 						UNIT_CLASS unitclass = UnitMan.UnitClassFromString(SelectedProp.strUnitClass);
@@ -255,8 +255,8 @@ namespace AlleVia.SMAP.BulkPartAdder {
 			this.Redraw = false;
 
 			DataView my = new DataView(er.Props);
-			my.RowFilter = "_nPropClass = " + ((short)PROP_CLASS.PROP_USER).ToString() + " OR _nPropClass = " + ((short)PROP_CLASS.PROP_PARM).ToString()
-				+ " OR _nPropClass = " + ((short)PROP_CLASS.PROP_INFO).ToString()
+			my.RowFilter = "_nPropClass = " + ((short)PROP_CLASS.SMAP).ToString() + " OR _nPropClass = " + ((short)PROP_CLASS.PROP_PARM).ToString()
+				+ " OR _nPropClass = " + ((short)PROP_CLASS.SMAPVAR).ToString()
 				+ " OR _nPropClass = " + ((short)PROP_CLASS.PROP_DEF).ToString()
 				+ " OR _nPropClass = " + ((short)PROP_CLASS.PROP_ULIMIT).ToString()
 				+ " OR _nPropClass = " + ((short)PROP_CLASS.PROP_MLIMIT).ToString();
@@ -374,8 +374,8 @@ namespace AlleVia.SMAP.BulkPartAdder {
 						//standard chars
 						PROP_CLASS nPropClass = (PROP_CLASS)((short)SelectedProp._nPropClass);
 						switch (nPropClass) {
-							case PROP_CLASS.PROP_USER:
-							case PROP_CLASS.PROP_INFO:
+							case PROP_CLASS.SMAP:
+							case PROP_CLASS.SMAPVAR:
 							case PROP_CLASS.PROP_PARM: {
 								Collection col = this.colDefCharsList;
 								SortedList slDefChars = (SortedList)col[er.Lang.ToString()];
@@ -396,7 +396,7 @@ namespace AlleVia.SMAP.BulkPartAdder {
 						}
 						string val = Convert.ToString(Rows[e.Row]["strVariable"]);
 						switch((short)SelectedProp._nPropClass) {
-							case (short)PROP_CLASS.PROP_INFO: {
+							case (short)PROP_CLASS.SMAPVAR: {
 								// A standard INFO characteristic must keep a variable, and any
 								// other class must have none.
 								e.Cancel = (val.Length == 0);
@@ -479,8 +479,8 @@ namespace AlleVia.SMAP.BulkPartAdder {
 						strLastPropName = Convert.ToString(Rows[e.Row][e.Col]);
 						PROP_CLASS nPropClass = (PROP_CLASS)((short)SelectedProp._nPropClass);
 						switch (nPropClass) {
-							case PROP_CLASS.PROP_USER:
-							case PROP_CLASS.PROP_INFO:
+							case PROP_CLASS.SMAP:
+							case PROP_CLASS.SMAPVAR:
 							case PROP_CLASS.PROP_PARM: {
 								// Original properties and standard characteristics keep their name
 								// and unit class. PROP_DEF rows are always editable, and every
@@ -502,14 +502,14 @@ namespace AlleVia.SMAP.BulkPartAdder {
 					case "strVariable": {
 						PROP_CLASS nPropClass = (PROP_CLASS)((short)SelectedProp._nPropClass);
 						switch (nPropClass) {
-							case PROP_CLASS.PROP_INFO: {
+							case PROP_CLASS.SMAPVAR: {
 								// An INFO variable is editable only when the report's
 								// CheckMyCatVer() passes.
 								e.Cancel = !Report.CheckMyCatVer();
 								break;
 							}
 							case PROP_CLASS.PROP_PARM:
-							case PROP_CLASS.PROP_USER: {
+							case PROP_CLASS.SMAP: {
 								if (SelectedProp._bOriginal) {
 									e.Cancel = true;
 									break;
@@ -528,8 +528,8 @@ namespace AlleVia.SMAP.BulkPartAdder {
 					case "strUnit": {
 						PROP_CLASS nPropClass = (PROP_CLASS)((short)SelectedProp._nPropClass);
 						switch (nPropClass) {
-							case PROP_CLASS.PROP_USER:
-							case PROP_CLASS.PROP_INFO:
+							case PROP_CLASS.SMAP:
+							case PROP_CLASS.SMAPVAR:
 							case PROP_CLASS.PROP_PARM: {
 								if (SelectedProp._bOriginal) {
 									//no changes
@@ -538,7 +538,7 @@ namespace AlleVia.SMAP.BulkPartAdder {
 								}
 								// String properties get no unit list, and the edit is not
 								// cancelled.
-								if (SelectedProp.strUnitClass == UnitMan.UnitClassToString(UNIT_CLASS.UNIT_STRING)) {
+								if (SelectedProp.strUnitClass == UnitMan.UnitClassToString(UNIT_CLASS.LENTEXT)) {
 									Cols["strUnit"].ComboList = "";
 									break;
 								}

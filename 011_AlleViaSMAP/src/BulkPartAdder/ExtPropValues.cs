@@ -82,7 +82,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             // 
             this.spcPropsVals.Dock = System.Windows.Forms.DockStyle.Fill;
             this.spcPropsVals.Location = new System.Drawing.Point(0, 0);
-            this.langRes1.SetLRSable(this.spcPropsVals, AlleVia.Common.LRSOption.NONE);
+            this.langRes1.SetLRSable(this.spcPropsVals, AlleVia.Common.LRSOption.None);
             this.spcPropsVals.Name = "spcPropsVals";
             // 
             // spcPropsVals.Panel1
@@ -108,7 +108,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             this.nudCount.BackgroundStyle.CornerType = DevComponents.DotNetBar.eCornerType.Square;
             this.nudCount.Font = new System.Drawing.Font("Tahoma", 8.25F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)(238)));
             this.nudCount.Location = new System.Drawing.Point(188, 6);
-            this.langRes1.SetLRSable(this.nudCount, AlleVia.Common.LRSOption.NONE);
+            this.langRes1.SetLRSable(this.nudCount, AlleVia.Common.LRSOption.None);
             this.nudCount.MaxValue = 999;
             this.nudCount.MinValue = 1;
             this.nudCount.Name = "nudCount";
@@ -143,7 +143,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             this.fxgProps.ColumnInfo = "2,0,0,0,0,100,Columns:";
             this.fxgProps.ExtendLastCol = true;
             this.fxgProps.Location = new System.Drawing.Point(3, 32);
-            this.langRes1.SetLRSable(this.fxgProps, AlleVia.Common.LRSOption.NONE);
+            this.langRes1.SetLRSable(this.fxgProps, AlleVia.Common.LRSOption.None);
             this.fxgProps.Name = "fxgProps";
             this.fxgProps.Rows.Count = 1;
             this.fxgProps.Rows.DefaultSize = 20;
@@ -178,7 +178,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             this.fxgValues.ColumnInfo = "1,0,0,0,0,100,Columns:";
             this.fxgValues.ExtendLastCol = true;
             this.fxgValues.Location = new System.Drawing.Point(3, 32);
-            this.langRes1.SetLRSable(this.fxgValues, AlleVia.Common.LRSOption.NONE);
+            this.langRes1.SetLRSable(this.fxgValues, AlleVia.Common.LRSOption.None);
             this.fxgValues.Name = "fxgValues";
             this.fxgValues.Rows.Count = 1;
             this.fxgValues.Rows.DefaultSize = 20;

@@ -60,8 +60,8 @@ namespace AlleVia.SMAP.BulkPartAdder
 			// An index of -1 means no selection, and then no event is raised.
 			if (cmbLanguage.SelectedIndex >= 0)
 			{
-				// CHINA is used only when the index lies beyond SupportedLanguages.
-				Language language = Language.CHINA;
+				// zh_cn is used only when the index lies beyond SupportedLanguages.
+				Language language = Language.zh_cn;
 				if (cmbLanguage.SelectedIndex < Settings.SupportedLanguages.Count)
 				{
 					language = Settings.SupportedLanguages[cmbLanguage.SelectedIndex];

@@ -100,11 +100,11 @@ namespace AlleVia.SMAP.BulkPartAdder
                 diaFile.Title = this.lblFiles.Text;
                 diaFile.CheckFileExists = true;
                 diaFile.MultiSelect = true;
-                if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.SOLIDWORKS_INTERFACE)
+                if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.UCCT_SOLIDWORKS)
                 {
                     diaFile.Filter = Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSWDocuments", "#<strSWDocuments>"] + "|" + Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSWPart", "#<strSWPart>"] + "|" + Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSWAssembly", "#<strSWAssembly>"] + "|" + Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSWDraft", "#<strSWDraft>"];
                 }
-                else if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.INVENTOR_INTERFACE)
+                else if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.CAD_INVENTOR)
                 {
                     diaFile.Filter = Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.Inventor", "strInvDocuments", "#<strInvDocuments>"] + "|" + Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.Inventor", "strInvPart", "#<strInvPart>"] + "|" + Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.Inventor", "strInvAssembly", "#<strInvAssembly>"] + "|" + Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.Inventor", "strInvDraft", "#<strInvDraft>"];
                 }
@@ -112,7 +112,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                 {
                     // The fallback covers every CAD type other than SolidWorks and Inventor, and
                     // its filter text is read in the neutral language.
-                    diaFile.Filter = AlleVia.SMAP.Base.LocalLRS.GetStr("strSEDocuments", null, AlleVia.Common.Language.Neutral) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEPart", null, AlleVia.Common.Language.Neutral) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSESheetMetal", null, AlleVia.Common.Language.Neutral) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEWeldment", null, AlleVia.Common.Language.Neutral) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEDraft", null, AlleVia.Common.Language.Neutral) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEAssembly", null, AlleVia.Common.Language.Neutral);
+                    diaFile.Filter = AlleVia.SMAP.Base.LocalLRS.GetStr("strSEDocuments", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEPart", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSESheetMetal", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEWeldment", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEDraft", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEAssembly", null, AlleVia.Common.Language.Default);
                 }
                 if (!(diaFile.ShowDialog(AlleVia.SMAP.Base.FileServer.BROWSE_STYLE.FILE, this.FindForm()) == DialogResult.OK))
                     return;
@@ -140,7 +140,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                 // Extensions are given upper-case and without a dot, and they depend on the active
                 // CAD type. ASM is in both the SolidWorks list and the fallback list.
                 Collection colExt = new Collection();
-                if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.SOLIDWORKS_INTERFACE)
+                if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.UCCT_SOLIDWORKS)
                 {
                     colExt.Add("SLDPRT");
                     colExt.Add("SLDASM");
@@ -149,7 +149,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                     colExt.Add("DRW");
                     colExt.Add("ASM");
                 }
-                else if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.INVENTOR_INTERFACE)
+                else if (AlleVia.SMAP.Base.Unicad.CADMaster.CADType == AlleVia.Common.Streams.CAD_TYPE.CAD_INVENTOR)
                 {
                     colExt.Add("IPT");
                     colExt.Add("IDW");

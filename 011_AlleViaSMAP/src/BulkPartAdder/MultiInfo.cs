@@ -459,7 +459,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		public bool IsMandatoryProp(int id)
 		{
 			var c = (PROP_CLASS) (short) PropDef.FindByidProp(id).nPropClass;
-			if (c == PROP_CLASS.CLASS_CUSTOM_PROP_FILE || c == PROP_CLASS.CLASS_CUSTOM_PROP_CAD || c == PROP_CLASS.CLASS_CUST)
+			if (c == PROP_CLASS.STANDARD || c == PROP_CLASS.CAD || c == PROP_CLASS.CUSTOM)
 			{
 				return false;
 			}
@@ -471,7 +471,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		{
 			get
 			{
-				var fp = FeatProps.FindByidPropClassidFeatProp((int) PROP_CLASS.CLASS_BC, BC_TYPE_FPID);
+				var fp = FeatProps.FindByidPropClassidFeatProp((int) PROP_CLASS.BC, BC_TYPE_FPID);
 				if (fp == null)
 				{
 					return default(BCStream.BC_CLASS);
@@ -486,14 +486,14 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public void LoadBC(BCStream.BC_CLASS bct)
 		{
-			ClearProps(PROP_CLASS.CLASS_BC);
-			FeatProps.AddFeatPropsRow((int) PROP_CLASS.CLASS_BC, BC_TYPE_FPID, bct.ToString());
+			ClearProps(PROP_CLASS.BC);
+			FeatProps.AddFeatPropsRow((int) PROP_CLASS.BC, BC_TYPE_FPID, bct.ToString());
 			foreach (BCStream.BC_ATTR ba in BCStream.ClassAttrs(bct))
 			{
 				var p = new BCStream.BCItem(ba, 0);
 				// Each BC attribute has the id CLASS_BC + attribute value, which ToBC uses to find
 				// it again.
-				var pp = PropDef.AddPropDefRow((int) PROP_CLASS.CLASS_BC + (int) ba, (int) PROP_CLASS.CLASS_BC, p.strUnitClass, p.strUnit, "", "", "", "", 0, false, 0, false);
+				var pp = PropDef.AddPropDefRow((int) PROP_CLASS.BC + (int) ba, (int) PROP_CLASS.BC, p.strUnitClass, p.strUnit, "", "", "", "", 0, false, 0, false);
 				foreach (Language l in Settings.SupportedLanguages)
 				{
 					PropNames.AddPropNamesRow(pp, LangDef.FindByidLang((int) l), BCStream.AttrToString(ba));
@@ -508,7 +508,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			var bc = new BCStream();
 			foreach (BCStream.BC_ATTR ba in BCStream.ClassAttrs(BCClass))
 			{
-				var pd = PropDef.FindByidProp((int) PROP_CLASS.CLASS_BC + (int) ba);
+				var pd = PropDef.FindByidProp((int) PROP_CLASS.BC + (int) ba);
 				var p = new BCStream.BCItem(ba, 0);
 				if (Strings.Len(pd.strUnit) > 0)
 				{
@@ -533,7 +533,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		public int PipingCSPairs
 		{
 			// Throws if LoadPiping has never run, because the feature property row does not exist.
-			get { return Convert.ToInt32(FeatProps.FindByidPropClassidFeatProp((int) PROP_CLASS.CLASS_PIPING, PIP_CS_FPID).strVal); }
+			get { return Convert.ToInt32(FeatProps.FindByidPropClassidFeatProp((int) PROP_CLASS.PIPING, PIP_CS_FPID).strVal); }
 		}
 
 		/// <summary>
@@ -542,14 +542,14 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// </summary>
 		public void LoadPiping(int cspairs)
 		{
-			ClearProps(PROP_CLASS.CLASS_PIPING);
-			FeatProps.AddFeatPropsRow((int) PROP_CLASS.CLASS_PIPING, PIP_CS_FPID, cspairs.ToString());
+			ClearProps(PROP_CLASS.PIPING);
+			FeatProps.AddFeatPropsRow((int) PROP_CLASS.PIPING, PIP_CS_FPID, cspairs.ToString());
 			for (var c = 0; c <= cspairs * 2 - 1; c++)
 			{
 				for (var a = 0; a <= 5; a++)
 				{
 					var p = new PipingStream.DefaultPipingItem(c, a, 0);
-					var pp = PropDef.AddPropDefRow((int) PROP_CLASS.CLASS_PIPING + c * 10 + a, (int) PROP_CLASS.CLASS_PIPING, p.strUnitClass, p.strUnit, "", "", "", "", 0, false, 0, false);
+					var pp = PropDef.AddPropDefRow((int) PROP_CLASS.PIPING + c * 10 + a, (int) PROP_CLASS.PIPING, p.strUnitClass, p.strUnit, "", "", "", "", 0, false, 0, false);
 					foreach (Language l in Settings.SupportedLanguages)
 					{
 						PropNames.AddPropNamesRow(pp, LangDef.FindByidLang((int) l), PipingStream.DefaultCSName(c) + "." + PipingStream.DefaultAttrName(a));
@@ -570,7 +570,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				for (var a = 0; a <= 5; a++)
 				{
 					// The ids must match the formula in LoadPiping, or the lookup returns null.
-					var pd = PropDef.FindByidProp((int) PROP_CLASS.CLASS_PIPING + c * 10 + a);
+					var pd = PropDef.FindByidProp((int) PROP_CLASS.PIPING + c * 10 + a);
 					var p = new PipingStream.DefaultPipingItem(c, a, 0);
 					var pv = PropVals.FindByidPropidVar(pd.idProp, idVar);
 					// Every piping value must be non-empty; the first gap throws, named in the
@@ -624,10 +624,10 @@ namespace AlleVia.SMAP.BulkPartAdder
 			// Restores the UI language after the loop switched the category through each language.
 			cat.Lang = LocalLRS.Lang;
 			OnCategoryChanged();
-			ClearProps(PROP_CLASS.CLASS_CATCHAR);
-			ClearProps(PROP_CLASS.CLASS_COMPCHAR);
-			ClearProps(PROP_CLASS.CLASS_CHAR);
-			ClearProps(PROP_CLASS.CLASS_ITEMCHAR);
+			ClearProps(PROP_CLASS.SMAP);
+			ClearProps(PROP_CLASS.SMAPINT);
+			ClearProps(PROP_CLASS.SMAPVAR);
+			ClearProps(PROP_CLASS.VARIABLE);
 			var pidl = DBCache.CatProp.FindByID_CAT(cat.ID);
 			originalCatCharGuids = new StringCollection();
 			for (var i = 0; i <= pidl.Count - 1; i++)
@@ -688,23 +688,23 @@ namespace AlleVia.SMAP.BulkPartAdder
 			var dw = new DataView(PropDef);
 			// New characteristic ids come after the highest id in the characteristic range, so ids
 			// stay unique after deletions.
-			dw.RowFilter = "nPropClass >= " + ((int) PROP_CLASS.CLASS_CATCHAR).ToString() + " AND nPropClass <= " + ((int) PROP_CLASS.CLASS_ITEMCHAR).ToString();
+			dw.RowFilter = "nPropClass >= " + ((int) PROP_CLASS.SMAP).ToString() + " AND nPropClass <= " + ((int) PROP_CLASS.VARIABLE).ToString();
 			dw.Sort = "idProp DESC";
-			var i = (int) PROP_CLASS.CLASS_CATCHAR;
+			var i = (int) PROP_CLASS.SMAP;
 			if (dw.Count > 0)
 			{
 				i = ((PropDefRow) (dw[0].Row)).idProp + 1;
 			}
 
 			dw.Dispose();
-			var pd = PropDef.AddPropDefRow(i, (int) PROP_CLASS.CLASS_CATCHAR, strUnitClass, strUnit, strVariable, "", "", "", 0, false, 0, false);
+			var pd = PropDef.AddPropDefRow(i, (int) PROP_CLASS.SMAP, strUnitClass, strUnit, strVariable, "", "", "", 0, false, 0, false);
 			if (bAutoNames)
 			{
 				foreach (Language l in Langs)
 				{
 					// The automatic name counts from the start of the class; e.g. id
 					// CLASS_CATCHAR+2 gets number 3.
-					PropNames.AddPropNamesRow(pd, LangDef.FindByidLang((int) l), LocalLRS.GetMulStr("strCharacteristic", l) + " " + (pd.idProp - (int) PROP_CLASS.CLASS_CATCHAR + 1).ToString());
+					PropNames.AddPropNamesRow(pd, LangDef.FindByidLang((int) l), LocalLRS.GetMulStr("strCharacteristic", l) + " " + (pd.idProp - (int) PROP_CLASS.SMAP + 1).ToString());
 				}
 			}
 
@@ -735,13 +735,13 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 			switch (p.SmapType)
 			{
-				case PROP_CLASS.CLASS_CATCHAR:
+				case PROP_CLASS.SMAP:
 					{
 						pd.strVariable = "";
 						break;
 					}
 
-				case PROP_CLASS.CLASS_CHAR:
+				case PROP_CLASS.SMAPVAR:
 					{
 						if (pd.strVariable.Length == 0)
 						{
@@ -753,7 +753,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 						break;
 					}
 
-				case PROP_CLASS.CLASS_COMPCHAR:
+				case PROP_CLASS.SMAPINT:
 					{
 						pd.strVariable = "";
 						break;
@@ -775,7 +775,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public DataView PropDefChars
 		{
-			get { return new DataView(PropDef, "nPropClass >= " + ((int) PROP_CLASS.CLASS_CATCHAR).ToString() + " AND nPropClass <= " + ((int) PROP_CLASS.CLASS_ITEMCHAR).ToString(), null, DataViewRowState.CurrentRows); }
+			get { return new DataView(PropDef, "nPropClass >= " + ((int) PROP_CLASS.SMAP).ToString() + " AND nPropClass <= " + ((int) PROP_CLASS.VARIABLE).ToString(), null, DataViewRowState.CurrentRows); }
 		}
 
 		/// <summary>
@@ -807,7 +807,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			// strPriority must parse as an integer or this conversion throws.
 			si.ids.PartInfo.AddPartInfoRow(0, Convert.ToInt32(vd.strPriority), vd.guidPart);
 			var dw = new DataView(PropDef);
-			dw.RowFilter = "nPropClass = " + ((int) PROP_CLASS.CLASS_CATCHAR).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.CLASS_COMPCHAR).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.CLASS_CHAR).ToString();
+			dw.RowFilter = "nPropClass = " + ((int) PROP_CLASS.SMAP).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.SMAPINT).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.SMAPVAR).ToString();
 			foreach (object w in dw)
 			{
 				var pd = (PropDefRow) (((DataRowView) w).Row);
@@ -851,7 +851,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// </summary>
 		public SMAPInfo ToMultiStream(string strSourcePath)
 		{
-			var si = new SMAPInfo(STREAM_TYPE.MULTI_STREAM);
+			var si = new SMAPInfo(STREAM_TYPE.MULTI);
 			si.gs = new GenStream();
 			si.ms.SH.strPartVersion = PartVersion;
 			si.ms.SH.nNormID = Norm;
@@ -888,7 +888,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				si.ids.PartInfo.AddPartInfoRow(j, Convert.ToInt32(vd.strPriority), vd.guidPart);
 				// Sorting by idProp gives every part the same property order, since index i is the
 				// slot PropItem(i, j) uses.
-				PropDef.DefaultView.RowFilter = "nPropClass = " + ((int) PROP_CLASS.CLASS_CATCHAR).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.CLASS_COMPCHAR).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.CLASS_CHAR).ToString();
+				PropDef.DefaultView.RowFilter = "nPropClass = " + ((int) PROP_CLASS.SMAP).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.SMAPINT).ToString() + " OR nPropClass = " + ((int) PROP_CLASS.SMAPVAR).ToString();
 				PropDef.DefaultView.Sort = "idProp";
 				for (var i = 0; i <= PropDef.DefaultView.Count - 1; i++)
 				{
@@ -940,20 +940,20 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public void LoadFileProps()
 		{
-			ClearProps(PROP_CLASS.CLASS_CUSTOM_PROP_FILE);
+			ClearProps(PROP_CLASS.STANDARD);
 			foreach (FILE_ID sp in PropMan.StdProps())
 			{
-				var pd = PropDef.AddPropDefRow((int) PROP_CLASS.CLASS_CUSTOM_PROP_FILE + (int) sp, (int) PROP_CLASS.CLASS_CUSTOM_PROP_FILE, UnitMan.UnitClassToString(UNIT_CLASS.LENTEXT), "", "", "", "", "", 0, false, 0, false);
+				var pd = PropDef.AddPropDefRow((int) PROP_CLASS.STANDARD + (int) sp, (int) PROP_CLASS.STANDARD, UnitMan.UnitClassToString(UNIT_CLASS.LENTEXT), "", "", "", "", "", 0, false, 0, false);
 				foreach (Language l in Settings.SupportedLanguages)
 				{
 					PropNames.AddPropNamesRow(pd, LangDef.FindByidLang((int) l), PropMan.StdName(sp, l));
 				}
 			}
 
-			ClearProps(PROP_CLASS.CLASS_CUSTOM_PROP_CAD);
+			ClearProps(PROP_CLASS.CAD);
 			foreach (CAD_ID sp in PropMan.CadProps)
 			{
-				var pd = PropDef.AddPropDefRow((int) PROP_CLASS.CLASS_CUSTOM_PROP_CAD + (int) sp, (int) PROP_CLASS.CLASS_CUSTOM_PROP_CAD, UnitMan.UnitClassToString(UNIT_CLASS.LENTEXT), "", "", "", "", "", 0, false, 0, false);
+				var pd = PropDef.AddPropDefRow((int) PROP_CLASS.CAD + (int) sp, (int) PROP_CLASS.CAD, UnitMan.UnitClassToString(UNIT_CLASS.LENTEXT), "", "", "", "", "", 0, false, 0, false);
 				foreach (Language l in Settings.SupportedLanguages)
 				{
 					PropNames.AddPropNamesRow(pd, LangDef.FindByidLang((int) l), PropMan.CadName(sp, l));
@@ -966,21 +966,21 @@ namespace AlleVia.SMAP.BulkPartAdder
 		public PropDefRow AddCustom(bool bAutoNames)
 		{
 			var dw = new DataView(PropDef);
-			dw.RowFilter = "nPropClass = " + ((int) PROP_CLASS.CLASS_CUST).ToString();
+			dw.RowFilter = "nPropClass = " + ((int) PROP_CLASS.CUSTOM).ToString();
 			dw.Sort = "idProp DESC";
-			var i = (int) PROP_CLASS.CLASS_CUST;
+			var i = (int) PROP_CLASS.CUSTOM;
 			if (dw.Count > 0)
 			{
 				i = ((PropDefRow) (dw[0].Row)).idProp + 1;
 			}
 
 			dw.Dispose();
-			var pd = PropDef.AddPropDefRow(i, (int) PROP_CLASS.CLASS_CUST, UnitMan.UnitClassToString(UNIT_CLASS.LENTEXT), "", "", "", "", "", 0, false, 0, false);
+			var pd = PropDef.AddPropDefRow(i, (int) PROP_CLASS.CUSTOM, UnitMan.UnitClassToString(UNIT_CLASS.LENTEXT), "", "", "", "", "", 0, false, 0, false);
 			if (bAutoNames)
 			{
 				foreach (Language l in Langs)
 				{
-					PropNames.AddPropNamesRow(pd, LangDef.FindByidLang((int) l), LocalLRS.GetStr("strCustom", null, Language.NONE) + " " + (pd.idProp - (int) PROP_CLASS.CLASS_CUST + 1).ToString());
+					PropNames.AddPropNamesRow(pd, LangDef.FindByidLang((int) l), LocalLRS.GetStr("strCustom", null, Language.Default) + " " + (pd.idProp - (int) PROP_CLASS.CUSTOM + 1).ToString());
 				}
 			}
 
@@ -1008,7 +1008,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             CadServer.CADMan.ReadAllProps((I_PropMan)p, VarDef.FindByidVar(idVar).strPath, true, true);
             foreach (FILE_ID sp in PropMan.StdProps())
 			{
-                var pv = PropVals.FindByidPropidVar((int) PROP_CLASS.CLASS_CUSTOM_PROP_FILE + (int) sp, idVar);
+                var pv = PropVals.FindByidPropidVar((int) PROP_CLASS.STANDARD + (int) sp, idVar);
 				if (pv != null)
 				{
 					p.NewStd(sp, pv.strVal);
@@ -1024,7 +1024,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                     p.NewCad(sp, "");
                 }
 
-                var pv = PropVals.FindByidPropidVar((int) PROP_CLASS.CLASS_CUSTOM_PROP_CAD + (int) sp, idVar);
+                var pv = PropVals.FindByidPropidVar((int) PROP_CLASS.CAD + (int) sp, idVar);
 				if (pv != null)
 				{
 					p.NewCad(sp, pv.strVal);
@@ -1061,7 +1061,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			}
 
 			var dw = new DataView(PropDef);
-			dw.RowFilter = "nPropClass = " + ((int) PROP_CLASS.CLASS_CUST).ToString();
+			dw.RowFilter = "nPropClass = " + ((int) PROP_CLASS.CUSTOM).ToString();
 			foreach (object w in dw)
 			{
 				var id = ((PropDefRow) (((DataRowView) w).Row)).idProp;
@@ -1124,7 +1124,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			{
 				try
 				{
-					PropVals.AddPropValsRow(PropDef.FindByidProp((int) PROP_CLASS.CLASS_CUSTOM_PROP_FILE + (int) sp), vd, p.GetStd(sp));
+					PropVals.AddPropValsRow(PropDef.FindByidProp((int) PROP_CLASS.STANDARD + (int) sp), vd, p.GetStd(sp));
 				}
 				catch (Exception x)
 				{
@@ -1135,7 +1135,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			{
 				try
 				{
-					PropVals.AddPropValsRow(PropDef.FindByidProp((int) PROP_CLASS.CLASS_CUSTOM_PROP_CAD + (int) sp), vd, p.GetCad(sp));
+					PropVals.AddPropValsRow(PropDef.FindByidProp((int) PROP_CLASS.CAD + (int) sp), vd, p.GetCad(sp));
 				}
 				catch (Exception x)
 				{
@@ -1146,9 +1146,9 @@ namespace AlleVia.SMAP.BulkPartAdder
 			// language, and a new column is named the same in every language.
 			foreach (AlleVia.SMAP.Base.PropValTwin pt in p)
 			{
-				if ((int) pt.SmapTyp == (int) PROP_CLASS.CLASS_CUST && Document.Document.IsReportableProp(pt.Name))
+				if ((int) pt.SmapTyp == (int) PROP_CLASS.CUSTOM && Document.Document.IsReportableProp(pt.Name))
 				{
-					var pd = FindPropByName(pt.Name, Langs[0], PROP_CLASS.CLASS_CUST);
+					var pd = FindPropByName(pt.Name, Langs[0], PROP_CLASS.CUSTOM);
 					if (pd == null)
 					{
 						pd = AddCustom(false);
@@ -1718,7 +1718,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 					string lfp;
 					if (makeCopy)
 					{
-						if (lng == Language.NONE)
+						if (lng == Language.Default)
 						{
 							lng = LocalLRS.Lang;
 						}
@@ -1968,7 +1968,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 							break;
 						}
 
-					case STREAM_TYPE.MULTI_STREAM:
+					case STREAM_TYPE.MULTI:
 						{
 							// In a multi-variant file only the entry for this document's variant
 							// is used, and its generic properties are merged into the file

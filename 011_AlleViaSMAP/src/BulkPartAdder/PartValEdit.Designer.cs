@@ -196,7 +196,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			this.fxgPartVal.ExtendLastCol = true;
 			this.fxgPartVal.Font = new System.Drawing.Font("Tahoma", 8.25f, FontStyle.Regular, GraphicsUnit.Point, ((byte) 238));
 			this.fxgPartVal.Location = new System.Drawing.Point(3, 3);
-			this.langRes1.SetLRSable(this.fxgPartVal, Common.LRSOption.LRSAble);
+			this.langRes1.SetLRSable(this.fxgPartVal, Common.LRSOption.LRSable);
 			this.fxgPartVal.Name = "fxgPartVal";
 			this.fxgPartVal.Rows.Count = 1;
 			this.fxgPartVal.Rows.DefaultSize = 18;
@@ -262,7 +262,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			//mnuRemoveRow
 			//
 			this.mnuRemoveRow.AutoExpandOnClick = true;
-			this.langRes1.SetLRSable(this.mnuRemoveRow, Common.LRSOption.LRSAble);
+			this.langRes1.SetLRSable(this.mnuRemoveRow, Common.LRSOption.LRSable);
 			this.mnuRemoveRow.Name = "mnuRemoveRow";
 			this.mnuRemoveRow.SubItems.AddRange(new DevComponents.DotNetBar.BaseItem[] {this.mitRemoveRow});
 			//

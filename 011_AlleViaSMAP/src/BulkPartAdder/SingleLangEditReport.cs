@@ -469,7 +469,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				return p;
 			}
             //2 => prefer std class
-            dv.RowFilter = "strName='" + GeneralBase.Escape(name) + "' AND _nPropClass<=" + ((int)PROP_CLASS.FILE).ToString();
+            dv.RowFilter = "strName='" + GeneralBase.Escape(name) + "' AND _nPropClass<=" + ((int)PROP_CLASS.STANDARD).ToString();
             if (dv.Count == 1)
             {
                 var p = (PropsRow) dv[0].Row;
@@ -545,8 +545,8 @@ namespace AlleVia.SMAP.BulkPartAdder
 		public void SyncProps()
 		{
             foreach (PropsRow r in Props)
-				if (r._nPropClass == (int)PROP_CLASS.CAD_ADOPTED | r._nPropClass == (int)PROP_CLASS.CAD | r._nPropClass == (int)PROP_CLASS.CUSTOM)
-					if (Props.Select("strName='" + GeneralBase.Escape(r.strName) + "' AND _nPropClass=" + ((int)PROP_CLASS.CLASS_ACCESS).ToString()).Length == 1)
+				if (r._nPropClass == (int)PROP_CLASS.CAD | r._nPropClass == (int)PROP_CLASS.STANDARD | r._nPropClass == (int)PROP_CLASS.CUSTOM)
+					if (Props.Select("strName='" + GeneralBase.Escape(r.strName) + "' AND _nPropClass=" + ((int)PROP_CLASS.SMAP).ToString()).Length == 1)
 						foreach (PartValRow pv in PartVal.Rows) pv[GetPropColName(r)] = pv[r.strName];
 		}
 
@@ -561,8 +561,8 @@ namespace AlleVia.SMAP.BulkPartAdder
 				pr = p;
 				switch ((PROP_CLASS)pr._nPropClass)
 				{
-					case PROP_CLASS.CAD_ADOPTED:
 					case PROP_CLASS.CAD:
+					case PROP_CLASS.STANDARD:
 					case PROP_CLASS.CUSTOM:
 						pr = null;
 						break;
@@ -581,7 +581,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				switch (CADMaster.CADType)
 				{
 					case CAD_TYPE.CAD_INVENTOR:
-					case CAD_TYPE.CAD_SOLIDWORKS:
+					case CAD_TYPE.UCCT_SOLIDWORKS:
 						strName = strMaterial + " (" + LocalLRS.GetStr("strCad") + ")";
 						// For these CAD systems the material is copied into the CAD-suffixed
 						// column, which must already exist.
@@ -757,9 +757,9 @@ namespace AlleVia.SMAP.BulkPartAdder
 		{
             switch ((PROP_CLASS)pr._nPropClass)
             {
-                case PROP_CLASS.CAD_ADOPTED:
-                    return pr.strName + CAD_END;
                 case PROP_CLASS.CAD:
+                    return pr.strName + CAD_END;
+                case PROP_CLASS.STANDARD:
                     return pr.strName + STD_END;
                 case PROP_CLASS.CUSTOM:
 					return pr.strName + CUSTOM_END;
@@ -781,10 +781,10 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// </summary>
 		public static PROP_CLASS GetPropClass(string strColName)
 		{
-			if (strColName.EndsWith(CAD_END)) return PROP_CLASS.CAD_ADOPTED;
-			if (strColName.EndsWith(STD_END)) return PROP_CLASS.CAD;
+			if (strColName.EndsWith(CAD_END)) return PROP_CLASS.CAD;
+			if (strColName.EndsWith(STD_END)) return PROP_CLASS.STANDARD;
 			if (strColName.EndsWith(CUSTOM_END)) return PROP_CLASS.CUSTOM; 
-			return PROP_CLASS.CLASS_ACCESS;
+			return PROP_CLASS.SMAP;
 		}
 
 		public delegate void VarsChangedEventHandler();
@@ -940,20 +940,20 @@ namespace AlleVia.SMAP.BulkPartAdder
 				{
 					// With bNotSmap, only classes outside CLASS_ACCESS to DOC_VARIABLE are
 					// written.
-					if (!bNotSmap || pdr.nPropClass < (int)PROP_CLASS.CLASS_ACCESS || pdr.nPropClass > (int)PROP_CLASS.DOC_VARIABLE)
+					if (!bNotSmap || pdr.nPropClass < (int)PROP_CLASS.SMAP || pdr.nPropClass > (int)PROP_CLASS.SMAPVAR)
 					{
 							//preserve variableness
 							pdr.strVariable = pr.strVariable;
 							// A variable name turns the property into DOC_VARIABLE; clearing it
 							// returns it to CLASS_ACCESS.
-							if (pdr.strVariable.Length > 0) pdr.nPropClass = (int)PROP_CLASS.DOC_VARIABLE;
-							else if (pdr.nPropClass == (int)PROP_CLASS.DOC_VARIABLE) pdr.nPropClass = (int)PROP_CLASS.CLASS_ACCESS;
+							if (pdr.strVariable.Length > 0) pdr.nPropClass = (int)PROP_CLASS.SMAPVAR;
+							else if (pdr.nPropClass == (int)PROP_CLASS.SMAPVAR) pdr.nPropClass = (int)PROP_CLASS.SMAP;
 
 							pdr.strUnitClass = pr.strUnitClass;
 							pdr.strUnit = pr.strUnit;
 
 							// CAD names are fixed, so only the definition is updated for them.
-							if (pr._nPropClass == (int)PROP_CLASS.CAD_ADOPTED | pr._nPropClass == (int)PROP_CLASS.CAD) continue;
+							if (pr._nPropClass == (int)PROP_CLASS.CAD | pr._nPropClass == (int)PROP_CLASS.STANDARD) continue;
 
 							//the properties with names assigned by customer 
 							if (pr._nPropClass == (int)PROP_CLASS.CUSTOM)
@@ -1117,7 +1117,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				SingleStream ss = null;
 				switch (si.nStreamType)
 				{
-					case STREAM_TYPE.SINGLE:
+					case STREAM_TYPE.SINGLE_STREAM:
 						ss = si.ss;
 						break;
 					case STREAM_TYPE.MULTI:
@@ -1189,11 +1189,11 @@ namespace AlleVia.SMAP.BulkPartAdder
 							// map through the CAD id onto CAD_ADOPTED.
 							if (Settings.WritePartNameInStandard <= General.CADPropsStartID)
 							{
-								nPropClass = (int) PROP_CLASS.CAD + Convert.ToInt32(Settings.WritePartNameInStandard);
+								nPropClass = (int) PROP_CLASS.STANDARD + Convert.ToInt32(Settings.WritePartNameInStandard);
 							}
 							else
 							{
-								nPropClass = (int) PROP_CLASS.CAD_ADOPTED + (int) General.GetCADID(Settings.WritePartNameInStandard);
+								nPropClass = (int) PROP_CLASS.CAD + (int) General.GetCADID(Settings.WritePartNameInStandard);
 							}
 							pr = Props.FindBy_idProp(nPropClass);
 						}

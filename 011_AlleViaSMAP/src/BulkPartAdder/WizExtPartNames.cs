@@ -112,7 +112,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                 SingleStream Source = null;
                 switch (current.nStreamType)
                 {
-                    case STREAM_TYPE.SINGLE:
+                    case STREAM_TYPE.SINGLE_STREAM:
                         Source = current.ss;
                         break;
                     case STREAM_TYPE.MULTI:
@@ -149,10 +149,10 @@ namespace AlleVia.SMAP.BulkPartAdder
                         string propName = (propNamesRow != null && Strings.Len(propNamesRow.strName) > 0 ? propNamesRow.strName : "");
                         switch ((PROP_CLASS)(short)propDefRow.nPropClass)
                         {
-                            case PROP_CLASS.DOC:
-                            case PROP_CLASS.STR:
-                            case PROP_CLASS.INT:
-                            case PROP_CLASS.DOUBLE:
+                            case PROP_CLASS.SMAP:
+                            case PROP_CLASS.SMAPINT:
+                            case PROP_CLASS.SMAPVAR:
+                            case PROP_CLASS.VARIABLE:
                                 if (!Guids.IsEmptyGuid(propDefRow.guidProp))
                                 {
                                     try
@@ -186,7 +186,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                                 else
                                     dataSource.PropVals.AddPropValsRow(propDefRow, varDefRow, "");
                                 break;
-                            case PROP_CLASS.CADPROP:
+                            case PROP_CLASS.CAD:
                                 // CAD property IDs are offset by 350 from CAD_ID.
                                 CAD_ID cid = (CAD_ID)(propDefRow.idProp - 350);
                                 if (!techParams.Contains(propName, StringComparer.OrdinalIgnoreCase) ||

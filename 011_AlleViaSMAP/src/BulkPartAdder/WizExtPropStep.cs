@@ -124,7 +124,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             {
                 // The last category segment must be a valid en_US path part of at most 32
                 // characters. A failure message names the category.
-                FileServer.ValidatePathPart(FileServer.PathFromNorm(General.GetLastCat(Report.rowHeader.strCatBranch), true), AlleVia.Common.Language.en_US, 32, 1, false);
+                FileServer.ValidatePathPart(FileServer.PathFromNorm(General.GetLastCat(Report.rowHeader.strCatBranch), true), AlleVia.Common.Language.English, 32, 1, false);
             }
             catch (Exception ecat)
             {
@@ -144,10 +144,10 @@ namespace AlleVia.SMAP.BulkPartAdder
 
                 switch ((PROP_CLASS)(short)propDefRow.nPropClass)
                 {
-                    case PROP_CLASS.DOC:
-                    case PROP_CLASS.STR:
-                    case PROP_CLASS.INT:
-                    case PROP_CLASS.DOUBLE:
+                    case PROP_CLASS.SMAP:
+                    case PROP_CLASS.SMAPINT:
+                    case PROP_CLASS.SMAPVAR:
+                    case PROP_CLASS.VARIABLE:
                         if (!propDefRow.bOriginal)
                             return true;
                         break;
@@ -184,10 +184,10 @@ namespace AlleVia.SMAP.BulkPartAdder
             {
                 switch ((PROP_CLASS)(short)propDefRow.nPropClass)
                 {
-                    case PROP_CLASS.DOC:
-                    case PROP_CLASS.STR:
-                    case PROP_CLASS.INT:
-                    case PROP_CLASS.DOUBLE:
+                    case PROP_CLASS.SMAP:
+                    case PROP_CLASS.SMAPINT:
+                    case PROP_CLASS.SMAPVAR:
+                    case PROP_CLASS.VARIABLE:
                         if (!guidList.Contains(propDefRow.guidProp)) // if not managed with specification
                         {
                             // managing custom or technical properties to be extended

@@ -45,9 +45,9 @@ namespace AlleVia.SMAP.BulkPartAdder
             // Going back returns to the method step of the active CAD system.
             switch (Unicad.CADMaster.CADType)
             {
-                case CAD_TYPE.SOLIDWORKS:
+                case CAD_TYPE.UCCT_SOLIDWORKS:
                     return sht[typeof(WizMethodSolidWorksStep)];
-                case CAD_TYPE.INVENTOR:
+                case CAD_TYPE.CAD_INVENTOR:
                     return sht[typeof(WizMethodInventorStep)];
                 default:
                     return sht[typeof(WizMethodStep)];

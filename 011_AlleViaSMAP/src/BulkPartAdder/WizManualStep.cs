@@ -54,9 +54,9 @@ namespace AlleVia.SMAP.BulkPartAdder
         /// </summary>
         public override WizardStep GetPrevStep(StepHashTable sht)
         {
-            if (Unicad.CADMaster.CADType == CAD_TYPE.SOLIDWORKS)
+            if (Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
                 return sht[typeof(WizMethodSolidWorksStep)];
-            else if (Unicad.CADMaster.CADType == CAD_TYPE.INVENTOR)
+            else if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_INVENTOR)
                 return sht[typeof(WizMethodInventorStep)];
             else
 			    return sht[typeof(WizMethodStep)];

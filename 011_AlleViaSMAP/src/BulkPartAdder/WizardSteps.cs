@@ -45,7 +45,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		{
 			// The previous step depends on both the CAD system and the chosen input mapping; a
 			// mapping not listed falls through and returns null.
-			if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_SOLIDWORKS)
+			if (Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
 			{
 				switch (Report.Mapping)
 				{
@@ -296,7 +296,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		{
 			switch (Unicad.CADMaster.CADType)
 			{
-				case CAD_TYPE.CAD_SOLIDWORKS:
+				case CAD_TYPE.UCCT_SOLIDWORKS:
 					return sht[typeof(WizMethodSolidWorksStep)];
 				case CAD_TYPE.CAD_INVENTOR:
 					return sht[typeof(WizMethodInventorStep)];

@@ -113,7 +113,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                             ret = false;
                         }
                     }
-                    else if (er.DataSource.WriteSingle(er.SourceFiles, er.TargetFiles, log, !BulkPartApp.EditMode, Language.EN))
+                    else if (er.DataSource.WriteSingle(er.SourceFiles, er.TargetFiles, log, !BulkPartApp.EditMode, Language.English))
                     {
                         log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
                         ret = true;

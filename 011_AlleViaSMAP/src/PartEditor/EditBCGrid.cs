@@ -169,7 +169,7 @@ namespace AlleVia.SMAP.PartEditor
                 switch (this.Cols[e.Col].Name)
                 {
                     case "strUnit":
-                        if (this.pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.eNoDefinedUnitClass)
+                        if (this.pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.UC_UNDEFINED)
                         {
                             this.Cols["strUnit"].ComboList = "";
                         }
@@ -183,7 +183,7 @@ namespace AlleVia.SMAP.PartEditor
                         }
                         break;
                     case "strValue":
-                        if (pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.eIsObjectType)
+                        if (pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.BOOLEAN)
                         {
                             // Object-type items are edited as a boolean through a True/False
                             // drop-down. Every other item is edited as free text.

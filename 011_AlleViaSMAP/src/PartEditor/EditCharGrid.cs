@@ -204,9 +204,9 @@ namespace AlleVia.SMAP.PartEditor
 				cr = (EditDataSet.CharsRow)o;
 				switch ((AlleVia.Common.Streams.PROP_CLASS)Convert.ToInt16(cr._nPropClass))
 				{
-					case AlleVia.Common.Streams.PROP_CLASS.SYSTEM:
-					case AlleVia.Common.Streams.PROP_CLASS.SYSTEM_EXT:
-					case AlleVia.Common.Streams.PROP_CLASS.FILE_PROP:
+					case AlleVia.Common.Streams.PROP_CLASS.STANDARD:
+					case AlleVia.Common.Streams.PROP_CLASS.CAD:
+					case AlleVia.Common.Streams.PROP_CLASS.CUSTOM:
 						cr = null;
 						break;
 					default:
@@ -427,7 +427,7 @@ namespace AlleVia.SMAP.PartEditor
 						break;
 
 					case "strUnit":
-						if (pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.UNDEFINED)
+						if (pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.UC_UNDEFINED)
 						{
 							((C1.Win.C1FlexGrid.RowCol)Cols["strUnit"]).ComboList = "";
 						}
@@ -541,12 +541,12 @@ namespace AlleVia.SMAP.PartEditor
 								pi.nUnitClass = pr.UnitClass;
 								// When the unit class changes, the unit falls back to the base
 								// unit, or to no unit for a counter whose unit cell is empty.
-								pi.nUnit = AlleVia.Common.Streams.UNIT.BASE_US;
+								pi.nUnit = AlleVia.Common.Streams.UNIT.STANDARD;
 								try
 								{
 									if (pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.COUNTER & string.IsNullOrEmpty(Convert.ToString(Rows[e.Row]["strUnit"])))
 									{
-										pi.nUnit = AlleVia.Common.Streams.UNIT.NO_UNIT;
+										pi.nUnit = AlleVia.Common.Streams.UNIT.NONE;
 									}
 								}
 								catch (Exception exc1)
@@ -567,7 +567,7 @@ namespace AlleVia.SMAP.PartEditor
 						{
 							if (pi.nUnitClass == AlleVia.Common.Streams.UNIT_CLASS.COUNTER & string.IsNullOrEmpty(Convert.ToString(Rows[e.Row]["strUnit"])))
 							{
-								pi.nUnit = AlleVia.Common.Streams.UNIT.NO_UNIT;
+								pi.nUnit = AlleVia.Common.Streams.UNIT.NONE;
 							}
 						}
 						catch (Exception exc)
@@ -632,7 +632,7 @@ namespace AlleVia.SMAP.PartEditor
 					{
 					}
 				}
-				if (pi.nType == AlleVia.Common.Streams.VAR_TYPE.VAR_DATE)
+				if (pi.nType == AlleVia.Common.Streams.VAR_TYPE.VT_DATE)
 				{
 					// A date with a zero value gets the current date and time as its value.
 					if (pi.numVal(0) == 0)

@@ -120,7 +120,7 @@ namespace AlleVia.SMAP.PartEditor
 
             foreach (EditDataSet.FilePropsRow row in er.data.FileProps)
             {
-                if ((short)row._nPropClass == (short)PROP_CLASS.PC_CUSTOM)
+                if ((short)row._nPropClass == (short)PROP_CLASS.CUSTOM)
                 {
                     if (Strings.Len(row.strName) == 0)
                     {
@@ -287,7 +287,7 @@ namespace AlleVia.SMAP.PartEditor
                 {
                     PROP_CLASS nPropClass = (PROP_CLASS)Rows[e.Row]["_nPropClass"];
                     // File properties keep their names, so editing their name cell is cancelled.
-                    if ((nPropClass == PROP_CLASS.PC_FILE) | (nPropClass == PROP_CLASS.PC_FILE_EX))
+                    if ((nPropClass == PROP_CLASS.STANDARD) | (nPropClass == PROP_CLASS.CAD))
                     {
                         e.Cancel = true;
                     }
@@ -319,7 +319,7 @@ namespace AlleVia.SMAP.PartEditor
             try
             {
                 EditDataSet.FilePropsRow row = er.data.FileProps.NewFilePropsRow();
-                row._nPropClass = (short)PROP_CLASS.PC_CUSTOM;
+                row._nPropClass = (short)PROP_CLASS.CUSTOM;
 
                 // A value of -1 means no row has been added yet, so numbering starts after the
                 // current row count.
@@ -342,7 +342,7 @@ namespace AlleVia.SMAP.PartEditor
                 er.data.FileProps.AddFilePropsRow(row);
 
                 if (FilePropSelected is not null)
-                    FilePropSelected(PROP_CLASS.PC_INVALID);
+                    FilePropSelected(PROP_CLASS.PROP_NONE);
 
                 UpdateView();
 
@@ -363,7 +363,7 @@ namespace AlleVia.SMAP.PartEditor
                 UpdateView();
 
                 if (FilePropSelected is not null)
-                    FilePropSelected(PROP_CLASS.PC_INVALID);
+                    FilePropSelected(PROP_CLASS.PROP_NONE);
             }
             catch (Exception ex)
             {

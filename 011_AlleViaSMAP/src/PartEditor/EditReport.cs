@@ -164,7 +164,7 @@ namespace AlleVia.SMAP.PartEditor
                 case STREAM_TYPE.SINGLE_STREAM:
                     ss = iSMAP.ss;
                     break;
-                case STREAM_TYPE.MULTI_STREAM:
+                case STREAM_TYPE.MULTI:
                     // An out-of-range variant falls back to part 0. The field nVariant keeps the
                     // value set above, so BC and piping items are still fetched with the caller's
                     // number.
@@ -420,7 +420,7 @@ namespace AlleVia.SMAP.PartEditor
                 // Everything else in PM stays untouched because SaveFileProps only writes these
                 // classes back.
                 if ((twin.SmapTyp == PROP_CLASS.CUSTOM &&
-                    Document.Document.IsReportableProp(twin.Name)) || twin.SmapTyp == PROP_CLASS.FILE_DES || twin.SmapTyp == PROP_CLASS.FILE_IF)
+                    Document.Document.IsReportableProp(twin.Name)) || twin.SmapTyp == PROP_CLASS.STANDARD || twin.SmapTyp == PROP_CLASS.CAD)
                 {
                     data.FileProps.AddFilePropsRow(twin.Id_prop, (int)twin.SmapTyp, twin.Name, twin.strVal, 0);
                 }
@@ -435,10 +435,10 @@ namespace AlleVia.SMAP.PartEditor
             {
                 switch ((PROP_CLASS)row._nPropClass)
                 {
-                    case PROP_CLASS.FILE_DES:
+                    case PROP_CLASS.STANDARD:
                         PM[row._idProp].StrVal = row.strValue;
                         break;
-                    case PROP_CLASS.FILE_IF:
+                    case PROP_CLASS.CAD:
                         PM[row._idProp].StrVal = row.strValue;
                         break;
                     case PROP_CLASS.CUSTOM:
@@ -515,7 +515,7 @@ namespace AlleVia.SMAP.PartEditor
             // Edits in the current language are stored before switching, because the item
             // collection is rebuilt for the new language.
             if (ss != null) SaveChars();
-            if (nLangID == Language.Unknown)
+            if (nLangID == Language.Default)
             {
                 return;
             }
@@ -524,7 +524,7 @@ namespace AlleVia.SMAP.PartEditor
             {
                 // Without a stream the cache is loaded only once, in its default language, and is
                 // never reloaded for nLangID.
-                if (cats.LoadedLang == Language.Unknown)
+                if (cats.LoadedLang == Language.Default)
                 {
                     cats.Clear();
                     cats.DB_Load();
@@ -811,7 +811,7 @@ namespace AlleVia.SMAP.PartEditor
                 BCStream.BCItem bi = bc.GetItem(v, nVariant);
                 // A length with unit 0 or 1 is treated as having no unit and gets the report's
                 // default length unit.
-                if (((PropItem)bi).nUnitClass == UNIT_CLASS.LENGTH && (int)((PropItem)bi).nUnit <= 1)
+                if (((PropItem)bi).nUnitClass == UNIT_CLASS.uccDistance && (int)((PropItem)bi).nUnit <= 1)
                 {
                     ((PropItem)bi).nUnit = Report.defLengthUnit;
                 }
@@ -845,7 +845,7 @@ namespace AlleVia.SMAP.PartEditor
                 bc.SetItem(bi);
             }
             // A BC stream of class none is dropped, which makes Write remove it from the file.
-            if (bc.bcClass == Common.Streams.BCStream.BC_CLASS.none)
+            if (bc.bcClass == Common.Streams.BCStream.BC_CLASS.CLASS_NONE)
             {
                 bc = null;
             }

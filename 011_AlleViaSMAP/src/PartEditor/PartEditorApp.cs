@@ -94,7 +94,7 @@ namespace AlleVia.SMAP.PartEditor
 
                 // & binds tighter than |: outside SolidWorks the SolidWorks flags are removed, but
                 // any bits they share with VAL_SMAP are kept.
-                if (Base.Unicad.CADMaster.CADType != CAD_TYPE.SOLIDWORKS)
+                if (Base.Unicad.CADMaster.CADType != CAD_TYPE.UCCT_SOLIDWORKS)
                     pt = pt & ~(PART_TYPE.SMAP_SW | PART_TYPE.SMAP_SWTABLE | PART_TYPE.SMAP_SW_ONEPART) | pt & PART_TYPE.VAL_SMAP;
 
 

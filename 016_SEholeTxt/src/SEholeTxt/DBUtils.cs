@@ -188,7 +188,8 @@ namespace SEholeTxt
             AppDomain.CurrentDomain.AssemblyResolve += new ResolveEventHandler(ResolveAssembly);
             String strCultureName = CultureInfo.CurrentCulture.Name;
             Thread.CurrentThread.CurrentUICulture = CultureInfo.GetCultureInfo(strCultureName);
-            IntPtr handle = GetConsoleWindow();
+            // kernel32/user32 exist only on Windows; elsewhere there is no console window to hide.
+            IntPtr handle = Environment.OSVersion.Platform == PlatformID.Win32NT ? GetConsoleWindow() : IntPtr.Zero;
 
             // Arguments are matched by content, not by position: one containing .sldedb is the
             // database, one containing a backslash and not .sldedb is the output folder, and the
@@ -226,8 +227,10 @@ namespace SEholeTxt
             {
                 strCultureName = CultureInfo.CurrentCulture.Name;
                 Thread.CurrentThread.CurrentUICulture = CultureInfo.GetCultureInfo(strCultureName);
-                ShowWindow(handle, SW_HIDE);
+                if (handle != IntPtr.Zero)
+                    ShowWindow(handle, SW_HIDE);
                 bIsUIApplication = true;
+                HoleDBUI_Form.bIsUIApplication = true;
                 Application.Run(new HoleDBUI_Form());
             }
             else
@@ -245,6 +248,8 @@ namespace SEholeTxt
         /// </summary>
         public static bool SWHoleDatabaseMigrationToSE(ref String mdbPath, ref String excelPath, ref string store_tabname, string strCultureName, ref bool bIsMigComplete)
         {
+            // Each run starts without help; the form runs one standard after another.
+            helpflag = 0;
             try
             {
                 // Any argument left at the single-space sentinel counts as missing and leads to
@@ -443,7 +448,7 @@ namespace SEholeTxt
                             tapered_pipe.m_ext_thd = Convert.ToDouble(dataReader["THD_LENGTH"].ToString(), CultureInfo.InvariantCulture);
                             tapered_pipe.m_inside_dia = Convert.ToDouble(dataReader["TAP_DRILL"].ToString(), CultureInfo.InvariantCulture);
                             tapered_pipe.m_int_thrds = Convert.ToDouble(dataReader["THD_DEPTH"].ToString(), CultureInfo.InvariantCulture);
-                            tapered_pipe.m_thd_hgt = Convert.ToDouble(Math.Round(ex_thd_hgt, 5).ToString(), CultureInfo.InvariantCulture);
+                            tapered_pipe.m_thd_hgt = Math.Round(ex_thd_hgt, 5);
                             // The label is the size followed by the series, e.g. "1/8 NPT"; the
                             // same text is used for the internal thread.
                             tapered_pipe.m_thrd_external = dataReader["SIZE"].ToString() + " " + thd_type;
@@ -633,9 +638,8 @@ namespace SEholeTxt
             }
         }
         /// <summary>
-        /// Writes the inch section between BeginInch and EndInch. For holes every inch row is
-        /// written; the diameter and family checks only decide whether the later lines of the loop
-        /// run.
+        /// Writes the inch section between BeginInch and EndInch. For holes an inch row is written
+        /// only when its diameter or family differs from the last row written, as for metric rows.
         /// </summary>
         private static void printInchData(ArrayList arraylist, ref StreamWriter filehole, int pipe_flag, string strCultureName)
         {
@@ -667,10 +671,6 @@ namespace SEholeTxt
                                 continue;
                             }
                         }
-                        writeGrid(filehole, i, strCultureName);
-
-                        Inch_Diameter = i.m_nominal_dia;
-                        thd_family_v = i.m_family;
                     }
                 }
             }

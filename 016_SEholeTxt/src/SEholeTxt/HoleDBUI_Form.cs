@@ -52,7 +52,6 @@ namespace SEholeTxt
             string strSWPath = "";
 
             int result = 0;
-            strSEPath = GetOutputDirFromSEHolePath();
             if (result == 0)
             {
                 strSEPath = GetOutputDirFromSEHolePath();
@@ -100,7 +99,7 @@ namespace SEholeTxt
                     if (swApp != null)
                         swAppWasRunning = true;
                 }
-                catch (Exception) { swApp = (interop.sldWorks.SldWorks)Activator.CreateInstance(System.Type.GetTypeFromProgID("SldWorks.Application")); }
+                catch (Exception) { swApp = (interop.sldWorks.SldWorks)Microsoft.VisualBasic.Interaction.CreateObject("SldWorks.Application"); }
 
                 swApp.Visible = false;
                 Thread.Sleep(1000);
@@ -192,7 +191,7 @@ namespace SEholeTxt
         {
             try
             {
-                application = (Application)Activator.CreateInstance(System.Type.GetTypeFromProgID("SolidEdge.Application"));
+                application = (Application)Microsoft.VisualBasic.Interaction.CreateObject("SolidEdge.Application");
                 application.Visible = false;
                 application.DisplayAlerts = false;
                 Thread.Sleep(1000);
@@ -443,6 +442,11 @@ namespace SEholeTxt
             catch (UnauthorizedAccessException)
             {
                 return false;
+            }
+            catch (PlatformNotSupportedException)
+            {
+                // No ACLs on this platform (Mono): the file system itself decides when the files are written.
+                return true;
             }
 
             var isAllow = false;

@@ -40,13 +40,12 @@ namespace SEholeTxt
         /// <summary>
         /// Fills whichever string is passed by ref; both callers pass the static field of the same
         /// name, so the path is rebuilt on every load and every save. Solid Edge's InstallData
-        /// ProgID must be registered, or GetTypeFromProgID returns null and CreateInstance throws;
-        /// in Load that happens outside the try.
+        /// ProgID must be registered, or CreateObject throws; in Load that happens outside the try.
         /// </summary>
         public void getIniPathExist(ref string iniFIlePath)
         {
             //Active Solid Edge Install Data instance
-            dynamic installData = Activator.CreateInstance(Type.GetTypeFromProgID("SolidEdge.InstallData"));
+            dynamic installData = Microsoft.VisualBasic.Interaction.CreateObject("SolidEdge.InstallData");
 
             //Get SolidWorks Tranlators directory settings Preferences\Translators\SolidWorks2SE.ini need to exist
             string[] installPath = ((string)installData.GetInstalledPath()).Split('\\');

@@ -1,4 +1,7 @@
-using System.Runtime.InteropServices;
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
 using System.Text;
 
 
@@ -12,14 +15,57 @@ namespace SEholeTxt
     {
             private string filePath;
 
-            [DllImport("kernel32", EntryPoint = "WritePrivateProfileString")]
-            private static extern long WritePrivateProfileString(string section,
-              string key, string val, string filePath);
+            // The kernel32 profile API (Get/WritePrivateProfileString) exists only on Windows; these
+            // do the same on the file itself: "[section]" lines, each followed by "key=value" lines.
+            private static long WritePrivateProfileString(string section,
+              string key, string val, string filePath)
+            {
+                List<string> lines = File.Exists(filePath) ? File.ReadAllLines(filePath).ToList() : new List<string>();
+                int start, end, at = FindKey(lines, section, key, out start, out end);
+                if (at >= 0)
+                    lines[at] = key + "=" + val;
+                else
+                {
+                    if (start < 0)
+                    {
+                        lines.Add("[" + section + "]");
+                        end = lines.Count;
+                    }
+                    while (end > start + 1 && lines[end - 1].Trim().Length == 0)
+                        end--;
+                    lines.Insert(end, key + "=" + val);
+                }
+                File.WriteAllLines(filePath, lines);
+                return 1;
+            }
 
-            [DllImport("kernel32", EntryPoint = "GetPrivateProfileString")]
-            private static extern int GetPrivateProfileString(string section,
+            private static int GetPrivateProfileString(string section,
               string key, string def, StringBuilder retVal,
-              int size, string filePath);
+              int size, string filePath)
+            {
+                List<string> lines = File.Exists(filePath) ? File.ReadAllLines(filePath).ToList() : new List<string>();
+                int start, end, at = FindKey(lines, section, key, out start, out end);
+                string value = at < 0 ? def : lines[at].Substring(lines[at].IndexOf('=') + 1).Trim();
+                retVal.Clear().Append(value.Length < size ? value : value.Substring(0, size - 1));
+                return retVal.Length;
+            }
+
+            /// <summary>
+            /// Line of the key within the section, or -1; start is the section's header line (-1 if
+            /// none) and end the line after the section.
+            /// </summary>
+            private static int FindKey(List<string> lines, string section, string key, out int start, out int end)
+            {
+                int at = -1;
+                start = lines.FindIndex(l => l.Trim().Equals("[" + section + "]", StringComparison.OrdinalIgnoreCase));
+                for (end = start + 1; start >= 0 && end < lines.Count && !lines[end].TrimStart().StartsWith("["); end++)
+                {
+                    int eq = lines[end].IndexOf('=');
+                    if (at < 0 && eq > 0 && lines[end].Substring(0, eq).Trim().Equals(key, StringComparison.OrdinalIgnoreCase))
+                        at = end;
+                }
+                return at;
+            }
 
             /// <summary>
             /// constructor
@@ -27,7 +73,6 @@ namespace SEholeTxt
             /// <param name="filePath">INI file path</param>
             public INIReadWrite_class(string filePath)
             {
-                // A path with no folder is looked up in the Windows directory by the profile API.
                 this.filePath = filePath;
             }
 

@@ -380,7 +380,7 @@ namespace AlleVia.SMAP.Base.Cad
             // IsCADVersionSupported still answer, while most other members throw.
             switch (AlleVia.SMAP.Base.Unicad.CADMaster.CADType)
             {
-                case AlleVia.Common.Streams.CAD_TYPE.CAD_SE:
+                case AlleVia.Common.Streams.CAD_TYPE.UCCT_SOLIDEDGE:
                     {
                         try
                         {
@@ -393,7 +393,7 @@ namespace AlleVia.SMAP.Base.Cad
                         }
                         break;
                     }
-                case AlleVia.Common.Streams.CAD_TYPE.CAD_SWX:
+                case AlleVia.Common.Streams.CAD_TYPE.UCCT_SOLIDWORKS:
                     {
                         try
                         {
@@ -406,7 +406,7 @@ namespace AlleVia.SMAP.Base.Cad
                         }
                         break;
                     }
-                case AlleVia.Common.Streams.CAD_TYPE.CAD_IN:
+                case AlleVia.Common.Streams.CAD_TYPE.CAD_INVENTOR:
                     {
                         try
                         {
@@ -511,7 +511,7 @@ namespace AlleVia.SMAP.Base.Cad
 				// Reports CAD_NOT_SET instead of throwing when construction left no instance.
 				// nType below has no such check.
 				if (cad == null)
-					return AlleVia.Common.Streams.CAD_TYPE.CAD_NOT_SET;
+					return AlleVia.Common.Streams.CAD_TYPE.UCCT_EMPTY;
 				else
 					return cad.nType;
 			}

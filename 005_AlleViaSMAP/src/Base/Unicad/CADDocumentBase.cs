@@ -438,10 +438,10 @@ namespace AlleVia.SMAP.Base.Unicad
                         cProp = HTs[i];
                         switch ((PROP_CLASS)(short)cProp.PropClass)
                         {
-                            case PROP_CLASS.PROP_PDM:
+                            case PROP_CLASS.STANDARD:
                                 cProp.Name = PDMCad.Properties.GetStdName((FILE_ID)cProp.EnumNumber);
                                 break;
-                            case PROP_CLASS.PROP_PDM2CAD:
+                            case PROP_CLASS.CAD:
                                 cProp.Name = PDMCad.Properties.GetCadName((CAD_ID)cProp.EnumNumber);
                                 break;
                         }
@@ -488,13 +488,13 @@ namespace AlleVia.SMAP.Base.Unicad
                         cProp = HTs[i];
                         switch ((PROP_CLASS)(short)cProp.PropClass)
                         {
-                            case PROP_CLASS.PROP_USER:
+                            case PROP_CLASS.CUSTOM:
                                 break;
 
-                            case PROP_CLASS.PROP_PDM2CAD:
+                            case PROP_CLASS.CAD:
                                 cProp.Name = PDMCad.Properties.GetCadName((CAD_ID)cProp.EnumNumber);
                                 break;
-                            case PROP_CLASS.PROP_PDM:
+                            case PROP_CLASS.STANDARD:
                                 cProp.Name = PDMCad.Properties.GetStdName((FILE_ID)cProp.EnumNumber);
                                 break;
                         }

@@ -82,7 +82,7 @@ namespace AlleVia.SMAP.Base.Unicad
                             ierr = 1;
                         }
                         break;
-                    case CAD_TYPE.UCCT_INVENTOR:
+                    case CAD_TYPE.CAD_INVENTOR:
                         try
                         {
                             createINInstance();
@@ -1462,10 +1462,10 @@ namespace AlleVia.SMAP.Base.Unicad
                         oProp = xColl[i];
                         switch ((PROP_CLASS)((short)oProp.PropClass))
                         {
-                            case PROP_CLASS.PROP_CLASS_STANDARD:
+                            case PROP_CLASS.STANDARD:
                                 oProp.Name = Properties.GetStdName((FILE_ID)oProp.EnumNumber);
                                 break;
-                            case PROP_CLASS.PROP_CLASS_CAD:
+                            case PROP_CLASS.CAD:
                                 oProp.Name = Properties.GetCadName((CAD_ID)oProp.EnumNumber);
                                 break;
 
@@ -1509,13 +1509,13 @@ namespace AlleVia.SMAP.Base.Unicad
                         oProp = xColl[ind];
                         switch ((PROP_CLASS)((short)oProp.PropClass))
                         {
-                            case PROP_CLASS.PROP_CLASS_STANDARD:
+                            case PROP_CLASS.STANDARD:
                                 oProp.Name = Properties.GetStdName((FILE_ID)oProp.EnumNumber);
                                 break;
-                            case PROP_CLASS.PROP_CLASS_CAD:
+                            case PROP_CLASS.CAD:
                                 oProp.Name = Properties.GetCadName((CAD_ID)oProp.EnumNumber);
                                 break;
-                            case PROP_CLASS.PROP_CLASS_CUSTOM:
+                            case PROP_CLASS.CUSTOM:
                                 //do nothing
                                 break;
                         }
@@ -1550,13 +1550,13 @@ namespace AlleVia.SMAP.Base.Unicad
                     cp = col[ind];
                     switch (cp.PropClass)
                     {
-                        case (int)PROP_CLASS.PROP_CLASS_CAD:
+                        case (int)PROP_CLASS.CAD:
                             pm.NewCad((CAD_ID)cp.EnumNumber, cp.Value);
                             break;
-                        case (int)PROP_CLASS.PROP_CLASS_STANDARD:
+                        case (int)PROP_CLASS.STANDARD:
                             pm.NewStd((FILE_ID)cp.EnumNumber, cp.Value);
                             break;
-                        case (int)PROP_CLASS.PROP_CLASS_CUSTOM:
+                        case (int)PROP_CLASS.CUSTOM:
                             pm.NewCustom(cp.Name, cp.Value);
                             break;
                     }
@@ -1676,7 +1676,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         oTmp = aProps[ind];
                         // A custom property with a null name is kept and not treated as forbidden.
-                        if ((oTmp.PropClass == (int)PROP_CLASS.PROP_CLASS_CUSTOM) && (oTmp.Name != null) && (oFCPNames.ContainsKey(oTmp.Name.ToUpper())))
+                        if ((oTmp.PropClass == (int)PROP_CLASS.CUSTOM) && (oTmp.Name != null) && (oFCPNames.ContainsKey(oTmp.Name.ToUpper())))
                             aProps.RemoveAt(ind);
                     }
                 }

@@ -25,7 +25,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 xParent.GetDynamicAttribute("SMAPVirtualCharSettings", "DefaultLanguage", ref tType, ref oVal);
                 if (oVal != null)
                     return (Language)Convert.ToInt32(oVal);
-                return Language.LNG_UNDEFINED;
+                return Language.Default;
             }
             set
             {
@@ -175,7 +175,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
         public void DeleteCharacteristic(string sName, Language lang)
         {
-            if (lang == Language.LNG_UNDEFINED)
+            if (lang == Language.Default)
                 lang = LocalLRS.Lang;
             string sAttSetName = locGetAttSetNameForVirtualChars(lang);
             if (!String.IsNullOrEmpty(sAttSetName))
@@ -184,7 +184,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
         public bool PutCharacteristic(string sName, string sValue, Language lang)
         {
-            if (lang == Language.LNG_UNDEFINED)
+            if (lang == Language.Default)
                 lang = LocalLRS.Lang;
             string sAttSetName = locGetAttSetNameForVirtualChars(lang);
             if (!String.IsNullOrEmpty(sAttSetName))
@@ -194,7 +194,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
         public bool PutCharacteristics(List<VirtualCharacteristic> aChars, Language lang)
         {
-            if (lang == Language.LNG_UNDEFINED)
+            if (lang == Language.Default)
                 lang = LocalLRS.Lang;
             string sAttSetName = locGetAttSetNameForVirtualChars(lang);
             bool result = true;
@@ -213,19 +213,19 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             string sAttSetName = "";
             bool result = true;
-            Language defLang = Language.LNG_UNDEFINED;
+            Language defLang = Language.Default;
             xParent.OpenDynamicAttributes();
             if (aChars.Count > 0)
             {
                 foreach (VirtualCharacteristic vChar in aChars)
                 {
-                    if (vChar.Language == Language.LNG_UNDEFINED)
+                    if (vChar.Language == Language.Default)
                         vChar.Language = LocalLRS.Lang;
                     // A characteristic with no language is written in the local language, and its
                     // Language field is changed in place on the caller's object.
                     sAttSetName = locGetAttSetNameForVirtualChars(vChar.Language);
                     // setting default language if there is no local default in DM
-                    if (defLang == Language.LNG_UNDEFINED && vChar.IsDefaultlanguage)
+                    if (defLang == Language.Default && vChar.IsDefaultlanguage)
                     {
                         // The first characteristic flagged as default sets the document default.
                         // Later flagged ones are ignored.
@@ -237,7 +237,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 }
                 // If nothing set a default, the local language becomes the default, but only when
                 // the list was not empty.
-                if (DefaultLanguage == Language.LNG_UNDEFINED)
+                if (DefaultLanguage == Language.Default)
                     DefaultLanguage = LocalLRS.Lang;
             }
             // Closing with true commits the writes. The read-only paths close with false.
@@ -247,7 +247,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
         public VirtualCharacteristic GetCharacteristic(string sName, Language lang)
         {
-            if (lang == Language.LNG_UNDEFINED)
+            if (lang == Language.Default)
                 lang = LocalLRS.Lang;
             string sAttSetName = locGetAttSetNameForVirtualChars(lang);
             if (!String.IsNullOrEmpty(sAttSetName))
@@ -282,7 +282,7 @@ namespace AlleVia.SMAP.Base.Unicad
         public List<VirtualCharacteristic> GetCharacteristics(Language lang)
         {
             xParent.OpenDynamicAttributes();
-            if (lang == Language.LNG_UNDEFINED)
+            if (lang == Language.Default)
                 lang = LocalLRS.Lang;
             string sAttSetName = locGetAttSetNameForVirtualChars(lang);
             List<VirtualCharacteristic> vChars = new List<VirtualCharacteristic>();
@@ -341,7 +341,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 return LocalLRS.LangFromSymbol(sAttSetName.Replace("SMAPVirtualCharValues_", "").ToUpper());
             }
             catch (Exception) { }
-            return Language.LNG_UNDEFINED;
+            return Language.Default;
         }
         protected string locGetAttSetNameForVirtualChars(Language lang)
         {

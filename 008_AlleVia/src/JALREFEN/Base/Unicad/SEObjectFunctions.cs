@@ -4,7 +4,7 @@ using System.Reflection;
 
 using System.Windows.Forms;
 using AlleVia.SEInterop.GeometryLib;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Framework.Interop;
 
 using System.Drawing;
 using static AlleVia.JALREFEN.Base.Unicad.UnicadVariableNamesList;
@@ -56,9 +56,9 @@ namespace AlleVia.JALREFEN.Base.Unicad
                 {
                     ((SolidEdgeAssembly.Occurrence)(oCOMOcc)).GetReferenceKey(ref RefKeyArray, ref BodyKey);
                 }
-                else if (oCOMOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence)
+                else if (oCOMOcc is global::SolidEdge.Assembly.Interop.Occurrence)
                 {
-                    ((AlleVia.SolidEdge.Assembly.Interop.Occurrence)(oCOMOcc)).GetReferenceKey(ref RefKeyArray, ref BodyKey);
+                    ((global::SolidEdge.Assembly.Interop.Occurrence)(oCOMOcc)).GetReferenceKey(ref RefKeyArray, ref BodyKey);
 
                 }
                 // For an object of neither occurrence type the untouched 50-byte buffer is

@@ -4,16 +4,16 @@ using System.Windows.Forms;
 
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Unicad;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.Part;
-using AlleVia.SolidEdge.Framework;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
+using SolidEdge.Part;
+using SolidEdge.Framework;
+using SolidEdge.Framework.Interop;
 using AlleVia.SMAP.Base.Cad;
 using AlleVia.Common.Streams;
 using Microsoft.VisualBasic;
-using SolidEdgeFramework = AlleVia.SolidEdge.Framework.Interop;
-using SolidEdgeFrameworkSupport = AlleVia.SolidEdge.FrameworkSupport.Interop;
-using SolidEdgeDraft = AlleVia.SolidEdge.Draft.Interop;
+using SolidEdgeFramework = SolidEdge.Framework.Interop;
+using SolidEdgeFrameworkSupport = SolidEdge.FrameworkSupport.Interop;
+using SolidEdgeDraft = SolidEdge.Draft.Interop;
 
 namespace AlleVia.SMAP.Base.Cad
 {

@@ -1,5 +1,5 @@
 using AlleVia.Common.Streams;
-using AlleVia.SolidEdge.Part.Interop;
+using SolidEdge.Part.Interop;
 using AlleVia.SMAP.Base.Unicad;
 using Microsoft.VisualBasic;
 using System;
@@ -150,8 +150,8 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override void g_SetFamilyMember(string sName, string Path)
         {
-            AlleVia.SolidEdge.Part.Interop.FamilyMembers oFella = null;
-            AlleVia.SolidEdge.Part.Interop.FamilyMember oMember = null;
+            global::SolidEdge.Part.Interop.FamilyMembers oFella = null;
+            global::SolidEdge.Part.Interop.FamilyMember oMember = null;
 
             try
             {
@@ -235,11 +235,11 @@ namespace AlleVia.SMAP.Base.Cad
                 }
                 if (string.IsNullOrEmpty(mat))
                 {
-                    mat = pm.GetCad(CAD_ID.CAD_MATERIAL);
+                    mat = pm.GetCad(CAD_ID.MATERIAL);
                 }
                 else
                 {
-                    pm.SetCad(CAD_ID.CAD_MATERIAL, mat);
+                    pm.SetCad(CAD_ID.MATERIAL, mat);
                 }
 
                 if (!string.IsNullOrEmpty(mat))
@@ -461,7 +461,7 @@ namespace AlleVia.SMAP.Base.Cad
                     {
                         if (oUnicad.CADAppDocumentsCount > 0)
                         {
-                            AlleVia.SolidEdge.Part.Interop.WeldmentDocument WDoc = oDocument as AlleVia.SolidEdge.Part.Interop.WeldmentDocument;
+                            global::SolidEdge.Part.Interop.WeldmentDocument WDoc = oDocument as global::SolidEdge.Part.Interop.WeldmentDocument;
                             if(WDoc != null)
                             {
                                 double BDensity = 0;
@@ -515,9 +515,9 @@ namespace AlleVia.SMAP.Base.Cad
                 {
                     if (oUnicad.CADAppDocumentsCount > 0)
                     {
-                        if (oDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                        if (oDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                         {
-                            ((AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)oDocument).PhysicalProperties.GetAssemblyPhysicalProperties(ref Mass, ref Volume, ref Area, ref aCenterOfGravity, ref aGlobalMomentsofInertia, ref aPrincipalAxes, ref aPrincipalMomentsofInertia, ref aRadiiOfGyration, ref aAsmValues1, ref aAsmValues2, ref aAsmValues3, ref IsWeldment, ref IsComputed);
+                            ((global::SolidEdge.Assembly.Interop.AssemblyDocument)oDocument).PhysicalProperties.GetAssemblyPhysicalProperties(ref Mass, ref Volume, ref Area, ref aCenterOfGravity, ref aGlobalMomentsofInertia, ref aPrincipalAxes, ref aPrincipalMomentsofInertia, ref aRadiiOfGyration, ref aAsmValues1, ref aAsmValues2, ref aAsmValues3, ref IsWeldment, ref IsComputed);
                         }
                         else if (IndexModel > 0)
                         {

@@ -4,8 +4,8 @@ using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Base.SMAPIntl;
 using AlleVia.SMAP.Base.SolidEdgeSupport;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Part.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
 using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Diagnostics;
@@ -125,7 +125,7 @@ namespace AlleVia.SMAP.Base.Cad
 			object val = null;
 			try
 			{
-				val = Unicad.SEObjectFunctions.GetObjectDocument(((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
+				val = Unicad.SEObjectFunctions.GetObjectDocument(((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
 			}
 			catch (Exception)
 			{
@@ -150,7 +150,7 @@ namespace AlleVia.SMAP.Base.Cad
 			object val = null;
 			try
 			{
-				val = Unicad.SEObjectFunctions.GetObjectDocument(((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
+				val = Unicad.SEObjectFunctions.GetObjectDocument(((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
 			}
 			catch (Exception)
 			{

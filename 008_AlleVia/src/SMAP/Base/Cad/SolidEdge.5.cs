@@ -1,17 +1,17 @@
-using AlleVia.SolidEdge.Constant.Interop;
+using SolidEdge.Constant.Interop;
 using System;
 using System.Collections.Specialized;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Part.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
 using System.Runtime.InteropServices;
 using System.Text;
 using System.Diagnostics;
 using AlleVia.SMAP.Base.Unicad;
-using AlleVia.SolidEdge.Part;
-using AlleVia.SolidEdge.FrameworkSupport.Interop;
-using AlleVia.SolidEdge.Geometry.Interop;
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Draft.Interop;
+using SolidEdge.Part;
+using SolidEdge.FrameworkSupport.Interop;
+using SolidEdge.Geometry.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Draft.Interop;
 using System.Collections.Generic;
 
 namespace AlleVia.SMAP.Base.Cad

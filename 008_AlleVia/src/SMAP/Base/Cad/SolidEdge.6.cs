@@ -1,6 +1,6 @@
 using AlleVia.Base;
 using AlleVia.SMAP.Base.Unicad;
-using AlleVia.SolidEdge.Draft.Interop;
+using SolidEdge.Draft.Interop;
 using Microsoft.VisualBasic;
 using System;
 using System.Collections.Generic;
@@ -62,37 +62,37 @@ namespace AlleVia.SMAP.Base.Cad
 
             // Index -1 means the active document; any index larger than the open document count,
             // or having no documents open, gives CAD_DOC_UNKNOWN.
-            if (oUnicad.CADAppCOMObject != null && ((AlleVia.SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).Documents.Count > 0 && Index <= ((AlleVia.SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).Documents.Count)
+            if (oUnicad.CADAppCOMObject != null && ((global::SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).Documents.Count > 0 && Index <= ((global::SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).Documents.Count)
             {
                 object oDoc = null;
                 if (Index == -1)
                 {
-                    oDoc = ((AlleVia.SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveDocument;
+                    oDoc = ((global::SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveDocument;
                 }
                 else
                 {
-                    oDoc = ((AlleVia.SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).Documents.Item(Index);
+                    oDoc = ((global::SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).Documents.Item(Index);
                 }
                 // Synchronous and ordinary variants of the same kind map to one result, so callers
                 // cannot tell them apart from this value.
                 switch (Unicad.SEObjectFunctions.GetDocumentType(oDoc))
                 {
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igAssemblyDocument:
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncAssemblyDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igAssemblyDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncAssemblyDocument:
                         iRes = CAD_Doc_Type.CAD_DOC_ASM;
                         break;
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument:
                         iRes = CAD_Doc_Type.CAD_DOC_DRAFT;
                         break;
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igPartDocument:
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncPartDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igPartDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncPartDocument:
                         iRes = CAD_Doc_Type.CAD_DOC_PART;
                         break;
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSheetMetalDocument:
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncSheetMetalDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSheetMetalDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncSheetMetalDocument:
                         iRes = CAD_Doc_Type.CAD_DOC_PSM;
                         break;
-                    case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igWeldmentDocument:
+                    case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igWeldmentDocument:
                         iRes = CAD_Doc_Type.CAD_DOC_WELDING;
                         break;
                     default:
@@ -260,20 +260,20 @@ namespace AlleVia.SMAP.Base.Cad
                 {
                     vDFT = oUnicad.GetDocumentCOMObjectByIndex(IndexDoc);
                 }
-                if (vDFT is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+                if (vDFT is global::SolidEdge.Draft.Interop.DraftDocument)
                 {
                     try
                     {
                         // Draft sections are looked up by the name "Backgrounds" first; when that
                         // throws, position 2 is tried, and if that also fails the section stays
                         // null and an empty collection is returned.
-                        vSection = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)vDFT).Sections.Item("Backgrounds");
+                        vSection = ((global::SolidEdge.Draft.Interop.DraftDocument)vDFT).Sections.Item("Backgrounds");
                     }
                     catch (Exception)
                     {
                         try
                         {
-                            vSection = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)vDFT).Sections.Item(2);
+                            vSection = ((global::SolidEdge.Draft.Interop.DraftDocument)vDFT).Sections.Item(2);
                         }
                         catch
                         {
@@ -309,19 +309,19 @@ namespace AlleVia.SMAP.Base.Cad
             Section vSection = null;
             Collection vColRes = new Collection();
             var vDoc = oUnicad.ActiveDocument;
-            if (vDoc is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+            if (vDoc is global::SolidEdge.Draft.Interop.DraftDocument)
             {
                 try
                 {
                     // Same name-then-position lookup as for backgrounds, using "Section1" and
                     // position 1 for the working sheets.
-                    vSection = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)vDoc).Sections.Item("Section1");
+                    vSection = ((global::SolidEdge.Draft.Interop.DraftDocument)vDoc).Sections.Item("Section1");
                 }
                 catch (Exception)
                 {
                     try
                     {
-                        vSection = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)vDoc).Sections.Item(1);
+                        vSection = ((global::SolidEdge.Draft.Interop.DraftDocument)vDoc).Sections.Item(1);
                     }
                     catch
                     {
@@ -345,10 +345,10 @@ namespace AlleVia.SMAP.Base.Cad
         {
             try
             {
-                if (oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+                if (oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument)
                 {
                     // Any failure, such as an unknown sheet name, yields an empty string.
-                    return ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(sWorkingName).Background.Name;
+                    return ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(sWorkingName).Background.Name;
                 }
                 return "";
             }
@@ -458,13 +458,13 @@ namespace AlleVia.SMAP.Base.Cad
             vDoc = oUnicad.GetDocumentCOMObjectByFullName(Path);
             // Only part documents are handled; any other document, or none found at the given
             // path, returns an empty string.
-            if (!(vDoc is AlleVia.SolidEdge.Part.Interop.PartDocument || vDoc is AlleVia.SolidEdge.Part.Interop.PartDocument))
+            if (!(vDoc is global::SolidEdge.Part.Interop.PartDocument || vDoc is global::SolidEdge.Part.Interop.PartDocument))
             {
                 return "";
             }
-            else if (vDoc is AlleVia.SolidEdge.Part.Interop.PartDocument)
+            else if (vDoc is global::SolidEdge.Part.Interop.PartDocument)
             {
-                var oDoc = (AlleVia.SolidEdge.Part.Interop.PartDocument)vDoc;
+                var oDoc = (global::SolidEdge.Part.Interop.PartDocument)vDoc;
                 // Each entry adds two lines, name then status, each ending in "\n"; for example
                 // one feature named "A" with status 5 gives "A\n5\n".
                 for (j = 1; j <= oDoc.Models.Count; j++)
@@ -571,9 +571,9 @@ namespace AlleVia.SMAP.Base.Cad
         {
             // The index is only checked against the upper bound; an index below the first link is
             // passed on to the API unchecked.
-            if (oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument && ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ModelLinks.Count >= Index)
+            if (oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument && ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ModelLinks.Count >= Index)
             {
-                return oUnicad.GetFileNameWithoutFamily(((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ModelLinks.Item(Index).FileName);
+                return oUnicad.GetFileNameWithoutFamily(((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ModelLinks.Item(Index).FileName);
             }
             return "";
         }
@@ -603,9 +603,9 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override void ActDocUpdateModelLink(int ModelLinkIndex)
         {
-            if (oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+            if (oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument)
             {
-                ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ModelLinks.Item(ModelLinkIndex).UpdateViews();
+                ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ModelLinks.Item(ModelLinkIndex).UpdateViews();
             }
         }
 
@@ -614,9 +614,9 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override void ActDocUpdateBOM(int BOM)
         {
-            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument)
             {
-                ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).PartsLists.Item(BOM).Update();
+                ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).PartsLists.Item(BOM).Update();
             }
         }
 
@@ -632,11 +632,11 @@ namespace AlleVia.SMAP.Base.Cad
                 // ignored silently.
                 if (index == 0)
                 {
-                    ((AlleVia.SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveSelectSet.RemoveAll();
+                    ((global::SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveSelectSet.RemoveAll();
                 }
-                else if (index <= ((AlleVia.SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveSelectSet.Count)
+                else if (index <= ((global::SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveSelectSet.Count)
                 {
-                    ((AlleVia.SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveSelectSet.Remove(index);
+                    ((global::SolidEdge.Framework.Interop.Application)oUnicad.CADAppCOMObject).ActiveSelectSet.Remove(index);
                 }
             }
         }
@@ -651,19 +651,19 @@ namespace AlleVia.SMAP.Base.Cad
             {
                 // Only the first selected object is inspected; a reference selection returns 0,
                 // the same value as no selection.
-                if (oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                if (oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                 {
-                    if (((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Count > 0)
+                    if (((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Count > 0)
                     {
-                        oSelectedObject = ((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(1);
-                        if (oSelectedObject is AlleVia.SolidEdge.Framework.Interop.Reference)
+                        oSelectedObject = ((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(1);
+                        if (oSelectedObject is global::SolidEdge.Framework.Interop.Reference)
                         {
                             // It is a reference object then the selection cannot handled
                             return 0;
                         }
-                        else if (oSelectedObject is AlleVia.SolidEdge.Assembly.Interop.Occurrence)
+                        else if (oSelectedObject is global::SolidEdge.Assembly.Interop.Occurrence)
                         {
-                            return ((AlleVia.SolidEdge.Assembly.Interop.Occurrence)oSelectedObject).Index;
+                            return ((global::SolidEdge.Assembly.Interop.Occurrence)oSelectedObject).Index;
                         }
                     }
                 }
@@ -691,12 +691,12 @@ namespace AlleVia.SMAP.Base.Cad
             object oSelectedObject = null;
             try
             {
-                if (oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                if (oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                 {
-                    if (((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Count > 0)
+                    if (((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Count > 0)
                     {
-                        oSelectedObject = ((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(1);
-                        if (oSelectedObject is AlleVia.SolidEdge.Framework.Interop.Reference oRef)
+                        oSelectedObject = ((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(1);
+                        if (oSelectedObject is global::SolidEdge.Framework.Interop.Reference oRef)
                         {
                             // The chain of references is followed upward through ImmediateParent,
                             // adding each index in order from the selected object to the top; the
@@ -704,9 +704,9 @@ namespace AlleVia.SMAP.Base.Cad
                             while (oRef is object)
                             {
                                 vPath.Add(FileServer.GetCADPath(Convert.ToString(Unicad.SEObjectFunctions.GetObjectIndex(oRef.Object))));
-                                if (oRef.ImmediateParent is AlleVia.SolidEdge.Framework.Interop.Reference)
+                                if (oRef.ImmediateParent is global::SolidEdge.Framework.Interop.Reference)
                                 {
-                                    oRef = (AlleVia.SolidEdge.Framework.Interop.Reference)oRef.ImmediateParent;
+                                    oRef = (global::SolidEdge.Framework.Interop.Reference)oRef.ImmediateParent;
                                 }
                                 else
                                 {
@@ -744,7 +744,7 @@ namespace AlleVia.SMAP.Base.Cad
         {
             try
             {
-                if (oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                if (oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                 {
                     string sCADNewOccFileName = FileServer.GetCADPath(sNewOccFileName);
                     // The colour flag passed in is not used; true is always passed for it, and any
@@ -764,7 +764,7 @@ namespace AlleVia.SMAP.Base.Cad
         {
             try
             {
-                if (oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                if (oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                 {
                     var vErr = UNICAD_ADD_DOCUMENT_ERRORS.ADDDOC_NO_ERROR;
                     string sCADNewOccFileName = FileServer.GetCADPath(sNewOccFileName);
@@ -835,9 +835,9 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override void ActiveDFTActSectionSheetActivate(int iSheet)
         {
-            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument)
             {
-                ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ActiveSection.Sheets.Item(iSheet).Activate();
+                ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ActiveSection.Sheets.Item(iSheet).Activate();
             }
         }
 
@@ -846,9 +846,9 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override int ActiveDFTActSectionSheetsCount()
         {
-            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument)
             {
-                return ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ActiveSection.Sheets.Count;
+                return ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).ActiveSection.Sheets.Count;
             }
             return 0;
         }
@@ -858,9 +858,9 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override int ActiveDFTSheetsCount()
         {
-            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument)
             {
-                return ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Count;
+                return ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Count;
             }
             return 0;
         }
@@ -872,9 +872,9 @@ namespace AlleVia.SMAP.Base.Cad
         {
             // SheetIndex must be strictly less than the sheet count, so the last sheet by 1-based
             // count is never reached here.
-            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument && ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Count > SheetIndex)
+            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument && ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Count > SheetIndex)
             {
-                return ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(SheetIndex).DrawingViews.Count;
+                return ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(SheetIndex).DrawingViews.Count;
             }
             return 0;
         }
@@ -886,7 +886,7 @@ namespace AlleVia.SMAP.Base.Cad
         {
             // The same strict bound on SheetIndex applies; any failed check returns false rather
             // than throwing.
-            return oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument && ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Count > SheetIndex && ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(SheetIndex).DrawingViews.Count >= DrawingViewIndex && ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(SheetIndex).DrawingViews.Item(DrawingViewIndex).IsUpToDate;
+            return oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument && ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Count > SheetIndex && ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(SheetIndex).DrawingViews.Count >= DrawingViewIndex && ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sheets.Item(SheetIndex).DrawingViews.Item(DrawingViewIndex).IsUpToDate;
         }
 
         /// <summary>
@@ -894,7 +894,7 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override void ActiveDFTSetSheetSetup(string sWorkingSheet, string sBackgroundSheet)
         {
-            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+            if (oUnicad.CADAppDocumentsCount > 0 && oUnicad.ActiveDocument is global::SolidEdge.Draft.Interop.DraftDocument)
             {
                 Section vSecWS = null;
                 Section vSecBG = null;
@@ -903,11 +903,11 @@ namespace AlleVia.SMAP.Base.Cad
                     // The working section is looked up by the name "Section1" first and by
                     // position 1 when the name lookup throws; unlike the getters, a failure here
                     // is not caught and propagates to the caller.
-                    vSecWS = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item("Section1");
+                    vSecWS = ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item("Section1");
                 }
                 catch (Exception)
                 {
-                    vSecWS = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item(1);
+                    vSecWS = ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item(1);
                 }
 
                 string vName = null;
@@ -930,11 +930,11 @@ namespace AlleVia.SMAP.Base.Cad
                     {
                         // Backgrounds are looked up by the name "Backgrounds" first and by
                         // position 2 as the fallback, matching ActiveDFTGetBackgroundsNames.
-                        vSecBG = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item("Backgrounds");
+                        vSecBG = ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item("Backgrounds");
                     }
                     catch (Exception)
                     {
-                        vSecBG = ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item(2);
+                        vSecBG = ((global::SolidEdge.Draft.Interop.DraftDocument)oUnicad.ActiveDocument).Sections.Item(2);
                     }
                     // The background is assigned first and the sheet setup values are copied
                     // afterwards, so the working sheet takes on the size option, paper units and

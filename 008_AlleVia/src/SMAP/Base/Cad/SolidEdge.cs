@@ -1,19 +1,19 @@
 using Core.BaseC;
 using AlleVia.Common.CADProperties;
 using AlleVia.Common.Streams;
-using AlleVia.SolidEdge.Draft.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.InstallData.Interop;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.RevisionManager.Interop;
+using SolidEdge.Draft.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.InstallData.Interop;
+using SolidEdge.Part.Interop;
+using SolidEdge.RevisionManager.Interop;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Unicad;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Linq;
-using SolidEdgeAssembly = AlleVia.SolidEdge.Assembly.Interop;
-using SolidEdgePart = AlleVia.SolidEdge.Part.Interop;
+using SolidEdgeAssembly = SolidEdge.Assembly.Interop;
+using SolidEdgePart = SolidEdge.Part.Interop;
 
 namespace AlleVia.SMAP.Base.Cad
 {
@@ -79,7 +79,7 @@ namespace AlleVia.SMAP.Base.Cad
 
 		public SolidEdge()
 		{
-			nCadType = CAD_TYPE.SE;
+			nCadType = CAD_TYPE.UCCT_SOLIDEDGE;
 			try
 			{
 				oUnicad = (Unicad.SolidEdge)Unicad.SolidEdge.Instance;
@@ -903,7 +903,7 @@ namespace AlleVia.SMAP.Base.Cad
 
 		public override CAD_ID[] GetCAD_PropertyNames()
 		{
-			return new[] { CAD_ID.CAD_ID_PARTNUMBER, CAD_ID.CAD_ID_DESCRIPTION, CAD_ID.CAD_ID_QTY, CAD_ID.CAD_ID_OCC_DES1 };
+			return new[] { CAD_ID.CID_PART_NUM1, CAD_ID.CAD_ID_DESCRIPTION, CAD_ID.CAD_ID_QTY, CAD_ID.CAD_ID_OCC_DES1 };
 		}
 
 
@@ -941,7 +941,7 @@ namespace AlleVia.SMAP.Base.Cad
 		{
 			try
 			{
-				((AlleVia.SolidEdge.Framework.Interop.Properties)((SolidEdgeDocument)this.oUnicad.GetDocumentCOMObjectByIndex((Index))).Properties).Save();
+				((global::SolidEdge.Framework.Interop.Properties)((SolidEdgeDocument)this.oUnicad.GetDocumentCOMObjectByIndex((Index))).Properties).Save();
 			}
 			catch (Exception ex)
 			{
@@ -954,7 +954,7 @@ namespace AlleVia.SMAP.Base.Cad
 			{
 				// Pauses of 350 ms before and after the save, about 0.7 s in total per call.
 				Utils.Sleep(350);
-				((AlleVia.SolidEdge.Framework.Interop.Properties)((SolidEdgeDocument)oUnicad.ActiveDocument).Properties).Save();
+				((global::SolidEdge.Framework.Interop.Properties)((SolidEdgeDocument)oUnicad.ActiveDocument).Properties).Save();
 				Utils.Sleep(350);
 			}
 			catch (Exception ex)
@@ -1134,9 +1134,9 @@ namespace AlleVia.SMAP.Base.Cad
 				{
 					//place the selected file in Draft with LinkType 1 as embedded and LinkType 0 As Linked
 					if (Embed)
-						((AlleVia.SolidEdge.Framework.Interop.Symbols)((DraftDocument)this.oUnicad.ActiveDocument).ActiveSheet.Symbols).Add(1, sPath, 0d, 0d, Type.Missing);
+						((global::SolidEdge.Framework.Interop.Symbols)((DraftDocument)this.oUnicad.ActiveDocument).ActiveSheet.Symbols).Add(1, sPath, 0d, 0d, Type.Missing);
 					else
-						((AlleVia.SolidEdge.Framework.Interop.Symbols)((DraftDocument)this.oUnicad.ActiveDocument).ActiveSheet.Symbols).Add(0, sPath, 0d, 0d, Type.Missing);
+						((global::SolidEdge.Framework.Interop.Symbols)((DraftDocument)this.oUnicad.ActiveDocument).ActiveSheet.Symbols).Add(0, sPath, 0d, 0d, Type.Missing);
 				}
 				catch (Exception ex)
 				{

@@ -66,7 +66,7 @@ namespace AlleVia.SMAP.Base.Jallerel
                         Param2 = 2;
                         break;
     
-                    case FILE_ID.siFileSummAuthor:
+                    case FILE_ID.AUTHOR:
                         sParam1 = "0";
                         Param2 = 6;
                         break;
@@ -105,7 +105,7 @@ namespace AlleVia.SMAP.Base.Jallerel
                         sParam1 = "MechanicalModeling";
                         Param2 = 3;
                         break;
-                    case CAD_ID.siCADPartNumber:
+                    case CAD_ID.CID_PART_NUM1:
                         sParam1 = "ProjectInformation";
                         Param2 = 2;
                         break;

@@ -1,7 +1,7 @@
 using System;
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Part.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
 
 namespace AlleVia.SMAP.Base.Jallerel
 {

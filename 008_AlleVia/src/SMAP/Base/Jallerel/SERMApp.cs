@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using AlleVia.SMAP.Base;
-using AlleVia.SolidEdge.RevisionManager.Interop;
+using SolidEdge.RevisionManager.Interop;
 using Microsoft.VisualBasic;
 
 namespace AlleVia.SMAP.Base.Jallerel

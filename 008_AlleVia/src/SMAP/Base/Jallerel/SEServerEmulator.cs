@@ -1,8 +1,8 @@
 using System;
 using System.Collections;
 using System.Runtime.InteropServices;
-using SEApp = AlleVia.SolidEdge.Framework.Interop;
-using SEAsm = AlleVia.SolidEdge.Assembly.Interop;
+using SEApp = SolidEdge.Framework.Interop;
+using SEAsm = SolidEdge.Assembly.Interop;
 using AlleVia.SMAP.Base;
 using Microsoft.VisualBasic;
 using AlleVia.SMAP.Base.Jallerel;

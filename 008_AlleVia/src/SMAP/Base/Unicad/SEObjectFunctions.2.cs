@@ -2,12 +2,12 @@ using System;
 
 using System.Windows.Forms;
 
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Framework.Interop;
 namespace AlleVia.SMAP.Base.Unicad
 {
     public partial class SEObjectFunctions
     {
-        public static AlleVia.SolidEdge.Framework.Interop.VariableList GetVariableQuery(dynamic oDoc)
+        public static global::SolidEdge.Framework.Interop.VariableList GetVariableQuery(dynamic oDoc)
         {
             // The "*" pattern matches every variable name.
             return oDoc.Variables.Query("*");

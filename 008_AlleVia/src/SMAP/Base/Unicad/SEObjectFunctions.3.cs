@@ -1,7 +1,7 @@
 using System;
 using System.Collections;
-using Assembly = AlleVia.SolidEdge.Assembly;
-using Framework = AlleVia.SolidEdge.Framework;
+using Assembly = SolidEdge.Assembly;
+using Framework = SolidEdge.Framework;
 
 namespace AlleVia.SMAP.Base.Unicad
 {

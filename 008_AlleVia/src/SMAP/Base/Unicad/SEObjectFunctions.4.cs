@@ -60,12 +60,12 @@ namespace AlleVia.SMAP.Base.Unicad
 
                         // After the loop the current reference is unwrapped to its underlying
                         // object before checking whether it is an occurrence.
-                        if (o is AlleVia.SolidEdge.Framework.Interop.Reference)
+                        if (o is global::SolidEdge.Framework.Interop.Reference)
                         {
                             o = o.dynamic;
                         }
 
-                        if (o is AlleVia.SolidEdge.Assembly.Interop.Occurrence)
+                        if (o is global::SolidEdge.Assembly.Interop.Occurrence)
                         {
                             if (((bOnlyVisible == o.Visible) | !bOnlyVisible) & !(bIgnoreParts & (o.Type == iPartObjectType)))
                             {
@@ -103,7 +103,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     if (oSEObjects.Count > 0)
                     {
                         // This cast throws for a non-document, which also yields an empty list.
-                        if (((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)o).InPlaceActivated)
+                        if (((global::SolidEdge.Framework.Interop.SolidEdgeDocument)o).InPlaceActivated)
                         {
                             oSEObjects.AddRange(GetDocumentObjectPath(o));
                         }

@@ -101,7 +101,7 @@ public partial class SEObjectFunctions
 			dynamic val2 = val.Parent;
 			// A Sketch3D parent is skipped two levels further up, so callers receive the owner
 			// above the sketch rather than the sketch itself.
-			if (val2 is AlleVia.SolidEdge.Part.Interop.Sketch3D)
+			if (val2 is global::SolidEdge.Part.Interop.Sketch3D)
 			{
 				dynamic val3 = val2;
 				return val3.parent.parent;
@@ -120,9 +120,9 @@ public partial class SEObjectFunctions
 		{
 			// Occurrences are checked first through the typed interop, since their path comes from
 			// OccurrenceFileName rather than FileName or FullName.
-			if (oSEObject is AlleVia.SolidEdge.Assembly.Interop.Occurrence)
+			if (oSEObject is global::SolidEdge.Assembly.Interop.Occurrence)
 			{
-				AlleVia.SolidEdge.Assembly.Interop.Occurrence val = (AlleVia.SolidEdge.Assembly.Interop.Occurrence)oSEObject;
+				global::SolidEdge.Assembly.Interop.Occurrence val = (global::SolidEdge.Assembly.Interop.Occurrence)oSEObject;
 				return val.OccurrenceFileName;
 			}
 			dynamic val2 = oSEObject;
@@ -155,13 +155,13 @@ public partial class SEObjectFunctions
 	/// <summary>
 	/// Neither this nor GetModel catches errors; a missing member throws at run time.
 	/// </summary>
-	public static AlleVia.SolidEdge.Part.Interop.Profile GetFeatureProfile(object oFeature)
+	public static global::SolidEdge.Part.Interop.Profile GetFeatureProfile(object oFeature)
 	{
 		dynamic obj = oFeature;
 		return obj.profile;
 	}
 
-	public static AlleVia.SolidEdge.Part.Interop.Model GetModel(object oFeature)
+	public static global::SolidEdge.Part.Interop.Model GetModel(object oFeature)
 	{
 		dynamic obj = oFeature;
 		return obj.parent;

@@ -2,8 +2,8 @@ using System;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.FileIO;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Geometry.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Geometry.Interop;
 
 namespace AlleVia.SMAP.Base.Unicad
 {
@@ -131,9 +131,9 @@ namespace AlleVia.SMAP.Base.Unicad
             {
                 // An assembly occurrence carries no coordinate systems of its own, so they are
                 // read from the document it refers to; anything else is asked directly.
-                if ((oDoc is AlleVia.SolidEdge.Assembly.Interop.Occurrence))
+                if ((oDoc is global::SolidEdge.Assembly.Interop.Occurrence))
                 {
-                    object oOccDoc = ((AlleVia.SolidEdge.Assembly.Interop.Occurrence)(oDoc)).OccurrenceDocument;
+                    object oOccDoc = ((global::SolidEdge.Assembly.Interop.Occurrence)(oDoc)).OccurrenceDocument;
                     return ((dynamic)oOccDoc).CoordinateSystems;
                 }
                 else
@@ -153,9 +153,9 @@ namespace AlleVia.SMAP.Base.Unicad
             {
                 // Face styles are resolved the same way: an occurrence is redirected to its
                 // occurrence document before reading them.
-                if ((oDoc is AlleVia.SolidEdge.Assembly.Interop.Occurrence))
+                if ((oDoc is global::SolidEdge.Assembly.Interop.Occurrence))
                 {
-                    object oOccDoc = ((AlleVia.SolidEdge.Assembly.Interop.Occurrence)(oDoc)).OccurrenceDocument;
+                    object oOccDoc = ((global::SolidEdge.Assembly.Interop.Occurrence)(oDoc)).OccurrenceDocument;
                     return ((FaceStyles)(((dynamic)oOccDoc).FaceStyles));
                 }
                 else

@@ -1,5 +1,5 @@
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Framework.Interop;
 
 namespace AlleVia.SMAP.Base.Unicad
 {

@@ -1,8 +1,8 @@
 using System;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Part.Interop.Admin;
-using AlleVia.SolidEdge.GeometryAdaptors;
+using SolidEdge.Part.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Part.Interop.Admin;
+using SolidEdge.GeometryAdaptors;
 using CORE.Application;
 using CORE.Application.ApplicationSupport;
 using CORE.Application.Unicad;
@@ -26,8 +26,8 @@ namespace AlleVia.SMAP.Base.Unicad
       try
       {
         dynamic oCSys = GetDocumentCoordinateSystems(oDoc);
-        if (oCSys is AlleVia.SolidEdge.Part.Interop.CoordinateSystems) return ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)oCSys).Item(index);
-        if (oCSys is AlleVia.SolidEdge.Assembly.Interop.CoordinateSystems) return ((AlleVia.SolidEdge.Assembly.Interop.CoordinateSystems)oCSys).Item(index);
+        if (oCSys is global::SolidEdge.Part.Interop.CoordinateSystems) return ((global::SolidEdge.Part.Interop.CoordinateSystems)oCSys).Item(index);
+        if (oCSys is global::SolidEdge.Assembly.Interop.CoordinateSystems) return ((global::SolidEdge.Assembly.Interop.CoordinateSystems)oCSys).Item(index);
       }
       catch (Exception)
       {
@@ -54,7 +54,7 @@ namespace AlleVia.SMAP.Base.Unicad
         // missing level ends in null through the catch.
         if (oObject is Occurrence || oObject is Occurrence) return oObject.OccurrenceDocument.Models(1).Body.Shells(1).Edges;
         // A tube is reached through its parent occurrence.
-        if (oObject is AlleVia.SolidEdge.Assembly.Interop.Tube) return oObject.Parent.OccurrenceDocument.Models(1).Body.Shells(1).Edges;
+        if (oObject is global::SolidEdge.Assembly.Interop.Tube) return oObject.Parent.OccurrenceDocument.Models(1).Body.Shells(1).Edges;
         return null;
       }
       catch (Exception)

@@ -1,8 +1,8 @@
 using System;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
-using AlleVia.SolidEdge.RevisionManager.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.RevisionManager.Interop;
+using SolidEdge.Framework.Interop;
 
 namespace AlleVia.SMAP.Base.Unicad
 {
@@ -42,9 +42,9 @@ namespace AlleVia.SMAP.Base.Unicad
                                           ref bool bRelativeLinkCheck)
     {
       Collection cItem = null;
-      AlleVia.SolidEdge.RevisionManager.Interop.Document oDoc = null;
+      global::SolidEdge.RevisionManager.Interop.Document oDoc = null;
       LinkedDocuments oLinkedDocs = null;
-      AlleVia.SolidEdge.RevisionManager.Interop.Document oLink = null;
+      global::SolidEdge.RevisionManager.Interop.Document oLink = null;
 
       try
       {
@@ -226,7 +226,7 @@ namespace AlleVia.SMAP.Base.Unicad
     /// </summary>
     public bool REV_SaveLink(string sFileName, string linkName, int iLink, string destinationName, bool bRestartOnException = true)
     {
-      AlleVia.SolidEdge.RevisionManager.Interop.Document oDoc = null;
+      global::SolidEdge.RevisionManager.Interop.Document oDoc = null;
       LinkedDocuments oLinkedDocs = null;
       bool bRet = false;
       try
@@ -246,7 +246,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
         // iLink is a 1-based index into the chosen link collection; an out-of-range index throws
         // and leads to the restart and retry.
-        AlleVia.SolidEdge.RevisionManager.Interop.Document oLink = oLinkedDocs.get_Item(iLink);
+        global::SolidEdge.RevisionManager.Interop.Document oLink = oLinkedDocs.get_Item(iLink);
         string sOldName = oLink.FullName;
         // The path is only rewritten when the link at iLink still points to linkName or already to
         // the destination, so a shifted index cannot retarget the wrong link.

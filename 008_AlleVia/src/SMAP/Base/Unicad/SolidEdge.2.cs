@@ -3,10 +3,10 @@ using System.Windows.Forms;
 using System.Linq;
 using AlleVia.Common;
 using AlleVia.Common.Streams;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.Draft.Interop;
-using AlleVia.SolidEdge.Assembly.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
+using SolidEdge.Draft.Interop;
+using SolidEdge.Assembly.Interop;
 using System.Drawing;
 using System.Diagnostics;
 using System.Runtime.InteropServices;
@@ -57,7 +57,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 // This attaches to an application instance that is already running and never
                 // starts one. If no instance is running, the call fails and ends up in the catch
                 // below.
-                oApp = (AlleVia.SolidEdge.Framework.Interop.Application)(Interaction.GetObject(null, "SolidEdge.Application")); //process instance
+                oApp = (global::SolidEdge.Framework.Interop.Application)(Interaction.GetObject(null, "SolidEdge.Application")); //process instance
                 if (oApp == null)
                 {
                     functionReturnValue = false;
@@ -86,7 +86,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                oApp = ((AlleVia.SolidEdge.Framework.Interop.Application)(oAppObject));
+                oApp = ((global::SolidEdge.Framework.Interop.Application)(oAppObject));
                 ConnectEvents();
                 return true;
             }
@@ -109,7 +109,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 }
                 // This always starts a new application instance rather than attaching to a running
                 // one.
-                oApp = (AlleVia.SolidEdge.Framework.Interop.Application)(Interaction.CreateObject("SolidEdge.Application", ""));
+                oApp = (global::SolidEdge.Framework.Interop.Application)(Interaction.CreateObject("SolidEdge.Application", ""));
                 if (oApp == null)
                 {
                     functionReturnValue = false;
@@ -473,17 +473,17 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         ((AssemblyDocument)oMyDoc).Save();
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                    else if (oMyDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                     {
-                        ((AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).Save();
+                        ((global::SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).Save();
                     }
                     else if (oMyDoc is PartDocument)
                     {
                         ((PartDocument)oMyDoc).Save();
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.PartDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.PartDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.PartDocument)oMyDoc).Save();
+                        ((global::SolidEdge.Part.Interop.PartDocument)oMyDoc).Save();
                     }
                     else if (oMyDoc is DraftDocument)
                     {
@@ -493,9 +493,9 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         ((SheetMetalDocument)oMyDoc).Save();
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.SheetMetalDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).Save();
+                        ((global::SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).Save();
                     }
                     else if (oMyDoc is WeldmentDocument)
                     {
@@ -537,17 +537,17 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         ((AssemblyDocument)oMyDoc).SaveCopyAs(sName);
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                    else if (oMyDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                     {
-                        ((AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).SaveCopyAs(sName);
+                        ((global::SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).SaveCopyAs(sName);
                     }
                     else if (oMyDoc is PartDocument)
                     {
                         ((PartDocument)oMyDoc).SaveCopyAs(sName);
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.PartDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.PartDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.PartDocument)oMyDoc).SaveCopyAs(sName);
+                        ((global::SolidEdge.Part.Interop.PartDocument)oMyDoc).SaveCopyAs(sName);
                     }
                     else if (oMyDoc is DraftDocument)
                     {
@@ -557,9 +557,9 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         ((SheetMetalDocument)oMyDoc).SaveCopyAs(sName);
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.SheetMetalDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).SaveCopyAs(sName);
+                        ((global::SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).SaveCopyAs(sName);
                     }
                     else if (oMyDoc is WeldmentDocument)
                     {
@@ -619,37 +619,37 @@ namespace AlleVia.SMAP.Base.Unicad
                     //get the document
                     object oMyDoc = SEObjectFunctions.GetObjectDocument(oDoc);
                     //
-                    if (oMyDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                    if (oMyDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                     {
-                        ((AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)
+                    else if (oMyDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                     {
-                        ((AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Assembly.Interop.AssemblyDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.PartDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.PartDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.PartDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Part.Interop.PartDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.PartDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.PartDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.PartDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Part.Interop.PartDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Draft.Interop.DraftDocument)
+                    else if (oMyDoc is global::SolidEdge.Draft.Interop.DraftDocument)
                     {
-                        ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Draft.Interop.DraftDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.SheetMetalDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.SheetMetalDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Part.Interop.SheetMetalDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.WeldmentDocument)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.WeldmentDocument)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.WeldmentDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
+                        ((global::SolidEdge.Part.Interop.WeldmentDocument)oMyDoc).SaveAs(sName, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing); //saves
                     }
                     // This returns true even when the document matched none of the types above.
                     return true;
@@ -679,7 +679,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     oApp.DisplayAlerts = bWarnings;
                     System.GC.Collect();
                     System.GC.WaitForPendingFinalizers();
-                    ((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)(oDoc)).Close(bSaveChanges);
+                    ((global::SolidEdge.Framework.Interop.SolidEdgeDocument)(oDoc)).Close(bSaveChanges);
                     oApp.DisplayAlerts = bDisplayAlerts;
                     // The document reference is released after the close, and then the collection
                     // runs again to finalize the wrappers.
@@ -712,9 +712,9 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         // The orientation is set only on part-style collections, yet any positive
                         // index returns true.
-                        if (SEObjectFunctions.GetDocumentCoordinateSystems(oDoc) is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                        if (SEObjectFunctions.GetDocumentCoordinateSystems(oDoc) is global::SolidEdge.Part.Interop.CoordinateSystems)
                         {
-                            ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(SEObjectFunctions.GetDocumentCoordinateSystems(oDoc))).Item(Index).SetOrientation(X, Y, Z, RX, RY, RZ);
+                            ((global::SolidEdge.Part.Interop.CoordinateSystems)(SEObjectFunctions.GetDocumentCoordinateSystems(oDoc))).Item(Index).SetOrientation(X, Y, Z, RX, RY, RZ);
                         }
                         return true;
                     }
@@ -737,17 +737,17 @@ namespace AlleVia.SMAP.Base.Unicad
                 if (oDoc != null)
                 {
                     oMyDoc = SEObjectFunctions.GetDocumentCoordinateSystems(oDoc);
-                    if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                    if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.CoordinateSystem)(((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Add(X, Y, Z, RX, RY, RZ))).Name = sName;
+                        ((global::SolidEdge.Part.Interop.CoordinateSystem)(((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Add(X, Y, Z, RX, RY, RZ))).Name = sName;
                         // The new system is appended, so its 1-based index equals the count after
                         // the Add. With 2 existing systems, the new one is index 3.
-                        iNewCSIndex = ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Count;
+                        iNewCSIndex = ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Count;
                     }
-                    else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                    else if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                     {
-                        ((AlleVia.SolidEdge.Part.Interop.CoordinateSystem)(((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Add(X, Y, Z, RX, RY, RZ))).Name = sName;
-                        iNewCSIndex = ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Count;
+                        ((global::SolidEdge.Part.Interop.CoordinateSystem)(((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Add(X, Y, Z, RX, RY, RZ))).Name = sName;
+                        iNewCSIndex = ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Count;
 
                     }
 
@@ -776,13 +776,13 @@ namespace AlleVia.SMAP.Base.Unicad
                     if (Index > 0)
                     {
                         object oMyDoc = SEObjectFunctions.GetDocumentCoordinateSystems(oDoc);
-                        if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                        if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                         {
-                            ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Delete();
+                            ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Delete();
                         }
-                        else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                        else if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                         {
-                            ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Delete();
+                            ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Delete();
                         }
                         return true;
                     }
@@ -797,14 +797,14 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                if (oCSObject is AlleVia.SolidEdge.Part.Interop.CoordinateSystem)
+                if (oCSObject is global::SolidEdge.Part.Interop.CoordinateSystem)
                 {
-                    return ((AlleVia.SolidEdge.Part.Interop.CoordinateSystem)(oCSObject)).Name;
+                    return ((global::SolidEdge.Part.Interop.CoordinateSystem)(oCSObject)).Name;
 
                 }
-                else if (oCSObject is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                else if (oCSObject is global::SolidEdge.Part.Interop.CoordinateSystems)
                 {
-                    return ((AlleVia.SolidEdge.Part.Interop.CoordinateSystem)(oCSObject)).Name;
+                    return ((global::SolidEdge.Part.Interop.CoordinateSystem)(oCSObject)).Name;
 
                 }
             }
@@ -818,13 +818,13 @@ namespace AlleVia.SMAP.Base.Unicad
             try
             {
                 object oMyDoc = SEObjectFunctions.GetDocumentCoordinateSystems(oParentDoc);
-                if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                 {
-                    return ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible;
+                    return ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible;
                 }
-                else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                else if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                 {
-                    return ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible;
+                    return ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible;
                 }
             }
             catch (Exception ex)
@@ -837,17 +837,17 @@ namespace AlleVia.SMAP.Base.Unicad
             try
             {
                 object oMyDoc = SEObjectFunctions.GetDocumentCoordinateSystems(oParentDoc);
-                if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                 {
-                    ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible = Value;
+                    ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible = Value;
                     // The value is read back, so the result shows whether the application accepted
                     // the change.
-                    return (((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible == Value);
+                    return (((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible == Value);
                 }
-                else if (oMyDoc is AlleVia.SolidEdge.Part.Interop.CoordinateSystems)
+                else if (oMyDoc is global::SolidEdge.Part.Interop.CoordinateSystems)
                 {
-                    ((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible = Value;
-                    return (((AlleVia.SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible == Value);
+                    ((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible = Value;
+                    return (((global::SolidEdge.Part.Interop.CoordinateSystems)(oMyDoc)).Item(Index).Visible == Value);
                 }
                 // A collection of another type returns true without making any change.
                 return true;
@@ -867,7 +867,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             if (oApp != null)
             {
-                Window oWin = (AlleVia.SolidEdge.Framework.Interop.Window)(this.oApp.ActiveWindow);
+                Window oWin = (global::SolidEdge.Framework.Interop.Window)(this.oApp.ActiveWindow);
                 oWin.View.GetCamera(ref xE, ref yE, ref zE, ref xT, ref yT, ref zT, ref UpX, ref UpY, ref UpZ, ref bPerspective, ref Scale);
                 return true;
             }
@@ -880,7 +880,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             if (oApp != null)
             {
-                AlleVia.SolidEdge.Framework.Interop.Window oWin = (AlleVia.SolidEdge.Framework.Interop.Window)(this.oApp.ActiveWindow);
+                global::SolidEdge.Framework.Interop.Window oWin = (global::SolidEdge.Framework.Interop.Window)(this.oApp.ActiveWindow);
                 oWin.View.SetCamera(xE, yE, zE, xT, yT, zT, UpX, UpY, UpZ, bPerspective, Scale);
                 return true;
             }

@@ -3,9 +3,9 @@ using System.Collections.Generic;
 using System.Reflection;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Part.Interop;
+using SolidEdge.Framework.Interop;
 using AlleVia.Common.Streams;
 
 
@@ -114,7 +114,7 @@ namespace AlleVia.SMAP.Base.Unicad
     private void locDelCustomProperty(PropertySets oPropSets, string PropertyName)
     {
       Properties oProps = null;
-      AlleVia.SolidEdge.Framework.Interop.Property oProp = null;
+      global::SolidEdge.Framework.Interop.Property oProp = null;
       try
       {
         oProps = oPropSets.Item("Custom");

@@ -5,14 +5,14 @@ namespace AlleVia.SMAP.Base.Unicad {
     using System.Linq;
     using AlleVia.Base;
     using AlleVia.Common.Streams;
-    using AlleVia.SolidEdge.Assembly.Interop;
-    using AlleVia.SolidEdge.Draft.Interop;
-    using AlleVia.SolidEdge.Framework.Interop;
-    using AlleVia.SolidEdge.FrameworkSupport.Interop;
-    using AlleVia.SolidEdge.Part.Interop;
+    using global::SolidEdge.Assembly.Interop;
+    using global::SolidEdge.Draft.Interop;
+    using global::SolidEdge.Framework.Interop;
+    using global::SolidEdge.FrameworkSupport.Interop;
+    using global::SolidEdge.Part.Interop;
     using AlleVia.SMAP.Base;
     using Microsoft.VisualBasic;
-    using Attribute = AlleVia.SolidEdge.Framework.Interop.Attribute;
+    using Attribute = global::SolidEdge.Framework.Interop.Attribute;
 
     public partial class SolidEdge : ICAD, IDisposable {
 
@@ -177,7 +177,7 @@ namespace AlleVia.SMAP.Base.Unicad {
                 Object oCSys = SEObjectFunctions.GetDocumentCoordinateSystems(oDoc);
                 // Only part-style coordinate system collections are handled; any other kind gives
                 // null. Index is 1-based, as passed to Item.
-                if (oCSys is AlleVia.SolidEdge.Part.Interop.CoordinateSystems oPartCSys) {
+                if (oCSys is global::SolidEdge.Part.Interop.CoordinateSystems oPartCSys) {
                     return oPartCSys.Item(Index);
                 }
                 return null;
@@ -190,7 +190,7 @@ namespace AlleVia.SMAP.Base.Unicad {
             try {
                 int i = 0;
                 Object oCSys = SEObjectFunctions.GetDocumentCoordinateSystems(oDoc);
-                if (oCSys is AlleVia.SolidEdge.Part.Interop.CoordinateSystems oPartCSys) {
+                if (oCSys is global::SolidEdge.Part.Interop.CoordinateSystems oPartCSys) {
                     for (i = 1; i <= oPartCSys.Count; i++) {
                         // The name match ignores case, and the first match in collection order
                         // wins.

@@ -1,9 +1,9 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Part.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
 using AlleVia.SMAP.Base;
 
 namespace AlleVia.SMAP.Base.Unicad

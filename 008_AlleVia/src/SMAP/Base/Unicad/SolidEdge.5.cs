@@ -2,17 +2,17 @@ using System;
 using AlleVia.SMAP.Base;
 using System.Collections.Generic;
 using System.Collections;
-using AlleVia.SolidEdge.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Draft.Interop;
+using SolidEdge.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Draft.Interop;
 using System.Reflection;
 using static AlleVia.SMAP.Base.Globals;
 using Core.Base.Events;
-using AlleVia.SolidEdge.Framework.Support;
+using SolidEdge.Framework.Support;
 using System.Windows.Forms;
-using AlleVia.SolidEdge.Support;
+using SolidEdge.Support;
 
 namespace AlleVia.SMAP.Base.Unicad
 {
@@ -395,7 +395,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 {
                     try
                     {
-                        if (oTopDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
+                        if (oTopDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
                         {
                             ((Occurrence)cOcc[i]).Select(false);
                         }
@@ -552,7 +552,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 // A document or an occurrence may be passed in. Either one is resolved to its
                 // document, and only an assembly document can take the new occurrence.
                 oDoc = SEObjectFunctions.GetObjectDocument(oDocOrOcc);
-                if (oDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
+                if (oDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
                 {
                     // Write access is requested before placement. The placement is still attempted
                     // whatever the request returns.
@@ -623,7 +623,7 @@ namespace AlleVia.SMAP.Base.Unicad
             {
                 oDoc = SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bSeek = true;
-                if (oDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
+                if (oDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
                 {
                     // The position and rotation values are passed through to the placement call
                     // unchanged.
@@ -672,7 +672,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 object oDoc;
                 oDoc = SEObjectFunctions.GetObjectDocument(oInDoc);
 
-                if (oDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
+                if (oDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
                 {
                     return oAsm.Occurrences.Item(index);
                 }
@@ -690,7 +690,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 object oDoc;
                 oDoc = SEObjectFunctions.GetObjectDocument(oInDoc);
 
-                if (oDoc is AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
+                if (oDoc is global::SolidEdge.Assembly.Interop.AssemblyDocument oAsm)
                 {
                     return oAsm.Occurrences.Item(sOccName);
                 }
@@ -749,7 +749,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 {
                     if (!bHasGround)
                     {
-                        ((AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)((Occurrences)oOcc1.Parent).Parent).Relations3d.AddGround(oOcc1);
+                        ((global::SolidEdge.Assembly.Interop.AssemblyDocument)((Occurrences)oOcc1.Parent).Parent).Relations3d.AddGround(oOcc1);
                     }
                 }
                 return true;

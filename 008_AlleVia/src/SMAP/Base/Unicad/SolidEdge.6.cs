@@ -2,9 +2,9 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using AlleVia.Common.Streams;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Part.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Part.Interop;
 
 namespace AlleVia.SMAP.Base.Unicad
 {
@@ -37,7 +37,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     for (iCrel = 1; iCrel <= iC; iCrel++)
                     {
                         ///Check for Relations3d
-                        if (oRelCol is AlleVia.SolidEdge.Assembly.Interop.Relations3d && !ASM_CheckRelation(((AlleVia.SolidEdge.Assembly.Interop.Relations3d)oRelCol).Item((iCrel))))
+                        if (oRelCol is global::SolidEdge.Assembly.Interop.Relations3d && !ASM_CheckRelation(((global::SolidEdge.Assembly.Interop.Relations3d)oRelCol).Item((iCrel))))
                         {
                             return false;
                         }
@@ -92,19 +92,19 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         // The parent is read before the Object lookup below, so that a failing
                         // lookup cannot stop the walk up the chain.
-                        oNextCOMObject = ((AlleVia.SolidEdge.Framework.Interop.Reference)(oCOMObject)).ImmediateParent;
+                        oNextCOMObject = ((global::SolidEdge.Framework.Interop.Reference)(oCOMObject)).ImmediateParent;
 
                         try
                         {
                             // Only sub-features (both type codes) and occurrences are added to the
                             // path. Other wrapped objects are skipped, but the walk still
                             // continues.
-                            switch (SEObjectFunctions.GetObjectType(((AlleVia.SolidEdge.Framework.Interop.Reference)(oCOMObject)).Object))
+                            switch (SEObjectFunctions.GetObjectType(((global::SolidEdge.Framework.Interop.Reference)(oCOMObject)).Object))
                             {
                                 case iTypeSubFeatureLow:
                                 case iTypeSubFeatureHigh:
                                 case iTypeOccurrence:
-                                    (oTmpArray).Add(((AlleVia.SolidEdge.Framework.Interop.Reference)(oCOMObject)).Object);
+                                    (oTmpArray).Add(((global::SolidEdge.Framework.Interop.Reference)(oCOMObject)).Object);
                                     break;
                             }
                         }
@@ -173,9 +173,9 @@ namespace AlleVia.SMAP.Base.Unicad
             {
                 // Objects that are not an Occurrence are ignored, and the method still reports
                 // true. False comes only from an exception.
-                if (oOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence)
+                if (oOcc is global::SolidEdge.Assembly.Interop.Occurrence)
                 {
-                    ((AlleVia.SolidEdge.Assembly.Interop.Occurrence)oOcc).Activate = Value;
+                    ((global::SolidEdge.Assembly.Interop.Occurrence)oOcc).Activate = Value;
                 }
                 return true;
             }
@@ -197,15 +197,15 @@ namespace AlleVia.SMAP.Base.Unicad
             var lstStrModelLinkPaths = new List<string>();
             try
             {
-                if ((SEObjectFunctions.GetDocumentType(oDoc) == AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument))
+                if ((SEObjectFunctions.GetDocumentType(oDoc) == global::SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument))
                 {
                     // ModelLinks is 1-based, so the loop runs to Count inclusive. Count is read
                     // again on each pass.
-                    for (int i = 1; i <= ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oDoc).ModelLinks.Count; i++)
+                    for (int i = 1; i <= ((global::SolidEdge.Draft.Interop.DraftDocument)oDoc).ModelLinks.Count; i++)
                     {
                         // Each stored path goes through GetFileNameWithoutFamily before it is
                         // listed.
-                        lstStrModelLinkPaths.Add(GetFileNameWithoutFamily(((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oDoc).ModelLinks.Item(i).FileName));
+                        lstStrModelLinkPaths.Add(GetFileNameWithoutFamily(((global::SolidEdge.Draft.Interop.DraftDocument)oDoc).ModelLinks.Item(i).FileName));
                     }
                 }
 
@@ -230,9 +230,9 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                if ((SEObjectFunctions.GetDocumentType(oDoc) == AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument))
+                if ((SEObjectFunctions.GetDocumentType(oDoc) == global::SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument))
                 {
-                    return ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oDoc).ModelLinks.Count;
+                    return ((global::SolidEdge.Draft.Interop.DraftDocument)oDoc).ModelLinks.Count;
                 }
                 else
                 {
@@ -257,9 +257,9 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                if ((SEObjectFunctions.GetDocumentType(oDoc) == AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument))
+                if ((SEObjectFunctions.GetDocumentType(oDoc) == global::SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument))
                 {
-                    return ((AlleVia.SolidEdge.Draft.Interop.DraftDocument)oDoc).ActiveSheet.Name;
+                    return ((global::SolidEdge.Draft.Interop.DraftDocument)oDoc).ActiveSheet.Name;
                 }
                 else
                 {
@@ -341,7 +341,7 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <returns>
         /// All Standard Properties of the Document
         /// </returns>
-        private System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> locGetAllStdProperties(AlleVia.SolidEdge.Framework.Interop.PropertySets oDocProps)
+        private System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> locGetAllStdProperties(global::SolidEdge.Framework.Interop.PropertySets oDocProps)
         {
 
             System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> mpReturn = null;
@@ -391,13 +391,13 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <returns>
         /// All Custom Properties of the Document
         /// </returns>
-        private System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> locGetAllCustomProperties(AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets)
+        private System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> locGetAllCustomProperties(global::SolidEdge.Framework.Interop.PropertySets oPropSets)
         {
             System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> mpReturn = null;
             int i = 0;
             int n = 0;
-            AlleVia.SolidEdge.Framework.Interop.Properties oProps = null;
-            AlleVia.SolidEdge.Framework.Interop.Property oProp = null;
+            global::SolidEdge.Framework.Interop.Properties oProps = null;
+            global::SolidEdge.Framework.Interop.Property oProp = null;
             AlleVia.SMAP.Base.CADProperty mp = null;
 
             try
@@ -405,7 +405,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 mpReturn = new System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty>();
                 // Custom properties live in the property set named "Custom". Its items are
                 // 1-based.
-                oProps = (AlleVia.SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
+                oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
                 n = oProps.Count;
                 for (i = 1; i <= n; i++)
                 {
@@ -413,7 +413,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         // Each property is read in its own try, so one unreadable property does
                         // not drop the rest. The failed index is simply left out.
-                        oProp = (AlleVia.SolidEdge.Framework.Interop.Property)oProps.Item(i);
+                        oProp = (global::SolidEdge.Framework.Interop.Property)oProps.Item(i);
                         mp = new AlleVia.SMAP.Base.CADProperty();
                         mp.PropClass = (int)AlleVia.SMAP.Base.CAD_PropClass.CAD_PRCLS_USER;
                         mp.Name = oProp.Name;
@@ -451,7 +451,7 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <returns>
         /// Property Value of the Property Name or Property Number captured from the Document's Property Sets
         /// </returns>
-        private string locGetProperty(AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets, object PropertyName)
+        private string locGetProperty(global::SolidEdge.Framework.Interop.PropertySets oPropSets, object PropertyName)
         {
             string sParam1 = "";
             int iParam1 = 0;
@@ -499,7 +499,7 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <returns>
         /// TRUE if set property is successful
         /// </returns>
-        private bool locSetProperty(AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets, object PropertyName, object Value)
+        private bool locSetProperty(global::SolidEdge.Framework.Interop.PropertySets oPropSets, object PropertyName, object Value)
         {
             string sParam1 = "";
             int iParam1 = 0;
@@ -659,10 +659,10 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <returns>
         /// Property Value of the Property captured from the Document's Property Sets
         /// </returns>
-        private string locGetStdProperty(AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets, object Param1, int Param2)
+        private string locGetStdProperty(global::SolidEdge.Framework.Interop.PropertySets oPropSets, object Param1, int Param2)
         {
-            AlleVia.SolidEdge.Framework.Interop.Properties oProps = null;
-            AlleVia.SolidEdge.Framework.Interop.Property oProp = null;
+            global::SolidEdge.Framework.Interop.Properties oProps = null;
+            global::SolidEdge.Framework.Interop.Property oProp = null;
             try
             {
                 // The MechanicalModeling set is read only for part, sheet metal and weldment
@@ -681,13 +681,13 @@ namespace AlleVia.SMAP.Base.Unicad
                 // name. Within the set, the property is found by its id in Param2.
                 if (Param1 is int)
                 {
-                    oProps = (AlleVia.SolidEdge.Framework.Interop.Properties)oPropSets.Item(System.Convert.ToInt32(Param1));
+                    oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item(System.Convert.ToInt32(Param1));
                 }
                 else
                 {
-                    oProps = (AlleVia.SolidEdge.Framework.Interop.Properties)oPropSets.Item(System.Convert.ToString(Param1));
+                    oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item(System.Convert.ToString(Param1));
                 }
-                oProp = (AlleVia.SolidEdge.Framework.Interop.Property)oProps.PropertyByID(Param2);
+                oProp = (global::SolidEdge.Framework.Interop.Property)oProps.PropertyByID(Param2);
                 return System.Convert.ToString(oProp.Value);
             }
             catch
@@ -707,20 +707,20 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <param name="oPropSets">Property Sets of the Document</param>
         /// <param name="sPropName">Property Name</param>
         /// <param name="Value">Property Value</param>
-        private void locSetCustomProperty(AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets, string sPropName, object Value)
+        private void locSetCustomProperty(global::SolidEdge.Framework.Interop.PropertySets oPropSets, string sPropName, object Value)
         {
             // A null value is stored as an empty string so that Add always receives a value.
             if (Value == null) Value = "";
-            AlleVia.SolidEdge.Framework.Interop.Properties oProps = null;
-            AlleVia.SolidEdge.Framework.Interop.Property oProp = null;
+            global::SolidEdge.Framework.Interop.Properties oProps = null;
+            global::SolidEdge.Framework.Interop.Property oProp = null;
             try
             {
-                oProps = (AlleVia.SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
+                oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
                 try
                 {
                     // An existing property of the same name is deleted and then added again, so
                     // the new value replaces it instead of causing a duplicate-name failure.
-                    oProp = (AlleVia.SolidEdge.Framework.Interop.Property)oProps.Item((object)sPropName);
+                    oProp = (global::SolidEdge.Framework.Interop.Property)oProps.Item((object)sPropName);
                     if (oProp != null)
                     {
                         oProp.Delete();
@@ -731,7 +731,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 {
                     if (oProp != null) AlleVia.SMAP.Base.General.ReleaseComObject(oProp);
                 }
-                oProp = (AlleVia.SolidEdge.Framework.Interop.Property)oProps.Add((object)sPropName, Value);
+                oProp = (global::SolidEdge.Framework.Interop.Property)oProps.Add((object)sPropName, Value);
                 return;
             }
             catch (Exception ex)
@@ -755,17 +755,17 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <returns>
         /// Returns Property Value if Property Name found in the Property Sets, else returns empty string
         /// </returns>
-        private string locGetCustomProperty(AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets, string sPropName)
+        private string locGetCustomProperty(global::SolidEdge.Framework.Interop.PropertySets oPropSets, string sPropName)
         {
-            AlleVia.SolidEdge.Framework.Interop.Properties oProps = null;
-            AlleVia.SolidEdge.Framework.Interop.Property oProp = null;
+            global::SolidEdge.Framework.Interop.Properties oProps = null;
+            global::SolidEdge.Framework.Interop.Property oProp = null;
             try
             {
-                oProps = (AlleVia.SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
+                oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
                 try
                 {
                     // A missing name throws here, which leads to the empty-string return below.
-                    oProp = (AlleVia.SolidEdge.Framework.Interop.Property)oProps.Item((object)sPropName);
+                    oProp = (global::SolidEdge.Framework.Interop.Property)oProps.Item((object)sPropName);
                     return System.Convert.ToString(oProp.Value);
                 }
                 catch (Exception ex)
@@ -794,7 +794,7 @@ namespace AlleVia.SMAP.Base.Unicad
         /// </returns>
         public bool SetProperty(object oDocOrOcc, object PropertyName, object sValue)
         {
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets = null;
+            global::SolidEdge.Framework.Interop.PropertySets oPropSets = null;
             try
             {
 
@@ -804,14 +804,14 @@ namespace AlleVia.SMAP.Base.Unicad
                     return true;
                 }
 
-                AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = (AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)SEObjectFunctions.GetObjectDocument(oDocOrOcc);
+                global::SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = (global::SolidEdge.Framework.Interop.SolidEdgeDocument)SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bool bScrUpdate = oApp.ScreenUpdating;
                 // This member name is replaced by locDocPropertyWriteSupport1 when the document is
                 // a family of assemblies. It is what support2 switches back to.
                 string sActMem = ASM_GetActiveMemberName(oDoc);
                 // The result of the write-access check is not tested here. If the lock fails,
                 // oPropSets stays null and Save throws, which returns false.
-                locDocPropertyWriteSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence);
+                locDocPropertyWriteSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence);
                 bool retBool = locSetProperty(oPropSets, PropertyName, sValue);
                 // Saving comes before the member is restored. If Save throws, support2 is skipped
                 // and the first family member stays active.
@@ -839,13 +839,13 @@ namespace AlleVia.SMAP.Base.Unicad
         /// </returns>
         public string GetProperty(object oDocOrOcc, object PropertyName)
         {
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets = null;
+            global::SolidEdge.Framework.Interop.PropertySets oPropSets = null;
             try
             {
                 object oDoc = SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bool bScrUpdate = oApp.ScreenUpdating;
                 string sActMem = "";
-                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence);
+                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence);
                 string sReturn = locGetProperty(oPropSets, PropertyName);
                 // The active member and screen updating are restored only when the read succeeds.
                 // An exception leaves the first family member active.
@@ -872,7 +872,7 @@ namespace AlleVia.SMAP.Base.Unicad
         public System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> GetAllProperties(object oDocOrOcc)
         {
             System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> mpReturn = null;
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oDocProps = null;
+            global::SolidEdge.Framework.Interop.PropertySets oDocProps = null;
 
             try
             {
@@ -880,7 +880,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 object oDoc = SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bool bScrUpdate = oApp.ScreenUpdating;
                 string sActMem = "";
-                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oDocProps, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence);
+                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oDocProps, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence);
                 // The standard list becomes the result list, and the custom entries are appended
                 // to it, so standard entries always come first.
                 mpReturn = locGetAllStdProperties(oDocProps);
@@ -910,7 +910,7 @@ namespace AlleVia.SMAP.Base.Unicad
         /// </returns>
         public System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> GetAllCustomProperties(object oDocOrOcc)
         {
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets = null;
+            global::SolidEdge.Framework.Interop.PropertySets oPropSets = null;
 
             try
             {
@@ -918,7 +918,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 object oDoc = SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bool bScrUpdate = oApp.ScreenUpdating;
                 string sActMem = "";
-                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence);
+                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence);
                 System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> retMPs = locGetAllCustomProperties(oPropSets);
                 locDocPropertyReadSupport2(oDoc, bScrUpdate, sActMem);
                 return retMPs;
@@ -942,13 +942,13 @@ namespace AlleVia.SMAP.Base.Unicad
         /// </returns>
         public System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> GetAllStandardProperties(object oDocOrOcc)
         {
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets = null;
+            global::SolidEdge.Framework.Interop.PropertySets oPropSets = null;
             try
             {
                 object oDoc = SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bool bScrUpdate = oApp.ScreenUpdating;
                 string sActMem = "";
-                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence);
+                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence);
                 System.Collections.Generic.List<AlleVia.SMAP.Base.CADProperty> retMPs = locGetAllStdProperties(oPropSets);
                 locDocPropertyReadSupport2(oDoc, bScrUpdate, sActMem);
                 return retMPs;
@@ -971,7 +971,7 @@ namespace AlleVia.SMAP.Base.Unicad
         /// <param name="PropertyName">Proeprty Name</param>
         public void DelCustomProperty(object oDocOrOcc, string PropertyName)
         {
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets = null;
+            global::SolidEdge.Framework.Interop.PropertySets oPropSets = null;
             try
             {
                 // A missing property and one holding an empty value both read as empty. In either
@@ -980,10 +980,10 @@ namespace AlleVia.SMAP.Base.Unicad
                 {
                     return;
                 }
-                AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = (AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)SEObjectFunctions.GetObjectDocument(oDocOrOcc);
+                global::SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = (global::SolidEdge.Framework.Interop.SolidEdgeDocument)SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bool bScrUpdate = oApp.ScreenUpdating;
                 string sActMem = ASM_GetActiveMemberName(oDoc);
-                locDocPropertyWriteSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence);
+                locDocPropertyWriteSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence);
                 locDelCustomProperty(oPropSets, PropertyName);
                 oPropSets.Save();
                 locDocPropertyWriteSupport2(oDoc, bScrUpdate, sActMem);
@@ -1009,17 +1009,17 @@ namespace AlleVia.SMAP.Base.Unicad
         /// </returns>
         public int GetCustomPropertiesCount(object oDocOrOcc)
         {
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets = null;
-            AlleVia.SolidEdge.Framework.Interop.Properties oProps = null;
+            global::SolidEdge.Framework.Interop.PropertySets oPropSets = null;
+            global::SolidEdge.Framework.Interop.Properties oProps = null;
             try
             {
                 object oDoc = SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bool bScrUpdate = oApp.ScreenUpdating;
                 string sActMem = "";
-                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence);
+                locDocPropertyReadSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence);
                 // Counts only the entries in the "Custom" set. Standard properties are not
                 // included.
-                oProps = (AlleVia.SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
+                oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item((object)"Custom");
                 int getCustomPropertiesCount = oProps.Count;
                 locDocPropertyReadSupport2(oDoc, bScrUpdate, sActMem);
                 return getCustomPropertiesCount;
@@ -1046,20 +1046,20 @@ namespace AlleVia.SMAP.Base.Unicad
         /// </returns>
         public bool WritePropManToDoc(object oDocOrOcc, I_PropMan oPropMan, bool bOverWrite)
         {
-            AlleVia.SolidEdge.Framework.Interop.PropertySets oPropSets = null;
-            AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = null;
+            global::SolidEdge.Framework.Interop.PropertySets oPropSets = null;
+            global::SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = null;
             var bScrUpdate = false;
             String sActMem = "";
             try
             {
                 FILE_ID eStdProp = (FILE_ID)(0);
                 string sTmpValue = null;
-                oDoc = (AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)SEObjectFunctions.GetObjectDocument(oDocOrOcc);
+                oDoc = (global::SolidEdge.Framework.Interop.SolidEdgeDocument)SEObjectFunctions.GetObjectDocument(oDocOrOcc);
                 bScrUpdate = oApp.ScreenUpdating;
                 sActMem = "";
                 // Stops with false before any write when write access cannot be obtained. The
                 // finally block still restores the member and screen state.
-                if (!locDocPropertyWriteSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is AlleVia.SolidEdge.Assembly.Interop.Occurrence)) return false;
+                if (!locDocPropertyWriteSupport1(oDoc, ref sActMem, ref oPropSets, oDocOrOcc is global::SolidEdge.Assembly.Interop.Occurrence)) return false;
                 // Standard ids 1 to 8 mirror locGetAllStdProperties. A null value from the manager
                 // leaves that property unchanged.
                 for (int iStdPropId = 1; iStdPropId <= 8; iStdPropId++)

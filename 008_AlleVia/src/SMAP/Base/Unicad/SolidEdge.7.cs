@@ -1,6 +1,6 @@
 using System;
 using Microsoft.VisualBasic;
-using AlleVia.SolidEdge.RevisionManager.Interop;
+using SolidEdge.RevisionManager.Interop;
 
 namespace AlleVia.SMAP.Base.Unicad
 {
@@ -10,7 +10,7 @@ namespace AlleVia.SMAP.Base.Unicad
     /// Lazily attaches to a running Revision Manager, and creates one when the held instance no
     /// longer answers a property call.
     /// </summary>
-    private AlleVia.SolidEdge.RevisionManager.Interop.Application rmApp
+    private global::SolidEdge.RevisionManager.Interop.Application rmApp
     {
       get
       {
@@ -54,7 +54,7 @@ namespace AlleVia.SMAP.Base.Unicad
       {
         try
         {
-          AlleVia.SolidEdge.RevisionManager.Interop.Application __rm = _seRevMan;
+          global::SolidEdge.RevisionManager.Interop.Application __rm = _seRevMan;
         }
         catch (System.Exception )
         {
@@ -65,7 +65,7 @@ namespace AlleVia.SMAP.Base.Unicad
         // which the outer catch turns into false.
         if (_seRevMan == null)
         {
-          _seRevMan = (AlleVia.SolidEdge.RevisionManager.Interop.Application)Microsoft.VisualBasic.Interaction.GetObject(
+          _seRevMan = (global::SolidEdge.RevisionManager.Interop.Application)Microsoft.VisualBasic.Interaction.GetObject(
             Class: "RevisionManager.Application");
         }
 
@@ -85,14 +85,14 @@ namespace AlleVia.SMAP.Base.Unicad
       {
         // Prefers a fresh process; attaching to an existing one is only the fallback when creation
         // fails.
-        _seRevMan = (AlleVia.SolidEdge.RevisionManager.Interop.Application)Microsoft.VisualBasic.Interaction.CreateObject(
+        _seRevMan = (global::SolidEdge.RevisionManager.Interop.Application)Microsoft.VisualBasic.Interaction.CreateObject(
           "RevisionManager.Application");
       }
       catch (System.Exception)
       {
         try
         {
-          _seRevMan = (AlleVia.SolidEdge.RevisionManager.Interop.Application)Microsoft.VisualBasic.Interaction.GetObject(
+          _seRevMan = (global::SolidEdge.RevisionManager.Interop.Application)Microsoft.VisualBasic.Interaction.GetObject(
             Class: "RevisionManager.Application");
         }
         catch (System.Exception)

@@ -8,14 +8,14 @@ using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Runtime.Remoting;
 
-using AlleVia.SolidEdge.Assembly.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.RevisionManager.Interop;
+using SolidEdge.Assembly.Interop;
+using SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
+using SolidEdge.RevisionManager.Interop;
 
 using Microsoft.VisualBasic;
 
-using Document = AlleVia.SolidEdge.RevisionManager.Interop.Document;
+using Document = SolidEdge.RevisionManager.Interop.Document;
 using File = System.IO.File;
 
 /// <summary>
@@ -49,7 +49,7 @@ public partial class SolidEdge : IDisposable, ICAD
     {
         // Both COM references are declared outside the try so the finally block can release
         // whatever was obtained before a failure.
-        AlleVia.SolidEdge.RevisionManager.Interop.Document oRevDoc = null;
+        global::SolidEdge.RevisionManager.Interop.Document oRevDoc = null;
         LinkedDocuments oMainLinks = null;
 
         try
@@ -416,8 +416,8 @@ public partial class SolidEdge : IDisposable, ICAD
         // one with any GroundRelation3d among its 3D relations.
         if (oOcc is Occurrence)
         {
-            AlleVia.SolidEdge.Assembly.Interop.Relations3d oGeomRels = null;
-            oGeomRels = (AlleVia.SolidEdge.Assembly.Interop.Relations3d)((Occurrence)oOcc).Relations3d;
+            global::SolidEdge.Assembly.Interop.Relations3d oGeomRels = null;
+            oGeomRels = (global::SolidEdge.Assembly.Interop.Relations3d)((Occurrence)oOcc).Relations3d;
             if (oGeomRels != null)
             {
                 for (int i = 1; i <= oGeomRels.Count; i++)
@@ -431,8 +431,8 @@ public partial class SolidEdge : IDisposable, ICAD
         }
         else if (oOcc is Occurrence)
         {
-            AlleVia.SolidEdge.Assembly.Interop.Relations3d oGeomRels = null;
-            oGeomRels = (AlleVia.SolidEdge.Assembly.Interop.Relations3d)((Occurrence)oOcc).Relations3d;
+            global::SolidEdge.Assembly.Interop.Relations3d oGeomRels = null;
+            oGeomRels = (global::SolidEdge.Assembly.Interop.Relations3d)((Occurrence)oOcc).Relations3d;
             if (oGeomRels != null)
             {
                 for (int i = 1; i <= oGeomRels.Count; i++)
@@ -519,7 +519,7 @@ public partial class SolidEdge : IDisposable, ICAD
             checkedLinks = [];
         }
 
-        AlleVia.SolidEdge.RevisionManager.Interop.Document inDocument = null;
+        global::SolidEdge.RevisionManager.Interop.Document inDocument = null;
         LinkedDocuments linkedDocuments = null;
         try
         {
@@ -528,7 +528,7 @@ public partial class SolidEdge : IDisposable, ICAD
                 REV_StartRMApp();
             }
 
-            inDocument = (AlleVia.SolidEdge.RevisionManager.Interop.Document)_seRevMan.Open(inDoc);
+            inDocument = (global::SolidEdge.RevisionManager.Interop.Document)_seRevMan.Open(inDoc);
             linkedDocuments = (LinkedDocuments)inDocument.get_LinkedDocuments(LinkTypeConstants.igLinkMain);
             foreach (Document rmDoc in linkedDocuments)
             {
@@ -663,7 +663,7 @@ public partial class SolidEdge : IDisposable, ICAD
             {
                 // A released document is reported as read-only even when it was opened for
                 // writing.
-                if (oSeDoc.ReadOnly || oSeDoc.Status == AlleVia.SolidEdge.Framework.Interop.DocumentStatus.igStatusReleased)
+                if (oSeDoc.ReadOnly || oSeDoc.Status == global::SolidEdge.Framework.Interop.DocumentStatus.igStatusReleased)
                 {
                     return AlleVia.SMAP.Base.DocumentStatus.OPEN_READ_ONLY;
                 }

@@ -8,7 +8,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
 		private SEServerEmulator oCAD6;
 
-		private AlleVia.SolidEdge.Framework.Interop.Application oApp;
+		private global::SolidEdge.Framework.Interop.Application oApp;
 
 		public event SelectSetChangedEventHandler SelectSetChanged;
 
@@ -48,7 +48,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		private bool _EventsConnected;
 
 		private AlleVia.Common.Language cadLang;
-		private AlleVia.SolidEdge.RevisionManager.Interop.Application _seRevMan;
+		private global::SolidEdge.RevisionManager.Interop.Application _seRevMan;
 
 		public static ICAD Instance
 		{
@@ -329,13 +329,13 @@ namespace AlleVia.SMAP.Base.Unicad
 			GC.Collect();
 		}
 
-		public void SEAfterAdd(object theDocument, object Object, AlleVia.SolidEdge.Framework.Interop.ObjectType Type)
+		public void SEAfterAdd(object theDocument, object Object, global::SolidEdge.Framework.Interop.ObjectType Type)
 		{
 			GC.Collect();
 		}
 
 
-		public void SEAfterModify(object theDocument, object Object, AlleVia.SolidEdge.Framework.Interop.ObjectType Type, AlleVia.SolidEdge.Framework.Interop.seAssemblyEventConstants ModifyType)
+		public void SEAfterModify(object theDocument, object Object, global::SolidEdge.Framework.Interop.ObjectType Type, global::SolidEdge.Framework.Interop.seAssemblyEventConstants ModifyType)
 		{
 			GC.Collect();
 		}
@@ -709,7 +709,7 @@ namespace AlleVia.SMAP.Base.Unicad
 				{
 					if (oApp != null)
 					{
-						return Convert.ToInt32(((AlleVia.SolidEdge.Framework.Interop.Window)oApp.ActiveWindow).WindowState);
+						return Convert.ToInt32(((global::SolidEdge.Framework.Interop.Window)oApp.ActiveWindow).WindowState);
 					}
 				}
 				catch (Exception expom)
@@ -723,7 +723,7 @@ namespace AlleVia.SMAP.Base.Unicad
 				{
 					if (oApp != null)
 					{
-						((AlleVia.SolidEdge.Framework.Interop.Window)oApp.ActiveWindow).WindowState = value;
+						((global::SolidEdge.Framework.Interop.Window)oApp.ActiveWindow).WindowState = value;
 					}
 				}
 				catch (Exception expom)
@@ -1190,7 +1190,7 @@ namespace AlleVia.SMAP.Base.Unicad
 				// errors from this call are not caught.
 				if (oApp != null)
 				{
-					((AlleVia.SolidEdge.Framework.Interop.Window)oApp.ActiveWindow).View.GetCamera(ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lPersp, ref lScale);
+					((global::SolidEdge.Framework.Interop.Window)oApp.ActiveWindow).View.GetCamera(ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lCeiling, ref lPersp, ref lScale);
 					return lScale;
 				}
 				return 1d;
@@ -1210,7 +1210,7 @@ namespace AlleVia.SMAP.Base.Unicad
 					// a fresh attempt on every call.
 					if (_CADAppVersion[0] == 0)
 					{
-                        string[] vss = (new AlleVia.SolidEdge.InstallData.Interop.SEInstallDataClass()).GetVersion().Split('.');
+                        string[] vss = (new global::SolidEdge.InstallData.Interop.SEInstallDataClass()).GetVersion().Split('.');
 						for (int i = 0; i <= 2; i++)
 						{
 							int res;
@@ -1235,7 +1235,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		{
 			get
 			{
-				if (cadLang == AlleVia.Common.Language.No)
+				if (cadLang == AlleVia.Common.Language.Default)
 				{
 					try
 					{
@@ -1268,14 +1268,14 @@ namespace AlleVia.SMAP.Base.Unicad
 						}
 						if (lcid == 0)
 						{
-							lcid = (new AlleVia.SolidEdge.InstallData.Interop.SEInstallDataClass()).GetLanguageID();
+							lcid = (new global::SolidEdge.InstallData.Interop.SEInstallDataClass()).GetLanguageID();
 						}
 
-						// Only a recognised language is cached. If LangFromLCID gives Language.No,
+						// Only a recognised language is cached. If LangFromLCID gives Language.Default,
 						// the UI language is returned but not stored, so the lookup runs again on
 						// the next call.
 						cadLang = AlleVia.Common.LRS.LangFromLCID(lcid);
-						if (cadLang == AlleVia.Common.Language.No)
+						if (cadLang == AlleVia.Common.Language.Default)
 							return SMAP.Base.LocalLRS.LangUI;
 					}
 					catch (Exception expom)
@@ -1361,14 +1361,14 @@ namespace AlleVia.SMAP.Base.Unicad
 		{
 			if (oDoc != null)
 			{
-				((AlleVia.SolidEdge.Framework.Interop.Window)((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).Windows.Item(1)).View.Fit();
+				((global::SolidEdge.Framework.Interop.Window)((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).Windows.Item(1)).View.Fit();
 			}
 		}
 
 
 		public void UpdateVariables(object oDoc)
 		{
-			AlleVia.SolidEdge.Framework.Interop.Variables vvars = null;
+			global::SolidEdge.Framework.Interop.Variables vvars = null;
 			object v = null;
 			try
 			{
@@ -1386,36 +1386,36 @@ namespace AlleVia.SMAP.Base.Unicad
 							{
 								try
 								{
-									if (v is AlleVia.SolidEdge.Framework.Interop.variable)
+									if (v is global::SolidEdge.Framework.Interop.variable)
 									{
 										// The density and accuracy physical-property variables are
 										// left as they are; every other variable or dimension is
 										// written back with its own formula, or with its value
 										// when it has no formula, so the document sees it as
 										// changed.
-										if (((AlleVia.SolidEdge.Framework.Interop.variable)v).Name != "PhysicalProperties_Density" && ((AlleVia.SolidEdge.Framework.Interop.variable)v).Name != "PhysicalProperties_Accuracy")
+										if (((global::SolidEdge.Framework.Interop.variable)v).Name != "PhysicalProperties_Density" && ((global::SolidEdge.Framework.Interop.variable)v).Name != "PhysicalProperties_Accuracy")
 										{
-											if (((AlleVia.SolidEdge.Framework.Interop.variable)v).Formula.Length > 0)
+											if (((global::SolidEdge.Framework.Interop.variable)v).Formula.Length > 0)
 											{
-												((AlleVia.SolidEdge.Framework.Interop.variable)v).Formula = ((AlleVia.SolidEdge.Framework.Interop.variable)v).Formula;
+												((global::SolidEdge.Framework.Interop.variable)v).Formula = ((global::SolidEdge.Framework.Interop.variable)v).Formula;
 											}
 											else
 											{
-												((AlleVia.SolidEdge.Framework.Interop.variable)v).Value = ((AlleVia.SolidEdge.Framework.Interop.variable)v).Value;
+												((global::SolidEdge.Framework.Interop.variable)v).Value = ((global::SolidEdge.Framework.Interop.variable)v).Value;
 											}
 										}
 									}
-									else if (v is AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)
+									else if (v is global::SolidEdge.FrameworkSupport.Interop.Dimension)
 									{
-										if (((AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)v).get_Name(Type.Missing) != "PhysicalProperties_Density" && ((AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)v).get_Name(Type.Missing) != "PhysicalProperties_Accuracy")
+										if (((global::SolidEdge.FrameworkSupport.Interop.Dimension)v).get_Name(Type.Missing) != "PhysicalProperties_Density" && ((global::SolidEdge.FrameworkSupport.Interop.Dimension)v).get_Name(Type.Missing) != "PhysicalProperties_Accuracy")
 										{
-											if (((AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)v).Formula.Length > 0)
+											if (((global::SolidEdge.FrameworkSupport.Interop.Dimension)v).Formula.Length > 0)
 											{
-												((AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)v).Formula = ((AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)v).Formula;
+												((global::SolidEdge.FrameworkSupport.Interop.Dimension)v).Formula = ((global::SolidEdge.FrameworkSupport.Interop.Dimension)v).Formula;
 											}
 											else
 											{
-												((AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)v).Value = ((AlleVia.SolidEdge.FrameworkSupport.Interop.Dimension)v).Value;
+												((global::SolidEdge.FrameworkSupport.Interop.Dimension)v).Value = ((global::SolidEdge.FrameworkSupport.Interop.Dimension)v).Value;
 											}
 										}
 									}
@@ -1460,7 +1460,7 @@ namespace AlleVia.SMAP.Base.Unicad
 			// document with at least one window, or the cast or the item lookup throws.
 			if (CADAppDocumentsCount > 0)
 			{
-				((AlleVia.SolidEdge.Framework.Interop.Window)((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).Windows.Item(1)).Visible = Visible;
+				((global::SolidEdge.Framework.Interop.Window)((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).Windows.Item(1)).Visible = Visible;
 			}
 		}
 
@@ -1515,14 +1515,14 @@ namespace AlleVia.SMAP.Base.Unicad
 
 		public virtual void SetStatus(string sFileName, int id)
 		{
-            AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = (AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)GetDocumentCOMObjectByFullName(sFileName);
+            global::SolidEdge.Framework.Interop.SolidEdgeDocument oDoc = (global::SolidEdge.Framework.Interop.SolidEdgeDocument)GetDocumentCOMObjectByFullName(sFileName);
 			// A document that is not open is opened, given the status, saved, closed and released.
 			// A document that is already open only has its status set and is left open and
 			// unsaved.
 			if ((oDoc == null))
 			{
-                oDoc = (AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)OpenTopLevelDocument(sFileName, false);
-				oDoc.Status = (AlleVia.SolidEdge.Framework.Interop.DocumentStatus)id;
+                oDoc = (global::SolidEdge.Framework.Interop.SolidEdgeDocument)OpenTopLevelDocument(sFileName, false);
+				oDoc.Status = (global::SolidEdge.Framework.Interop.DocumentStatus)id;
 
 				oDoc.Save();
 				oDoc.Close();
@@ -1540,7 +1540,7 @@ namespace AlleVia.SMAP.Base.Unicad
 				try
 				{
 					// For an open document, a failure to set the status is ignored.
-					oDoc.Status = (AlleVia.SolidEdge.Framework.Interop.DocumentStatus)id;
+					oDoc.Status = (global::SolidEdge.Framework.Interop.DocumentStatus)id;
 				}
 				catch (Exception expom)
 				{
@@ -1550,14 +1550,14 @@ namespace AlleVia.SMAP.Base.Unicad
 
         public void SetStatus(object CADObject, int status)
 		{
-            ((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)CADObject).Status = (AlleVia.SolidEdge.Framework.Interop.DocumentStatus)status;
+            ((global::SolidEdge.Framework.Interop.SolidEdgeDocument)CADObject).Status = (global::SolidEdge.Framework.Interop.DocumentStatus)status;
 		}
 
 		public string CADAppInstallPath()
 		{
 			try
 			{
-				return (new AlleVia.SolidEdge.InstallData.Interop.SEInstallDataClass()).GetInstalledPath();
+				return (new global::SolidEdge.InstallData.Interop.SEInstallDataClass()).GetInstalledPath();
 			}
 			catch (Exception expom)
 			{
@@ -1592,7 +1592,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		{
 			try
 			{
-				return ((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).ReadOnly;
+				return ((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).ReadOnly;
 			}
 			catch (Exception expom)
 			{
@@ -1606,7 +1606,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		{
 			try
 			{
-				return ((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).CreatedVersion;
+				return ((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).CreatedVersion;
 			}
 			catch
 			{
@@ -1619,7 +1619,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		{
 			try
 			{
-				return ((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).LastSavedVersion;
+				return ((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).LastSavedVersion;
 			}
 			catch
 			{
@@ -1632,11 +1632,11 @@ namespace AlleVia.SMAP.Base.Unicad
 		{
 			try
 			{
-				return AlleVia.Common.LRS.LangFromLCID(((AlleVia.SolidEdge.Framework.Interop.SummaryInfo)((AlleVia.SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).SummaryInfo).CreationLocale);
+				return AlleVia.Common.LRS.LangFromLCID(((global::SolidEdge.Framework.Interop.SummaryInfo)((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oDoc).SummaryInfo).CreationLocale);
 			}
 			catch
 			{
-				return AlleVia.Common.Language.No;
+				return AlleVia.Common.Language.Default;
 			}
 		}
 
@@ -1647,20 +1647,20 @@ namespace AlleVia.SMAP.Base.Unicad
 			{
 				switch (SEObjectFunctions.GetDocumentType(oDoc))
 				{
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igAssemblyDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igAssemblyDocument:
 					// The synchronous document kinds share the extension of their ordinary
 					// counterparts; any unknown type, or a failure, gives an empty string.
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncAssemblyDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncAssemblyDocument:
 						return "ASM";
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument:
 						return "DFT";
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igPartDocument:
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncPartDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igPartDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncPartDocument:
 						return "PAR";
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSheetMetalDocument:
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncSheetMetalDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSheetMetalDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncSheetMetalDocument:
 						return "PSM";
-					case AlleVia.SolidEdge.Framework.Interop.DocumentTypeConstants.igWeldmentAssemblyDocument:
+					case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igWeldmentAssemblyDocument:
 						return "PWD";
 					default:
 						return "";

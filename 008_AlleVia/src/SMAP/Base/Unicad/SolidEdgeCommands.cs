@@ -1,8 +1,8 @@
 using System;
 using System.Threading;
 using System.Windows.Forms;
-using AlleVia.SolidEdge.Part.Interop;
-using AlleVia.SolidEdge.Framework.Interop;
+using SolidEdge.Part.Interop;
+using SolidEdge.Framework.Interop;
 using Application = System.Windows.Forms.Application;
 namespace AlleVia.SMAP.Base.Unicad
 {

@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
 using System.Xml;
-using AlleVia.SolidEdge.RevisionManager.Interop;
+using SolidEdge.RevisionManager.Interop;
 using Microsoft.VisualBasic;
 using AlleVia.SMAP.Base;
 using AlleVia.Common.Streams;
@@ -61,7 +61,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
     private UNICAD_ENVIRONMENTS locGetEnvironmentType(object oCOMEnvironment)
     {
-      return locGetEnviromentFromName(((AlleVia.SolidEdge.Framework.Interop.Environment)oCOMEnvironment).Name);
+      return locGetEnviromentFromName(((global::SolidEdge.Framework.Interop.Environment)oCOMEnvironment).Name);
     }
 
     /// <summary>
@@ -176,7 +176,7 @@ namespace AlleVia.SMAP.Base.Unicad
       try
       {
         if (oApp == null)
-          oApp = (AlleVia.SolidEdge.Framework.Interop.Application)Interaction.GetObject(Class: "SolidEdge.Application");
+          oApp = (global::SolidEdge.Framework.Interop.Application)Interaction.GetObject(Class: "SolidEdge.Application");
         if (oApp == null)
         {
           bRetOK = false;
@@ -211,7 +211,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
           // Unlike locGetApplication, this starts a new process and makes it visible;
           // NoCADApplication is always raised on failure.
-          oApp = (AlleVia.SolidEdge.Framework.Interop.Application)Microsoft.VisualBasic.Interaction.CreateObject("SolidEdge.Application");
+          oApp = (global::SolidEdge.Framework.Interop.Application)Microsoft.VisualBasic.Interaction.CreateObject("SolidEdge.Application");
         }
         if (oApp == null)
         {
@@ -239,7 +239,7 @@ namespace AlleVia.SMAP.Base.Unicad
     /// from innermost outward, and the last item is the assembly document. Fewer than three items
     /// give null.
     /// </summary>
-    private AlleVia.SolidEdge.Framework.Interop.Reference locCreateReferenceFromObjPath(Collection cObjectPath)
+    private global::SolidEdge.Framework.Interop.Reference locCreateReferenceFromObjPath(Collection cObjectPath)
     {
       try
       {
@@ -247,9 +247,9 @@ namespace AlleVia.SMAP.Base.Unicad
           return null;
 
         object oRef = null;
-        AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument oAsmDoc = (AlleVia.SolidEdge.Assembly.Interop.AssemblyDocument)cObjectPath[cObjectPath.Count];
+        global::SolidEdge.Assembly.Interop.AssemblyDocument oAsmDoc = (global::SolidEdge.Assembly.Interop.AssemblyDocument)cObjectPath[cObjectPath.Count];
         if (cObjectPath.Count > 2)
-          oRef = oAsmDoc.CreateReference((AlleVia.SolidEdge.Assembly.Interop.Occurrence)cObjectPath[2], cObjectPath[1]);
+          oRef = oAsmDoc.CreateReference((global::SolidEdge.Assembly.Interop.Occurrence)cObjectPath[2], cObjectPath[1]);
 
         // Each occurrence wraps the previous reference; one that fails is skipped and the chain
         // continues.
@@ -257,13 +257,13 @@ namespace AlleVia.SMAP.Base.Unicad
         {
           try
           {
-            oRef = oAsmDoc.CreateReference((AlleVia.SolidEdge.Assembly.Interop.Occurrence)cObjectPath[iPos], oRef);
+            oRef = oAsmDoc.CreateReference((global::SolidEdge.Assembly.Interop.Occurrence)cObjectPath[iPos], oRef);
           }
           catch (Exception)
           {
           }
         }
-        return (AlleVia.SolidEdge.Framework.Interop.Reference)oRef;
+        return (global::SolidEdge.Framework.Interop.Reference)oRef;
       }
       catch (Exception)
       {
@@ -278,8 +278,8 @@ namespace AlleVia.SMAP.Base.Unicad
     private int locGetFaceStyleIndexFromName(object oDoc, string sFaceName)
     {
       int iRet = 0;
-      AlleVia.SolidEdge.Framework.Interop.FaceStyle oFaceStyle = null;
-      AlleVia.SolidEdge.Framework.Interop.FaceStyles oFaceStyles = null;
+      global::SolidEdge.Framework.Interop.FaceStyle oFaceStyle = null;
+      global::SolidEdge.Framework.Interop.FaceStyles oFaceStyles = null;
       int iIndex = 0;
       int i = 0;
 
@@ -292,7 +292,7 @@ namespace AlleVia.SMAP.Base.Unicad
           iIndex = 1;
           for (i = 1; i <= oFaceStyles.Count; i++)
           {
-            oFaceStyle = (AlleVia.SolidEdge.Framework.Interop.FaceStyle)oFaceStyles.Item(i);
+            oFaceStyle = (global::SolidEdge.Framework.Interop.FaceStyle)oFaceStyles.Item(i);
             if (oFaceStyle.StyleName.Equals(sFaceName))
               break;
             iIndex++;

@@ -1,16 +1,14 @@
 namespace SolidEdge.Framework.Interop
 {
     /// <summary>
-    /// Local COM contract for the material table, matched to the running application by this GUID.
-    /// TypeIdentifier marks it as an embedded interop type, so the GUID and dispatch IDs must match
-    /// the application's library exactly or calls fail.
+    /// Local COM contract for the material table, matched to the running application by this GUID,
+    /// so the GUID and dispatch IDs must match the application's library exactly or calls fail.
     /// </summary>
     [System.Runtime.InteropServices.ComImport()]
     [System.Runtime.InteropServices.Guid("E25441E6-A8EC-4907-B3C5-0454EE164E1D")]
     [System.Runtime.InteropServices.InterfaceType(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)]
-    [System.Runtime.InteropServices.TypeIdentifier()]
     [System.Reflection.DefaultMember("GetMaterialList")]
-    public interface MatTable
+    public partial interface MatTable
     {
         /// <summary>
         /// PreserveSig keeps the COM HRESULT from being turned into a return value, so this void

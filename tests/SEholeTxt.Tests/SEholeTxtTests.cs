@@ -1,0 +1,159 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using DocumentFormat.OpenXml.Packaging;
+using DocumentFormat.OpenXml.Spreadsheet;
+using Mono.Data.Sqlite;
+using SEholeTxt;
+using Xunit;
+
+// SEholeTxt as its users start it: the console conversion runs the program (under MONO_IOMAP=all, as the
+// README says), the mapping dialog runs in this process (under Xvfb).
+public class SEholeTxtTests
+{
+    static readonly string Exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SEholeTxt.exe");
+
+    static string NewDir()
+    {
+        string dir = Path.Combine(Path.GetTempPath(), "seholetxt-" + Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(Path.Combine(dir, "out"));
+        return dir;
+    }
+
+    /// <summary>A hole database: ANSI inch (AI), ANSI metric (AM) and DIN threads, AI and DIN pipe tap drills.
+    /// Measures are texts with '.', as the loader parses them.</summary>
+    static string MakeDb(string dir)
+    {
+        string db = Path.Combine(dir, "holes.sldedb");
+        using (var c = new SqliteConnection("Data Source=" + db))
+        {
+            c.Open();
+            string thrd = "(SIZE, THD_DIA, ADVANCE, THD_MINORI, THD_MINOR, TAP_DRILL, TPU, KEY INTEGER, THD_DESC, FULL_SIZE, SERIES, ENABLED INTEGER)";
+            string pipe = "(SIZE, SERIES, THD_DESC, DIAMETER, PITCH_DIA, THD_LENGTH, TAP_DRILL, THD_DEPTH)";
+            string sql = "CREATE TABLE AI_DATA_THRD " + thrd + "; CREATE TABLE AM_DATA_THRD " + thrd + "; CREATE TABLE DIN_DATA_THRD " + thrd + ";" +
+                "CREATE TABLE AI_DATA_HW_PIPETAPDRILLS " + pipe + "; CREATE TABLE DIN_DATA_HW_PIPETAPDRILLS " + pipe + ";" +
+                "INSERT INTO AI_DATA_THRD VALUES ('#10','0.19','0.03','0.1507','0.1389','0.159','24',1,'','#10-24 UNC','UNC',1)," +
+                "('#10','0.19','0.03','0.1507','0.1389','0.159','24',2,'','#10-24 UNC','UNC',1)," +
+                "('1/4','0.25','0.04','0.2013','0.1887','0.201','28',3,'','1/4-28 UNF','UNF',1)," +
+                "('1/8','0.3954','0','0.3479','0.3479','0.3479','28',4,'1/8 NPSM','1/8 NPSM','NPSM',1);" +
+                "INSERT INTO AM_DATA_THRD VALUES ('M6','6','1','4.917','4.773','5','1',1,'','M6x1.0','M',1);" +
+                "INSERT INTO DIN_DATA_THRD VALUES ('M10','10','1.5','8.376','8.16','8.5','0.66',1,'','M10x1.5','M',1)," +
+                "('M10','10','1.5','8.376','8.16','8.5','0.66',2,'','M10x1.5','M',1)," +
+                "('M12','12','1.75','10.106','9.853','10.2','0.57',3,'','M12x1.75','',1);" +
+                "INSERT INTO AI_DATA_HW_PIPETAPDRILLS VALUES ('1/8','NPT','1/8 NPT','0.405','0.3736','0.2639','0.339','0.3896');" +
+                "INSERT INTO DIN_DATA_HW_PIPETAPDRILLS VALUES ('R1/8','Rc','Rc1/8','9.728','9.147','6.5','8.4','6.5');";
+            using (var cmd = new SqliteCommand(sql, c))
+                cmd.ExecuteNonQuery();
+        }
+        return db;
+    }
+
+    /// <summary>Runs the program with the arguments (single-quoted for Mono) and answers its closing key press.</summary>
+    static string Run(string lang, params string[] args)
+    {
+        var psi = new ProcessStartInfo("mono", "'" + Exe + "' " + string.Join(" ", args.Select(a => "'" + a + "'")))
+        { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+        psi.EnvironmentVariables["MONO_IOMAP"] = "all";
+        psi.EnvironmentVariables["LANG"] = lang;
+        using (Process p = Process.Start(psi))
+        {
+            p.StandardInput.WriteLine();
+            string output = p.StandardOutput.ReadToEnd();
+            p.WaitForExit();
+            return output;
+        }
+    }
+
+    /// <summary>The sheet's rows below the header, each as "A:value B:value ..." over its filled cells.</summary>
+    static List<string> Rows(string xlsx, string sheetName)
+    {
+        using (SpreadsheetDocument doc = SpreadsheetDocument.Open(xlsx, false))
+        {
+            WorkbookPart wb = doc.WorkbookPart;
+            Sheet sheet = wb.Workbook.Descendants<Sheet>().Single(s => s.Name == sheetName);
+            var strings = wb.SharedStringTablePart.SharedStringTable.Elements<SharedStringItem>().Select(i => i.InnerText).ToList();
+            return ((WorksheetPart)wb.GetPartById(sheet.Id)).Worksheet.Descendants<Row>().Skip(sheetName == "Units" ? 0 : 1)
+                .Select(r => string.Join(" ", r.Elements<Cell>().Select(c => new string(c.CellReference.Value.TakeWhile(char.IsLetter).ToArray()) + ":" +
+                    (c.DataType != null && c.DataType.Value == CellValues.SharedString ? strings[int.Parse(c.CellValue.Text)] : c.CellValue.Text)))).ToList();
+        }
+    }
+
+    [Fact]
+    public void ConsoleConvertsTwoStandardsIntoHoleSpreadsheets()
+    {
+        string dir = NewDir(), db = MakeDb(dir), outDir = dir.Replace('/', '\\') + "\\out\\";
+        Assert.Contains("successfully created", Run("en_US.UTF-8", db, outDir, "DIN"));
+        // A comma-decimal culture: the numbers still come out right.
+        Assert.Contains("successfully created", Run("de_DE.UTF-8", db, outDir, "AI"));
+
+        string din = Path.Combine(dir, "out", "holes_DIN.xlsx");
+        using (SpreadsheetDocument doc = SpreadsheetDocument.Open(din, false))
+            Assert.Equal(new[] { "Instruction", "Units", "Simple", "Threaded", "Counterbore", "Countersink" },
+                doc.WorkbookPart.Workbook.Descendants<Sheet>().Select(s => s.Name.Value));
+        Assert.Equal(new[] { "A:mm" }, Rows(din, "Units"));
+        // Repeated rows are written once; an empty SERIES takes its family from the full size.
+        Assert.Equal(new[] {
+            "A:1 B:Standard Thread C:M D:M10x1.5 E:10 G:8.376 H:8.16",
+            "A:1 B:Standard Thread C:Mx1.75 D:M12x1.75 E:12 G:10.106 H:9.853",
+            "A:3 B:Tapered Pipe Thread C:Rc I:9.728 J:6.5 K:8.4 L:6.5 M:0.581 N:R1/8 Rc O:R1/8 Rc" }, Rows(din, "Threaded"));
+
+        string inch = Path.Combine(dir, "out", "holes_ANSI_Inch.xlsx");
+        Assert.Equal(new[] { "A:inch" }, Rows(inch, "Units"));
+        Assert.Equal(new[] {
+            "A:1 B:Standard Thread C:UNC D:#10-24 UNC E:0.19 G:0.151 H:0.139",
+            "A:1 B:Standard Thread C:UNF D:1/4-28 UNF E:0.25 G:0.201 H:0.189",
+            "A:2 B:Straight Pipe Thread C:NPSM D:1/8 NPSM E:0.3954 G:0.3479 H:0.3479",
+            "A:3 B:Tapered Pipe Thread C:NPT I:0.405 J:0.2639 K:0.339 L:0.3896 M:0.0314 N:1/8 NPT O:1/8 NPT" }, Rows(inch, "Threaded"));
+        Assert.Equal(new[] { "A:1 B:Standard Thread C:M D:M6x1.0 E:6 G:4.917 H:4.773",
+            "A:3 B:Tapered Pipe Thread C:Rc I:9.728 J:6.5 K:8.4 L:6.5 M:0.581 N:R1/8 Rc O:R1/8 Rc" },
+            Rows(Path.Combine(dir, "out", "holes_ANSI_Metric.xlsx"), "Threaded"));
+    }
+
+    [Theory]
+    [InlineData("/?", "out", "Usage: SEholeTxt")]
+    [InlineData("GB", "out", "GB standard is not supported")]
+    [InlineData("DIN", "missing", "Usage: SEholeTxt")]
+    public void HelpAndRefusalsConvertNothing(string standard, string folder, string expected)
+    {
+        string dir = NewDir();
+        string output = Run("en_US.UTF-8", MakeDb(dir), dir.Replace('/', '\\') + "\\" + folder + "\\", standard);
+        Assert.Contains(expected, output);
+        Assert.Empty(Directory.GetFiles(Path.Combine(dir, "out")));
+    }
+
+    [Fact]
+    public void MappingDialogWritesTheIniAndReadsItBack()
+    {
+        // The Solid Edge stand-in's install, with its translator settings, in a folder of its own.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", NewDir());
+        string ini = "";
+        new HoleMappingUI().getIniPathExist(ref ini);
+        Directory.CreateDirectory(Path.GetDirectoryName(ini));
+        File.WriteAllText(ini, "[General]\nVersion=1\n\n[Hole Table mapping]\nswStandardDIN=Old DIN\nswStandardGB=GB holes\n");
+        var map = (IDictionary<string, string>)typeof(HoleMappingUI).Assembly.GetType("SEholeTxt.DBUtils").GetField("mapDataBaseNames").GetValue(null);
+
+        // Opening the dialog after a run writes the new spreadsheet names; the other values stay.
+        map.Clear();
+        map["DIN"] = "holes_DIN.xlsx";
+        using (var dialog = new HoleMappingUI())
+            dialog.Show();
+        string[] lines = File.ReadAllLines(ini);
+        Assert.Equal(new[] { "[General]", "Version=1", "", "[Hole Table mapping]", "swStandardDIN=holes_DIN", "swStandardGB=GB holes" }, lines.Take(6));
+        Assert.Equal(17, lines.Count(l => l.StartsWith("swStandard")));
+
+        // Without a run the dialog shows the file's values, and OK saves what the user typed.
+        map.Clear();
+        using (var dialog = new HoleMappingUI())
+        {
+            dialog.Show();
+            Assert.Equal("holes_DIN", dialog.Controls.Find("txt_DIN", true)[0].Text);
+            Assert.Equal("GB holes", dialog.Controls.Find("txt_GB", true)[0].Text);
+            dialog.Controls.Find("txt_JIS", true)[0].Text = "JIS holes";
+            ((Button)dialog.Controls.Find("btn_OKINI", true)[0]).PerformClick();
+        }
+        Assert.Contains("swStandardJIS=JIS holes", File.ReadAllLines(ini));
+    }
+}
