@@ -147,7 +147,7 @@ namespace AlleVia.SMAP
 				var d = new Base.DocDNFTerm();
 				// The database filter only narrows candidates by a Like on the part name. The
 				// regex below then applies the whole-word and case options.
-				d.AddDocClause(Base.DOCATTRIB._PARTNAME, Base.Comparation.Like, "*" + query + "*");
+				d.AddDocClause(Base.DOCATTRIB._PARTNAME, Base.Comparation.C_LIKE, "*" + query + "*");
 				docAr.Filter.DocFilter.Add(d);
 				docAr.Filter.Order = Convert.ToInt32(Base.DOCATTRIB._ID_CAT);
 				docAr.Filter.UpdateFilterContent();

@@ -422,7 +422,7 @@ namespace AlleVia.SMAP.Utilities
         }
 
         public static bool StartCheck(LicenseClient lic, bool bUseCad, bool bUseDB, string strAppName = null,
-                                      LIC_PRODUCTS licProduct = LIC_PRODUCTS.None)
+                                      LIC_PRODUCTS licProduct = LIC_PRODUCTS.UNDEF)
         {
             if (strAppName == null)
             {
@@ -445,7 +445,7 @@ namespace AlleVia.SMAP.Utilities
             string strMessage = "";
 
             Settings.LOAD_SETTINGS_RESULT rv = Settings.LoadSettings(lic, false, licProduct);
-            if (rv == Settings.LOAD_SETTINGS_RESULT.SUCCESS)
+            if (rv == Settings.LOAD_SETTINGS_RESULT.OK)
             {
                 //start db cache...
                 if (Settings.UseDatabase || !bUseDB)
@@ -470,7 +470,7 @@ namespace AlleVia.SMAP.Utilities
                 //Init file management
                 try
                 {
-                    if (Settings.TargetPlatform == Settings.ETargetPlatform.ManagedPLM)
+                    if (Settings.TargetPlatform == Settings.ETargetPlatform.Teamcenter)
                     {
                         FileServer.InitManagedPlatform(new AlleVia.Base.TeamCenterFileMan());
                     }
@@ -587,7 +587,7 @@ namespace AlleVia.SMAP.Utilities
 
         }
 
-        public override void Log(Exception ex, LOG_MODE lmFilter = LOG_MODE.REFRESH_FRED)
+        public override void Log(Exception ex, LOG_MODE lmFilter = LOG_MODE.ALL)
         {
             try
             {
@@ -598,17 +598,17 @@ namespace AlleVia.SMAP.Utilities
             {
                 // If the form cannot be shown, this falls back to the base message log with the
                 // full exception text.
-                base.Log(ex.Message, Microsoft.VisualBasic.MsgBoxStyle.Exclamation, LOG_MODE.REFRESH_FRED, ex.ToString());
+                base.Log(ex.Message, Microsoft.VisualBasic.MsgBoxStyle.Exclamation, LOG_MODE.ALL, ex.ToString());
             }
         }
 
-        public override void Log(FilterLangException ex, LOG_MODE lmFilter = LOG_MODE.REFRESH_FRED)
+        public override void Log(FilterLangException ex, LOG_MODE lmFilter = LOG_MODE.ALL)
         {
             // The language-aware exception types share the same dialog path.
             Log(ex as Exception, lmFilter);
         }
 
-        public override void Log(MultiLangException ex, LOG_MODE lmFilter = LOG_MODE.REFRESH_FRED)
+        public override void Log(MultiLangException ex, LOG_MODE lmFilter = LOG_MODE.ALL)
         {
             Log(ex as Exception, lmFilter);
         }

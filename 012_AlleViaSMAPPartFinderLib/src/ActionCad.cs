@@ -385,7 +385,7 @@ namespace AlleVia.SMAP.PartFinderLib
 
 				sfdAsm = new BrowseDialog();
 				sfdAsm.Title = LocalLRS.GetStr("strSaveASM", null);
-				sfdAsm.DefaultExt = CadServer.CADMan.GetFileExtension(CAD_Doc_Type.ASSEMBY);
+				sfdAsm.DefaultExt = CadServer.CADMan.GetFileExtension(CAD_Doc_Type.CAD_DOC_ASSY);
 				sfdAsm.AddExtension = true;
 				if (Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
 				{
@@ -1128,7 +1128,7 @@ namespace AlleVia.SMAP.PartFinderLib
 					LicenseClient lc = new LicenseClient(false);
 					// LIC_UNDEF needs no license but is still stored, so later actions skip the
 					// request.
-					if ((neededProduct == LIC_PRODUCTS.LIC_UNDEF) || (lc.GetLicense(neededProduct, true)))
+					if ((neededProduct == LIC_PRODUCTS.UNDEF) || (lc.GetLicense(neededProduct, true)))
 						catalogLics.Add(neededProduct, lc);
 					else
 						throw new LicenseException();
@@ -1150,8 +1150,8 @@ namespace AlleVia.SMAP.PartFinderLib
 
 			// Placing a file from the managed server into an unmanaged active document is refused
 			// before any dialog or license is taken.
-			if (FileServer.GetFileSystem(doc.FilePath) == FILE_SYSTEM.M_SERVER
-				&& FileServer.GetFileSystem(CadServer.CADMan.ActDocFullName) != FILE_SYSTEM.M_SERVER)
+			if (FileServer.GetFileSystem(doc.FilePath) == FILE_SYSTEM.MANAGED
+				&& FileServer.GetFileSystem(CadServer.CADMan.ActDocFullName) != FILE_SYSTEM.MANAGED)
 			{
 				showActionMessage(LocalLRS.GetStr("strASMUnmanaged", null), false);
 				return false;
@@ -1216,7 +1216,7 @@ namespace AlleVia.SMAP.PartFinderLib
 				// load from DB
 				SuppressOpenParams(0);
 				CADDocumentBase openDoc = PDMCad.CADMaster.OpenTopLevelDocument(
-					FileServer.GetCADPath(placeDoc.DisplayPath(), CAD_ACTION.ACTION_OPEN),
+					FileServer.GetCADPath(placeDoc.DisplayPath(), CAD_ACTION.CAD_Open),
 					Unicad.CADMaster.CADType == CAD_TYPE.AUTOCAD);
 				ApplyVariantOnOpenDoc(openDoc);
 
@@ -1248,7 +1248,7 @@ namespace AlleVia.SMAP.PartFinderLib
 					{
 						FileServer.CheckIn(placeDoc.DisplayPath());
 						FileServer.Copy(
-							FileServer.GetCADPath(placeDoc.FilePath, CAD_ACTION.ACTION_SAVE),
+							FileServer.GetCADPath(placeDoc.FilePath, CAD_ACTION.CAD_Write),
 							FileServer.GetLocalPath(placeDoc.FilePath), true);
 						try
 						{
@@ -1518,12 +1518,12 @@ namespace AlleVia.SMAP.PartFinderLib
 				sfdAsm.InitialDirectory = defaultFolder;
 				sfdAsm.FileName = FileServer.GetFileName(sFullName);
 				string sAsmFolder = null;
-				if (sfdAsm.ShowDialog(BROWSE_STYLE.BROWSE_SAVE_FILE, this.FindForm()) == DialogResult.OK)
+				if (sfdAsm.ShowDialog(BROWSE_STYLE.SAVE, this.FindForm()) == DialogResult.OK)
 				{
 					sFullName = sfdAsm.FileName;
 					try
 					{
-						CadServer.CADMan.ActDocSaveAs(sFullName, DisplayAlerts.ALERTS_APPLY_CAD_SETTING);
+						CadServer.CADMan.ActDocSaveAs(sFullName, DisplayAlerts.CADApp);
 						sAsmFolder = FileServer.GetParentFolderName(sFullName);
 					}
 					catch (Exception)

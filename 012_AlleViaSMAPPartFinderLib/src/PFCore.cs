@@ -855,7 +855,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.dtStdPart = cMultiCat.Categories.Select(cat =>
             {
                 var term = new DocDNFTerm();
-                term.AddDocClause(DOCATTRIB.CatID, Comparation.EQ, cat.ID);
+                term.AddDocClause(DOCATTRIB.CatID, Comparation.C_EQUAL, cat.ID);
                 term.Add(this.fcPriority);
                 return term;
             }).ToArray();
@@ -1313,7 +1313,7 @@ namespace AlleVia.SMAP.PartFinderLib
                 // With a standard-parts-only filter, user-part bookmarks (category ID 0) are
                 // hidden. The document term is cloned first, so this clause does not leak into the
                 // shared filter.
-                this.baDocBmk.DocTerm.AddDocClause(DOCATTRIB.CatID, Comparation.NE, 0);
+                this.baDocBmk.DocTerm.AddDocClause(DOCATTRIB.CatID, Comparation.C_UNEQUAL, 0);
             }
             this.baDocBmk.GUIDArray = this.guidFilter;
             this.baDocBmk.DB_Load();
@@ -1458,7 +1458,7 @@ namespace AlleVia.SMAP.PartFinderLib
             // Priority filtering keeps documents whose priority is at most the selected value; one
             // clause object is shared by all category terms and the query term, so changing its
             // Value affects them all.
-            this.fcPriority = new DocClause(DOCATTRIB.Priority, Comparation.LE, PriorityCombo.DefaultValue);
+            this.fcPriority = new DocClause(DOCATTRIB.Priority, Comparation.C_LESS_OR_EQUAL, PriorityCombo.DefaultValue);
         }
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
@@ -1935,7 +1935,7 @@ namespace AlleVia.SMAP.PartFinderLib
             DBFilter filter = this.GetStdPartFilter(this.DocumentCategory);
             foreach (DocDNFTerm term in filter.DocFilter)
             {
-                term.AddDocClause(DOCATTRIB.DocID, Comparation.EQ, doc.ID);
+                term.AddDocClause(DOCATTRIB.DocID, Comparation.C_EQUAL, doc.ID);
             }
             docs.Filter = filter;
             docs.onFilterChanged();

@@ -958,7 +958,7 @@ namespace AlleVia.SMAP.PFCOM
 
             switch (Settings.LoadSettings(_lic, true, LIC_PRODUCTS.UNDEF))
             {
-                case Settings.LOAD_SETTINGS_RESULT.SUCCESS:
+                case Settings.LOAD_SETTINGS_RESULT.OK:
                     ApplySettings();
                     break;
                 case Settings.LOAD_SETTINGS_RESULT.FOLDER_NOT_EXIST:

@@ -320,7 +320,7 @@ namespace AlleVia.SMAP.Controls{
 		
 		private void rdbNoLog_CheckedChanged(object sender, System.EventArgs e){
 			if (rdbNoLog.Checked){
-				m_LogMode = SMAP.Base.LogMan.LOG_MODE.LOG_NONE;
+				m_LogMode = SMAP.Base.LogMan.LOG_MODE.NO;
 				chkAppend.Enabled = false;
 				}
 			else{
@@ -331,12 +331,12 @@ namespace AlleVia.SMAP.Controls{
 			}
 		private void rdbLogToWindow_CheckedChanged(object sender, System.EventArgs e){
 			if(rdbLogToWindow.Checked){
-				m_LogMode = SMAP.Base.LogMan.LOG_MODE.LOG_FORM;
+				m_LogMode = SMAP.Base.LogMan.LOG_MODE.BOX;
 				}
 			}
 		private void rdbLogToTable_CheckedChanged(object sender, System.EventArgs e){
 			if (rdbLogToTable.Checked){
-				m_LogMode = SMAP.Base.LogMan.LOG_MODE.LOG_TABLE_NAME;
+				m_LogMode = SMAP.Base.LogMan.LOG_MODE.FILE;
 				chkIncludeTime.Enabled = true;
 				}
 			else{
@@ -354,7 +354,7 @@ namespace AlleVia.SMAP.Controls{
 			this.btnLogFolder.Enabled = barry;
 			this.chkIncludeTime.Enabled = barry;
 			if(barry){
-				m_LogMode = SMAP.Base.LogMan.LOG_MODE.LOG_TABLE_NAME;
+				m_LogMode = SMAP.Base.LogMan.LOG_MODE.FILE;
 				if(string.IsNullOrEmpty(this.txtLogFolder.Text)){
 					this.btnLogFolder_Click(null, null);
 					}
@@ -367,7 +367,7 @@ namespace AlleVia.SMAP.Controls{
 		
 		private void btnLogFolder_Click(object sender, System.EventArgs e){
 			string sOutput = this.txtLogFolder.Text;
-			SMAP.Base.FileServer.Browse(this.FindForm(), ref sOutput, this.rdbLogToFolder.Text, SMAP.Base.FileServer.BROWSE_STYLE.BROWSE_STYLE_FOLDER, "", "", false, "", true);
+			SMAP.Base.FileServer.Browse(this.FindForm(), ref sOutput, this.rdbLogToFolder.Text, SMAP.Base.FileServer.BROWSE_STYLE.bsFolderOnly, "", "", false, "", true);
 			this.txtLogFolder.Text = sOutput;
 			}
 		

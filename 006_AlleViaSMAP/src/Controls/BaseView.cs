@@ -723,7 +723,7 @@ namespace AlleVia.SMAP.Controls
             sfdExport.Filter = miExportText.Text + "|*." + ext;
             sfdExport.AddExtension = true;
 
-            if (sfdExport.ShowDialog(AlleVia.SMAP.Base.FileServer.BROWSE_STYLE.SAVE_FILE, this.FindForm()) == DialogResult.OK)
+            if (sfdExport.ShowDialog(AlleVia.SMAP.Base.FileServer.BROWSE_STYLE.SAVE, this.FindForm()) == DialogResult.OK)
             {
                 expTable.ExportBaseView(sfdExport.FileName, this);
                 OpenExportedDocument(sfdExport.FileName);

@@ -404,7 +404,7 @@ namespace AlleVia.SMAP.Controls
 					}
 				}
 			} catch (Exception ex) {
-				lm.Log(ex, Base.LogMan.LOG_MODE.Automatic);
+				lm.Log(ex, Base.LogMan.LOG_MODE.ALL);
 			}
 		}
 
@@ -418,7 +418,7 @@ namespace AlleVia.SMAP.Controls
 					OnChange();
 				}
 			} catch (Exception ex) {
-				lm.Log(ex, Base.LogMan.LOG_MODE.Automatic);
+				lm.Log(ex, Base.LogMan.LOG_MODE.ALL);
 			}
 		}
 
@@ -441,7 +441,7 @@ namespace AlleVia.SMAP.Controls
 					OnChange();
 				}
 			} catch (Exception ex) {
-				lm.Log(ex, Base.LogMan.LOG_MODE.Automatic);
+				lm.Log(ex, Base.LogMan.LOG_MODE.ALL);
 			}
 		}
 
@@ -479,7 +479,7 @@ namespace AlleVia.SMAP.Controls
 				// pending.
 				m_ChangesPending = false;
 			} catch (Exception ex) {
-				lm.Log(ex, Base.LogMan.LOG_MODE.Automatic);
+				lm.Log(ex, Base.LogMan.LOG_MODE.ALL);
 			}
 		}
 

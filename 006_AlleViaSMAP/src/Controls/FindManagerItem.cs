@@ -164,7 +164,7 @@ namespace AlleVia.SMAP.Controls
             var clause = new DocDNFTerm();
             // The database filter narrows rows by a wildcard substring first. The regex then
             // applies the whole-word and case rules to what comes back.
-            clause.AddDocClause(DOCATTRIB._DOCNAME, Comparation.Contain, "*" + query + "*");
+            clause.AddDocClause(DOCATTRIB._DOCNAME, Comparation.C_CONTAINS, "*" + query + "*");
             a.Filter.DocFilter.Add(clause);
             a.Filter.Order = Convert.ToInt32(DOCATTRIB._DOCNAME);
             a.Filter.UpdateFilterContent();

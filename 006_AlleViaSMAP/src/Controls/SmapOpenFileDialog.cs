@@ -160,7 +160,7 @@ namespace AlleVia.SMAP.Controls
             {
                 // Browse takes the path by ref; FileName only changes when the user confirms.
                 string p = FileName;
-                if (FileServer.Browse(fm, ref p, Title, FileServer.BROWSE_STYLE.BROWSE_OPEN_DIALOG, Filter, "", true, DefaultExt, true))
+                if (FileServer.Browse(fm, ref p, Title, FileServer.BROWSE_STYLE.OPEN, Filter, "", true, DefaultExt, true))
                 {
                     FileName = p;
                     return DialogResult.OK;

@@ -195,7 +195,7 @@ namespace AlleVia.SMAP.Controls
                 sfd.CreatePrompt = CreatePrompt;
                 sfd.OverwritePrompt = OverwritePrompt;
                 sfd.FileName = FileName;
-                Result = sfd.ShowDialog(FileServer.BROWSE_STYLE.BROWSE_SAVE_DIALOG, fm);
+                Result = sfd.ShowDialog(FileServer.BROWSE_STYLE.SAVE, fm);
                 // Copied back whatever the result, so a cancelled dialog may still change FileName
                 // to the dialog's value.
                 FileName = sfd.FileName;

@@ -344,7 +344,7 @@ namespace AlleVia.SMAP.Document
                 // Both version modes replace any category filter the caller set.
                 Filter.CatFilter.Clear();
                 CatDNFTerm t = new CatDNFTerm();
-                t.Add(new CatLastVerClause(Comparation.EQ, "1"));
+                t.Add(new CatLastVerClause(Comparation.C_EQUAL, "1"));
                 this.Filter.CatFilter.Add(t);
             }
 

@@ -298,12 +298,12 @@ namespace AlleVia.SMAP.Document
 						object PartNameWrittenIn = "";
 						switch (Settings.WritePartNameIn)
 						{
-							case Settings.EWritePartNameIn.e_pnCustom:
+							case Settings.EWritePartNameIn.Custom:
 								pm.SetCustom(Settings.WritePartNameInCustom, obj.strPartName);
 								PartNameWrittenIn = Settings.WritePartNameInCustom;
 
 								break;
-							case Settings.EWritePartNameIn.e_pnCustomStandard:
+							case Settings.EWritePartNameIn.SpecificStandard:
 								if (Settings.WritePartNameInStandard > 0)
 								{
 									// IDs up to CADPropsStartID are file properties; larger ones
@@ -444,7 +444,7 @@ namespace AlleVia.SMAP.Document
 
 					switch (fs)
 					{
-						case FILE_SYSTEM.LOCAL_FILE_SYSTEM:
+						case FILE_SYSTEM.LOCAL:
 						{
 							// Take Reserved Number
 							var docNumber = "";
@@ -483,7 +483,7 @@ namespace AlleVia.SMAP.Document
 							break;
 						}
 
-						case FILE_SYSTEM.MANAGED_FILE_SYSTEM:
+						case FILE_SYSTEM.MANAGED:
 						{
 							// THIS WILL REMOVE ALL STREAMS WITHOUT SENDING A MESSAGE!
 							// 1. Check the target file exists on the server and is checked out - if so remove all streams, or
@@ -492,7 +492,7 @@ namespace AlleVia.SMAP.Document
 								try
 								{
 									// if the file is 'readonly', only read its info and return it
-									if (FileServer.CheckOutState(strTarget) == FileServer.CHECK_OUT_STATE.READ_ONLY)
+									if (FileServer.CheckOutState(strTarget) == FileServer.CHECK_OUT_STATE.CHK_IN)
 									{
 										ssi.Read(FileServer.DownloadForRead(strTarget), false, false, false);
 										return ssi;
@@ -756,7 +756,7 @@ namespace AlleVia.SMAP.Document
 		public override bool fileSetReleased
 		{
             // Release after generation applies only when the target platform is the PDM platform.
-            get => Settings.TargetPlatform == Settings.ETargetPlatform.e_tpSMAP3D_PDM & Settings.ReleaseAfterGenerate;
+            get => Settings.TargetPlatform == Settings.ETargetPlatform.SMAP & Settings.ReleaseAfterGenerate;
             set
 			{
 			}

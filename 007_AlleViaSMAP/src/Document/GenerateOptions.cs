@@ -73,12 +73,12 @@ namespace AlleVia.SMAP.Document
         {
             // The GUID settings live in the shared Settings object, not in this instance, so
             // defaults are filled in there on every construction.
-            if (AlleVia.SMAP.Base.Settings.GUIDAuthorityMode == GUID_AUTHORITY.NotSet)
+            if (AlleVia.SMAP.Base.Settings.GUIDAuthorityMode == GUID_AUTHORITY.NOT_CONNECTED)
             {
                 AlleVia.SMAP.Base.Settings.GUIDAuthorityMode = GUID_AUTHORITY.Default;
             }
 
-            if (AlleVia.SMAP.Base.Settings.GUIDDBType == GUID_DB.NotSet)
+            if (AlleVia.SMAP.Base.Settings.GUIDDBType == GUID_DB._NOTCONNECTED)
             {
                 AlleVia.SMAP.Base.Settings.GUIDDBType = GUID_DB.Default;
             }

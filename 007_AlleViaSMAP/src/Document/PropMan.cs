@@ -96,7 +96,7 @@ namespace AlleVia.SMAP.Document
                         pv.SmapTyp = 0;
                         pv.unitclass = Common.Streams.UNIT_CLASS.UC_UNDEFINED;
                     }
-                    if( pv.SmapTyp == SClass.SMAP_DOCUMENT_DATE
+                    if( pv.SmapTyp == SClass.DATE
                         | pv.SmapTyp == SClass.SMAP_DOCUMENT_TIME )
                     {
                         if( pv.unitclass == Common.Streams.UNIT_CLASS.U_DATE )
@@ -387,7 +387,7 @@ namespace AlleVia.SMAP.Document
                 // Goes through the enumerator, so values with no definition (type 0) are never
                 // counted.
                 foreach (PropValTwin pvt in this)
-                    if (pvt.SmapTyp == SClass.SMAP_DOCUMENT_PROP)
+                    if (pvt.SmapTyp == SClass.CUSTOM)
                         cust++;
                 return cust;
             }
@@ -553,7 +553,7 @@ namespace AlleVia.SMAP.Document
                     // manager, and is written to the database only by Synchronize.
                     pd = this.pd.getNew();
                     pd.Name = name;
-                    pd.SmapType = SClass.SMAP_DOCUMENT_PROP;
+                    pd.SmapType = SClass.CUSTOM;
                     this.pd.Add(pd);
                 }
                 else
@@ -627,9 +627,9 @@ namespace AlleVia.SMAP.Document
         {
             switch (pc)
             {
-                case SClass.SMAP_DOCUMENT_STD:
+                case SClass.STANDARD:
                     return GetStd( (FILE_ID)id);
-                case SClass.SMAP_DOCUMENT_CAD:
+                case SClass.CAD:
                     return GetCad( (CAD_ID)id);
                 default:
                     throw new System.NotSupportedException();
@@ -641,10 +641,10 @@ namespace AlleVia.SMAP.Document
         {
             switch (pc)
             {
-                case SClass.SMAP_DOCUMENT_STD:
+                case SClass.STANDARD:
                     SetStd( (FILE_ID)id, value);
                     break;
-                case SClass.SMAP_DOCUMENT_CAD:
+                case SClass.CAD:
                     SetCad( (CAD_ID)id, value);
                     break;
                 default:
@@ -716,7 +716,7 @@ namespace AlleVia.SMAP.Document
             // enumerating the dictionary would invalidate the enumerator.
             Microsoft.VisualBasic.Collection todel = new Microsoft.VisualBasic.Collection();
             foreach (PropValTwin pvt in this)
-                if (pvt.SmapTyp == SClass.SMAP_DOCUMENT_PROP
+                if (pvt.SmapTyp == SClass.CUSTOM
                     & AlleVia.SMAP.Document.Document.IsReportableProp(pvt.Name))
                     todel.Add(pvt.Id_prop);
             foreach (int r in todel)
@@ -805,7 +805,7 @@ namespace AlleVia.SMAP.Document
                 lm = new ExceptionLogMan();
             if (AlleVia.SMAP.Document.Document.IsReportableProp(strName) == false)
             {
-                lm.Log( new ReservedCustomNameException(strName), LogMan.LOG_MODE.End);
+                lm.Log( new ReservedCustomNameException(strName), LogMan.LOG_MODE.ALL);
             }
             else
                 ReportableProp = true;
@@ -846,7 +846,7 @@ namespace AlleVia.SMAP.Document
                     if (pd.ID <= 0)
                     {
                         ID_back = pd.ID;
-                        if (pd.SmapType == SClass.SMAP_DOCUMENT_PROP & !AlleVia.SMAP.Document.Document.IsReportableProp(pd.Name))
+                        if (pd.SmapType == SClass.CUSTOM & !AlleVia.SMAP.Document.Document.IsReportableProp(pd.Name))
                             support = false;
 
                         if (support)
@@ -941,9 +941,9 @@ namespace AlleVia.SMAP.Document
         {
             switch (pc)
             {
-                case SClass.SMAP_DOCUMENT_STD:
-                case SClass.SMAP_DOCUMENT_CAD:
-                case SClass.SMAP_DOCUMENT_PROP:
+                case SClass.STANDARD:
+                case SClass.CAD:
+                case SClass.CUSTOM:
                     return true;
             }
             return false;

@@ -341,7 +341,7 @@ namespace AlleVia.SMAP.Document
                 filt.Add(new FilterClauseID(id_prop, (PROP_CLASS)(short)clause.PropRow.SMAP_Type, comp, val));
 
                 // Each property that takes an EMPTY comparison is listed once in EmptyPropList.
-                if (comp == Comparation.EMPTY && !filt.EmptyPropList.Contains(id_prop))
+                if (comp == Comparation.C_EMPTY && !filt.EmptyPropList.Contains(id_prop))
                     filt.EmptyPropList.Add(id_prop);
             }
 

@@ -104,7 +104,7 @@ namespace AlleVia.SMAP.Document
 		public static bool IsDraft(I_Document doc)
 		{
 			// Compared without regard to case, so "DFT" and "dft" both count as a draft.
-			return Strings.UCase(doc.Extension) == Strings.UCase(AlleVia.SMAP.Base.Cad.CadServer.CADMan.GetFileExtension(CAD_Doc_Type.CAD_Doc_Draft));
+			return Strings.UCase(doc.Extension) == Strings.UCase(AlleVia.SMAP.Base.Cad.CadServer.CADMan.GetFileExtension(CAD_Doc_Type.CAD_DOC_DRAFT));
 		}
 
 		public static bool HasDraft(I_LinkArray linkArray)

@@ -128,7 +128,7 @@ namespace AlleVia.SMAP.Document
         {
             // Import-flagged documents sync only when the up-to-date check is skipped or fails; a
             // document in New status always syncs, whatever ImportHist.ToImport says.
-            if (ImportHist.ToImport && (DoNotCheckUpToDate || !IsUpToDate()) || StatusID == STATUS.New)
+            if (ImportHist.ToImport && (DoNotCheckUpToDate || !IsUpToDate()) || StatusID == STATUS.NEW)
             {
 
                 if (RegServer.IsInterfaceAvailable(RegServer.SMAP_Interface.UserDocs))

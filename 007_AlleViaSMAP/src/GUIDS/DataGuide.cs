@@ -551,7 +551,7 @@ namespace AlleVia.SMAP.GUIDS
 			{
 				e.Cancel = true;
 
-				if(lm.Log(LocalLRS.GetStr("guidAllowNewCatName") + " '" + e.strCat + "' [" + e.guidCat + "]", (MsgBoxStyle.YesNo | MsgBoxStyle.Question), AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL_INVOLVED) == MsgBoxResult.Yes)
+				if(lm.Log(LocalLRS.GetStr("guidAllowNewCatName") + " '" + e.strCat + "' [" + e.guidCat + "]", (MsgBoxStyle.YesNo | MsgBoxStyle.Question), AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL) == MsgBoxResult.Yes)
 				{
 					e.Cancel = false;
 				}
@@ -565,7 +565,7 @@ namespace AlleVia.SMAP.GUIDS
 			{
 				e.Cancel = true;
 
-				if(lm.Log(LocalLRS.GetStr("guidAllowNewChar") + " '" + e.strChar + "'", (MsgBoxStyle.YesNo | MsgBoxStyle.Question), AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL_INVOLVED) == MsgBoxResult.Yes)
+				if(lm.Log(LocalLRS.GetStr("guidAllowNewChar") + " '" + e.strChar + "'", (MsgBoxStyle.YesNo | MsgBoxStyle.Question), AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL) == MsgBoxResult.Yes)
 				{
 					e.Cancel = false;
 				}
@@ -578,7 +578,7 @@ namespace AlleVia.SMAP.GUIDS
 			if(bSpecMode)
 			{
 				e.Allow = true;
-				lm.Log(LocalLRS.GetStr("guidAllowPartMove") + " " + e.guidDoc + ": " + e.strCatFrom + " >> " + e.strCatTo, MsgBoxStyle.Information, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL_INVOLVED);
+				lm.Log(LocalLRS.GetStr("guidAllowPartMove") + " " + e.guidDoc + ": " + e.strCatFrom + " >> " + e.strCatTo, MsgBoxStyle.Information, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 			}
 		}
 

@@ -257,13 +257,13 @@ namespace AlleVia.SMAP.GUIDS
 				if(gee.Severity == MSG.Type.Error || gee.Severity == MSG.Type.FATAL) throw gee;
 				else 
 				{
-					DataGuide.lm.Log(gee, LogMan.LOG_MODE.ALL_INVOLVED);
+					DataGuide.lm.Log(gee, LogMan.LOG_MODE.ALL);
 					return false;
 				}
 			}
 			catch(Exception exc)
 			{
-				DataGuide.lm.Log(exc, LogMan.LOG_MODE.ALL_INVOLVED);
+				DataGuide.lm.Log(exc, LogMan.LOG_MODE.ALL);
 				return false;
 			}
 			
@@ -283,13 +283,13 @@ namespace AlleVia.SMAP.GUIDS
 			if(GeneralBase.IsEmptyGuid(og))
 			{
 				if(gt != GUID_TYPE.DOCUMENT)
-					DataGuide.lm.Log(new NewGuidException(gt, ng + "; " + err), LogMan.LOG_MODE.ALL_INVOLVED);
+					DataGuide.lm.Log(new NewGuidException(gt, ng + "; " + err), LogMan.LOG_MODE.ALL);
 			}
 			else
 			{
 				GuidMismatchException gm = new GuidMismatchException(gt, og + " " + LocalLRS.GetStr("guidChangedTo") + " " + ng + "; " + err);
 				if(gt != GUID_TYPE.DOCUMENT)
-					DataGuide.lm.Log(gm, LogMan.LOG_MODE.ALL_INVOLVED);
+					DataGuide.lm.Log(gm, LogMan.LOG_MODE.ALL);
 			}
 
 			og = ng;

@@ -20,7 +20,7 @@ namespace AlleVia.SMAP.GUIDS
         {
             get
             {
-                return AlleVia.SMAP.Base.GUID_AUTHORITY.GUIDS;
+                return AlleVia.SMAP.Base.GUID_AUTHORITY.GUID_DB_AUTHORITY;
             }
         }
 
@@ -187,7 +187,7 @@ namespace AlleVia.SMAP.GUIDS
         {
             get
             {
-                return AlleVia.SMAP.Base.GUID_AUTHORITY.DB;
+                return AlleVia.SMAP.Base.GUID_AUTHORITY.DB_AUTHORITY;
             }
         }
 

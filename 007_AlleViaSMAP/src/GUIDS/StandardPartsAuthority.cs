@@ -20,7 +20,7 @@ namespace AlleVia.SMAP.GUIDS
         dynamic pfc;
         public override AlleVia.SMAP.Base.GUID_AUTHORITY Type
         {
-            get { return GUID_AUTHORITY.Standard; }
+            get { return GUID_AUTHORITY.STANDARD_PART_SERVER_AUTHORITY; }
         }
 
 

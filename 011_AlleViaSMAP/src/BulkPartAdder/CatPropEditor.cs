@@ -1054,7 +1054,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				}
 				else
 				{
-						BulkPartApp.lm.Log(f, LogMan.LOG_MODE.All);
+						BulkPartApp.lm.Log(f, LogMan.LOG_MODE.ALL);
 						this.txtVersion.Text = this.er.rowHeader.partVersion;
 						return;
 					}
@@ -1107,7 +1107,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			}
 			catch (System.Exception f)
 			{
-				BulkPartApp.lm.Log(f, LogMan.LOG_MODE.All);
+				BulkPartApp.lm.Log(f, LogMan.LOG_MODE.ALL);
 			}
 		}
 		private void txtVersion_KeyPress(object sender, KeyPressEventArgs e)

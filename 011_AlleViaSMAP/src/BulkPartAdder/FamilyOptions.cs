@@ -330,14 +330,14 @@ namespace AlleVia.SMAP.BulkPartAdder
                     // show message if the part is not valid family of parts 
 					if (fi.Members.Length == 0)
 					{
-						BulkPartApp.lm.Log(Common.Singleton<Common.LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaInvalidFOP", "#<bpaInvalidFOP>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.LOG_MB_WARNING, null);
+						BulkPartApp.lm.Log(Common.Singleton<Common.LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaInvalidFOP", "#<bpaInvalidFOP>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.MSG, null);
 						fi = null;
 						txtMaster.Text = "";
 					}
 				}
 				catch (Exception ex)
 				{
-					BulkPartApp.lm.Log(Common.Singleton<Common.LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaInvalidFOP", "#<bpaInvalidFOP>"] + Constants.vbCrLf + Constants.vbCrLf + "[" + ex.Message + "]", MsgBoxStyle.Exclamation, LogMan.LOG_MODE.LOG_MB_WARNING, null);
+					BulkPartApp.lm.Log(Common.Singleton<Common.LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaInvalidFOP", "#<bpaInvalidFOP>"] + Constants.vbCrLf + Constants.vbCrLf + "[" + ex.Message + "]", MsgBoxStyle.Exclamation, LogMan.LOG_MODE.MSG, null);
 					fi = null;
 					txtMaster.Text = "";
 				}
@@ -396,7 +396,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				b.CheckFileExists = true;
 				b.FileName = txtMaster.Text;
 				b.Filter = LocalLRS.GetStr("strSEPart");
-				if (b.ShowDialog(BROWSE_STYLE.dsOpen, FindForm()) != DialogResult.OK) return;
+				if (b.ShowDialog(BROWSE_STYLE.OPEN, FindForm()) != DialogResult.OK) return;
 				txtMaster.Text = b.FileName;
 				ReadFamilyInfo();
 			}

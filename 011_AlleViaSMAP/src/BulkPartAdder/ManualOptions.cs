@@ -114,7 +114,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                     // its filter text is read in the neutral language.
                     diaFile.Filter = AlleVia.SMAP.Base.LocalLRS.GetStr("strSEDocuments", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEPart", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSESheetMetal", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEWeldment", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEDraft", null, AlleVia.Common.Language.Default) + "|" + AlleVia.SMAP.Base.LocalLRS.GetStr("strSEAssembly", null, AlleVia.Common.Language.Default);
                 }
-                if (!(diaFile.ShowDialog(AlleVia.SMAP.Base.FileServer.BROWSE_STYLE.FILE, this.FindForm()) == DialogResult.OK))
+                if (!(diaFile.ShowDialog(AlleVia.SMAP.Base.FileServer.BROWSE_STYLE.OPEN, this.FindForm()) == DialogResult.OK))
                     return;
                 // Add skips paths already listed, so picking the same file again has no effect.
                 foreach (string strPath in diaFile.FileNames)
@@ -122,7 +122,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             }
             catch (System.Exception ex)
             {
-                BulkPartApp.lm.Log(ex, AlleVia.SMAP.Base.LogMan.LOG_MODE.DEBUG);
+                BulkPartApp.lm.Log(ex, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
             }
             // Reached after an exception as well, so files added before the failure are still
             // shown. A cancelled dialog returns earlier and skips this.
@@ -135,7 +135,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             {
                 AlleVia.SMAP.Base.FileServer.BrowseDialog diaFile = new AlleVia.SMAP.Base.FileServer.BrowseDialog();
                 diaFile.Title = this.lblFiles.Text;
-                if (!(diaFile.ShowDialog(AlleVia.SMAP.Base.FileServer.BROWSE_STYLE.DIRECTORY, this.FindForm()) == DialogResult.OK))
+                if (!(diaFile.ShowDialog(AlleVia.SMAP.Base.FileServer.BROWSE_STYLE.bsFolderOnly, this.FindForm()) == DialogResult.OK))
                     return;
                 // Extensions are given upper-case and without a dot, and they depend on the active
                 // CAD type. ASM is in both the SolidWorks list and the fallback list.
@@ -170,7 +170,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             }
             catch (System.Exception ex)
             {
-                BulkPartApp.lm.Log(ex, AlleVia.SMAP.Base.LogMan.LOG_MODE.DEBUG);
+                BulkPartApp.lm.Log(ex, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
             }
             // As with Add Files, the list is refreshed after a failure but not after a cancelled
             // dialog.
@@ -191,7 +191,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             }
             catch (System.Exception ex)
             {
-                BulkPartApp.lm.Log(ex, AlleVia.SMAP.Base.LogMan.LOG_MODE.DEBUG);
+                BulkPartApp.lm.Log(ex, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
             }
         }
 

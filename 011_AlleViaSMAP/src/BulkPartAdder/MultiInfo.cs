@@ -1201,7 +1201,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 					}
 					catch (Exception ex)
 					{
-						lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+						lm.Log(ex, LogMan.LOG_MODE.MSG);
 						return false;
 					}
 				}
@@ -1217,7 +1217,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
                     if (hm && Settings.ApplyMaterial)
                     {
-                        lm.Log("   " + LRS.Instance["AlleVia.SMAP.PartEditor", "strAplyingMaterial", "Applying material..."], MsgBoxStyle.OkOnly, LogMan.LOG_MODE.ERRMSGBOX);
+                        lm.Log("   " + LRS.Instance["AlleVia.SMAP.PartEditor", "strAplyingMaterial", "Applying material..."], MsgBoxStyle.OkOnly, LogMan.LOG_MODE.MSG);
                         try
                         {
                             if (!CadServer.CADMan.g_ApplyMaterial(path, si, ps))
@@ -1225,13 +1225,13 @@ namespace AlleVia.SMAP.BulkPartAdder
                         }
                         catch
                         {
-                            lm.Log("   " + LRS.Instance["AlleVia.SMAP.PartEditor", "strApplyingMaterialFailed", "Applying material failed. Material won't be updated."], MsgBoxStyle.OkOnly, LogMan.LOG_MODE.ERRMSGBOX);
+                            lm.Log("   " + LRS.Instance["AlleVia.SMAP.PartEditor", "strApplyingMaterialFailed", "Applying material failed. Material won't be updated."], MsgBoxStyle.OkOnly, LogMan.LOG_MODE.MSG);
                         }
                     }
 				}
 				catch (Exception ex)
 				{
-					lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+					lm.Log(ex, LogMan.LOG_MODE.MSG);
 				}
 
 				// Feature streams are written after the properties; the second upload sends these
@@ -1305,7 +1305,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 					}
 					catch (Exception ex)
 					{
-						lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+						lm.Log(ex, LogMan.LOG_MODE.MSG);
 						return false;
 					}
 				}
@@ -1388,7 +1388,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 					}
 					catch (Exception ex1)
 					{
-						lm.Log(new StreamCorruptedException("BC: " + ex1.Message), LogMan.LOG_MODE.ERRMSGBOX);
+						lm.Log(new StreamCorruptedException("BC: " + ex1.Message), LogMan.LOG_MODE.MSG);
 					}
 				}
 
@@ -1416,7 +1416,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 					}
 					catch (Exception ex1)
 					{
-						lm.Log(new StreamCorruptedException("Piping: " + ex1.Message), LogMan.LOG_MODE.ERRMSGBOX);
+						lm.Log(new StreamCorruptedException("Piping: " + ex1.Message), LogMan.LOG_MODE.MSG);
 					}
 				}
 
@@ -1484,7 +1484,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				bfd = new FileServer.BrowseDialog();
 				bfd.RootDirectory = Settings.StandardFolder;
 				bfd.FileName = "";
-				if (bfd.ShowDialog(FileServer.BROWSE_STYLE.FOLDERS_ONLY, null) == DialogResult.OK && bfd.FileName.StartsWith(Settings.StandardFolder, StringComparison.OrdinalIgnoreCase))
+				if (bfd.ShowDialog(FileServer.BROWSE_STYLE.bsFolderOnly, null) == DialogResult.OK && bfd.FileName.StartsWith(Settings.StandardFolder, StringComparison.OrdinalIgnoreCase))
 				{
 					assignedPaths.Add(pfn.ToUpper(), bfd.FileName);
 					return bfd.FileName;
@@ -1516,7 +1516,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                 }
                 catch (Exception ex)
                 {
-                    lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+                    lm.Log(ex, LogMan.LOG_MODE.MSG);
                     return false;
                 }
                 hasDoc = true;
@@ -1532,7 +1532,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				var gsf = GetCustomPartsFolder(vd.strPath, ha);
 				if (map != InputMappingType.ContentCenter && !FileServer.FileExists(vd.strPath))
 				{
-					lm.Log(new PathNotFoundException(vd.strPath), LogMan.LOG_MODE.ERRMSGBOX);
+					lm.Log(new PathNotFoundException(vd.strPath), LogMan.LOG_MODE.MSG);
 					r = false;
 				} else
 				{
@@ -1628,7 +1628,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 					}
 					catch (Exception ex)
 					{
-						lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+						lm.Log(ex, LogMan.LOG_MODE.MSG);
 						r = false;
 					}
 				}
@@ -1648,7 +1648,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                 }
                 catch (Exception ex)
                 {
-                    lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+                    lm.Log(ex, LogMan.LOG_MODE.MSG);
                     r = false;
                 }
             }
@@ -1711,7 +1711,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				var dfp = "";
 				if (!FileServer.FileExists(spath))
 				{
-					lm.Log(new PathNotFoundException(spath), LogMan.LOG_MODE.ERRMSGBOX);
+					lm.Log(new PathNotFoundException(spath), LogMan.LOG_MODE.MSG);
 					r = false;
 				} else
 				{
@@ -1778,7 +1778,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 						}
 						catch (Exception ex)
 						{
-							lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+							lm.Log(ex, LogMan.LOG_MODE.MSG);
 							r = false;
 						}
 					} else
@@ -1840,7 +1840,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 				if (!FileServer.FileExists(spath))
 				{
-					lm.Log(new PathNotFoundException(spath), LogMan.LOG_MODE.ERRMSGBOX);
+					lm.Log(new PathNotFoundException(spath), LogMan.LOG_MODE.MSG);
 					r = false;
 				} else
 				{
@@ -1911,7 +1911,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 					}
 					catch (Exception ex)
 					{
-						lm.Log(ex, LogMan.LOG_MODE.ERRMSGBOX);
+						lm.Log(ex, LogMan.LOG_MODE.MSG);
 						r = false;
 					}
 				}

@@ -523,7 +523,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 			if (strEmptyList.Length > 0)
 			{
-				lm.Log(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaMandatoryValueEmpty", "#<bpaMandatoryValueEmpty>"] + "\r\n\r\n" + strEmptyList, MsgBoxStyle.Exclamation, LogMan.LOG_MODE.ASRUN | LogMan.LOG_MODE.MSGBOX);
+				lm.Log(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaMandatoryValueEmpty", "#<bpaMandatoryValueEmpty>"] + "\r\n\r\n" + strEmptyList, MsgBoxStyle.Exclamation, LogMan.LOG_MODE.ALL | LogMan.LOG_MODE.MSG);
 				return false;
 			}
 
@@ -1181,7 +1181,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				PropsRow pr = null;
 				switch (Settings.WritePartNameIn)
 				{
-					case Settings.EWritePartNameIn.CAD_STD:
+					case Settings.EWritePartNameIn.SpecificStandard:
 						if (Settings.WritePartNameInStandard > 0)
 						{
 							int nPropClass = 0;
@@ -1199,7 +1199,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 						}
 						break;
 
-					case Settings.EWritePartNameIn.CUSTOM:
+					case Settings.EWritePartNameIn.Custom:
 						MultiInfoSet.PropDefRow r = DataSource.FindPropByName(Settings.WritePartNameInCustom, Lang, PROP_CLASS.CUSTOM);
 						// The custom property is created if missing and looked up again, since
 						// AddCustom returns nothing used here.

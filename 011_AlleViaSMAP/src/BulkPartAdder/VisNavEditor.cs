@@ -668,7 +668,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             }
             catch (Exception ex)
             {
-                ((LogMan)BulkPartApp.lm).Log(ex, LOG_MODE.CONSOLE);
+                ((LogMan)BulkPartApp.lm).Log(ex, LOG_MODE.BOX);
             }
         }
 
@@ -721,7 +721,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             }
             catch (Exception ex)
             {
-                ((LogMan)BulkPartApp.lm).Log(ex, LOG_MODE.CONSOLE);
+                ((LogMan)BulkPartApp.lm).Log(ex, LOG_MODE.BOX);
             }
         }
 
@@ -747,7 +747,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             }
             catch (Exception ex)
             {
-                ((LogMan)BulkPartApp.lm).Log(Singleton<LRS>.Instance["peInvalidPreviewCode", "#<peInvalidPreviewCode>"] + "\r\n" + ex.Message, MsgBoxStyle.Exclamation, LOG_MODE.CONSOLE);
+                ((LogMan)BulkPartApp.lm).Log(Singleton<LRS>.Instance["peInvalidPreviewCode", "#<peInvalidPreviewCode>"] + "\r\n" + ex.Message, MsgBoxStyle.Exclamation, LOG_MODE.BOX);
                 txtPreviewCode.Text = er.rowHeader.strPreviewCode;
             }
         }

@@ -201,7 +201,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			// rather than a direct message box.
 			if (!(ConfigurationControl.txtMaster.Text.Length > 0))
 			{
-				lm.Log(Singleton<LRS>.Instance[LRSNamespace, "bpaSelectConfigurationMaster", "#<bpaSelectConfigurationMaster>"], MsgBoxStyle.Information, LogMan.LOG_MODE.USER_SHOWMSG_USER);
+				lm.Log(Singleton<LRS>.Instance[LRSNamespace, "bpaSelectConfigurationMaster", "#<bpaSelectConfigurationMaster>"], MsgBoxStyle.Information, LogMan.LOG_MODE.MSG);
 				return false;
 			}
 
@@ -311,7 +311,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			if (!ExcelControl.LoadExcel())
 			{
 				parent.Activate();
-				BulkPartApp.lm.Log(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaNoExcelSheetSelected", "#<bpaNoExcelSheetSelected>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.USER_SHOWMSG_USER);
+				BulkPartApp.lm.Log(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaNoExcelSheetSelected", "#<bpaNoExcelSheetSelected>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.MSG);
 				return false;
 			}
 

@@ -104,18 +104,18 @@ namespace AlleVia.SMAP.BulkPartAdder
                     {
                         if (er.DataSource.WriteMulti(er.SourceFiles, er.TargetFiles, log, !BulkPartApp.EditMode))
                         {
-                            log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
+                            log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                             ret = true;
                         }
                         else
                         {
-                            log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFailed", "#<bpaWriteFailed>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
+                            log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFailed", "#<bpaWriteFailed>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                             ret = false;
                         }
                     }
                     else if (er.DataSource.WriteSingle(er.SourceFiles, er.TargetFiles, log, !BulkPartApp.EditMode, Language.English))
                     {
-                        log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
+                        log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                         ret = true;
                         if (Settings.ApplyMaterial)
                         {
@@ -123,18 +123,18 @@ namespace AlleVia.SMAP.BulkPartAdder
                     }
                     else
                     {
-                        log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFailed", "#<bpaWriteFailed>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
+                        log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFailed", "#<bpaWriteFailed>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                         ret = false;
                     }
                 }
                 else if (er.DataSource.Write(log, er.Mapping, er.Lang, false))
                 {
-                    log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
+                    log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                     ret = true;
                 }
                 else
                 {
-                    log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFailed", "#<bpaWriteFailed>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
+                    log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFailed", "#<bpaWriteFailed>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                     ret = false;
                 }
             }
@@ -142,7 +142,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             {
                 // Any exception ends up in the log and a false result, so callers see only the
                 // return value.
-                log.Log(ex, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSGBOX | LogMan.LOG_MODE.WINDOW | LogMan.LOG_MODE.XML);
+                log.Log(ex, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                 ret = false;
             }
 

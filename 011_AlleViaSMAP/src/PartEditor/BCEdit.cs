@@ -490,7 +490,7 @@ namespace AlleVia.SMAP.PartEditor
 		{
 			if(chkBC.Checked && cmbBCType.SelectedIndex<0) 
 			{
-				lm.Log(LRS.Instance["AlleVia.SMAP.PartEditor","peSelectBCType"],MsgBoxStyle.Exclamation, LogMan.LOG_MODE.LOG_SHOW_ALL);
+				lm.Log(LRS.Instance["AlleVia.SMAP.PartEditor","peSelectBCType"],MsgBoxStyle.Exclamation, LogMan.LOG_MODE.ALL);
 				if(WantFocus != null)
 					WantFocus();
 				return false;
@@ -644,7 +644,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch(Exception ex)
 			{
-				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.LOG_SHOW_ALL);
+				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
 			}
 		}
 
@@ -765,7 +765,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch(Exception ex)
 			{
-				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.LOG_SHOW_ALL);
+				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
 			}
 		}
 
@@ -814,7 +814,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch(Exception ex)
 			{
-				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.LOG_SHOW_ALL);
+				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
 			}
 		}
 		#endregion

@@ -121,7 +121,7 @@ namespace AlleVia.SMAP.PartEditor
                     }
                     catch (Exception ex)
                     {
-                        PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.eLMAll);
+                        PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
                         // If the text is rejected, the item is replaced with the clone taken on
                         // selection, so the bad value is not loaded back.
                         this.pi = this.opi;
@@ -135,7 +135,7 @@ namespace AlleVia.SMAP.PartEditor
                     }
                     catch(Exception ex)
                     {
-                        PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.eLMAll);
+                        PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
                     }
                 }
                 UpdateView();
@@ -198,7 +198,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.eLMAll);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
 
             }
         }
@@ -245,7 +245,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.eLMAll);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
             }
             if (bRefresh)
             {
@@ -256,7 +256,7 @@ namespace AlleVia.SMAP.PartEditor
                 }
                 catch (Exception ex)
                 {
-                    PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.eLMAll);
+                    PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
                 }
             }
             UpdateView();

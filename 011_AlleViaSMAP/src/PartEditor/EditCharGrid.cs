@@ -34,7 +34,7 @@ namespace AlleVia.SMAP.PartEditor
 					}
 					catch (Exception exc)
 					{
-						PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.MODELESS);
+						PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 						// If writing the value fails, the item reverts to the clone taken when the
 						// row was entered, so a bad value is not reloaded into the grid.
 						pi = opi;
@@ -48,7 +48,7 @@ namespace AlleVia.SMAP.PartEditor
 					}
 					catch (Exception exc)
 					{
-						PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.MODELESS);
+						PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 					}
 				}
 				UpdateView();
@@ -342,7 +342,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch (Exception exc)
 			{
-				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.MODELESS);
+				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 			}
 		}
 
@@ -363,7 +363,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch (Exception exc)
 			{
-				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.MODELESS);
+				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 			}
 		}
 
@@ -468,7 +468,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch (Exception exc)
 			{
-				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.MODELESS);
+				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 			}
 			finally
 			{
@@ -615,7 +615,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch (Exception exc)
 			{
-				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.MODELESS);
+				PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 			}
 
 			if (b)
@@ -647,7 +647,7 @@ namespace AlleVia.SMAP.PartEditor
 				}
 				catch (Exception exc)
 				{
-					PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.MODELESS);
+					PartEditorApp.lm.Log(exc, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
 				}
 			}
 			else

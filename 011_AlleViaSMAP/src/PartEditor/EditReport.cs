@@ -154,7 +154,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.AUTO);
+                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
             }
             switch (iSMAP.nStreamType)
             {
@@ -182,7 +182,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.AUTO);
+                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
                 // A null bc or pip means "no such stream". Load skips it, Save ignores it, and
                 // Write removes the stream from the file.
                 bc = null;
@@ -195,7 +195,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.AUTO);
+                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
                 pip = null;
             }
 
@@ -371,7 +371,7 @@ namespace AlleVia.SMAP.PartEditor
             // failure is only logged; it does not change the result returned.
             if (!ApplyMaterial(strFile))
             {
-                Log(Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor", "strApplyingMaterialFailed", "Applying material failed. Material won't be updated."], Microsoft.VisualBasic.MsgBoxStyle.OkOnly, AlleVia.SMAP.Base.LogMan.LOG_MODE.ERROR);
+                Log(Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor", "strApplyingMaterialFailed", "Applying material failed. Material won't be updated."], Microsoft.VisualBasic.MsgBoxStyle.OkOnly, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
             }
 
             // The upload happens whether or not the individual writes above failed, because each
@@ -1046,7 +1046,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ERROR);
+                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
                 return false;
             }
             return bRet;

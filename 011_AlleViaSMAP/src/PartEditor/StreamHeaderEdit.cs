@@ -671,7 +671,7 @@ namespace AlleVia.SMAP.PartEditor
             {
                 if (WantFocus is object)
                     WantFocus();
-                lm.Log(LRS.Instance["AlleVia.SMAP.PartEditor", "peNoSMAPInfo", "#<peNoSMAPInfo>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.V5);
+                lm.Log(LRS.Instance["AlleVia.SMAP.PartEditor", "peNoSMAPInfo", "#<peNoSMAPInfo>"], MsgBoxStyle.Exclamation, LogMan.LOG_MODE.ALL);
                 return false;
             }
 
@@ -714,7 +714,7 @@ namespace AlleVia.SMAP.PartEditor
                     {
                         if (WantFocus is object)
                             WantFocus();
-                        lm.Log(ex, LogMan.LOG_MODE.V5);
+                        lm.Log(ex, LogMan.LOG_MODE.ALL);
                         return false;
                     }
                 }
@@ -746,7 +746,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                PartEditorApp.lm.Log(e, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(e, LogMan.LOG_MODE.ALL);
             }
         }
         public void SelectVisNav()
@@ -758,7 +758,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                PartEditorApp.lm.Log(e, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(e, LogMan.LOG_MODE.ALL);
             }
         }
         /// <summary>
@@ -776,7 +776,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                PartEditorApp.lm.Log(e, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(e, LogMan.LOG_MODE.ALL);
                 txtVersion.Text = er.ss.SH.strPartVersion;
                 return;
             }
@@ -867,7 +867,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
             }
         }
         #endregion
@@ -891,7 +891,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
             }
         }
 
@@ -905,7 +905,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
             }
         }
         private void txtVersion_Leave(System.Object sender, System.EventArgs e)
@@ -922,7 +922,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
             }
         }
         
@@ -940,7 +940,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
             }
         }
 
@@ -1003,7 +1003,7 @@ namespace AlleVia.SMAP.PartEditor
                 FileServer.BrowseDialog bd = new FileServer.BrowseDialog();
                 bd.Title = LRS.Instance["AlleVia.SMAP.PartEditor", "peSelectPreview", "#<peSelectPreview>"];
                 bd.Filter = LRS.Instance["AlleVia.SMAP.PartEditor", "peDrawings", "#<peDrawings>"];
-                if (bd.ShowDialog(FileServer.BROWSE_STYLE.Pickup_Files, base.FindForm()) == DialogResult.OK)
+                if (bd.ShowDialog(FileServer.BROWSE_STYLE.OPEN, base.FindForm()) == DialogResult.OK)
                 {
                     string dest = FileServer.BuildPath(Settings.StandardFolder, "Previews2");
                     // The drawing is copied into Previews2 as "<preview code>_1.dxf". For example,
@@ -1017,7 +1017,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception ex)
             {
-                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.V5);
+                PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
             }
         }
     }

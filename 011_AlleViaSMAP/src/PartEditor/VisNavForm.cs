@@ -533,7 +533,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch (Exception ex)
 			{
-				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.Exception);
+				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
 			}
 			return false;
 		}
@@ -768,7 +768,7 @@ namespace AlleVia.SMAP.PartEditor
 			}
 			catch (Exception ex)
 			{
-				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.Exception);
+				PartEditorApp.lm.Log(ex, LogMan.LOG_MODE.ALL);
 			}
 		}
 

@@ -602,7 +602,7 @@ namespace AlleVia.SMAP.Base.Cad
             }
             // The closed file is uploaded only when it is checked out. The upload happens after
             // the CAD program has released it.
-            if (FileServer.CheckOutState(p) == FileServer.CHECK_OUT_STATE.CHECKED_OUT)
+            if (FileServer.CheckOutState(p) == FileServer.CHECK_OUT_STATE.CHK_OUT_ME)
                 FileServer.UploadAfterEdit(FileServer.GetManagedPath(p, false));
 		}
 
@@ -1540,7 +1540,7 @@ namespace AlleVia.SMAP.Base.Cad
 			{
 				if (!(Convert.ToInt32(fh.Value) == 1216476310))
 				{
-					lm.Log(new FeatureCheckException(Convert.ToString(fh.Key) + ": " + ((FeatureStatusConstants)fh.Value).ToString()), LogMan.LOG_MODE.LOG_EXCEPTION | LogMan.LOG_MODE.LOG_POPUP | LogMan.LOG_MODE.LOG_TAKE_USER_ACCPETANCE);
+					lm.Log(new FeatureCheckException(Convert.ToString(fh.Key) + ": " + ((FeatureStatusConstants)fh.Value).ToString()), LogMan.LOG_MODE.ALL | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.MSG);
 					b = false;
 				}
 
@@ -2024,7 +2024,7 @@ namespace AlleVia.SMAP.Base.Cad
 		{
 			// Without a CAD instance the version is reported as not supported.
 			if (cad == null)
-				return VersionSupport.NOT_SUPPORTED;
+				return VersionSupport.NotSupported;
 			else
 				return cad.IsCADVersionSupported();
 		}

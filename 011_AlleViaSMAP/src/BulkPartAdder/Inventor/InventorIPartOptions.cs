@@ -273,7 +273,7 @@ namespace AlleVia.SMAP.BulkPartAdder.Inventor
             }
             catch (Exception ex)
             {
-                BulkPartApp.lm.Log(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder.Inventor","bpaInvalidIPart","#<bpaInvalidIPart>"] + Constants.vbCrLf + Constants.vbCrLf + "[" + ex.Message + "]", MsgBoxStyle.Exclamation, LogMan.LOG_MODE.LOG_TO_ALL_WITH_MSGBOX);
+                BulkPartApp.lm.Log(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder.Inventor","bpaInvalidIPart","#<bpaInvalidIPart>"] + Constants.vbCrLf + Constants.vbCrLf + "[" + ex.Message + "]", MsgBoxStyle.Exclamation, LogMan.LOG_MODE.ALL);
                 // A failed read clears both the info and the path, so UpdateReport loads nothing
                 // and CheckStatus reports false.
                 this.ci = null;
@@ -305,7 +305,7 @@ namespace AlleVia.SMAP.BulkPartAdder.Inventor
                 FileName = this.txtMaster.Text,
                 Filter = Singleton<LRS>.Instance["AlleVia.PartsManagement.Global.Inventor", "strInvPart", "#<strInvPart>"]
             };
-            if (dlg.ShowDialog(BROWSE_STYLE.CAD, this.FindForm()) != DialogResult.OK)
+            if (dlg.ShowDialog(BROWSE_STYLE.OPEN, this.FindForm()) != DialogResult.OK)
                 return;
             this.txtMaster.Text = dlg.FileName;
             this.ReadConfigurationInfo();

@@ -235,7 +235,7 @@ namespace AlleVia.SMAP.BulkPartAdder.SolidWorks
                 Filter = AlleVia.Common.Singleton<AlleVia.Common.LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSWPart", "#<strSWPart>"]
             };
 
-            if (dlg.ShowDialog(Base.FileServer.BROWSE_STYLE.Load, FindForm()) != DialogResult.OK) { return; }
+            if (dlg.ShowDialog(Base.FileServer.BROWSE_STYLE.OPEN, FindForm()) != DialogResult.OK) { return; }
 
             this.txtMaster.Text = dlg.FileName;
             ReadSolidworksConfigurationInfo();

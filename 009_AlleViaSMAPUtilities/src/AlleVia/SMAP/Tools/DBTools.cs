@@ -456,7 +456,7 @@ namespace AlleVia.SMAP.Tools {
                         oCat.DB_Load(catID);
 
                         Base.DocDNFTerm docTerm = new Base.DocDNFTerm();
-                        docTerm.AddDocClause(Base.DOCATTRIB.DOC_CAT_ID, Base.Comparation.IS_EQUAL, catID);
+                        docTerm.AddDocClause(Base.DOCATTRIB.DOC_CAT_ID, Base.Comparation.C_EQUAL, catID);
 
                         Base.DNFFilter vfilter = new Base.DNFFilter();
                         // All clauses go into one term, which is added to the value filter once.
@@ -557,7 +557,7 @@ namespace AlleVia.SMAP.Tools {
                         oCat.DB_Load(catID);
 
                         Base.DocDNFTerm docTerm = new Base.DocDNFTerm();
-                        docTerm.AddDocClause(Base.DOCATTRIB.DOC_CAT_ID, Base.Comparation.IS_EQUAL, catID);
+                        docTerm.AddDocClause(Base.DOCATTRIB.DOC_CAT_ID, Base.Comparation.C_EQUAL, catID);
 
                         Base.DNFFilter vfilter = new Base.DNFFilter();
                         Base.DNFFilterTerm cTerm = new Base.DNFFilterTerm(new Base.CatListGUID());
