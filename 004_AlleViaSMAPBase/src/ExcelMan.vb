@@ -1352,7 +1352,7 @@ Public Class ExcelMan
 
         officeCulture = RegServer.GetMachineTopSetting("OfficeCulture", "")
 
-        If LocalLRS.Lang = AlleVia.Common.Language.ENG Or Len(officeCulture) > 0 Then
+        If LocalLRS.Lang = AlleVia.Common.Language.English Or Len(officeCulture) > 0 Then
             If ciCurrent Is Nothing Then
                 ciCurrent = System.Threading.Thread.CurrentThread.CurrentCulture
             End If

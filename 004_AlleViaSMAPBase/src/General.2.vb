@@ -44,7 +44,6 @@ Partial Public Class General
     Public Shared CATEGORY_SEPARATOR As Char = "\"c
 
 
-    Private Shared _Docall As DOCATTRIB() = Nothing
     Public Shared PartColor As Color = Color.RoyalBlue
     Public Shared MasterPartColor As Color = Color.Turquoise
     Public Shared ReregActUserColor As Color = Color.DeepPink
@@ -64,12 +63,12 @@ Partial Public Class General
         Dim pclass As Streams.PROP_CLASS
         Select Case ofid
             Case Is <= OLD_FILE_ID.EMPTY
-                pclass = Streams.PROP_CLASS.UNDEFINED
+                pclass = Streams.PROP_CLASS.PROP_NONE
                 nfid = -1
             ' strAuthor (1) through strCompany (7) keep their number as FILE IDs.
             Case Is < OLD_FILE_ID.strManager
                 nfid = ofid
-                pclass = Streams.PROP_CLASS.FILE
+                pclass = Streams.PROP_CLASS.STANDARD
             Case Is <= OLD_FILE_ID.MAX
                 ' CAD indexes count from strManager. strManager gives 0 and strMaterial (9) gives
                 ' 1.
@@ -95,8 +94,8 @@ Partial Public Class General
     ''' Matches the localized display name case-insensitively. FILE IDs 1–8 are tried before CAD
     ''' IDs, so a name found in both resolves to the FILE ID.
     ''' </summary>
-    Public Shared Function GetPropID(ByVal strName As String, Optional ByVal lang As AlleVia.Common.Language = AlleVia.Common.Language.AUTO) As Integer
-        If lang = AlleVia.Common.Language.AUTO Then lang = LocalLRS.Lang
+    Public Shared Function GetPropID(ByVal strName As String, Optional ByVal lang As AlleVia.Common.Language = AlleVia.Common.Language.Default) As Integer
+        If lang = AlleVia.Common.Language.Default Then lang = LocalLRS.Lang
 
         For A As Integer = 1 To 8
             If UCase(strName) = UCase(LocalLRS.GetStr(CType(A, Streams.FILE_ID).ToString(), , lang)) Then
@@ -125,7 +124,7 @@ Partial Public Class General
         Dim nPClass As Streams.PROP_CLASS
         Dim nID As Integer
         Try
-            OldFileToNew(oldID, nPClass, nID)
+            nPClass = OldFileToNew(oldID, nID)
         Catch
             Return EMPTY
         End Try
@@ -135,9 +134,9 @@ Partial Public Class General
         Select Case nPClass
             Case Streams.PROP_CLASS.CAD
                 Return CADPropsStartID + nID
-            Case Streams.PROP_CLASS.FILE
+            Case Streams.PROP_CLASS.STANDARD
                 Return nID
-            Case Streams.PROP_CLASS.VIRT
+            Case Streams.PROP_CLASS.VIRTUAL
                 Return VirtualPropsStartID() + nID
             Case Else
                 Return EMPTY
@@ -180,11 +179,11 @@ Partial Public Class General
     ''' </summary>
     Public Shared Function GetDataType(ByVal type As Streams.VAR_TYPE) As System.Type
         Select Case type
-            Case Streams.VAR_TYPE.BOOL
+            Case Streams.VAR_TYPE.BOOLEAN
                 Return GetType(System.Boolean)
-            Case Streams.VAR_TYPE.DATE
+            Case Streams.VAR_TYPE.VT_DATE
                 Return GetType(System.DateTime)
-            Case Streams.VAR_TYPE.DB_REAL
+            Case Streams.VAR_TYPE.VT_R4
                 Return GetType(System.Double)
             Case Else
                 Return GetType(System.String)
@@ -1357,7 +1356,7 @@ Partial Public Class General
     ''' </summary>
     Public Shared Function DefaultUnit(ByVal uc As Streams.UNIT_CLASS) As Streams.UNIT
         Select Case uc
-            Case Streams.UNIT_CLASS.DEG
+            Case Streams.UNIT_CLASS.uccAngle
                 Return Streams.UNIT.RADIAN
             Case Else
                 Return Streams.UNIT.MM
@@ -1459,28 +1458,6 @@ Partial Public Class General
         Return ret
     End Function
 
-#Region " Drawing mode "
-
-
-
-    ''' <summary>
-    ''' The array is built on first read and cached. It has 23 slots filled with every value
-    ''' GetValues returns except the last.
-    ''' </summary>
-    Public Shared ReadOnly Property DocAll() As DOCATTRIB()
-        Get
-            If _Docall Is Nothing Then
-                Dim temp As DOCATTRIB() = CType([Enum].GetValues(GetType(DOCATTRIB)), DOCATTRIB())
-                _Docall = DirectCast(Array.CreateInstance(GetType(DOCATTRIB), 23), DOCATTRIB())
-                For A As Integer = 0 To temp.Length - 2
-                    _Docall(A) = temp(A)
-                Next
-            End If
-            Return _Docall
-        End Get
-    End Property
-
-#End Region
 
 #Region " DB / enums "
 
@@ -1495,14 +1472,6 @@ Partial Public Class General
         Return False
     End Function
 
-    ''' <summary>
-    ''' Relies on TBLNames and TblPrefix sharing numeric values. The result is the TblPrefix member
-    ''' name.
-    ''' </summary>
-    Friend Shared Function GetTblPrefixStr(ByVal table As TBLNames) As String
-        Dim tp As TblPrefix = CType(table, TblPrefix)
-        Return tp.ToString()
-    End Function
 #End Region
 
     ''' <summary>

@@ -84,7 +84,7 @@ Public Class LRSExtension
     End Function
 
     Function GetStrUncoded(ns As String, id As String, ByVal [property] As String, ByVal defaultValue As String, ByVal lng As Common.Language) As String Implements AlleVia.Common.UserInterfaces.Controls.ILRSx.GetStrUncoded
-        Return GetStrUncoded(ns, id, [property], defaultValue, lng)
+        Return _lrs(ns, id & "." & [property], defaultValue, lng)
     End Function
 
     Function [GetTranslations](ns As String, ByVal key As String, defaultValue As String) As System.Collections.Generic.IDictionary(Of Common.Language, String) Implements AlleVia.Common.UserInterfaces.Controls.ILRSx.GetTranslations

@@ -9,7 +9,7 @@ Imports AlleVia.UserInterfaces
 Public Class PathNotFoundException
     Inherits MultiLangException
     Sub New(ByVal details As String)
-        m_details = details
+        MyBase.New(details)
     End Sub
 
 End Class
@@ -17,7 +17,7 @@ End Class
 Public Class InvalidPathException
     Inherits MultiLangException
     Sub New(ByVal details As String)
-        m_details = details
+        MyBase.New(details)
     End Sub
 End Class
 

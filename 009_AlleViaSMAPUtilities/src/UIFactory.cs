@@ -1,12 +1,8 @@
-using AlleVia.Common.UserInterfaces.UIPages;
 using AlleVia.Common.UserInterfaces.Dialogues;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.DB;
 using AlleVia.SMAP.Base.Licensing;
-using AlleVia.SMAP.Base.Session;
 using AlleVia.SMAP.Controls;
-using AlleVia.SMAP.Controls.Dialogues;
-using AlleVia.SMAP.Controls.UIPages;
 using AlleVia.SMAP.Document;
 using System;
 using System.Diagnostics;

@@ -784,7 +784,7 @@ namespace AlleVia.SMAP.PFCOM
             try
             {
                 Settings.DBName = _dbNameWithoutPrefix;
-                Settings.DBType = AlleVia.SMAP.Base.DB.Executive.DBType.Mssql;
+                Settings.DBType = AlleVia.SMAP.Base.DB.Executive.DBType.MSSQL;
                 Settings.IsServerLocal = false;
 
                 Mssqldbcreator creator = new Mssqldbcreator();
@@ -939,7 +939,7 @@ namespace AlleVia.SMAP.PFCOM
                 if (_wrapperForSmapX)
                 {
                     Settings.TargetPlatform = Settings.ETargetPlatform.SmapX;
-                    Settings.DBType = AlleVia.SMAP.Base.DB.Executive.DBType.Mssql;
+                    Settings.DBType = AlleVia.SMAP.Base.DB.Executive.DBType.MSSQL;
 
                     var settingsData = InvokeWrappedMethod<IEnumerable<KeyValuePair<string,object>>>("GetSettingsData", null);
                     ParseSettings(settingsData);
@@ -1455,7 +1455,7 @@ namespace AlleVia.SMAP.PFCOM
 
         private void SetupDBInfo()
         {
-            DBInfo.SetNewDBInfo(_dbServer, _dbNameWithoutPrefix, AlleVia.SMAP.Base.DB.Executive.DBType.Mssql, _dbServerUser, _dbServerPassword, "", "", "", false, _isServerLocal);
+            DBInfo.SetNewDBInfo(_dbServer, _dbNameWithoutPrefix, AlleVia.SMAP.Base.DB.Executive.DBType.MSSQL, _dbServerUser, _dbServerPassword, "", "", "", false, _isServerLocal);
             DBInfo.UseNewDBInfo();
             _dbNameChanged = false;
         }

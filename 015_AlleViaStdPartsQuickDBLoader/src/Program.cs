@@ -127,8 +127,9 @@ namespace AlleVia.StdParts.QuickDBLoader
 						// Check catalogues
 						List<int> catList = null;
 
-						// Matches case-insensitively because the argument is upper-cased first.
-						if(Enum.TryParse(args[1].ToUpper(), out CATALOGUES argCat))
+						// Matches case-insensitively because the argument is upper-cased first; a
+						// number is taken only when it names a catalogue.
+						if(Enum.TryParse(args[1].ToUpper(), out CATALOGUES argCat) && Enum.IsDefined(typeof(CATALOGUES), argCat))
 						{
 							switch(argCat)
 							{
@@ -162,17 +163,17 @@ namespace AlleVia.StdParts.QuickDBLoader
 							foreach(string nArg in normArgs)
 							{
 								// Enum.Parse throws on an unknown norm name, which ends in
-								// GENERIC_ERROR; IsDefined only drops numeric entries that match
-								// no norm.
-								int normInt = (int)Enum.Parse(typeof(ID_NORMS), nArg.ToUpper(), true);
-								if(Enum.IsDefined(typeof(ID_NORMS), normInt))
+								// GENERIC_ERROR; IsDefined drops numeric entries that match no
+								// norm, and none left is NORM_VALUE.
+								int normInt = (int)Enum.Parse(typeof(AlleVia.Common.Streams.NORM_ID), nArg.ToUpper(), true);
+								if(Enum.IsDefined(typeof(AlleVia.Common.Streams.NORM_ID), normInt))
 								{
 									if(normList == null) normList = new List<int>();
 									normList.Add(normInt);
 								}
 							}
 						}
-						else
+						if(normList == null)
 						{
 							errorMsg = LocalLRS.GetStr("dblNormArgumentValue", "#Norm command line argument value is not valid.");
 							return (int)ID_QDBLOADER_CLASS_START_ERROR_DETAILS.NORM_VALUE;

@@ -1,8 +1,5 @@
-using AlleVia.Common.Exceptions;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.BLL.Exceptions;
-using AlleVia.SMAP.BLL.Services;
 using AlleVia.StdParts.QuickDBLoader.Properties;
 using System;
 using System.Collections.Generic;

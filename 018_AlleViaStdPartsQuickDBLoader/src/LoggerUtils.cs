@@ -46,15 +46,15 @@ namespace AlleVia.StdParts.QuickDBLoader
             }
         }
         /// <summary>
-        /// Clears the console on every call, so only the title and the newest message are ever on
-        /// screen.
+        /// Clears the console on every call (unless the output is redirected, where Clear throws), so
+        /// only the title and the newest message are ever on screen.
         /// </summary>
         public static void WriteInConsoleWithAppHeader(string message)
         {
             AssemblyTitleAttribute assemblyTitle = _programType.Assembly.GetCustomAttributes(typeof(AssemblyTitleAttribute)).SingleOrDefault() as AssemblyTitleAttribute;
             Version version = _programType.Assembly.GetName().Version;
 
-            Console.Clear();
+            if (!Console.IsOutputRedirected) Console.Clear();
             Console.WriteLine(assemblyTitle?.Title + " " + version + Environment.NewLine);
             Console.WriteLine(message + Environment.NewLine);
         }

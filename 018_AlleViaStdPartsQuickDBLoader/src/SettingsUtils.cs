@@ -1,8 +1,5 @@
 using AlleVia.SMAP.Base;
-using AlleVia.SMAP.BLL.Services;
 using System.IO;
-using AlleVia.SMAP.BLL.Exceptions;
-using AlleVia.SMAP.Base.ConfigData;
 
 namespace AlleVia.StdParts.QuickDBLoader
 {
@@ -32,7 +29,7 @@ namespace AlleVia.StdParts.QuickDBLoader
         internal static string GetInstallDbFullName()
         {
             string installDbFolder = string.Format("{0}_V{1}", "3D-Standard_Parts", "19.00");
-            string installDbParentFolder = FileServer.BuildPath(Settings.StandardFolder, installDbFolder, "Parent_Parts");
+            string installDbParentFolder = FileServer.BuildPath(FileServer.BuildPath(Settings.StandardFolder, installDbFolder), "Parent_Parts");
             /// 0. Check if the Quick DB parent parts folder exists. If not, there is nothing we can do.
             if (!Directory.Exists(installDbParentFolder))
             {

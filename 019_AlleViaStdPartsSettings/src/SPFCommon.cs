@@ -97,7 +97,7 @@ namespace AlleVia.StdParts.Settings
 			SMAP.Base.Settings.WorkingFolder = Path.Combine(SMAP.Base.BaseSettings.ConfigFolder, "Working folder");
 			SMAP.Base.Settings.HTMLFolder = Path.Combine(SMAP.Base.BaseSettings.ConfigFolder, "HTML");
 			SMAP.Base.Settings.SeparatorPrefix = "_";
-			SMAP.Base.Settings.WritePartNameIn = SMAP.Base.Settings.EWritePartNameIn.EWPN_StandardName;
+			SMAP.Base.Settings.WritePartNameIn = SMAP.Base.Settings.EWritePartNameIn.SpecificStandard;
 			SMAP.Base.Settings.WritePartNameInStandard = 5;
 			SMAP.Base.Settings.WritePartNameInCustom = string.Empty;
 			SMAP.Base.Settings.AddVersionSuffix = true;
@@ -121,7 +121,7 @@ namespace AlleVia.StdParts.Settings
 				var xsmpDbName = "xsmp95_" + dbName;
 				SMAP.Base.Settings.IsServerLocal = true;
 				SMAP.Base.Settings.DBName = xsmpDbName;
-				SMAP.Base.Settings.DBType = DBType.eMSSQLDB;
+				SMAP.Base.Settings.DBType = DBType.MSSQL;
 				Mssqldbcreator mssqldbCreator = new Mssqldbcreator();
                 mssqldbCreator.CreateProfile(SMAP.Base.Settings.DBServer, SMAP.Base.Settings.IsServerLocal);
                 mssqldbCreator.ConnectDB(SMAP.Base.Settings.DBServer, dbName, Cache.StdProperties);

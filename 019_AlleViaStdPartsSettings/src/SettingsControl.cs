@@ -352,7 +352,7 @@ namespace AlleVia.StdParts.Settings
                             break;
 
                         AlleVia.SMAP.Base.I_Property property = Cache.StdProperties[prop];
-                        cmbPartName.Items.Add(new PropertyComboItem(prop, property.Name, AlleVia.SMAP.Base.Settings.EWritePartNameIn.propset));
+                        cmbPartName.Items.Add(new PropertyComboItem(prop, property.Name, AlleVia.SMAP.Base.Settings.EWritePartNameIn.SpecificStandard));
                         break;
                 }
             }
@@ -692,9 +692,9 @@ namespace AlleVia.StdParts.Settings
 
             // Three-state check boxes are saved as the int value of CheckState (0 unchecked, 1
             // checked, 2 indeterminate); LoadSettings casts the value back.
-            Base.Settings.CopyToWorkingFolder = (int)chkCopyToWrkFolder.CheckState;
-            Base.Settings.UseASMWorkingFolder = (int)chkUseASMFolder.CheckState;
-            Base.Settings.WritePartNameIn = Base.Settings.EWritePartNameIn.propset;
+            Base.Settings.CopyToWorkingFolder = (Base.EConfigCheckBoxAccess)chkCopyToWrkFolder.CheckState;
+            Base.Settings.UseASMWorkingFolder = (Base.EConfigCheckBoxAccess)chkUseASMFolder.CheckState;
+            Base.Settings.WritePartNameIn = Base.Settings.EWritePartNameIn.SpecificStandard;
             // Relies on an item being selected in cmbPartName, which FillPropertyComboBox or
             // LoadSettings normally ensures.
             Base.Settings.WritePartNameInStandard = ((PropertyComboItem)(cmbPartName.SelectedItem)).PropId;
@@ -708,7 +708,7 @@ namespace AlleVia.StdParts.Settings
             //Set database
             Base.Settings.DBServer = _serverName;
             Base.Settings.DBName = _fullDbName;
-            Base.Settings.DBType = DBType.Mssql;
+            Base.Settings.DBType = DBType.MSSQL;
             Base.Settings.IsServerLocal = isServerLocal;
             // The database and the GUID database are created if missing before the settings are
             // written, so the saved settings point at existing databases.

@@ -116,7 +116,8 @@ namespace AlleVia.Common.Streams
 	/// <summary>The value is the index into the norm names of General.NormToString.</summary>
 	public enum NORM_ID
 	{
-		EMPTY = 0
+		EMPTY = 0,
+		ANSI, DIN, JIS, UNI, GB, GOST, BS, CSN, ISO, EN, NF, IS, OENORM, SN, PN, STN, UNE, MSZ, CSA, KS, CNS, AS
 	}
 
 	public enum CATALOG_ID

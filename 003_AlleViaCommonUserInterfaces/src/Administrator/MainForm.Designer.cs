@@ -1,5 +1,3 @@
-using AlleVia.Common.UserInterfaces.Resources;
-
 namespace AlleVia.Common.UserInterfaces.Administrator
 {
    partial class MainForm

@@ -10,7 +10,6 @@ using AlleVia.Common.Persistence;
 using AlleVia.Common.UserInterfaces.Controls;
 using AlleVia.Common.UserInterfaces.DotNetBar;
 using DevComponents.DotNetBar;
-using AlleVia.Common.UserInterfaces.Resources;
 
 namespace AlleVia.Common.UserInterfaces.Administrator
 {

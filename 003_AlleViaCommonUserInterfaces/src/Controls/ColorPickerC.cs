@@ -134,7 +134,7 @@ namespace AlleVia.Common.UserInterfaces.Controls
          {
             // Rebuilt from the ARGB value, so the result is a plain colour without a known-colour
             // name.
-            return Color.FromArgb(base.Color.ToArgb());
+            return System.Drawing.Color.FromArgb(base.Color.ToArgb());
          }
          set
          {

@@ -6,8 +6,6 @@ using System.Linq;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.ScrollBar;
-using AlleVia.Controls;
-using KeyEventArgs = System.Windows.Input.KeyEventArgs;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {

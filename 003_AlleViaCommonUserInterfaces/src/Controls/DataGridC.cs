@@ -6,11 +6,9 @@ using System.Drawing.Design;
 using System.Linq;
 using System.Threading.Tasks;
 using System.Windows.Forms;
-using System.Windows.Input;
 using AlleVia.Common.UserInterfaces.Properties;
 using DevComponents.DotNetBar.SuperGrid;
 using DevComponents.DotNetBar.SuperGrid.Style;
-using Key = System.Windows.Input.Key;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
@@ -111,9 +109,26 @@ namespace AlleVia.Common.UserInterfaces.Controls
         {
             // A double-click made while Delete is held is swallowed and not passed to the base
             // handler.
-            if (Keyboard.IsKeyDown(Key.Delete)) return;
+            if (_deleteDown) return;
 
             base.OnMouseDoubleClick(e);
+        }
+
+        /// <summary>
+        /// Whether Delete is held down, tracked from the grid's own key events.
+        /// </summary>
+        private bool _deleteDown;
+
+        protected override void OnKeyDown(KeyEventArgs e)
+        {
+            if (e.KeyCode == Keys.Delete) _deleteDown = true;
+            base.OnKeyDown(e);
+        }
+
+        protected override void OnKeyUp(KeyEventArgs e)
+        {
+            if (e.KeyCode == Keys.Delete) _deleteDown = false;
+            base.OnKeyUp(e);
         }
 
         protected override void OnKeyPress(KeyPressEventArgs e)

@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using AlleVia.Controls.Controls;
 using DevComponents.DotNetBar;
 
 namespace AlleVia.Common.UserInterfaces.Controls
@@ -35,8 +34,8 @@ namespace AlleVia.Common.UserInterfaces.Controls
         /// </summary>
         private void InitializeComponent()
         {
-            this.tbPath = new AlleVia.Controls.Controls.TextBoxC();
-            this.btnBrowse = new AlleVia.Controls.Controls.ButtonC();
+            this.tbPath = new AlleVia.Common.UserInterfaces.Controls.TextBoxC();
+            this.btnBrowse = new AlleVia.Common.UserInterfaces.Controls.ButtonC();
             ((System.ComponentModel.ISupportInitialize)(this.langRes1)).BeginInit();
             this.SuspendLayout();
             // 
@@ -56,7 +55,7 @@ namespace AlleVia.Common.UserInterfaces.Controls
             this.tbPath.Border.CornerType = DevComponents.DotNetBar.eCornerType.Square;
             this.tbPath.Font = new System.Drawing.Font("Tahoma", 8.25F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)(238)));
             this.tbPath.Location = new System.Drawing.Point(0, 0);
-            this.langRes1.SetLRSable(this.tbPath, AlleVia.Base.Localization.LRSOption.LRSRecurse);
+            this.langRes1.SetLRSable(this.tbPath, AlleVia.Common.LRSOption.LRSRecurse);
             this.tbPath.Margin = new System.Windows.Forms.Padding(0);
             this.tbPath.Name = "tbPath";
             this.tbPath.Size = new System.Drawing.Size(99, 21);
@@ -71,8 +70,8 @@ namespace AlleVia.Common.UserInterfaces.Controls
             this.btnBrowse.ColorTable = DevComponents.DotNetBar.eButtonColor.OrangeWithBackground;
             this.btnBrowse.Font = new System.Drawing.Font("Tahoma", 8.25F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)(238)));
             this.btnBrowse.Location = new System.Drawing.Point(100, 0);
-            this.btnBrowse.LRSable = AlleVia.Base.Localization.LRSOption.LRSRecurse;
-            this.langRes1.SetLRSable(this.btnBrowse, AlleVia.Base.Localization.LRSOption.LRSRecurse);
+            this.btnBrowse.LRSable = AlleVia.Common.LRSOption.LRSRecurse;
+            this.langRes1.SetLRSable(this.btnBrowse, AlleVia.Common.LRSOption.LRSRecurse);
             this.btnBrowse.Margin = new System.Windows.Forms.Padding(0);
             this.btnBrowse.Name = "btnBrowse";
             this.btnBrowse.Size = new System.Drawing.Size(20, 20);
@@ -88,7 +87,7 @@ namespace AlleVia.Common.UserInterfaces.Controls
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None;
             this.Controls.Add(this.btnBrowse);
             this.Controls.Add(this.tbPath);
-            this.langRes1.SetLRSable(this, AlleVia.Base.Localization.LRSOption.LRSNotRecurse);
+            this.langRes1.SetLRSable(this, AlleVia.Common.LRSOption.LRSNotRecurse);
             this.Name = "FileSystemBrowseC";
             this.Size = new System.Drawing.Size(120, 20);
             this.SizeChanged += new System.EventHandler(this.TextBoxFS_SizeChanged);

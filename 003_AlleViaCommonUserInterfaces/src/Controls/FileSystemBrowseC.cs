@@ -1,6 +1,5 @@
 using System.IO;
 using System.Windows.Forms;
-using AlleVia.Controls.Controls;
 using System;
 using System.ComponentModel;
 using System.Drawing;

@@ -72,8 +72,8 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
 
         public static void LoadStyleOptions(DevComponents.DotNetBar.StyleManager styleManager, System.Windows.Forms.Control.ControlCollection controls, out Language language) {
             // If any step below throws, the remaining settings stay unchanged and language keeps
-            // Unknown.
-            language = Language.Unknown;
+            // Default.
+            language = Language.Default;
             try {
                 var bs = PanelToolbar.ToolbarButtonStyle;
                 int bsi;
@@ -88,10 +88,10 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
 
                 int ms;
                 styleManager.ManagerStyle = int.TryParse(LoadSetting(APP_THEME), out ms) ? (DevComponents.DotNetBar.eStyle)ms : DevComponents.DotNetBar.eStyle.Office2016;
-                Language l = Language.Unknown;
+                Language l = Language.Default;
                 Enum.TryParse(LoadSetting(USER_INTERFACE_LANGUAGE_SETTINGS_KEY), out l);
-                // An Unknown result, including a stored "Unknown", becomes EnglishUnitedStates.
-                language = l != Language.Unknown ? l : Language.EnglishUnitedStates;
+                // A Default result, including a stored "Default", becomes English.
+                language = l != Language.Default ? l : Language.English;
             } catch {}
         }
         #endregion Styling

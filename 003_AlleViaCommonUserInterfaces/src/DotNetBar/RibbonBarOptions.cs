@@ -335,7 +335,7 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
         }
 
         /// <summary>
-        /// Lists only languages that are in myForm.AvailableLanguages and are not Unknown. A null
+        /// Lists only languages that are in myForm.AvailableLanguages and are not Default. A null
         /// list gives an empty menu.
         /// </summary>
         private ItemContainer GetButtonLanguage() {
@@ -355,7 +355,7 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
             };
 
             foreach(var lng in System.Enum.GetValues(typeof(Language))) {
-                if(lng != null && (Language)lng != Language.Unknown && myForm.AvailableLanguages != null && myForm.AvailableLanguages.Any(item => item == (Language)lng)) {
+                if(lng != null && (Language)lng != Language.Default && myForm.AvailableLanguages != null && myForm.AvailableLanguages.Any(item => item == (Language)lng)) {
                     var btn = new ButtonItem {
                         Name = "btnLng" + lng,
                         Text = Singleton<LRS>.Instance.GetEnum(Constants.LRS_ENUM_NAMESPACE, (Language)lng)
@@ -379,8 +379,8 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
         /// Saves user interface settings
         /// </summary>
         protected void SaveStyleOptions() {
-            // With no language checked, Unknown is saved. On the next load it turns into
-            // EnglishUnitedStates.
+            // With no language checked, Default is saved. On the next load it turns into
+            // English.
             OptionsManager.SaveStyleOptions(myForm.StyleManager, GetLanguage());
         }
 
@@ -412,16 +412,16 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
         }
 
         /// <summary>
-        /// Returns the first checked entry's language, or Unknown when none is checked.
+        /// Returns the first checked entry's language, or Default when none is checked.
         /// </summary>
         private Language GetLanguage() {
             foreach(var item in buttonLanguage.SubItems) {
                 var item1 = ((ButtonItem)item);
                 if(item1.Checked) {
-                    return (item1.Tag != null && item1.Tag is Language) ? ((Language)((ButtonItem)item).Tag) : Language.EnglishUnitedStates;
+                    return (item1.Tag != null && item1.Tag is Language) ? ((Language)((ButtonItem)item).Tag) : Language.English;
                 }
             }
-            return Language.Unknown;
+            return Language.Default;
         }
         #endregion
     }

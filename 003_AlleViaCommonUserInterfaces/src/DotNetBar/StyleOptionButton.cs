@@ -98,13 +98,13 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar
         /// <param name="sender">ButtonItem checked/unchecked.</param>
         private void buttonTxt_Click(object sender, EventArgs e)
         {
-            eButtonStyle currentButtonStyle = AlleVia.Controls.PanelToolbar.ToolbarButtonStyle;
+            eButtonStyle currentButtonStyle = PanelToolbar.ToolbarButtonStyle;
             // Toggles between the two styles; any style other than ImageAndText switches to
             // ImageAndText.
             eButtonStyle newButtonStyle = currentButtonStyle == eButtonStyle.ImageAndText ? eButtonStyle.Default : eButtonStyle.ImageAndText;
             // Applies the new style to the toolbars among the main form's controls, so Initialize
             // must have run before the first click.
-            AlleVia.Controls.PanelToolbar.ChangeBarButtonStyle(_myForm.Controls, newButtonStyle);
+            PanelToolbar.ChangeBarButtonStyle(_myForm.Controls, newButtonStyle);
             ButtonItem b = sender as ButtonItem;
             if (b != null)
             {
@@ -269,10 +269,10 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar
             // Restores the saved theme, tint and toolbar button style and hands back the saved
             // language; the language only marks the menu choice here, since a new language applies
             // after restart.
-            Persistence.OptionsManager.LoadStyleOptions(_myStyle, _myForm.Controls, out selectedLanguage);
+            OptionsManager.LoadStyleOptions(_myStyle, _myForm.Controls, out selectedLanguage);
             // The labels check box is re-synced from the shared toolbar style after loading,
             // overriding the unconditional true set when the item was built.
-            this.buttonTxt.Checked = AlleVia.Controls.PanelToolbar.ToolbarButtonStyle == eButtonStyle.ImageAndText;
+            this.buttonTxt.Checked = PanelToolbar.ToolbarButtonStyle == eButtonStyle.ImageAndText;
             // A saved Default language leaves every language item unchecked, so a later save also
             // writes Default.
             this.ChangeLanguage(selectedLanguage);
@@ -430,7 +430,7 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar
                 {
                     // Returns the Tag of the first checked item; a checked item without a Language
                     // tag falls back to en_US rather than Default.
-                    return button.Tag != null && button.Tag is Language ? (Language)button.Tag : Language.en_US;
+                    return button.Tag != null && button.Tag is Language ? (Language)button.Tag : Language.English;
                 }   
             }
 

@@ -180,23 +180,23 @@ Public Class Utils
     ''' </summary>
     Public Shared Function GetPropColor(ByVal propType As Common.Streams.PROP_CLASS) As System.Drawing.Color
         Select Case propType
-            Case Common.Streams.PROP_CLASS.CTS_PROP_CADSTARTER
+            Case Common.Streams.PROP_CLASS.CAD
                 Return col_CAD
-            Case Common.Streams.PROP_CLASS.CTS_PROP_CUSTOM
+            Case Common.Streams.PROP_CLASS.CUSTOM
                 Return col_CUSTOM
-            Case Common.Streams.PROP_CLASS.CTS_PROP_INTERNAL
+            Case Common.Streams.PROP_CLASS.SMAPINT
                 Return col_SMAP
-            Case Common.Streams.PROP_CLASS.CTS_PROP_SMAPUSER
+            Case Common.Streams.PROP_CLASS.SMAP
                 Return col_SmapINT
-            Case Common.Streams.PROP_CLASS.CTS_PROP_SMAPVAR
+            Case Common.Streams.PROP_CLASS.SMAPVAR
                 Return col_SmapVar
-            Case Common.Streams.PROP_CLASS.CTS_PROP_STANDARD
+            Case Common.Streams.PROP_CLASS.STANDARD
                 Return col_Standard
-            Case Common.Streams.PROP_CLASS.CTS_PROP_VIRTUAL
+            Case Common.Streams.PROP_CLASS.VIRTUAL
                 Return col_Virtual
-            Case Common.Streams.PROP_CLASS.CTS_PROP_PROJECT
+            Case Common.Streams.PROP_CLASS.PROJECT
                 Return col_Project
-            Case Common.Streams.PROP_CLASS.CTS_PROP_PROCESS
+            Case Common.Streams.PROP_CLASS.PROCESS
                 Return col_Process
             Case Else
                 Return System.Drawing.SystemColors.Control

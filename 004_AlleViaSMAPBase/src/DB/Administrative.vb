@@ -2,7 +2,6 @@ Imports System.Collections.Generic
 Imports AlleVia.SMAP.Base.DB.Executive
 Imports AlleVia.Common
 Imports System.Data.OleDb
-Imports System.Data
 Imports AlleVia.CORE
 Imports AlleVia
 Imports System
@@ -219,7 +218,7 @@ Public Class Administrative
         TestConn()
         Select Case (DBInfo.Typ)
             Case DBType.ACCESS : Return Access.Dropdatabase(DBname, err)
-            Case DBType.MySQL : Return mysql.dropdatabase(DBname, err)
+            Case DBType.MySQL : Return Executive.mysql.dropdatabase(DBname, err)
             Case DBType.MSSQL : Return mssql.dropdatabase(DBname, err)
             Case DBType.Oracle : Return oracle.dropdatabase(DBname, err)
         End Select
@@ -237,7 +236,7 @@ Public Class Administrative
         TestConn()
         Select Case (DBInfo.Typ)
             Case DBType.ACCESS : Return Access.Createdatabase(DBName)
-            Case DBType.MySQL : Return mysql.createdatabase(DBName, path)
+            Case DBType.MySQL : Return Executive.mysql.createdatabase(DBName, path)
             Case DBType.MSSQL : Return mssql.createdatabase(DBName, path)
             ' On Oracle a database is created as a user.
             Case DBType.Oracle : Return oracle.createdatabaseuser(DBName, path, "smapPassword")
@@ -344,7 +343,7 @@ Public Class Administrative
     Friend Shared Sub CreateTempTable(ByVal Table As String, ByVal params As String)
         TestConn()
         Select Case (DBInfo.Typ)
-            Case DBType.MySQL : mysql.createtemptable(Table, params)
+            Case DBType.MySQL : Executive.mysql.createtemptable(Table, params)
             Case DBType.MSSQL : CreateTable(Table, params)
             Case DBType.ACCESS : CreateTable(Table, params)
             Case DBType.Oracle : CreateTable(Table, params)
@@ -356,7 +355,7 @@ Public Class Administrative
     Public Shared Sub DropTempTable(ByVal Table As String)
         TestConn()
         Select Case (DBInfo.Typ)
-            Case DBType.MySQL : mysql.droptemptable(Table)
+            Case DBType.MySQL : Executive.mysql.droptemptable(Table)
             Case DBType.MSSQL : DropTable(Table)
             Case DBType.ACCESS : DropTable(Table)
             Case DBType.Oracle : DropTable(Table)
@@ -383,7 +382,7 @@ Public Class Administrative
     Public Shared Sub TestConn()
         Select Case (DBInfo.Typ)
             Case DBType.ACCESS : If Not Access.Isok Then Access.Init()
-            Case DBType.MySQL : If Not mysql.isok Then mysql.init()
+            Case DBType.MySQL : If Not Executive.mysql.isok Then Executive.mysql.init()
             Case DBType.MSSQL : If Not mssql.isok Then mssql.init()
             Case DBType.Oracle : If Not oracle.isok Then oracle.init()
         End Select
@@ -392,7 +391,7 @@ Public Class Administrative
     Public Shared Sub ResetConn()
         Select Case (DBInfo.Typ)
             Case DBType.ACCESS : Access.Init()
-            Case DBType.MySQL : mysql.init()
+            Case DBType.MySQL : Executive.mysql.init()
             Case DBType.MSSQL : mssql.init()
             Case DBType.Oracle : oracle.init()
         End Select
@@ -406,7 +405,7 @@ Public Class Administrative
     Public Shared Function tmpcount(ByVal tmp As String) As Integer
         Select Case (DBInfo.Typ)
             Case DBType.ACCESS : Return Access.Tmpcount(tmp)
-            Case DBType.MySQL : Return mysql.tmpcount(tmp)
+            Case DBType.MySQL : Return Executive.mysql.tmpcount(tmp)
             Case DBType.MSSQL : Return mssql.tmpcount(tmp)
             Case DBType.Oracle : Return oracle.tmpcount(tmp)
         End Select

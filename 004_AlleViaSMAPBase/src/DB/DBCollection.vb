@@ -13,7 +13,7 @@ Public Class DBCollection
         cmdCnt = commandCount
     End Sub
 
-    Public Overridable Function GetEnumerator() As System.Collections.IEnumerator
+    Public Overridable Function GetEnumerator() As System.Collections.IEnumerator Implements IEnumerable.GetEnumerator
         Return New DBEnumerator(cmd)
     End Function
 

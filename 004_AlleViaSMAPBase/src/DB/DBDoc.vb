@@ -150,7 +150,7 @@ Namespace DB
         Public Shared Function Get_DocIDs_By_GUID(ByVal docGUID As String) As Integer()
             ' The empty GUID short-circuits without a query and returns a single element of -1, so
             ' callers can always read element 0.
-            If docGUID = Guids.EMPTY_GUID Then Return New Integer() {-1}
+            If docGUID = General.EMPTY_GUID Then Return New Integer() {-1}
             Return BaseDB.get_docids_by_guid(docGUID)
         End Function
 
@@ -160,7 +160,7 @@ Namespace DB
         ''' </summary>
         <Obsolete("This function returns only the highest version of the document by GUID. Think about using 'Get_DocID_By_GUIDVer' or 'Get_DocID_By_GUID_Highest_Ver' method")> _
         Public Shared Function Get_DocID_By_GUID(ByVal docGUID As String) As Integer
-            If docGUID = Guids.EMPTY_GUID Then Return -1
+            If docGUID = General.EMPTY_GUID Then Return -1
             Try
                 Return BaseDB.get_docids_by_guid(docGUID)(0)
             Catch ex As Exception
@@ -173,7 +173,7 @@ Namespace DB
         ''' get_docids_by_guid puts that id first.
         ''' </summary>
         Public Shared Function Get_DocID_By_GUID_Highest_Ver(ByVal docGUID As String) As Integer
-            If docGUID = Guids.EMPTY_GUID Then Return -1
+            If docGUID = General.EMPTY_GUID Then Return -1
             Try
                 Return BaseDB.get_docids_by_guid(docGUID)(0)
             Catch ex As Exception
@@ -264,7 +264,7 @@ Namespace DB
             Dim id_prop As Integer = -1
             Dim T As PROP_CLASS
             Administrative.TestConn()
-            If Not GUIDprop = Guids.EMPTY_GUID Then
+            If Not GUIDprop = General.EMPTY_GUID Then
                 DBProp.GetIDSMtypByGUID(GUIDprop, id_prop, T)
             Else
                 id_prop = DBProp.GetPropIDByName(PropertyName)
@@ -282,7 +282,7 @@ Namespace DB
                     ' The Access variant receives only the template, so init has no effect there.
                     Return Access.Gener_get_maxname(Template)
                 Case DBType.MySQL
-                    Return mysql.gener_get_maxname(Template, init)
+                    Return Executive.mysql.gener_get_maxname(Template, init)
                 Case DBType.MSSQL
                     Return mssql.gener_get_maxname(Template, init)
                 Case DBType.Oracle
@@ -386,7 +386,7 @@ Namespace DB
                 Case DBType.ACCESS
                     Return Access.Edsgetdocs(ga, cats, orderBy)
                 Case DBType.MySQL
-                    Return mysql.edsgetdocs(ga, cats, orderBy)
+                    Return Executive.mysql.edsgetdocs(ga, cats, orderBy)
                 Case DBType.MSSQL
                     Return mssql.edsgetdocs(ga, cats, orderBy)
                 Case DBType.Oracle
@@ -419,7 +419,7 @@ Namespace DB
                 Try
                     ' If no category clause is found and this throws, the method returns without
                     ' loading anything, and DA is left as it was.
-                    catid = F.DocFilter.FindFirstClauseValue(DOCATTRIB.Doc_Cat)
+                    catid = F.DocFilter.FindFirstClauseValue(DOCATTRIB.ID_CAT)
                 Catch ex As Exception
                     Exit Sub
                 End Try
@@ -460,7 +460,7 @@ Namespace DB
                 Case DBType.MSSQL
                     Return mssql.flt_GetEmtyDoc(id_props, bAND, glFiltr, catf)
                 Case DBType.MySQL
-                    Return mysql.flt_GetEmtyDoc(id_props, bAND, glFiltr, catf)
+                    Return Executive.mysql.flt_GetEmtyDoc(id_props, bAND, glFiltr, catf)
                 Case DBType.Oracle
                     Return oracle.flt_GetEmtyDoc(id_props, bAND, glFiltr, catf)
             End Select
@@ -479,12 +479,12 @@ Namespace DB
                         pgr.Count = Administrative.tmpcount(tmp)
                         Return tmp
                     ElseIf pgr.PagerType = PagerSortType.OnlyByProp Then
-                        Dim ts As String = mysql.pg_loadsorttableproponly( _
+                        Dim ts As String = Executive.mysql.pg_loadsorttableproponly( _
                             tmp, pgr.SortByID_Prop.id_prop, pgr.SortByID_Prop.bNum, pgr.SortByID_Prop.bInterval)
                         pgr.Count = Administrative.tmpcount(ts)
                         Return ts
                     ElseIf pgr.PagerType = PagerSortType.AllThenProp Then
-                        Dim ts As String = mysql.pg_loadsorttablepropall( _
+                        Dim ts As String = Executive.mysql.pg_loadsorttablepropall( _
                             tmp, pgr.SortByID_Prop.id_prop, pgr.SortByID_Prop.bNum, pgr.SortByID_Prop.bInterval)
                         pgr.Count = Administrative.tmpcount(ts)
                         Return ts
@@ -566,22 +566,22 @@ Namespace DB
                     ' also receives SortBYDOC.
                     If pgr.SortBYDOC = DOCATTRIB.Doc_nothing And pgr.SortByID_Prop Is Nothing Then
                         Dim ts As String
-                        ts = mysql.pg_loaddatabylimit(tmp, pgr.Data, Lfrom, LCnt)
+                        ts = Executive.mysql.pg_loaddatabylimit(tmp, pgr.Data, Lfrom, LCnt)
                         BaseDB.pg_loadprops(ts, pgr.Data)
                         Return ts
                     ElseIf pgr.SortBYDOC <> DOCATTRIB.Doc_nothing Then
                         Dim ts As String
-                        ts = mysql.pg_loaddatabylimitdoc(tmp, pgr.Data, Lfrom, LCnt, pgr.SortBYDOC)
+                        ts = Executive.mysql.pg_loaddatabylimitdoc(tmp, pgr.Data, Lfrom, LCnt, pgr.SortBYDOC)
                         BaseDB.pg_loadprops(ts, pgr.Data)
                         Return ts
                     ElseIf pgr.PagerType = PagerSortType.AllThenProp Then
                         Dim ts As String
-                        ts = mysql.pg_loaddatabylimitpropall(tmp, pgr.Data, Lfrom, LCnt)
+                        ts = Executive.mysql.pg_loaddatabylimitpropall(tmp, pgr.Data, Lfrom, LCnt)
                         BaseDB.pg_loadprops(ts, pgr.Data)
                         Return ts
                     Else
                         Dim ts As String
-                        ts = mysql.pg_loaddatabylimitproponly(tmp, pgr.Data, Lfrom, LCnt)
+                        ts = Executive.mysql.pg_loaddatabylimitproponly(tmp, pgr.Data, Lfrom, LCnt)
                         BaseDB.pg_loadprops(ts, pgr.Data)
                         Return ts
                     End If

@@ -158,7 +158,7 @@ Namespace DB
         ''' </summary>
         Public Shared Sub WriteVal(ByVal id_doc As Long, ByVal PV As PropValTwin, ByVal id_cat As Integer)
             Select Case PV.SmapTyp
-                Case Common.Streams.PROP_CLASS.SMAP_limit, PROP_CLASS.SMAP_Ref, PROP_CLASS.SMAP_sel, PROP_CLASS.SMAP_table
+                Case Common.Streams.PROP_CLASS.SMAP_limit, Common.Streams.PROP_CLASS.SMAP_Ref, Common.Streams.PROP_CLASS.SMAP_sel, Common.Streams.PROP_CLASS.SMAP_table
                     If PV.strVal Is Nothing OrElse String.IsNullOrEmpty(PV.strVal.Trim) Then
                         Exit Sub
                     End If
@@ -174,7 +174,7 @@ Namespace DB
         ''' </summary>
         Public Shared Sub UpdateVal(ByVal iddoc As Integer, ByVal PVT As PropValTwin, ByVal idcat As Integer)
             Select Case PVT.SmapTyp
-                Case PROP_CLASS.SMAP_limit, PROP_CLASS.SMAP_Ref, PROP_CLASS.SMAP_sel, PROP_CLASS.SMAP_table
+                Case Common.Streams.PROP_CLASS.SMAP_limit, Common.Streams.PROP_CLASS.SMAP_Ref, Common.Streams.PROP_CLASS.SMAP_sel, Common.Streams.PROP_CLASS.SMAP_table
                     If PVT.strVal.Trim = "" Then
                         BaseDB.remove_doc_value(iddoc, PVT.Id_prop, PVT.SmapTyp, idcat)
                         Exit Sub
@@ -207,7 +207,7 @@ Namespace DB
         Public Shared Sub CleanProperties()
             ' Every database type other than MySQL goes to the access backend.
             If Administrative.DBInfo.Typ = DBType.MySQL Then
-                mysql.cleanproperties()
+                Executive.mysql.cleanproperties()
             Else
                 access.Cleanproperties()
             End If

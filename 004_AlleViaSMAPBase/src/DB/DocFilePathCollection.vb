@@ -9,8 +9,8 @@ Public Class DocFilePathCollection
         idc = docCountable
     End Sub
 
-    Public Function GetEnumerator() As System.Collections.IEnumerator
-        Return New DocFilePathEnumerator(idc)
+    Public Function GetEnumerator() As System.Collections.IEnumerator Implements IEnumerable.GetEnumerator
+        Return New DocFilePathEnumerator(CType(idc, I_DocEnumerable))
     End Function
 
     Public ReadOnly Property Count() As Integer Implements ICountable.Count

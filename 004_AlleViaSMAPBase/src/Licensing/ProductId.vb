@@ -1,10 +1,10 @@
 Namespace Licensing
 
     ''' <summary>
-    ''' Values are explicit from 0 to 17, so keep them fixed. None = 0 is what an unset field holds.
+    ''' Values are explicit, so keep them fixed. UNDEF = 0 is what an unset field holds.
     ''' </summary>
     Public Enum LIC_PRODUCTS
-        None = 0
+        UNDEF = 0
         Part_Finder = 1
         Part_Keeper = 2
         Part_Factory = 3
@@ -22,11 +22,18 @@ Namespace Licensing
         mySQL = 15
         MS_SQL = 16
         Oracle = 17
+        CATALOGUES = 18
+        SERVER = 19
+        MININPARTS = 20
+        PARTEXTENDED = 21
+        base_bom_Edge = 22
+        base_pm_Siemens = 23
+        base_StdParts_Siemens = 24
     End Enum
 
     ''' <summary>
     ''' The caller passes the candidate ProductIds, and the delegate returns the one to use.
     ''' </summary>
-    Public Delegate Function SelectLicense(ByVal products As IEnumerable(Of ProductId)) As ProductId
+    Public Delegate Function SelectLicense(ByVal products As IEnumerable(Of LIC_PRODUCTS)) As LIC_PRODUCTS
 
 End Namespace

@@ -1,4 +1,5 @@
 using System.Collections;
+using AlleVia.SMAP.Base.Unicad;
 
 namespace AlleVia.SMAP.Base
 {

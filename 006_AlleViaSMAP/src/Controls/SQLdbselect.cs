@@ -267,7 +267,7 @@ namespace AlleVia.SMAP.Controls
 
 			// For a remote Microsoft server, GUID database versions are also taken from a second
 			// list. The grid itself is left unchanged.
-			if (DBTyp == DBType.Microsoft && !Administrative.IsLocalServer(Server))
+			if (DBTyp == DBType.MSSQL && !Administrative.IsLocalServer(Server))
 			{
 				Mssqldbcreator db = new Mssqldbcreator();
 				DataTable t = null;
@@ -311,7 +311,7 @@ namespace AlleVia.SMAP.Controls
                         db1.FillGuidFromOld(Settings.GUIDServer);
                     }
 					break;
-				case DBType.Microsoft:
+				case DBType.MSSQL:
 					if (!string.IsNullOrWhiteSpace(Server))
 					{
 						Mssqldbcreator cg = new Mssqldbcreator();
@@ -377,7 +377,7 @@ namespace AlleVia.SMAP.Controls
                 txtServer.Text = aserver;
                 m_Server = aserver;
                 GetList(false);
-                if (atyp == DBType.Microsoft)
+                if (atyp == DBType.MSSQL)
                 {
                     new Mssqldbcreator();
                 }

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 
 using AlleVia.SMAP.Base;
-using AlleVia.UserInterfaces;
 using AlleVia.dDebug;
 using AlleVia.SMAP.Document;
 
@@ -40,9 +39,9 @@ namespace AlleVia
         {
             // The GUID entry is removed while the document can still be found by id. An unknown id
             // skips the index.
-            if (DocbyID.ContainsKey(id))
+            if (DocbyID.ContainsKey(id.ToString()))
             {
-                DocByGuid.Remove(AlleVia.Common.Streams.Guids.GuidFromString(((I_Document)(DocbyID[id])).GUIDVer.GUID));
+                DocByGuid.Remove(AlleVia.Common.Streams.Guids.GuidFromString(((I_Document)(DocbyID[id.ToString()])).GUIDVer.GUID));
             }
             base.Delete(id);
         }

@@ -5,7 +5,6 @@ using System.ComponentModel;
 
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.IO;
 using AlleVia.Common.Streams;
 
 namespace AlleVia.SMAP.Document

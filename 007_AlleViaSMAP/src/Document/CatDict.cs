@@ -6,8 +6,8 @@ using System.ComponentModel;
 
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.DB;
+using DB = AlleVia.SMAP.Base.DB;
 using AlleVia.Common;
-using AlleVia.SMAP.Base.Statuses;
 
 namespace AlleVia.SMAP.Document
 {

@@ -136,7 +136,7 @@ namespace AlleVia.SMAP.Document
             // the file supplies real values. A variant of -1 and a priority of 0 mark values that
             // have not been set.
             this.PartName = "#";
-            this.Revision.FromInteger(0);
+            this.m_Rev = new SmapVersion(0);
             this.SourceFP = "#";
             iVariant = -1;
             PriorityID = 0;
@@ -227,7 +227,6 @@ namespace AlleVia.SMAP.Document
         int AlleVia.SMAP.Base.I_SMAPDocument.VariantID
         {
             get { return this.iVariant; }
-            set { this.iVariant = value; }
         }
         public bool CopyToWorkingFolder
         {
@@ -935,11 +934,6 @@ namespace AlleVia.SMAP.Document
                 }
                 return m_IntRef;
             }
-        }
-
-        SMAP.Base.I_SmapLinkArray I_ReferenceHolder.InterPReferences
-        {
-            get { return this.IntPReferences; }
         }
 
         public bool DB_ReferencesLoaded

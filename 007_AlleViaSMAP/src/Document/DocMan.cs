@@ -3,8 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using media_standard.form;
-using Media_Standard;
 
 using AlleVia.SMAP.Base;
 

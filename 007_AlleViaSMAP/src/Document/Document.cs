@@ -1,4 +1,5 @@
 using System;
+using AlleVia.SMAP.Base;
 namespace AlleVia.SMAP.Document
 {
 	/// <summary>
@@ -213,7 +214,7 @@ namespace AlleVia.SMAP.Document
                 // REVISION directly.
                 if (m_Rev.ToInteger() != Convert.ToInt32(m_Row?[(int)Base.DOCATTRIB.REVISION]))
                 {
-                    m_Rev.FromInteger(Convert.ToInt32(m_Row?[(int)Base.DOCATTRIB.REVISION]));
+                    m_Rev = new AlleVia.Common.SmapVersion(Convert.ToInt32(m_Row?[(int)Base.DOCATTRIB.REVISION]));
                 }
                 return m_Rev;
             }
@@ -240,7 +241,7 @@ namespace AlleVia.SMAP.Document
             {
                 if (m_Ver.ToInteger() != Convert.ToInt32(m_Row?[(int)Base.DOCATTRIB.VERSION]))
                 {
-                    m_Ver.FromInteger(Convert.ToInt32(m_Row?[(int)Base.DOCATTRIB.VERSION]));
+                    m_Ver = new AlleVia.Common.SmapVersion(Convert.ToInt32(m_Row?[(int)Base.DOCATTRIB.VERSION]));
                 }
                 return m_Ver;
             }
@@ -446,7 +447,7 @@ namespace AlleVia.SMAP.Document
         internal void Clear()
         {
             // Unlike Dispose, this keeps the change handler attached and the row data intact.
-            Properties.Unbind();
+            Properties.Unbind(false);
         }
 
         /// <summary>

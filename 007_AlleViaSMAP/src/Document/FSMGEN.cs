@@ -6,7 +6,7 @@ using AlleVia.Common;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Cad;
-using AlleVia.SMAP.Base.PDMCad;
+using static AlleVia.SMAP.Base.PDMCad;
 using Microsoft.VisualBasic;
 
 namespace AlleVia.SMAP.Document
@@ -103,7 +103,7 @@ namespace AlleVia.SMAP.Document
 
 				// Variant Properties
 				genf.Advance("FileProps");
-				cm.WriteAllProps(strMotherName, pm);
+				cm.WriteAllProps(strMotherName, pm, false);
 
 				try
 				{
@@ -136,7 +136,7 @@ namespace AlleVia.SMAP.Document
 				{
 					try
 					{
-                        cm.g_SetStatus(CADClient.rmDocumentStatus.rmDocumentStatusReleased, strMotherName);
+                        cm.g_SetStatus(CADClient.rmDocumentStatus.igStatusReleased, strMotherName);
 					}
 					catch (Exception)
 					{
@@ -406,7 +406,7 @@ namespace AlleVia.SMAP.Document
 						// The material key strips spaces and separators, e.g. "Steel 1.4301"
 						// becomes "mtrSteel14301", and is translated only when a string exists for
 						// the CAD's install language.
-						var sMtr = "mtr" + Global.RemoveWhiteSpace(pm.GetCad(CAD_ID.MATERIAL).Trim(), " _-.,;|/\\");
+						var sMtr = "mtr" + General.RemoveWhiteSpace(pm.GetCad(CAD_ID.MATERIAL).Trim(), " _-.,;|/\\");
 						if (LocalLRS.HasMulStr(sMtr, cm.CADInstallLang))
 							pm.SetCad(CAD_ID.MATERIAL, (string)LocalLRS.GetMulStr(sMtr, cm.CADInstallLang).Trim());
 					}
@@ -539,7 +539,7 @@ namespace AlleVia.SMAP.Document
 							}
 
 							// THIS LINE IS PERFORMING THE GENERATION
-							GenerateInCAD(go, pm, lm, ssi, si.gs, idVariant, FileServer.GetCADPath(strMother), targetLocalPath, cm, genf);
+							GenerateInCAD(go, pm, lm, ssi, si.gs, idVariant, FileServer.GetCADPath(strMother, FileServer.CAD_ACTION.CAD_Open), targetLocalPath, cm, genf);
 
 							cm.CADManagedMode = filesOnDisk;
 							if (bConnectionCreatedHere)
@@ -559,7 +559,7 @@ namespace AlleVia.SMAP.Document
 
 					// Copy File
 					FileServer.Copy(strMother, strTarget, true);
-					CadServer.CADMan.WriteAllProps(strTarget, pm);
+					CadServer.CADMan.WriteAllProps(strTarget, pm, false);
 				}
 
 				// Post Generation Operations

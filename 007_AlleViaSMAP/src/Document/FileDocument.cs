@@ -1,6 +1,7 @@
 using System;
 using AlleVia.SMAP.Base;
 using AlleVia.Common.Streams;
+using Cad = AlleVia.SMAP.Base.Cad;
 namespace AlleVia.SMAP.Document
 {
 	public class FileDocument : Document, I_LinkHolder
@@ -183,7 +184,7 @@ namespace AlleVia.SMAP.Document
 		protected void ncf_SetDefLink()
 		{
 			string m_strFilePath = this.FilePath;
-			m_Row[(int)DOCATTRIB.FileName] = NCFLink;
+			m_Row[(int)DOCATTRIB.filename] = NCFLink;
 			this.m_FilenameWE = FileServer.GetFileNameWithoutExtension(Cad.CadServer.CADMan.LNKTemplate);
 			this.m_Ext = NCFExt;
 			this.m_NCFdisplayPath = m_strFilePath;
@@ -923,7 +924,7 @@ namespace AlleVia.SMAP.Document
 			if (this.FilePath == "@#$%^&\\\\\\\\\\$%//")
 				return false;
 
-			if (this.StatusID == AlleVia.SMAP.Base.Unicad.AccessRight.NONE)
+			if ((int)this.StatusID == (int)AlleVia.SMAP.Base.Unicad.AccessRight.NONE)
 				return false;
 
 			AlleVia.SMAP.Base.Unicad.UNICAD_ADD_DOCUMENT_ERRORS err = default(AlleVia.SMAP.Base.Unicad.UNICAD_ADD_DOCUMENT_ERRORS);
@@ -967,7 +968,7 @@ namespace AlleVia.SMAP.Document
 				
 				// The pipe type is read from a custom property and must parse to a defined enum
 				// value; any other value yields None.
-				if (Properties.HasCustom(strPipType, ref idx) != Common.PropertyState.PT_NO_PROPERTY)
+				if (Properties.HasCustom(strPipType, ref idx) != PropMan.HAS_CUSTOM.HasValue)
 					return PowerPipType.None;
 
 				int cadPipType = 0;

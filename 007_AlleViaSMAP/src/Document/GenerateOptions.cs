@@ -75,12 +75,12 @@ namespace AlleVia.SMAP.Document
             // defaults are filled in there on every construction.
             if (AlleVia.SMAP.Base.Settings.GUIDAuthorityMode == GUID_AUTHORITY.NOT_CONNECTED)
             {
-                AlleVia.SMAP.Base.Settings.GUIDAuthorityMode = GUID_AUTHORITY.Default;
+                AlleVia.SMAP.Base.Settings.GUIDAuthorityMode = GUID_AUTHORITY.GUID_DB_AUTHORITY;
             }
 
             if (AlleVia.SMAP.Base.Settings.GUIDDBType == GUID_DB._NOTCONNECTED)
             {
-                AlleVia.SMAP.Base.Settings.GUIDDBType = GUID_DB.Default;
+                AlleVia.SMAP.Base.Settings.GUIDDBType = GUID_DB.UGS;
             }
         }
 

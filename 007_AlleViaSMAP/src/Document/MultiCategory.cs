@@ -71,7 +71,7 @@ namespace AlleVia.SMAP.Document
 
         public void DB_Load_Defaults()
         {
-            ((ArrayList)Defaults).Clear();
+            Defaults.Clear();
             // Defaults are loaded for the IDs of the categories currently held, so the categories
             // must be loaded first.
             DBCat.LoadCatsDefaults(((IEnumerable<I_Category>)Categories).Select(cat => cat.ID),

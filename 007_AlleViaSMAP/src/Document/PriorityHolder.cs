@@ -1,6 +1,7 @@
 using System;
 using System.ComponentModel;
 using AlleVia.SMAP.Base;
+using DB = AlleVia.SMAP.Base.DB;
 
 namespace AlleVia.SMAP.Document
 {

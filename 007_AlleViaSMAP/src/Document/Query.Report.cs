@@ -3,7 +3,7 @@ using System.ComponentModel;
 using AlleVia.Common;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.Base.Settings;
+using static AlleVia.SMAP.Base.Settings;
 using System.Collections.Specialized;
 using Microsoft.VisualBasic;
 using AlleVia.Common.Streams;
@@ -181,7 +181,7 @@ namespace AlleVia.SMAP.Document
 			bool noFilter = this.mPropClassHT.Count == 0;
 
 			propTable.Clear();
-			foreach (PropDef prop in this.DataSource.Data)
+			foreach (PropDef prop in (System.Collections.IEnumerable)this.DataSource.Data)
 			{
 				if ((noFilter || this.mPropClassHT.Contains(prop.SmapType)) &&
 					(this.Pfilter.Count == 0 || this.Pfilter.Contains(prop.ID)))
@@ -269,7 +269,7 @@ namespace AlleVia.SMAP.Document
 			catTable = (repTable.CatDataTable)this.mDT;
 
 			catTable.Clear();
-			foreach (Category cat in this.DataSource.Data)
+			foreach (Category cat in (System.Collections.IEnumerable)this.DataSource.Data)
 			{
 				catRow = catTable.NewCatRow();
 			    catRow.id_cat = cat.ID;

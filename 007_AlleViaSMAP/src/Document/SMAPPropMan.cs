@@ -46,7 +46,7 @@ namespace AlleVia.SMAP.Document
 		public void SetSMAP(SMAPPropDef prop, SMAPValueDef value)
 		{
 			var v = vd[prop.ID];
-			v.SetNumVal(value.NumVal);
+			v.SetNumVal(0, value.NumVal);
 			v.StrVal = value.StrVal;
 			v.ValFormat = value.ValFormat;
 		}

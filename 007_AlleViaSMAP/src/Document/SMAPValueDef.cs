@@ -27,7 +27,7 @@ namespace AlleVia.SMAP.Document
 			Unit = sd.Unit;
 
 			ValFormat = sv.ValFormat;
-			NumVal = sv.GetNumVal();
+			NumVal = sv.GetNumVal(0);
 			// Slot 1 holds the upper bound for intervals, so it is copied along with the main
 			// number.
 			SetNumVal(1, sv.GetNumVal(1));

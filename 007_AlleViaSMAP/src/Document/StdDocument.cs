@@ -356,7 +356,7 @@ namespace AlleVia.SMAP.Document
 				UserDocument ud = new UserDocument();
 				tempRvDoc = ud;
 				int id = 0;
-				if (this.Properties.HasCustom("OriginDoc", ref id) == CUST_PROP_STATUS.ok)
+				if (this.Properties.HasCustom("OriginDoc", ref id) == PropMan.HAS_CUSTOM.HasValue)
 				{
 					DBDoc.rvGetLatestRevisionORIG(this.Properties[id].StrVal, ref tempRvDoc);
 				}

@@ -1,6 +1,3 @@
-using SmapUtilities;
-using gStr = AlleVia.StreamD.GraphicStream;
-
 namespace AlleVia.SMAP.Document
 {
     public class UGSDocument : StdDocument

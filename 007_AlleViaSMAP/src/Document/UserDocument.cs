@@ -262,16 +262,16 @@ namespace AlleVia.SMAP.Document
                 // marker used elsewhere here for "no link".
                 if (string.IsNullOrEmpty(Properties.GetCustom(strOriginDoc).Trim()))
                 {
-                    SetVal(DOCATTRIB.Orig_Doc, "#");
+                    SetVal(DOCATTRIB.origdoc, "#");
                 }
                 else
                 {
-                    SetVal(DOCATTRIB.Orig_Doc, Properties.GetCustom(strOriginDoc));
+                    SetVal(DOCATTRIB.origdoc, Properties.GetCustom(strOriginDoc));
                 }
             }
             if (Properties.HasCustom(strParentDoc))
             {
-                SetVal(DOCATTRIB.Parent_Doc, Properties.GetCustom(strParentDoc));
+                SetVal(DOCATTRIB.parentdoc, Properties.GetCustom(strParentDoc));
             }
             else
             {
@@ -361,9 +361,7 @@ namespace AlleVia.SMAP.Document
         {
             get
             {
-                // The getter reads GUIDVer.Version while the setter writes base.Version, so a
-                // value set here need not be what the getter returns.
-                return GUIDVer.Version;
+                return base.Version;
             }
             set
             {

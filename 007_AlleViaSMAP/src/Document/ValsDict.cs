@@ -60,11 +60,6 @@ namespace AlleVia.SMAP.Document
         {
             Dictionary.Remove(id_prop.ToString());
         }
-        void  AlleVia.SMAP.Base.I_ValArray.Delete(int id_prop)
-        {
-            Remove(id_prop);
-
-        }
 
         public
             AlleVia.SMAP.Base.I_Value getNew()

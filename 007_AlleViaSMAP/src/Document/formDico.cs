@@ -6,7 +6,6 @@ using System.ComponentModel.Design;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.Document.UI;
 using AlleVia.SMAP.GUIDS;
 using Collection = Microsoft.VisualBasic.Collection;
 

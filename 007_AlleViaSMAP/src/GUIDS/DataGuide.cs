@@ -160,7 +160,7 @@ namespace AlleVia.SMAP.GUIDS
 						}
 						case GUID_DB.ORACLE8I:
 						{
-							gdbc = new oracleguiddbclient(Settings.GUIDServer, Settings.OraclePort, Settings.OracleSID, Settings.GUIDDBName, "", "<oracle-sys-password>");
+							gdbc = new oracleguiddbclient(Settings.GUIDServer, Settings.OraclePort, Settings.OracleSID, Settings.GUIDDBName, "", Settings.GUIDPassword);
 							break;
 						}
 							
@@ -395,14 +395,14 @@ namespace AlleVia.SMAP.GUIDS
 				case GUID_AUTHORITY.DB_AUTHORITY:
 					switch(Settings.DBType)
 					{
-						case DBType.ACCESS97:
+						case DBType.ACCESS:
 							str = str + " " + Settings.DBName;
 							break;
 						case DBType.MSSQL:
-						case DBType.MYSQL:
+						case DBType.MySQL:
 							str = str + " " + Settings.DBName + "@" + Settings.DBServer;
 							break;
-						case DBType.ORACLE8I:
+						case DBType.Oracle:
 							str = str + " " + Settings.DBName + "@" + Settings.OracleSID + "@" + Settings.OraclePort + "@" + Settings.DBServer;
 							break;
 					}

@@ -20,7 +20,7 @@ namespace AlleVia.SMAP.GUIDS
         {
             get
             {
-                return AlleVia.SMAP.Base.GUID_AUTHORITY.GUID_DB_AUTHORITY;
+                return AlleVia.SMAP.Base.GUID_AUTHORITY.TEST_AUTHORITY;
             }
         }
 
@@ -187,7 +187,7 @@ namespace AlleVia.SMAP.GUIDS
         {
             get
             {
-                return AlleVia.SMAP.Base.GUID_AUTHORITY.DB_AUTHORITY;
+                return AlleVia.SMAP.Base.GUID_AUTHORITY.GUID_DB_AUTHORITY;
             }
         }
 
@@ -531,9 +531,9 @@ namespace AlleVia.SMAP.GUIDS
             else
                 guid = guidPart;
             string printMsg = "";
-            // SmapDBAuthority overrides Type to SMAP and so skips all database checks and writes
-            // for parts.
-            if (Type != GUID_AUTHORITY.SMAP)
+            // SmapDBAuthority overrides Type to DB_AUTHORITY and so skips all database checks and
+            // writes for parts.
+            if (Type != GUID_AUTHORITY.DB_AUTHORITY)
             {
                 int catID = gdbc.GetCatID(guidCat, partVer.ToInteger());
                 int ID = gdbc.GetPartID(guid);
@@ -650,7 +650,7 @@ namespace AlleVia.SMAP.GUIDS
         {
             get
             {
-                return AlleVia.SMAP.Base.GUID_AUTHORITY.SMAP;
+                return AlleVia.SMAP.Base.GUID_AUTHORITY.DB_AUTHORITY;
             }
         }
 

@@ -26,16 +26,11 @@ namespace AlleVia.SMAP.GUIDS
 
         public StandardPartsAuthority()
         {
-            // Tries the 64-bit server first. If its Init reports false, it falls back to the other
-            // ProgID. If neither initialises, construction fails.
-            pfc = Interaction.CreateObject("PFCOMServer.PFCOM64");
-            if (!pfc.Init)
+            // If the server does not initialise, construction fails.
+            pfc = Interaction.CreateObject("AlleVia.SMAP.PFCOM.PFCOM");
+            if (!pfc.Init(false))
             {
-                pfc = Interaction.CreateObject("PFCOMServer.PFCOM");
-                if (!pfc.Init)
-                {
-                    throw new NotSupportedException("PFCOM");
-                }
+                throw new NotSupportedException("PFCOM");
             }
         }
 

@@ -9,7 +9,6 @@ using System.Security.AccessControl;
 using Microsoft.VisualBasic;
 using Microsoft.Win32;
 using AlleVia.Common;
-using AlleVia.Common.UI;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using SolidEdge.Framework.Interop;
@@ -116,7 +115,7 @@ namespace AlleVia.Base
 				if (strErr.Contains("conflict with the filename in the existing"))
 				{
 					//allow override
-					string str = ManagedFileMan.FormatPlatform(AlleVia.Common.Singleton<LRS>.Instance["tcManagedFileAlreadyExists"].Replace("? ", "?\r\n")
+					string str = ManagedFileMan.FormatPlatform(AlleVia.Common.Singleton<LRS>.Instance["tcManagedFileAlreadyExists", "<tcManagedFileAlreadyExists>"].Replace("? ", "?\r\n")
 						+ "\r\n\r\n" + FileServer.GetDisplayPath(fn)
 						+ "\r\n\r\n" + strErr);
 					// Yes returns false so the caller retries the check-in, Cancel aborts with the

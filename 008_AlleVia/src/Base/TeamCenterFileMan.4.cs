@@ -21,7 +21,7 @@ namespace AlleVia.Base
 		{
 			// Managed files take their property locations from the field map; unmanaged files fall
 			// back to fixed project-property IDs below.
-			if (base.mfk)
+			if (mfk)
 			{
 				#region Get Native Properties
 				dynamic prop = Interaction.CreateObject("SolidEdge.FileProperties", "");

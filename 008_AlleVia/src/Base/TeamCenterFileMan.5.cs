@@ -1,5 +1,3 @@
-using CETCommon;
-using AlleVia.Integration.Base;
 using System;
 using Microsoft.VisualBasic;
 

@@ -4,9 +4,7 @@ namespace AlleVia.Base
     using System.Runtime.InteropServices;
     using System.Collections;
     using AlleVia.SMAP.Base;
-    using SolidEdgeAssembly;
-    using SolidEdgeGeometry;
-    using SolidEdgeDraft;
+    using Cad = AlleVia.SMAP.Base.Cad;
     using System.Diagnostics;
     using System.Runtime.CompilerServices;
     using Microsoft.CSharp.RuntimeBinder;
@@ -40,7 +38,7 @@ namespace AlleVia.Base
                         // When the name is kept, only the Doc_Number_ID entry is checked. It is
                         // skipped if it is the property chosen to hold the part name, so that
                         // property keeps its value.
-                        if (bKeepProjName && key == UID_FIELD.Doc_Number_ID)
+                        if (bKeepProjName && key == UID_FIELD.ItemID)
                         {
                             if (Settings.WritePartNameIn == Settings.EWritePartNameIn.SpecificStandard)
                             {

@@ -17,7 +17,7 @@ namespace AlleVia.Base
 		/// </summary>
 		protected override void WriteUID(string strFile, ManagedFileMan.UID ui)
 		{
-			if (this.mfk)
+			if (mfk)
 			{
 				string[] mfkNames = MFKNames(ui.ItemType);
 				if (mfkNames != null && mfkNames.Length != 0)

@@ -1,5 +1,3 @@
-using CORE.Base.VB39Kit;
-using CORE.Base.VB39Kit.Tools;
 using SolidEdge.PropAuto.Interop;
 using System;
 
@@ -20,17 +18,17 @@ public partial class TeamCenterFileMan : ManagedFileMan
       case ManagedFileMan.UID_FIELD.ItemType:
         // Custom properties are addressed by name, so the ID is passed as "0" for all three.
         return new ManagedFileMan.PROP_ID("Custom", (object) "0", "Teamcenter Item Type");
-      case ManagedFileMan.UID_FIELD.ItemIdPattern:
+      case ManagedFileMan.UID_FIELD.ItemPattern:
         return new ManagedFileMan.PROP_ID("Custom", (object) "0", "Item ID Pattern");
-      case ManagedFileMan.UID_FIELD.RevisionPattern:
+      case ManagedFileMan.UID_FIELD.RevIDPattern:
         return new ManagedFileMan.PROP_ID("Custom", (object) "0", "Revision Pattern");
-      case ManagedFileMan.UID_FIELD.ProjectName:
+      case ManagedFileMan.UID_FIELD.ItemName:
         // Project information fields reuse the summary-information IDs shown rather than IDs of
         // their own.
         return new ManagedFileMan.PROP_ID("ProjectInformation", (object) PropertyIDs.igSumInfoAuthor, "Project Name");
-      case ManagedFileMan.UID_FIELD.DocumentNumber:
+      case ManagedFileMan.UID_FIELD.ItemID:
         return new ManagedFileMan.PROP_ID("ProjectInformation", (object) PropertyIDs.igSumInfoTitle, "Document Number");
-      case ManagedFileMan.UID_FIELD.Revision:
+      case ManagedFileMan.UID_FIELD.RevID:
         return new ManagedFileMan.PROP_ID("ProjectInformation", (object) PropertyIDs.igSumInfoSubject, "Revision");
       default:
         throw new NotSupportedException(uif.ToString());

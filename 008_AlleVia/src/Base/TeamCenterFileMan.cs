@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.Common;
 using Application = SolidEdge.Framework.Interop.Application;
+using Utils = AlleVia.SMAP.Base.Utils;
 
 namespace AlleVia.Base
 {
@@ -72,7 +73,7 @@ namespace AlleVia.Base
         {
             get
             {
-                return @get_tce(COM_CHECK.None);
+                return @get_tce(COM_CHECK.NO_CHECK);
             }
         }
 
@@ -96,7 +97,7 @@ namespace AlleVia.Base
                     // Waits up to 2500 ms on "edge" before the interface is used, so calls made
                     // right after a connect do not run ahead of the CAD program.
                     Utils.WaitFor("edge", 2500);
-                    bool flag4 = nCheckMode >= COM_CHECK.Ready;
+                    bool flag4 = nCheckMode >= COM_CHECK.CHECK_CREATE;
                     if (flag4)
                     {
                         try
@@ -106,7 +107,7 @@ namespace AlleVia.Base
                             // The switch into managed mode happens only for Ready_Set and only
                             // while the mode is off; Ready alone just checks that the mode can be
                             // read.
-                            bool flag5 = nCheckMode >= COM_CHECK.Ready_Set & (!flag);
+                            bool flag5 = nCheckMode >= COM_CHECK.CHECK_SET & (!flag);
                             if (flag5)
                             {
                                 // A false result from BeforeSetManagedMode leaves the mode off and
@@ -362,7 +363,7 @@ namespace AlleVia.Base
                 try
                 {
                     bool flag = false;
-                    get_tce(COM_CHECK.None).GetTeamCenterMode(out flag);
+                    get_tce(COM_CHECK.NO_CHECK).GetTeamCenterMode(out flag);
                     result = flag;
                 }
                 catch (Exception ex)
@@ -375,7 +376,7 @@ namespace AlleVia.Base
             }
             set
             {
-                get_tce(COM_CHECK.Ready).SetTeamCenterMode(value);
+                get_tce(COM_CHECK.CHECK_CREATE).SetTeamCenterMode(value);
                 // Reads the mode back instead of trusting the setter, so the caption changes only
                 // when the switch actually took effect.
                 bool flag = ActiveMode == value;
@@ -461,7 +462,7 @@ namespace AlleVia.Base
                 bool flag2 = string.IsNullOrEmpty(ui.ItemType);
                 if (flag2)
                 {
-                    result = UID_VALID.NoItemType;
+                    result = UID_VALID.UID_ITEM_TYPE_EMPTY;
                     return result;
                 }
 
@@ -482,7 +483,7 @@ namespace AlleVia.Base
                         bool flag4 = dataSet.Tables["Value"].Select("Value_text='" + ui.ItemType.Replace("'", "''") + "'").Length == 0;
                         if (flag4)
                         {
-                            result = UID_VALID.BadItemType;
+                            result = UID_VALID.UID_ITEM_TYPE_INVALID;
                             return result;
                         }
                     }
@@ -502,14 +503,14 @@ namespace AlleVia.Base
                     bool flag5 = !string.IsNullOrEmpty(ui.ItemIDPattern) && obj != null && Array.IndexOf((Array)obj, ui.ItemIDPattern) < 0;
                     if (flag5)
                     {
-                        result = UID_VALID.BadItemIdPattern;
+                        result = UID_VALID.UID_ITEMID_PATTERN_INVALID;
                         return result;
                     }
 
                     bool flag6 = !string.IsNullOrEmpty(ui.RevIDPattern) && obj2 != null && Array.IndexOf((Array)obj2, ui.RevIDPattern) < 0;
                     if (flag6)
                     {
-                        result = UID_VALID.BadRevIdPattern;
+                        result = UID_VALID.UID_REV_PATTERN_INVALID;
                         return result;
                     }
                 }
@@ -521,7 +522,7 @@ namespace AlleVia.Base
 
             result = base.Validate(ui);
 
-            if (result == UID_VALID.OK & mfk)
+            if (result == UID_VALID.UID_COMPLETE & mfk)
             {
                 string[] array = MFKNames(ui.ItemType);
                 bool flag7 = array != null;
@@ -530,7 +531,7 @@ namespace AlleVia.Base
                     bool flag8 = ui.MFKAttributes == null;
                     if (flag8)
                     {
-                        result = UID_VALID.MFKMissing;
+                        result = UID_VALID.UID_MFK_INVALID;
                         return result;
                     }
 
@@ -539,7 +540,7 @@ namespace AlleVia.Base
                     bool flag9 = ui.MFKAttributes.Length < array.Length;
                     if (flag9)
                     {
-                        result = UID_VALID.MFKMissing;
+                        result = UID_VALID.UID_MFK_INVALID;
                         return result;
                     }
 
@@ -548,7 +549,7 @@ namespace AlleVia.Base
                         bool flag10 = string.IsNullOrEmpty(ui.MFKAttributes[i, 1]);
                         if (flag10)
                         {
-                            result = UID_VALID.MFKMissing;
+                            result = UID_VALID.UID_MFK_INVALID;
                             return result;
                         }
                     }
@@ -576,10 +577,10 @@ namespace AlleVia.Base
                             case 0:
                                 break;
                             case 1:
-                                result = UID_VALID.MFKMissing;
+                                result = UID_VALID.UID_MFK_INVALID;
                                 return result;
                             case 2:
-                                result = UID_VALID.MFKMismatch;
+                                result = UID_VALID.UID_MFK_OVERRIDE;
                                 return result;
                         }
                         num += 1;
@@ -676,6 +677,22 @@ namespace AlleVia.Base
             }
         }
 
+        /// <summary>
+        /// Fields still empty in ui are taken from the UID the file holds.
+        /// </summary>
+        private void SyncUID(string strFile, ref UID ui)
+        {
+            UID uiFile = new UID();
+            ReadUID(strFile, ref uiFile);
+            foreach (UID_FIELD f in Enum.GetValues(typeof(UID_FIELD)))
+            {
+                if (string.IsNullOrEmpty(ui.GetField(f)))
+                    ui.SetField(f, uiFile.GetField(f));
+            }
+            if (ui.MFKAttributes == null)
+                ui.MFKAttributes = uiFile.MFKAttributes;
+        }
+
         protected override bool ResolveUID(ref UID ui, UID_VALID valid, UriPath tcp)
         {
             bool flag = mfk;
@@ -683,13 +700,13 @@ namespace AlleVia.Base
             {
                 switch (valid)
                 {
-                    case UID_VALID.MFKMissing:
+                    case UID_VALID.UID_MFK_INVALID:
 
                         // A missing key value cannot be repaired here. In multi-generation mode
                         // the exception is created with the flag off so the run can carry on.
                         throw new WebInvalidTCID(ui.ToString("/", true), !MultiGenMode);
 
-                    case UID_VALID.MFKMismatch:
+                    case UID_VALID.UID_MFK_OVERRIDE:
                         {
                             object[,] pdmPropSet = ui.GetMFKAttributes();
                             object obj = null;
@@ -712,15 +729,15 @@ namespace AlleVia.Base
                             break;
                         }
 
-                    case UID_VALID.BadItemType:
+                    case UID_VALID.UID_ITEM_TYPE_INVALID:
 
                         throw new WebInvalidTCID(((PROP_ID)GetFieldMap(tcp.strLocalPath)[UID_FIELD.ItemType]).PropName + "='" + ui.ItemType + "'", !MultiGenMode);
 
-                    case UID_VALID.BadItemIdPattern:
+                    case UID_VALID.UID_ITEMID_PATTERN_INVALID:
 
-                        throw new WebInvalidTCID(((PROP_ID)GetFieldMap(tcp.strLocalPath)[UID_FIELD.ItemIDPattern]).PropName + "='" + ui.ItemIDPattern + "'", !MultiGenMode);
+                        throw new WebInvalidTCID(((PROP_ID)GetFieldMap(tcp.strLocalPath)[UID_FIELD.ItemPattern]).PropName + "='" + ui.ItemIDPattern + "'", !MultiGenMode);
 
-                    case UID_VALID.BadRevIdPattern:
+                    case UID_VALID.UID_REV_PATTERN_INVALID:
 
                         throw new WebInvalidTCID(((PROP_ID)GetFieldMap(tcp.strLocalPath)[UID_FIELD.RevIDPattern]).PropName + "='" + ui.RevIDPattern + "'", !MultiGenMode);
                 }
@@ -770,7 +787,7 @@ namespace AlleVia.Base
             {
                 string result = "";
                 // Requesting the cache path makes sure managed mode is switched on first.
-                get_tce(COM_CHECK.Ready_Set).GetPDMCachePath(out result);
+                get_tce(COM_CHECK.CHECK_SET).GetPDMCachePath(out result);
                 return result;
             }
         }

@@ -2,7 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Specialized;
 using AlleVia.SMAP.Base;
-using AlleVia.SMAP.Base.Cad.CadServer;
+using static AlleVia.SMAP.Base.Cad.CadServer;
 using AlleVia.SMAP.Base.DB;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;

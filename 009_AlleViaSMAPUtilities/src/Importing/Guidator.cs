@@ -4,7 +4,7 @@ using System.Windows.Forms;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.Base.Cad.CadServer;
+using static AlleVia.SMAP.Base.Cad.CadServer;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.GUIDS;
 using AlleVia.SMAP.Document;

@@ -242,7 +242,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
                       "order by d.aguid";
 
             var te = new DataTable();
-            BaseDB.RunSQL(sql, ref te);
+            BaseDB.RunSQLQuery(sql, ref te);
 
             foreach (DataRow row in te.Rows)
             {
@@ -269,7 +269,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
                       "order by d.aguid";
          
             var te = new DataTable();
-            BaseDB.RunSQL(sql, ref te);
+            BaseDB.RunSQLQuery(sql, ref te);
 
             foreach (DataRow row in te.Rows)
             {

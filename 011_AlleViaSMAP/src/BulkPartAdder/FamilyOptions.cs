@@ -17,8 +17,8 @@ using DevComponents.DotNetBar.Controls;
 using DevComponents.DotNetBar;
 using AlleVia.SMAP.Base;
 using C1.Win.C1FlexGrid;
-using AlleVia.SMAP.Base.Cad.CADClient;
-using AlleVia.SMAP.Base.Cad.CadServer;
+using static AlleVia.SMAP.Base.Cad.CADClient;
+using static AlleVia.SMAP.Base.Cad.CadServer;
 using AlleVia.SMAP.Base.FileServer;
 using System.Runtime.CompilerServices;
 

@@ -11,7 +11,7 @@ using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;
-using AlleVia.SMAP.Base.Cad.CadServer;
+using static AlleVia.SMAP.Base.Cad.CadServer;
 using AlleVia.SMAP.Base.DB;
 using AlleVia.SMAP.Base.Unicad;
 

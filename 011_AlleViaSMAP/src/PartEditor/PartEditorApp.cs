@@ -2,7 +2,7 @@ using AlleVia.Common;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Cad;
-using AlleVia.SMAP.Base.PDMCad;
+using static AlleVia.SMAP.Base.PDMCad;
 using AlleVia.SMAP.Document;
 using AlleVia.SMAP.GUIDS;
 using AlleVia.SMAP.Tools;

@@ -13,6 +13,7 @@ namespace SolidEdge.Assembly.Interop
     public class AssemblyDocument : ModelDocument
     {
         internal AssemblyDocument(SolidEdgeApplication app, string fullName, DocumentFile data) : base(app, fullName, data) { }
+        public DocumentTypeConstants Type { get { return DocumentTypeConstants.igAssemblyDocument; } }
 
         public Occurrences Occurrences { get { return new Occurrences(this); } }
         public RefPlanesObject AsmRefPlanes { get { return RefPlanes; } }
@@ -96,6 +97,7 @@ namespace SolidEdge.Assembly.Interop
         public AssemblyDocument TopLevelDocument { get { return doc; } }
         public object AttributeSets { get { return new AttributeSetsObject(doc, "occurrence:" + o.Name); } }
         public EmptyCollection SubOccurrences { get { return new EmptyCollection(); } }
+        public Relations3d Relations3d { get { return new Relations3d(); } }
 
         /// <summary>The placed file's document, read from disk (not added to the open documents).</summary>
         public object OccurrenceDocument { get { return doc.App.DocumentsObject.Load(o.FileName); } }

@@ -12,6 +12,7 @@ namespace SolidEdge.Draft.Interop
     public class DraftDocument : Document
     {
         internal DraftDocument(SolidEdgeApplication app, string fullName, DocumentFile data) : base(app, fullName, data) { }
+        public DocumentTypeConstants Type { get { return DocumentTypeConstants.igDraftDocument; } }
 
         public SheetSectionTypeConstants ActiveSectionType { get; set; } = SheetSectionTypeConstants.igWorkingSection;
         public Sections Sections { get { return new Sections(this); } }
@@ -71,7 +72,11 @@ namespace SolidEdge.Draft.Interop
         private readonly SheetData s;
         internal Sheet(DraftDocument doc, SheetData s) { this.doc = doc; this.s = s; }
         public string Name { get { return s.Name; } set { s.Name = value; } }
-        public Sheet Background { get { SheetData b = doc.Data.Sheets.FirstOrDefault(x => x.IsBackground && x.Name == s.Background); return b == null ? null : new Sheet(doc, b); } }
+        public Sheet Background
+        {
+            get { SheetData b = doc.Data.Sheets.FirstOrDefault(x => x.IsBackground && x.Name == s.Background); return b == null ? null : new Sheet(doc, b); }
+            set { s.Background = value == null ? "" : value.Name; }
+        }
         public Symbols Symbols { get { return new SymbolsObject(); } }
         public DrawingViews DrawingViews { get { return new DrawingViews(); } }
         public SheetSetup SheetSetup { get { return new SheetSetup(s); } }

@@ -4,6 +4,7 @@
 using System;
 using System.Collections;
 using System.Linq;
+using SolidEdge.Framework.Interop;
 using SolidEdge.StandIn;
 
 namespace SolidEdge.Part.Interop
@@ -11,16 +12,19 @@ namespace SolidEdge.Part.Interop
     public class PartDocument : ModelDocument
     {
         internal PartDocument(SolidEdgeApplication app, string fullName, DocumentFile data) : base(app, fullName, data) { }
+        public DocumentTypeConstants Type { get { return DocumentTypeConstants.igPartDocument; } }
     }
 
     public class SheetMetalDocument : ModelDocument
     {
         internal SheetMetalDocument(SolidEdgeApplication app, string fullName, DocumentFile data) : base(app, fullName, data) { }
+        public DocumentTypeConstants Type { get { return DocumentTypeConstants.igSheetMetalDocument; } }
     }
 
     public class WeldmentDocument : ModelDocument
     {
         internal WeldmentDocument(SolidEdgeApplication app, string fullName, DocumentFile data) : base(app, fullName, data) { }
+        public DocumentTypeConstants Type { get { return DocumentTypeConstants.igWeldmentDocument; } }
         public Models WeldmentModels { get { return new Models(); } }
     }
 
@@ -55,6 +59,7 @@ namespace SolidEdge.Part.Interop
         private readonly CoordinateSystemData cs;
         internal CoordinateSystem(Document doc, CoordinateSystemData cs) { this.doc = doc; this.cs = cs; }
         public string Name { get { return cs.Name; } set { cs.Name = value; } }
+        public string EdgebarName { get { return cs.Name; } }
         public bool Visible { get { return cs.Visible; } set { cs.Visible = value; } }
         public void SetOrientation(double X, double Y, double Z, double RX, double RY, double RZ) { cs.Origin = new[] { X, Y, Z, RX, RY, RZ }; }
         public void Delete() { doc.Data.CoordinateSystems.Remove(cs); }

@@ -31,7 +31,7 @@ namespace SolidEdge.RevisionManager.Interop
         object this[int Index] { get; }
     }
 
-    public enum LinkTypeConstants { igLinkMain, igDerivedLink, igUpdateReferencesLink, rmLinkTypeAll, rmLinkTypeError, rmLinkTypeMissing }
+    public enum LinkTypeConstants { igLinkMain, igDerivedLink, igUpdateReferencesLink, rmLinkTypeAll, rmLinkTypeError, rmLinkTypeMissing, igLinkDrawings }
 
     [ProgId("RevisionManager.Application")]
     public class Application : IRMgrApp
@@ -64,6 +64,9 @@ namespace SolidEdge.RevisionManager.Interop
         public void SetPath(string NewPath) { link.FileName = NewPath; }
 
         public void SaveAllLinks() { Data.Save(path); }
+
+        /// <summary>Copies the document's file.</summary>
+        public void Copy(string NewName) { File.Copy(DocumentFile.LocalPath(FullName), DocumentFile.LocalPath(NewName), true); }
     }
 
     public class LinkedDocumentsByType
@@ -90,6 +93,8 @@ namespace SolidEdge.RevisionManager.Interop
         public int Count { get { return links.Length; } }
         public Document get_Item(int Index) { return links[Index - 1]; }
         public Document Item(int Index) { return links[Index - 1]; }
+        [System.Runtime.CompilerServices.IndexerName("Links")]
+        public Document this[int Index] { get { return links[Index - 1]; } }
         object ILinkedDocsAuto.this[int Index] { get { return links[Index - 1]; } }
         public IEnumerator GetEnumerator() { return links.GetEnumerator(); }
     }

@@ -21,6 +21,7 @@ namespace SolidEdge.StandIn
         internal Document Active { get; private set; }
 
         public int Count { get { return docs.Count; } }
+        public string TemplatePath { get { return Install.Folder("Template"); } }
 
         public object Item(object Index)
         {

@@ -33,5 +33,7 @@ namespace SolidEdge.StandIn
         public void CheckOutDocumentsFromTeamCenterServerUsingKeyProperties(ref object Attributes, string ItemType, string RevID, bool OnlyDownload) { throw NotConnected(); }
         public void DeleteFilesFromCache(ref Array Files) { throw NotConnected(); }
         public void GetErrorMessages(ref object Messages, ref object Status, ref object All) { throw NotConnected(); }
+        public void DoesTeamCenterFileExists(string ItemID, string RevID, ref bool Exists) { throw NotConnected(); }
+        public void DoesTeamCenterFileExistsUsingKeyProperties(string ItemType, ref object Attributes, string RevID, ref bool Exists) { throw NotConnected(); }
     }
 }

@@ -1302,7 +1302,7 @@ namespace AlleVia.Common.UserInterfaces.Administrator.Library
             {
                 // The first catalog with an existing folder triggers one Yes/No question for the
                 // whole batch. With no existing folder no question is asked and the answer is Yes.
-                if (Directory.Exists(Path.Combine(StdPathHead, Path.Combine(getVersionOnly(cllCatalogName[i]), strWizParentParts))))
+                if (Directory.Exists(Path.Combine(StdPathHead + getVersionOnly(cllCatalogName[i]), strWizParentParts)))
                     // Restore standard formerly installed
                     return MSG.Info(MSG.Buttons.YesNo, Constants.LRS_NAMESPACE, "wizCatalogIsInstalled") == DialogResult.Yes;
             }

@@ -211,18 +211,18 @@ Friend Class Access
         BaseDB.ExecQuery(strSQL, ex)
         Return tmp
     End Function
-    Public Shared Function Pg_loadsorttabledoc(ByVal tbl As String, ByVal fltdocatt As OLEDB.DOCATTRIB) As String
+    Public Shared Function Pg_loadsorttabledoc(ByVal tbl As String, ByVal fltdocatt As DOCATTRIB) As String
 
 
         Dim l_notempty As String = Administrative.CreateNewTempTable("id counter primary key, id_doc integer")
         Dim strSQL As String
-        Dim myselect As SQLSelect = DocSQLSelect.CreateSelect(New OLEDB.DOCATTRIB() {fltdocatt})
+        Dim myselect As SQLSelect = DocSQLSelect.CreateSelect(New DOCATTRIB() {fltdocatt})
         myselect.sel = "tmp.id_doc"
         myselect.header.Add("tmp", tbl)
         ' The version attribute is sorted by the dwg table column. All other attributes are sorted
         ' by documents.
-        If fltdocatt = OLEDB.DOCATTRIB.version Then
-            myselect.order = General.GetTblPrefixStr(TBLNames.dwg) & "." & fltdocatt.ToString
+        If fltdocatt = DOCATTRIB.version Then
+            myselect.order = General.GetTblPrefixStr(TBLNames.documents) & "." & fltdocatt.ToString
         Else
             myselect.order = General.GetTblPrefixStr(TBLNames.documents) & "." & fltdocatt.ToString
         End If

@@ -347,13 +347,13 @@ Namespace DB.Executive
 
 
         Friend Shared Function synchronizestdcustproperty(ByRef p As I_Property) As SYNCHRONIZE_CMD
-            If p.SmapType = Property_Type.Custom_Property Then
+            If p.SmapType = PROP_CLASS.CUSTOM Then
                 Return _synchrocustom(p)
             Else
                 'synchronize the property by its guid
-                'if p.GUIDProp = Guids.EMPTY_GUID then it is synchronized by label,
+                'if p.GUIDProp = General.EMPTY_GUID then it is synchronized by label,
                 '	if it does not exist an empty guid prop will be added
-                'if p.GUIDProp <> Guids.EMPTY_GUID then
+                'if p.GUIDProp <> General.EMPTY_GUID then
                 '	select properties with guid as key
                 '	if exists then make the existing prop visible
                 '	if it does not exist, add new prop with guid value
@@ -362,7 +362,7 @@ Namespace DB.Executive
                 Dim idd As Integer
                 Dim ag As String = ""
 
-                If p.GUIDProp <> Guids.EMPTY_GUID Then
+                If p.GUIDProp <> General.EMPTY_GUID Then
                     s = "select id_prop from properties where aguid='" & ResolveStr(p.GUIDProp) & "' "
                     Try
                         idd = CType(GetFirstRc(s), Integer)
@@ -504,9 +504,9 @@ Namespace DB.Executive
             If dbguid = "" Then
                 Return SYNCHRONIZE_CMD.NO_SYNCHRONIZATION_NEEDED
             End If
-            If p.GUIDProp <> Guids.EMPTY_GUID Then
+            If p.GUIDProp <> General.EMPTY_GUID Then
                 If p.GUIDProp = dbguid Then
-                ElseIf dbguid = Guids.EMPTY_GUID Then
+                ElseIf dbguid = General.EMPTY_GUID Then
                     Dim s As String = String.Format("update properties set aguid='{0}', visible=1 where id_prop={1}", ResolveStr(p.GUIDProp), p.ID)
                     If ExecQuery(s) Then
                         Return SYNCHRONIZE_CMD.OY_SYNCHRONIZATION_ERROR
@@ -517,7 +517,7 @@ Namespace DB.Executive
                     Return SYNCHRONIZE_CMD.GENERIC_ERROR
                 End If
             Else
-                If dbguid <> Guids.EMPTY_GUID Then
+                If dbguid <> General.EMPTY_GUID Then
                     p.GUIDProp = dbguid
                 End If
                 Return SYNCHRONIZE_CMD.ACTION_EXECUTED_OK

@@ -22,7 +22,7 @@ Namespace DB.Executive
 
             getprops("select id_prop,aguid,smap_type,unitclass from properties where visible=1", pa)
 
-            For Each lang As Common.Language In AlleVia.Base.Settings.SupportedLanguages
+            For Each lang As Common.Language In AlleVia.SMAP.Base.Settings.SupportedLanguages
                 propfilllangnames(pa, lang)
             Next
         End Sub
@@ -368,7 +368,7 @@ Namespace DB.Executive
 
 		Friend Shared Function loadallcat(ByRef ca As I_CatArray, ByVal lng As AlleVia.Common.Language, ByVal VerFilter As String) As Boolean
 
-			If lng = Common.Language.NULL Then lng = LocalLRS.Lang
+			If lng = Common.Language.Default Then lng = LocalLRS.Lang
 
 			Dim cmd As String = Nothing
 			If Settings.DefaultLanguage = lng Then
@@ -504,7 +504,7 @@ Namespace DB.Executive
                 cmdstr = "insert into categories(branch, specification, scatalog, aguid, id_norm,version, navigation, lastver, DXFcode ) values ("
                 cmdstr &= DBUnicodeStr(0) & ", " & DBUnicodeStr(1) & ", '{2}', '{3}', {4} ,{5}, '{6}', {7}, '{8}' )"
                 cmdstr = String.Format(cmdstr, branch, _
-                    ResolveStr(c.Specification), c.Catalog, Replace(c.GUIDVer.GUID, "'", "''"), c.Norma, _
+                    ResolveStr(c.Specification), CInt(c.Catalog), Replace(c.GUIDVer.GUID, "'", "''"), CInt(c.Norma), _
                     c.GUIDVer.Version.ToInteger, Replace(c.Navigation, "'", "''"), IIf(c.LastVer, 1, 0), _
                     If(String.IsNullOrEmpty(c.DXFcode), "#", Replace(c.DXFcode, "'", "''")))
 
@@ -539,7 +539,7 @@ Namespace DB.Executive
 
 		Private Shared Sub updatecat(ByVal c As I_Category)
 
-			Dim cmd As String = String.Format("update categories set id_norm = {0}, scatalog='{1}', aguid = '{2}', navigation = '{3}' where id_cat={4}", c.Norma, c.Catalog, Replace(c.GUIDVer.GUID, "'", "''"), Replace(c.Navigation, "'", "''"), c.ID)
+			Dim cmd As String = String.Format("update categories set id_norm = {0}, scatalog='{1}', aguid = '{2}', navigation = '{3}' where id_cat={4}", CInt(c.Norma), CInt(c.Catalog), Replace(c.GUIDVer.GUID, "'", "''"), Replace(c.Navigation, "'", "''"), c.ID)
             Dim errstr As System.Exception = Nothing
             ExecQuery(cmd, errstr)
         End Sub
@@ -615,7 +615,7 @@ Namespace DB.Executive
             If idr Is Nothing Then Return
             While idr.Read
 				Try
-					defs.Add(da(idr.Item("id_doc")).Properties.GetValue(idr.Item("id_prop")))
+					defs.Add(da(CInt(idr.Item("id_doc"))).Properties.GetValue(idr.Item("id_prop")))
                 Catch ex As Exception
                     Log.LogError("", ex.ToString)
                 End Try
@@ -629,7 +629,7 @@ Namespace DB.Executive
             Dim props As New Generic.Dictionary(Of Integer, I_Value)
             While idr.Read
                 Try
-                    Dim def As I_Value = da(idr.Item("id_doc")).Properties.GetValue(idr.Item("id_prop"))
+                    Dim def As I_Value = da(CInt(idr.Item("id_doc"))).Properties.GetValue(idr.Item("id_prop"))
                     If Not props.ContainsKey(def.ID_Prop) _
                     Then props.Add(def.ID_Prop, def)
                 Catch ex As Exception

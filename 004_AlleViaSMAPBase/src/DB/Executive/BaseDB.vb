@@ -290,7 +290,7 @@ Namespace DB.Executive
       If res Then
         sqlcmd = "insert into lngdoc(id_doc, id_lang, partname) values ({0}, {1}, " & DBUnicodeStr(2) & ")"
         For Each li As Language In Settings.SupportedLanguages
-          If d.StatusID = STATUS.in_創建 Or d.StatusID = STATUS.none Then
+          If d.StatusID = STATUS.[NEW] Or d.StatusID = STATUS.none Then
             d.Lang = li
             ExecQuery(String.Format(sqlcmd, d.ID, CInt(li), ResolveStr(d.PartName)))
           Else
@@ -308,7 +308,7 @@ Namespace DB.Executive
 
       sel = DocSQLSelect.CreateSelect(General.DocAll)
       strterm = " {0}.filepath = " & DBUnicodeStr(1)
-      strterm = String.Format(strterm, General.GetTblPrefixStr(TBLNames.T_Documents), filepath)
+      strterm = String.Format(strterm, General.GetTblPrefixStr(TBLNames.documents), filepath)
       sel.AddTerm(strterm)
       sqlcmd = sel.ToString
       Return m_getdoc(sqlcmd, d)
@@ -318,7 +318,7 @@ Namespace DB.Executive
       Dim strterm As String
       Dim sel As SQLSelect
       sel = DocSQLSelect.CreateSelect(General.DocAll)
-      strterm = String.Format(" {0}.id_doc = {1}", General.GetTblPrefixStr(TBLNames.T_Documents), id_doc)
+      strterm = String.Format(" {0}.id_doc = {1}", General.GetTblPrefixStr(TBLNames.documents), id_doc)
       sel.AddTerm(strterm)
       sqlcmd = sel.ToString
       Return m_getdoc(sqlcmd, d)
@@ -330,7 +330,7 @@ Namespace DB.Executive
       Dim sel As SQLSelect
 
       sel = DocSQLSelect.CreateSelect(General.DocAll)
-      strterm = String.Format(" {0}.aguid = '{1}'", General.GetTblPrefixStr(TBLNames.T_Documents), ResolveStr(docGuid))
+      strterm = String.Format(" {0}.aguid = '{1}'", General.GetTblPrefixStr(TBLNames.documents), ResolveStr(docGuid))
       sel.AddTerm(strterm)
       sqlcmd = sel.ToString
       Return m_getdoc(sqlcmd, objDoc)
@@ -341,7 +341,7 @@ Namespace DB.Executive
       Dim sel As SQLSelect
 
       sel = DocSQLSelect.CreateSelect(General.DocAll)
-      strterm = String.Format(" {0}.aguid = '{1}' AND {0}.version={2} AND {0}.revision={3}", General.GetTblPrefixStr(TBLNames.T_Documents), ResolveStr(docGuid), ver, rev)
+      strterm = String.Format(" {0}.aguid = '{1}' AND {0}.version={2} AND {0}.revision={3}", General.GetTblPrefixStr(TBLNames.documents), ResolveStr(docGuid), ver, rev)
       sel.AddTerm(strterm)
       sqlcmd = sel.ToString
       Return m_getdoc(sqlcmd, objDoc)
@@ -373,7 +373,7 @@ Namespace DB.Executive
 
     Friend Shared Sub fillDocFlags(ByVal d As I_SMAPDocument)
       Dim id_doc As Integer = d.ID
-      Dim lastrev As Integer = d.GetVal(DOCATTRIB.lastrev)
+      Dim lastrev As Integer = d.GetVal(DOCATTRIB.Last_rev)
       Dim hasrefs As Integer = d.GetVal(DOCATTRIB.hasrefs)
       Dim haslinks As Integer = d.GetVal(DOCATTRIB.haslinks)
       _GetLastrevrefslinks(id_doc, lastrev, hasrefs, haslinks)
@@ -499,9 +499,9 @@ Namespace DB.Executive
       Dim sel As SQLSelect
       Dim strterm As String
       sel = DocSQLSelect.CreateSelect(General.DocAll)
-      strterm = General.GetTblPrefixStr(TBLNames.T_Documents) & ".origdoc=" & DBUnicodeStr(0)
+      strterm = General.GetTblPrefixStr(TBLNames.documents) & ".origdoc=" & DBUnicodeStr(0)
       sel.AddTerm(String.Format(strterm, ResolveStr(origdoc)))
-      sel.order = String.Format("{0}.revision desc, {0}.version desc", General.GetTblPrefixStr(TBLNames.T_Documents))
+      sel.order = String.Format("{0}.revision desc, {0}.version desc", General.GetTblPrefixStr(TBLNames.documents))
       ftlfilldocs(sel.ToString, da)
     End Sub
 
@@ -510,9 +510,9 @@ Namespace DB.Executive
       Dim strterm As String
       Dim sel As SQLSelect
       sel = DocSQLSelect.CreateSelect(General.DocAll)
-      strterm = General.GetTblPrefixStr(TBLNames.T_Documents) & ".origdoc=" & DBUnicodeStr(0)
+      strterm = General.GetTblPrefixStr(TBLNames.documents) & ".origdoc=" & DBUnicodeStr(0)
       sel.AddTerm(String.Format(strterm, ResolveStr(origname)))
-      sel.order = String.Format("{0}.revision desc, {0}.version desc", General.GetTblPrefixStr(TBLNames.T_Documents))
+      sel.order = String.Format("{0}.revision desc, {0}.version desc", General.GetTblPrefixStr(TBLNames.documents))
       sqlcmd = sel.ToString
       m_getdoc(sqlcmd, d)
     End Sub

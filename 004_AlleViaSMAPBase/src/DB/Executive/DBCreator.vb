@@ -5,15 +5,15 @@ Namespace DB.Executive
 #Region "MySQL DATABASE CREATOR"
 	''' <summary>
 	''' This class handles MySQL project schemas named xsmp95_&lt;name&gt; and the identifier schema
-	''' xCP_localGUIDdb95, always through the appuser123 account.
+	''' xCP_localGUIDdb95, always through the login the settings hold.
 	''' </summary>
 	<CLSCompliant(False)> Public Class MySQLDBCreator : Inherits _connBase
 #Region "Connect / Disconnect"
 		Protected Overrides Sub Connect(ByVal server As String, ByVal dbname As String, ByVal user As String, ByVal pwd As String, Optional ByVal timeout As Integer = 0)
-			myadapt = New MySql.Data.MySqlClient.MySqlDataAdapter
-			mycmd = New MySql.Data.MySqlClient.MySqlCommand
-			Dim Myconnstring As String = "database=" & dbname & ";data source=" & server & ";user id=" & user & ";password=" & pwd
-			myconn = New MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
+			myadapt = New Global.MySql.Data.MySqlClient.MySqlDataAdapter
+			mycmd = New Global.MySql.Data.MySqlClient.MySqlCommand
+			Dim Myconnstring As String = "database=" & dbname & ";data source=" & server & ";user id=" & user & ";password=" & pwd & ";SslMode=None"
+			myconn = New Global.MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
 			myconn.Open()
 			mycmd.Connection = myconn
 		End Sub
@@ -24,7 +24,7 @@ Namespace DB.Executive
 #Region "GuidDB"
 		Public Function CreateGuiddb(ByVal server As String, ByRef errs As String) As Boolean
 			Try
-				Connect(server, "mysql", "appuser123", "<password>")
+				Connect(server, "mysql", Settings.DBServerUser, Settings.DBServerPwd)
 			Catch e As Exception
 				Final()
 				errs = e.Message
@@ -40,7 +40,7 @@ Namespace DB.Executive
 			End Try
 			Final()
 			Try
-				Connect(server, "xCP_localGUIDdb95", "appuser123", "<password>")
+				Connect(server, "xCP_localGUIDdb95", Settings.DBServerUser, Settings.DBServerPwd)
 
 				If Not Createtables(IO.Directory.GetParent(Reflection.Assembly.GetExecutingAssembly.Location).FullName, "mysqlGUID95.script") Then
 					Final()
@@ -66,7 +66,7 @@ Namespace DB.Executive
 
 		Public Function DBExists(ByVal server As String, ByVal dbName As String) As Boolean
 			Try
-				Connect(server, "mysql", "appuser123", "<password>")
+				Connect(server, "mysql", Settings.DBServerUser, Settings.DBServerPwd)
 			Catch e As Exception
 				Final()
 				Return False
@@ -74,7 +74,7 @@ Namespace DB.Executive
 			Try
 				mycmd.CommandText = "select count(*) from information_schema.SCHEMATA where SCHEMA_NAME = @SCHEMA_NAME"
 				' Passing dbName as a parameter keeps it out of the SQL text.
-				mycmd.Parameters.Add(New MySql.Data.MySqlClient.MySqlParameter("SCHEMA_NAME", String.Format("{0}", dbName)))
+				mycmd.Parameters.Add(New Global.MySql.Data.MySqlClient.MySqlParameter("SCHEMA_NAME", String.Format("{0}", dbName)))
 				' CBool turns the count into a Boolean: 0 gives False and anything else gives
 				' True. The Finally block still calls Final after this Return.
 				Return CBool(mycmd.ExecuteScalar)
@@ -88,7 +88,7 @@ Namespace DB.Executive
 		Private Function GetServerGuidVersions(ByVal server As String) As List(Of Integer)
 			Dim versions As New List(Of Integer)
 			Try
-				Connect(server, "mysql", "appuser123", "<password>")
+				Connect(server, "mysql", Settings.DBServerUser, Settings.DBServerPwd)
 			Catch e As Exception
 				Final()
 				Return versions
@@ -128,10 +128,10 @@ Namespace DB.Executive
 			' over. The list must not be empty, or Item throws.
 			Dim version As Integer = ver.Item(ver.Count - 1)
 			Dim OldGuidDb As String = BaseDBInfo.GetGuidDbName(version, DBType.MySQL)
-			Dim Myconnstring As String = "database=" & OldGuidDb & ";data source=" & server & ";user id=appuser123;password=<password>"
-			Dim conOldGuiddb As New MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
-			Myconnstring = "database=xCP_localGUIDdb90;data source=" & server & ";user id=appuser123;password=<password>"
-			Dim cnGuidDb90 As New MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
+			Dim Myconnstring As String = "database=" & OldGuidDb & ";data source=" & server & ";user id=" & Settings.DBServerUser & ";password=" & Settings.DBServerPwd & ";SslMode=None"
+			Dim conOldGuiddb As New Global.MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
+			Myconnstring = "database=xCP_localGUIDdb90;data source=" & server & ";user id=" & Settings.DBServerUser & ";password=" & Settings.DBServerPwd & ";SslMode=None"
+			Dim cnGuidDb90 As New Global.MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
 
 			Try
 				conOldGuiddb.Open()
@@ -156,7 +156,7 @@ Namespace DB.Executive
 #Region "CREATE DB"
 		Public Function CreateDB(ByVal server As String, ByVal name As String, ByRef errs As String) As Boolean
 			Try
-				Connect(server, "mysql", "appuser123", "<password>")
+				Connect(server, "mysql", Settings.DBServerUser, Settings.DBServerPwd)
 			Catch e As Exception
 				Final()
 				errs = e.Message
@@ -189,7 +189,7 @@ Namespace DB.Executive
 			Try
 				' The target database is opened first only to read the ugs file name before the
 				' database is dropped.
-				Connect(server, name, "appuser123", "<password>")
+				Connect(server, name, Settings.DBServerUser, Settings.DBServerPwd)
 			Catch e As Exception
 				errs = e.Message
 				Final()
@@ -208,7 +208,7 @@ Namespace DB.Executive
 			Catch e As Exception
 			End Try
 			Try
-				Connect(server, "mysql", "appuser123", "<password>")
+				Connect(server, "mysql", Settings.DBServerUser, Settings.DBServerPwd)
 			Catch e As Exception
 				errs = e.Message
 				Final()
@@ -232,7 +232,7 @@ Namespace DB.Executive
 #Region "create function"
 		Public Function GetDBList(ByVal server As String, ByRef dt As DataTable) As Defaultdbcreatorerr
 			Try
-				Connect(server, "mysql", "appuser123", "<password>")
+				Connect(server, "mysql", Settings.DBServerUser, Settings.DBServerPwd)
 			Catch e As Exception
 				Final()
 				Try
@@ -240,7 +240,7 @@ Namespace DB.Executive
 					Createprofil(server, "appuser", "<default-password>")
 					' Createprofil calls Final before it returns, so the new standard account
 					' needs a fresh connection.
-					Connect(server, "mysql", "appuser123", "<password>")
+					Connect(server, "mysql", Settings.DBServerUser, Settings.DBServerPwd)
 				Catch ex As Exception
 					Final()
 					Return Defaultdbcreatorerr.cannotconnect
@@ -254,7 +254,7 @@ Namespace DB.Executive
 				Dim server_version As String = dataread.GetString(1)
 				dataread.Close()
 				' Only 4.0, 4.1 and any 5.x pass. For example, "8.0.33" returns UnsupportedServer.
-				If Not (server_version.StartsWith("4.0") Or server_version.StartsWith("4.1") Or server_version.StartsWith("5")) Then
+				If Not (server_version.StartsWith("4.0") Or server_version.StartsWith("4.1") Or server_version.StartsWith("5") Or server_version.Contains("MariaDB")) Then
 					Return Defaultdbcreatorerr.UnsupportedServer
 				End If
 			Catch ex As Exception

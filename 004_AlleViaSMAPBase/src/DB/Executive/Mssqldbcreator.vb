@@ -54,7 +54,7 @@ Namespace DB.Executive
             Const guidDbName As String = "xCP_localGUIDdb95"
             Dim fullDbName As String = "xsmp95_" & dbNameWithoutPrefix
             Dim log As String
-            Dim testres As AlleVia.SMAP.Common.Administrative.eDBtestResult = Administrative.eDBtestResult.Noerror
+            Dim testres As AlleVia.SMAP.Base.DB.Administrative.eDBtestResult = Administrative.eDBtestResult.Noerror
             Dim vererr As String
             Dim bsmall As Boolean = False
 

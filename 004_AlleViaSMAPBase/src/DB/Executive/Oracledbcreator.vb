@@ -20,8 +20,8 @@ Public Class Oracledbcreator
     End Sub
 
     Protected Overrides Sub ConnectORA(ByVal server As String, ByVal port As String, ByVal sid As String, ByVal dbName As String, ByVal passw As String)
-        myadapt = New ORASmap.ORASmapDataAdapter()
-        mycmd = New ORASmap.ORASmapCommand()
+        myadapt = New ORASmapDataAdapter()
+        mycmd = New ORASmapCommand()
 
         Dim conn As String = "Data Source=(DESCRIPTION=(ADDRESS_LIST=(ADDRESS=(PROTOCOL=TCP)(HOST=" & server & ")(PORT=" & port & ")))(CONNECT_DATA=(SERVER=DEDICATED)(SERVICE_NAME=" & sid & ")));User Id=" & dbName & ";Password=" & passw & ";Unicode=True;Pooling=true;"
         myconn = New System.Data.OracleClient.OracleConnection(conn)

@@ -286,7 +286,7 @@ Namespace DB.Executive
 				ConnectSMAP(server, fullDbname, isLocalServer)
 			Catch ex As Exception
 				Final()
-				Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotSmapDB
+				Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotSmapDB
 			End Try
 
 			Dim mydataset As New DataSet
@@ -297,31 +297,31 @@ Namespace DB.Executive
 				myadapt.Fill(mydataset)
 				' The checks run in order: table, row, version, caching. The first that fails
 				' decides the result.
-				If mydataset.Tables.Count = 0 Then Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotSmapDB
-				If mydataset.Tables(0).Rows.Count = 0 Then Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotInitialized
+				If mydataset.Tables.Count = 0 Then Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotSmapDB
+				If mydataset.Tables(0).Rows.Count = 0 Then Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotInitialized
 				' Only versions 10000 and 9500 pass. A missing or null version or caching column
 				' lands in the Catch as NotSmapDB.
 				Select Case CInt(mydataset.Tables(0).Rows(0)("version"))
 					Case 10000, 9500
 					Case Else
-						Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.WrongVersion
+						Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.WrongVersion
 				End Select
 				' Caching set to 1 is rejected even when the version is supported.
-				If CInt(mydataset.Tables(0).Rows(0)("caching")) = 1 Then Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.WrongCaching
+				If CInt(mydataset.Tables(0).Rows(0)("caching")) = 1 Then Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.WrongCaching
 			Catch ex As Exception
-				Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotSmapDB
+				Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotSmapDB
 			Finally
 				Final()
 			End Try
 
-			Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.Noerror
+			Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.Noerror
 		End Function
 		Public Function TestdbORA(server As String, port As String, sid As String, dbName As String) As Administrative.eDBtestResult
 			Try
 				ConnectORA(server, port, sid, dbName, "<db-password>")
 			Catch ex As Exception
 				Final()
-				Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotSmapDB
+				Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotSmapDB
 			End Try
 
 			Dim mydataset As New DataSet
@@ -330,21 +330,21 @@ Namespace DB.Executive
 			myadapt.SelectCommand = mycmd
 			Try
 				myadapt.Fill(mydataset)
-				If mydataset.Tables.Count = 0 Then Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotSmapDB
-				If mydataset.Tables(0).Rows.Count = 0 Then Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotInitialized
+				If mydataset.Tables.Count = 0 Then Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotSmapDB
+				If mydataset.Tables(0).Rows.Count = 0 Then Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotInitialized
 				Select Case CInt(mydataset.Tables(0).Rows(0)("version"))
 					Case 10000, 9500
 					Case Else
-						Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.WrongVersion
+						Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.WrongVersion
 				End Select
-				If CInt(mydataset.Tables(0).Rows(0)("caching")) = 1 Then Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.WrongCaching
+				If CInt(mydataset.Tables(0).Rows(0)("caching")) = 1 Then Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.WrongCaching
 			Catch ex As Exception
-				Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.NotSmapDB
+				Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.NotSmapDB
 			Finally
 				Final()
 			End Try
 
-			Return AlleVia.SMAP.Base.DB.Executive.Administrative.eDBtestResult.Noerror
+			Return AlleVia.SMAP.Base.DB.Administrative.eDBtestResult.Noerror
 		End Function
 
 	End Class

@@ -519,7 +519,7 @@ Public Class guiddbtransform
             Case DBType.MSSQL
                 Return New System.Data.SqlClient.SqlDataAdapter
             Case DBType.MySQL
-                Return New MySql.Data.MySqlClient.MySqlDataAdapter
+                Return New Global.MySql.Data.MySqlClient.MySqlDataAdapter
             Case DBType.Oracle
                 Return New System.Data.OracleClient.OracleDataAdapter
         End Select

@@ -286,12 +286,12 @@ Namespace DB.Executive
             sltDoc.sel = "tmp.id_doc"
 
             sltDoc.header.Add("tmp", tmp_tmp2)
-            If fltdocatt = DOCATTRIB.ID_FILEBOND Then
-                sltDoc.order = GetTblPrefixStr(TBLNames.BOND) & "." & fltdocatt.ToString
+            If fltdocatt = DOCATTRIB.filename Then
+                sltDoc.order = GetTblPrefixStr(TBLNames.lngdoc) & "." & fltdocatt.ToString
             Else
-                sltDoc.order = GetTblPrefixStr(TBLNames.DOCS) & "." & fltdocatt.ToString
+                sltDoc.order = GetTblPrefixStr(TBLNames.documents) & "." & fltdocatt.ToString
             End If
-            sltDoc.AddTerm("tmp.id_doc=" & GetTblPrefixStr(TBLNames.DOCS) & ".id_doc")
+            sltDoc.AddTerm("tmp.id_doc=" & GetTblPrefixStr(TBLNames.documents) & ".id_doc")
 
             Dim sQuery2 As String
             sQuery2 = String.Format("insert into {0}(id_doc)", tmp) & sltDoc.ToString
@@ -334,7 +334,7 @@ Namespace DB.Executive
 
             sQuery = String.Format("update {0} set sort=val.{2} from {0} tmp,{1} val where tmp.id_doc=val.id_doc and val.id_prop={3}",
                                    tmp,
-                                   IIf(binterval, TBLNames.PROPMINMAX.ToString, TBLNames.PROPVAL.ToString),
+                                   IIf(binterval, TBLNames.int_vals.ToString, TBLNames.prop_vals.ToString),
                                    IIf(binterval, "minval", IIf(bnum, "numval", "strval")),
                                    id_prop)
             e = Nothing
@@ -451,13 +451,13 @@ Namespace DB.Executive
                 sltDoc.header.AddFrom(catf)
                 sltDoc.AddTermFrom(glFiltr)
                 sltDoc.AddTermFrom(catf)
-                sltDoc.header.Add(TBLNames.PROPVAL)
-                sltDoc.sel = "DISTINCT " & GetTblPrefixStr(TBLNames.PROPVAL) & ".id_doc"
+                sltDoc.header.Add(TBLNames.prop_vals)
+                sltDoc.sel = "DISTINCT " & GetTblPrefixStr(TBLNames.prop_vals) & ".id_doc"
 
                 If Not IsProcessProp(id_prop) Then
-                    sltDoc.AddTerm(String.Format("{2}.id_doc NOT IN (SELECT id_doc FROM prop_vals {2} where {2}.id_prop={0} {1})", id_prop, "", GetTblPrefixStr(TBLNames.PROPVAL), 0, 1))
+                    sltDoc.AddTerm(String.Format("{2}.id_doc NOT IN (SELECT id_doc FROM prop_vals {2} where {2}.id_prop={0} {1})", id_prop, "", GetTblPrefixStr(TBLNames.prop_vals), 0, 1))
                 Else
-                    sltDoc.AddTerm(String.Format("{2}.id_doc NOT IN (SELECT id_doc FROM pc_prop_val {2} where {2}.id_prop={0} {1})", id_prop, "", GetTblPrefixStr(TBLNames.PROPVAL), 0, 1))
+                    sltDoc.AddTerm(String.Format("{2}.id_doc NOT IN (SELECT id_doc FROM pc_prop_val {2} where {2}.id_prop={0} {1})", id_prop, "", GetTblPrefixStr(TBLNames.prop_vals), 0, 1))
                 End If
 
                 Dim sQuery As String

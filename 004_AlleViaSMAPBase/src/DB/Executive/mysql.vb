@@ -68,7 +68,9 @@ Friend Class mysql
     End Sub
     Private Shared Function getconn() As MySqlConnection
 
-        Throw New Exception("MySQL no longer supported")
+        Dim conn As New MySqlConnection(String.Format("database={0};data source={1};user id={2};password={3};SslMode=None", Administrative.DBInfo.DBName, Administrative.DBInfo.Server, Settings.DBServerUser, Settings.DBServerPwd))
+        conn.Open()
+        Return conn
 
     End Function
 #End Region
@@ -157,7 +159,7 @@ Friend Class mysql
         Sql = "create index isort on " & tmptbl & " (sort)"
         ExecQuery(Sql)
         ss = New SQLSelect
-        stbl = IIf(binterval, General.GetTblPrefixStr(TBLNames.interval_vals), General.GetTblPrefixStr(TBLNames.prop_vals))
+        stbl = IIf(binterval, General.GetTblPrefixStr(TBLNames.int_vals), General.GetTblPrefixStr(TBLNames.prop_vals))
         ss.header.Add("tmp", tbl)
         If Not binterval Then
             ss.header.Add(TBLNames.prop_vals)
@@ -166,7 +168,7 @@ Friend Class mysql
             ss.AddTerm(stbl & ".id_prop=" & id_prop)
             ss.order = stbl & "." & IIf(bnum, "numval", "strval")
         Else
-            ss.header.Add(TBLNames.interval_vals)
+            ss.header.Add(TBLNames.int_vals)
             ss.sel = "DISTINCT tmp.id_doc, " & stbl & ".minval"
             ss.AddTerm("tmp.id_doc=" & stbl & ".id_doc")
             ss.AddTerm(stbl & ".id_prop=" & id_prop)
@@ -189,7 +191,7 @@ Friend Class mysql
         ExecQuery(Sql)
         sqlup = String.Format("update {0} tmp,{1} val set tmp.sort=val.{2} where tmp.id_doc=val.id_doc and val.id_prop={3}",
                                           tmptbl,
-                                          IIf(binterval, TBLNames.interval_vals.ToString, TBLNames.prop_vals.ToString),
+                                          IIf(binterval, TBLNames.int_vals.ToString, TBLNames.prop_vals.ToString),
                                           IIf(binterval, "minval", IIf(bnum, "numval", "strval")),
                                           id_prop)
         ExecQuery(sqlup)

@@ -12,9 +12,9 @@ Friend Class oracle
     Public Shared ReadOnly Property isok() As Boolean
         Get
             If Not b_handler Then
-                AddHandler AlleVia.SMAP.Base.Administrative.DBContextChanged, AddressOf ondbcontextchange
-                AddHandler AlleVia.SMAP.Base.Administrative.NewDBInfo, AddressOf newdbinfo
-                AddHandler AlleVia.SMAP.Base.Administrative.NewEmptyDB, AddressOf newdbinfo
+                AddHandler AlleVia.SMAP.Base.DB.Administrative.DBContextChanged, AddressOf ondbcontextchange
+                AddHandler AlleVia.SMAP.Base.DB.Administrative.NewDBInfo, AddressOf newdbinfo
+                AddHandler AlleVia.SMAP.Base.DB.Administrative.NewEmptyDB, AddressOf newdbinfo
                 b_handler = True
             End If
             Return b_isok
@@ -268,7 +268,7 @@ Friend Class oracle
         ExecQuery(idx_case)
         Dim mysql As String = String.Format("insert into {0} (id_doc) select DISTINCT id_doc from {1} ", tmptable, tbl)
         ExecQuery(mysql)
-        mysql = String.Format("update {0} tmp set sort= (SELECT val.{2} from {1} val where tmp.id_doc=val.id_doc and val.id_prop={3})", tmptable, IIf(binterval, TBLNames.PROP_VALS_INTERVAL.ToString, TBLNames.PROP_VALS.ToString), IIf(binterval, "minval", IIf(bnum, "numval", "strval")), id_prop)
+        mysql = String.Format("update {0} tmp set sort= (SELECT val.{2} from {1} val where tmp.id_doc=val.id_doc and val.id_prop={3})", tmptable, IIf(binterval, TBLNames.int_vals.ToString, TBLNames.PROP_VALS.ToString), IIf(binterval, "minval", IIf(bnum, "numval", "strval")), id_prop)
         ExecQuery(mysql)
         Dim tmptable2 As String = Administrative.CreateNewTempTable("id integer ,id_doc integer , sort " & IIf(bnum, "float", "varchar(255)") & ", CONSTRAINT " & SetUniquePK() & " PRIMARY KEY ( id ) ENABLE")
         Dim idx As String = tmptable2 & "S"

@@ -56,7 +56,7 @@ Friend Class Catresolver
                 ii.aguid = dt.Rows(i).Item("aguid")
                 chtid.Add(ii.id.ToString, ii)
                 ' Only categories with a non-empty GUID can be found by GUID.
-                If ii.aguid <> Guids.EMPTY_GUID Then chtguid.Add(ii.aguid, ii)
+                If ii.aguid <> General.EMPTY_GUID Then chtguid.Add(ii.aguid, ii)
             Next
         End Sub
 #End Region

@@ -64,7 +64,7 @@ Friend Class SQLFactory
         sCatsTable = catres.Getsqlfromlist(t.Cats)
         If sCatsTable <> "" Then
             sqlTmp.header.Add("cattmp", sCatsTable)
-            sqlTmp.AddTerm("cattmp.id_cat = " & General.GetTblPrefixStr(TBLNames.DocumentPLM) & ".id_cat")
+            sqlTmp.AddTerm("cattmp.id_cat = " & General.GetTblPrefixStr(TBLNames.documents) & ".id_cat")
             temptables.Add(sCatsTable)
         End If
 
@@ -82,13 +82,13 @@ Friend Class SQLFactory
             ' cats_prop joins only when categories are given, because the added condition refers
             ' to cattmp, which exists only in that case.
             If t.ExcludeInvisibleChars AndAlso t.Cats.Count > 0 Then
-                sqlTmp.header.Add(TBLNames.CatsProp)
+                sqlTmp.header.Add(TBLNames.cats_prop)
             End If
         End If
 
         ivcount = t.GetUniquePropsCount(PROP_CLASS.PROP_INTEGERVAL, True)
-        isvcount = t.GetUniquePropsCount(PROP_CLASS.PROP_LINK_INTEGER, True)
-        imvcount = t.GetUniquePropsCount(PROP_CLASS.PROP_PROJECT, True)
+        isvcount = t.GetUniquePropsCount(PROP_CLASS.PROCESS, True)
+        imvcount = t.GetUniquePropsCount(PROP_CLASS.PROJECT, True)
         ' Used for the string-value group: the total from the second call, less the link-integer
         ' and project counts.
         isecount = t.GetUniquePropsCount(PROP_CLASS.PROP_INTEGERVAL, False) - isvcount - imvcount
@@ -103,14 +103,14 @@ Friend Class SQLFactory
             ' A document must match one row per property: each property's clauses form one OR'd
             ' group, so with ivcount = 3 a document passes only when count(id_doc) = 3.
             If ivcount > 1 Then
-                sGrpby = String.Format("{0}.id_doc", General.GetTblPrefixStr(TBLNames.DocumentPLM))
-                sHavingClause = String.Format("count({0}.id_doc)={1}", General.GetTblPrefixStr(TBLNames.DocumentPLM), ivcount)
+                sGrpby = String.Format("{0}.id_doc", General.GetTblPrefixStr(TBLNames.documents))
+                sHavingClause = String.Format("count({0}.id_doc)={1}", General.GetTblPrefixStr(TBLNames.documents), ivcount)
             Else
                 sGrpby = ""
                 sHavingClause = ""
             End If
 
-            Termexec(sqlTmp, s2pn, TBLNames.CatsIntVal, sTmp, sGrpby, sHavingClause)
+            Termexec(sqlTmp, s2pn, TBLNames.int_vals, sTmp, sGrpby, sHavingClause)
             ' sTmp obsahuje id_doc co splnuji podminku z prvku termu
 
         End If
@@ -122,14 +122,14 @@ Friend Class SQLFactory
 
             s1pn = "( " & s1pn & " )"
             If isecount > 1 Then
-                sGrpby = String.Format("{0}.id_doc", General.GetTblPrefixStr(TBLNames.DocumentPLM))
-                sHavingClause = String.Format("count({0}.id_doc)={1}", General.GetTblPrefixStr(TBLNames.DocumentPLM), isecount)
+                sGrpby = String.Format("{0}.id_doc", General.GetTblPrefixStr(TBLNames.documents))
+                sHavingClause = String.Format("count({0}.id_doc)={1}", General.GetTblPrefixStr(TBLNames.documents), isecount)
             Else
                 sGrpby = ""
                 sHavingClause = ""
             End If
 
-            Termexec(sqlTmp, s1pn, TBLNames.CatsStrVal, sTmp, sGrpby, sHavingClause)
+            Termexec(sqlTmp, s1pn, TBLNames.prop_vals, sTmp, sGrpby, sHavingClause)
             ' sTmp obsahuje id_doc co splnuji podminku z prvku termu
 
         End If
@@ -149,8 +149,8 @@ Friend Class SQLFactory
 
             s3pe = "( " & s3pe & " )"
             If isvcount > 1 Then
-                sGrpby = String.Format("{0}.id_doc", General.GetTblPrefixStr(TBLNames.DocumentPLM))
-                sHavingClause = String.Format("count({0}.id_doc)={1}", General.GetTblPrefixStr(TBLNames.DocumentPLM), isvcount)
+                sGrpby = String.Format("{0}.id_doc", General.GetTblPrefixStr(TBLNames.documents))
+                sHavingClause = String.Format("count({0}.id_doc)={1}", General.GetTblPrefixStr(TBLNames.documents), isvcount)
             Else
                 sGrpby = ""
                 sHavingClause = ""
@@ -204,7 +204,7 @@ Friend Class SQLFactory
     ''' the groups are joined with OR. Project clauses add nothing here.
     ''' </summary>
     Private Sub CreateInnerClauseQueries(ByVal T As DNFFilterTerm, ByRef spv As String, ByRef sin As String, ByRef sproc As String, ByRef baddcatsprop As Boolean)
-        Dim uprops As Collections.Specialized.HybridDictionary = T.GetUniqueProps
+        Dim uprops As System.Collections.Specialized.HybridDictionary = T.GetUniqueProps
         Dim prp As String
         Dim spvitem, sinitem, sprocitem As String
         baddcatsprop = False
@@ -217,7 +217,7 @@ Friend Class SQLFactory
             For j As Integer = 0 To T.Count - 1
                 If CStr(T(j).Prop) = prp Then
                     Select Case T(j).Smap_type
-                        Case PROP_CLASS.PROP_PROJECT
+                        Case PROP_CLASS.PROJECT
                         Case PROP_CLASS.PROP_INTEGERVAL
                             If sin <> "" Then
                                 sin &= " or "
@@ -226,7 +226,7 @@ Friend Class SQLFactory
                                 sinitem &= " AND "
                             End If
                             sinitem &= T(j).ToSQL(Me)
-                        Case PROP_CLASS.PROP_LINK_INTEGER
+                        Case PROP_CLASS.PROCESS
                             If sproc <> "" Then
                                 sproc &= " or "
                             End If
@@ -309,7 +309,7 @@ Friend Class SQLFactory
         sCatsTable = catres.Getsqlfromlist(t.Cats)
         If sCatsTable <> "" Then
             sqlTmp.header.Add("cattmp", sCatsTable)
-            sqlTmp.AddTerm("cattmp.id_cat = " & General.GetTblPrefixStr(TBLNames.DocumentPLM) & ".id_cat")
+            sqlTmp.AddTerm("cattmp.id_cat = " & General.GetTblPrefixStr(TBLNames.documents) & ".id_cat")
             temptables.Add(sCatsTable)
         End If
 
@@ -322,7 +322,7 @@ Friend Class SQLFactory
 
         For j As Integer = 0 To t.Count - 1
             Select Case t(j).Smap_type
-                Case PROP_CLASS.PROP_PROJECT
+                Case PROP_CLASS.PROJECT
                 ' Here s3pe collects the integer-range clauses and s2pn the link-integer clauses,
                 ' the reverse of the AND path.
                 Case PROP_CLASS.PROP_INTEGERVAL
@@ -330,7 +330,7 @@ Friend Class SQLFactory
                         s3pe &= " or "
                     End If
                     s3pe &= t(j).ToSQL(Me)
-                Case PROP_CLASS.PROP_LINK_INTEGER
+                Case PROP_CLASS.PROCESS
                     If s2pn <> "" Then
                         s2pn &= " or "
                     End If
@@ -356,14 +356,14 @@ Friend Class SQLFactory
         Next
 
         If bdeleteinvisibleprops AndAlso t.ExcludeInvisibleChars AndAlso t.Cats.Count > 0 Then
-            sqlTmp.header.Add(TBLNames.CatsProp)
+            sqlTmp.header.Add(TBLNames.cats_prop)
         End If
 
         If s3pe <> "" Then
             s3pe = "( " & s3pe & " )"
             sTmp = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
             temptables.Add(sTmp)
-            Termexec(sqlTmp, s3pe, TBLNames.CatsIntVal, sTmp)
+            Termexec(sqlTmp, s3pe, TBLNames.int_vals, sTmp)
         End If
 
         If s1pn <> "" Then
@@ -373,7 +373,7 @@ Friend Class SQLFactory
             End If
 
             s1pn = "( " & s1pn & " )"
-            Termexec(sqlTmp, s1pn, TBLNames.CatsStrVal, sTmp)
+            Termexec(sqlTmp, s1pn, TBLNames.prop_vals, sTmp)
             ' sTmp obsahuje id_doc co splnuji podminku z prvku termu
         End If
 
@@ -401,7 +401,7 @@ Friend Class SQLFactory
 
         ' Removal runs backwards so removing an entry does not shift the ones not yet visited.
         For i As Integer = t.Count - 1 To 0 Step -1
-            If t(i).Comparator = Base.DB.Filter.Comparation.C_EMPTY Then
+            If t(i).Comparator = Comparation.C_EMPTY Then
                 t.Remove(t(i))
             End If
         Next
@@ -504,11 +504,11 @@ Friend Class SQLFactory
             Return ""
         End If
 
-        sqldc.header.Add(TBLNames.DocumentPLM)
+        sqldc.header.Add(TBLNames.documents)
         If df.DocFilter.LangFilter Then
-            sqldc.header.Add(TBLNames.Language)
+            sqldc.header.Add(TBLNames.lngdoc)
         End If
-        sqldc.sel = "distinct " & General.GetTblPrefixStr(TBLNames.DocumentPLM) & ".id_doc"
+        sqldc.sel = "distinct " & General.GetTblPrefixStr(TBLNames.documents) & ".id_doc"
         Dim sdc As String = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
         temptables.Add(sdc)
         Dim sqls As String = String.Format("insert into {0} " & sqldc.ToString, sdc)
@@ -597,9 +597,9 @@ Friend Class SQLFactory
                 globalfilter = New SQLSelect
             End If
             globalfilter.AddTerm(Processdnffilter(f.DocFilter))
-            globalfilter.header.Add(TBLNames.DocumentPLM)
+            globalfilter.header.Add(TBLNames.documents)
             If f.DocFilter.LangFilter Then
-                globalfilter.header.Add(TBLNames.Language)
+                globalfilter.header.Add(TBLNames.lngdoc)
             End If
         End If
 
@@ -608,7 +608,7 @@ Friend Class SQLFactory
                 globalfilter = New SQLSelect
             End If
             globalfilter.AddTerm(Processdnffilter(f.CatFilter))
-            globalfilter.header.Add(TBLNames.CatDoc)
+            globalfilter.header.Add(TBLNames.categories)
         End If
 
         If f.ProjectIDList.Count > 0 Then
@@ -617,7 +617,7 @@ Friend Class SQLFactory
             End If
             globalfilter.AddTerm(ProcessProjectFilter(f.ProjectIDList))
             globalfilter.header.Add(TBLNames.ProjectsDoc)
-            globalfilter.header.Add(TBLNames.DocumentPLM)
+            globalfilter.header.Add(TBLNames.documents)
         End If
 
 
@@ -652,9 +652,9 @@ Friend Class SQLFactory
                 Return Stdtosql(id, q)
             Case Streams.PROP_CLASS.PROP_INTEGERVAL
                 Return Inttosql(id, q)
-            Case Streams.PROP_CLASS.PROP_LINK_INTEGER
+            Case Streams.PROP_CLASS.PROCESS
                 Return Proctosql(id, q)
-            Case Streams.PROP_CLASS.PROP_PROJECT
+            Case Streams.PROP_CLASS.PROJECT
                 Return Projtosql(id, q)
             Case Else
                 Return ""
@@ -668,20 +668,20 @@ Friend Class SQLFactory
     ''' values 3 and 5 out of 3, 5, 8, the descending order puts 5 first. Ascending order picks the
     ''' smallest qualifying value.
     ''' </summary>
-    Public Function GetfirstValue(ByVal id_prop As Integer, ByVal val As Double, ByVal oper As Base.DB.Filter.Comparation) As Double Implements I_SQLFactory.GetfirstValue
+    Public Function GetfirstValue(ByVal id_prop As Integer, ByVal val As Double, ByVal oper As Comparation) As Double Implements I_SQLFactory.GetfirstValue
 
         Dim sqls As New SQLSelect
         Preparesqlselect(sqls)
 
-        sqls.header.Add(TBLNames.CatsStrVal)
-        sqls.sel = String.Format("distinct {0}.numval", General.GetTblPrefixStr(TBLNames.CatsStrVal))
+        sqls.header.Add(TBLNames.prop_vals)
+        sqls.sel = String.Format("distinct {0}.numval", General.GetTblPrefixStr(TBLNames.prop_vals))
         Dim sval As String
         sval = Utils.Double2Str(val)
 
-        sqls.AddTerm(String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.CatsStrVal), id_prop, Filter.FilterClause.ComparToStr(oper), sval))
+        sqls.AddTerm(String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.prop_vals), id_prop, FilterClause.ComparToStr(oper), sval))
         Dim by As String
-        by = String.Format("{0}.numval", General.GetTblPrefixStr(TBLNames.CatsStrVal))
-        If oper = Filter.Comparation.C_FIRST_LESS Or oper = Filter.Comparation.C_FIRST_LESS_OR_EQUAL Then
+        by = String.Format("{0}.numval", General.GetTblPrefixStr(TBLNames.prop_vals))
+        If oper = Comparation.C_FIRST_LESS Or oper = Comparation.C_FIRST_LESS_OR_EQUAL Then
             by &= " desc "
         Else
             by &= " asc "
@@ -691,12 +691,12 @@ Friend Class SQLFactory
         Return DBProp.GetfirstValue(sqls.ToString)
     End Function
 
-    Public Function Projtosql(ByVal id As Integer, ByVal q As Base.DB.Filter.FilterClause) As String
+    Public Function Projtosql(ByVal id As Integer, ByVal q As FilterClause) As String
         Dim s As String
         Dim sql As String
         Select Case q.Comparator
-            Case Filter.Comparation.C_LIKE, Filter.Comparation.C_CONTAINS
-                If q.Comparator = Filter.Comparation.C_CONTAINS Then
+            Case Comparation.C_LIKE, Comparation.C_CONTAINS
+                If q.Comparator = Comparation.C_CONTAINS Then
                     sql = FilterClause.ContainsToSQL(q.Value)
                 Else
                     sql = FilterClause.LikeToSQL(q.Value)
@@ -705,7 +705,7 @@ Friend Class SQLFactory
                 s = String.Format("( {0}.id_prop = {1} and {0}.strval like '{2}' )", General.GetTblPrefixStr(TBLNames.Projects), id, sql)
 
 
-            Case Filter.Comparation.C_FIRST_LESS, Filter.Comparation.C_FIRST_LESS_OR_EQUAL, Filter.Comparation.C_FIRST_GREATER, Filter.Comparation.C_FIRST_GREATER_OR_EQUAL
+            Case Comparation.C_FIRST_LESS, Comparation.C_FIRST_LESS_OR_EQUAL, Comparation.C_FIRST_GREATER, Comparation.C_FIRST_GREATER_OR_EQUAL
 
                 ' -1000 marks an unresolved first value. The result is cached on the clause, so
                 ' later ToSQL calls do not query again, and it is then matched with equality.
@@ -720,7 +720,7 @@ Friend Class SQLFactory
                 End If
                 sql = GeneralBase.DblToStr(q.FirstVal)
                 s = String.Format("( {0}.id_prop = {1} and {0}.numval = {2} )", General.GetTblPrefixStr(TBLNames.Projects), id, sql)
-            Case Filter.Comparation.C_EMPTY
+            Case Comparation.C_EMPTY
                 s = ""
             Case Else
                 Dim i As Integer = DBProp.GetPropUnitClass(id)
@@ -728,20 +728,20 @@ Friend Class SQLFactory
                 ' These unit classes are compared as text on strval; every other class compares
                 ' numval as a number.
                 If i = -1 OrElse i = 0 OrElse i = 1 OrElse i = 127 Then
-                    s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.Projects), id, Filter.FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
+                    s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.Projects), id, FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
                 Else
-                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.Projects), id, Filter.FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
+                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.Projects), id, FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
                 End If
         End Select
         Return s
     End Function
 
-    Public Function Proctosql(ByVal id As Integer, ByVal q As Base.DB.Filter.FilterClause) As String
+    Public Function Proctosql(ByVal id As Integer, ByVal q As FilterClause) As String
         Dim s As String
         Dim sql As String
         Select Case q.Comparator
-            Case Filter.Comparation.C_LIKE, Filter.Comparation.C_CONTAINS
-                If q.Comparator = Filter.Comparation.C_CONTAINS Then
+            Case Comparation.C_LIKE, Comparation.C_CONTAINS
+                If q.Comparator = Comparation.C_CONTAINS Then
                     sql = FilterClause.ContainsToSQL(q.Value)
                 Else
                     sql = FilterClause.LikeToSQL(q.Value)
@@ -749,7 +749,7 @@ Friend Class SQLFactory
                 sql = AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(sql, True)
                 s = String.Format("( {0}.id_prop = {1} and {0}.strval like '{2}' )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, sql)
 
-            Case Filter.Comparation.C_FIRST_LESS, Filter.Comparation.C_FIRST_LESS_OR_EQUAL, Filter.Comparation.C_FIRST_GREATER, Filter.Comparation.C_FIRST_GREATER_OR_EQUAL
+            Case Comparation.C_FIRST_LESS, Comparation.C_FIRST_LESS_OR_EQUAL, Comparation.C_FIRST_GREATER, Comparation.C_FIRST_GREATER_OR_EQUAL
 
                 If q.FirstVal = -1000 Then
                     Try
@@ -761,37 +761,37 @@ Friend Class SQLFactory
                 End If
                 sql = GeneralBase.DblToStr(q.FirstVal)
                 s = String.Format("( {0}.id_prop = {1} and {0}.numval = {2} )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, sql)
-            Case Filter.Comparation.C_EMPTY
+            Case Comparation.C_EMPTY
                 s = ""
             Case Else
 
                 Dim i As UNIT_CLASS = DBProp.GetPropUnitClass(id)
 
                 If i = -1 OrElse i = 0 OrElse i = 1 OrElse i = 127 Then
-                    s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, Filter.FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
+                    s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
                 ElseIf i = Streams.UNIT_CLASS.DocNumProcess Then
-                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} and {0}.numval > 0 )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, Filter.FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
+                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} and {0}.numval > 0 )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
                 Else
-                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, Filter.FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
+                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal), id, FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
                 End If
         End Select
         Return s
     End Function
 
-    Public Function Smaptosql(ByVal id As Integer, ByVal q As Base.DB.Filter.FilterClause) As String
+    Public Function Smaptosql(ByVal id As Integer, ByVal q As FilterClause) As String
         Dim s As String
         Dim sql As String
         Select Case q.Comparator
-            Case Filter.Comparation.C_LIKE, Filter.Comparation.C_CONTAINS
-                If q.Comparator = Filter.Comparation.C_CONTAINS Then
+            Case Comparation.C_LIKE, Comparation.C_CONTAINS
+                If q.Comparator = Comparation.C_CONTAINS Then
                     sql = FilterClause.ContainsToSQL(q.Value)
                 Else
                     sql = FilterClause.LikeToSQL(q.Value)
                 End If
                 sql = AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(sql, True)
-                s = String.Format("( {0}.id_prop = {1} and {0}.strval like '{2}' )", General.GetTblPrefixStr(TBLNames.CatsStrVal), id, sql)
+                s = String.Format("( {0}.id_prop = {1} and {0}.strval like '{2}' )", General.GetTblPrefixStr(TBLNames.prop_vals), id, sql)
 
-            Case Filter.Comparation.C_FIRST_LESS, Filter.Comparation.C_FIRST_LESS_OR_EQUAL, Filter.Comparation.C_FIRST_GREATER, Filter.Comparation.C_FIRST_GREATER_OR_EQUAL
+            Case Comparation.C_FIRST_LESS, Comparation.C_FIRST_LESS_OR_EQUAL, Comparation.C_FIRST_GREATER, Comparation.C_FIRST_GREATER_OR_EQUAL
 
                 If q.FirstVal = -1000 Then
                     Try
@@ -802,36 +802,36 @@ Friend Class SQLFactory
 
                 End If
                 sql = GeneralBase.DblToStr(q.FirstVal)
-                s = String.Format("( {0}.id_prop = {1} and {0}.numval = {2} )", General.GetTblPrefixStr(TBLNames.CatsStrVal), id, sql)
-            Case Filter.Comparation.C_EMPTY
+                s = String.Format("( {0}.id_prop = {1} and {0}.numval = {2} )", General.GetTblPrefixStr(TBLNames.prop_vals), id, sql)
+            Case Comparation.C_EMPTY
                 s = ""
             Case Else
 
                 Dim i As Integer = DBProp.GetPropUnitClass(id)
 
                 If i = -1 OrElse i = 0 OrElse i = 1 OrElse i = 127 Then
-                    s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.CatsStrVal), id, Filter.FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
+                    s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.prop_vals), id, FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
                 Else
-                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.CatsStrVal), id, Filter.FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
+                    s = String.Format("( {0}.id_prop = {1} and {0}.numval {2} {3} )", General.GetTblPrefixStr(TBLNames.prop_vals), id, FilterClause.ComparToStr(q.Comparator), GeneralBase.DblToStr(CType(q.Value, Double)))
                 End If
         End Select
         Return s
     End Function
 
 
-    Public Function Inttosql(ByVal id As Integer, ByVal q As Base.DB.Filter.FilterClause) As String
+    Public Function Inttosql(ByVal id As Integer, ByVal q As FilterClause) As String
         Dim s As String
         Dim val1 As String = GeneralBase.DblToStr(CType(q.Value, Double))
 
         Select Case q.Comparator
-            Case Filter.Comparation.C_EQUAL
+            Case Comparation.C_EQUAL
                 ' Equal: the value lies within minval..maxval inclusive. A row 10..20 matches 15
                 ' and also matches 10.
-                s = String.Format(" ( {0}.id_prop = {1} ", General.GetTblPrefixStr(TBLNames.CatsIntVal), id) & String.Format(" and ( {0}.minval <= {1} and {0}.maxval >= {1} )", General.GetTblPrefixStr(TBLNames.CatsIntVal), val1) & " ) "
-            Case Filter.Comparation.C_UNEQUAL
+                s = String.Format(" ( {0}.id_prop = {1} ", General.GetTblPrefixStr(TBLNames.int_vals), id) & String.Format(" and ( {0}.minval <= {1} and {0}.maxval >= {1} )", General.GetTblPrefixStr(TBLNames.int_vals), val1) & " ) "
+            Case Comparation.C_UNEQUAL
                 ' Unequal: the whole range lies above or below the value. A row 10..20 matches 25
                 ' but not 15 or 20.
-                s = String.Format(" ( {0}.id_prop = {1} ", General.GetTblPrefixStr(TBLNames.CatsIntVal), id) & String.Format(" and (( {0}.minval > {1} and {0}.maxval > {1}) or ({0}.minval < {1} and {0}.maxval < {1}))", General.GetTblPrefixStr(TBLNames.CatsIntVal), val1) & " ) "
+                s = String.Format(" ( {0}.id_prop = {1} ", General.GetTblPrefixStr(TBLNames.int_vals), id) & String.Format(" and (( {0}.minval > {1} and {0}.maxval > {1}) or ({0}.minval < {1} and {0}.maxval < {1}))", General.GetTblPrefixStr(TBLNames.int_vals), val1) & " ) "
             Case Else
                 ' Only equal and unequal are supported; other comparators add no condition.
                 s = ""
@@ -840,12 +840,12 @@ Friend Class SQLFactory
         Return s
     End Function
 
-    Public Function Stdtosql(ByVal id As Integer, ByVal q As Base.DB.Filter.FilterClause) As String
+    Public Function Stdtosql(ByVal id As Integer, ByVal q As FilterClause) As String
         Dim s As String
         Dim sql As String
         Select Case q.Comparator
-            Case Filter.Comparation.C_LIKE, Filter.Comparation.C_CONTAINS
-                If q.Comparator = Filter.Comparation.C_CONTAINS Then
+            Case Comparation.C_LIKE, Comparation.C_CONTAINS
+                If q.Comparator = Comparation.C_CONTAINS Then
                     sql = FilterClause.ContainsToSQL(q.Value)
                 Else
                     sql = FilterClause.LikeToSQL(q.Value)
@@ -860,15 +860,15 @@ Friend Class SQLFactory
                 End If
 
                 sql = AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(sql, True)
-                s = String.Format("( {0}.id_prop = {1} and {0}.strval like " & BaseDB.DBUnicodeStr(2) & " {3} )", General.GetTblPrefixStr(TBLNames.CatsStrVal), id, sql, esc)
+                s = String.Format("( {0}.id_prop = {1} and {0}.strval like " & BaseDB.DBUnicodeStr(2) & " {3} )", General.GetTblPrefixStr(TBLNames.prop_vals), id, sql, esc)
 
             ' These classes have no first-value lookup, so such comparators add no condition.
-            Case Filter.Comparation.C_FIRST_LESS, Filter.Comparation.C_FIRST_LESS_OR_EQUAL, Filter.Comparation.C_FIRST_GREATER, Filter.Comparation.C_FIRST_GREATER_OR_EQUAL
+            Case Comparation.C_FIRST_LESS, Comparation.C_FIRST_LESS_OR_EQUAL, Comparation.C_FIRST_GREATER, Comparation.C_FIRST_GREATER_OR_EQUAL
                 s = ""
-            Case Filter.Comparation.C_EMPTY
+            Case Comparation.C_EMPTY
                 s = ""
             Case Else
-                s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.CatsStrVal), id, Filter.FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
+                s = String.Format("( {0}.id_prop = {1} and {0}.strval {2} " & BaseDB.DBUnicodeStr(3) & " )", General.GetTblPrefixStr(TBLNames.prop_vals), id, FilterClause.ComparToStr(q.Comparator), AlleVia.SMAP.Base.DB.Executive.BaseDB.ResolveStr(CStr(q.Value)))
 
         End Select
         Return s
@@ -892,12 +892,12 @@ Friend Class SQLFactory
         sql.header.Add(fromtable)
         ' The document table's id_doc is chosen first. The value tables serve only when the
         ' document table is not in the query.
-        If sql.header.ContainsKey(TBLNames.DocumentPLM) Then
-            sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.DocumentPLM) & ".id_doc"
-        ElseIf sql.header.ContainsKey(TBLNames.CatsStrVal) Then
-            sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.CatsStrVal) & ".id_doc"
-        ElseIf sql.header.ContainsKey(TBLNames.CatsIntVal) Then
-            sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.CatsIntVal) & ".id_doc"
+        If sql.header.ContainsKey(TBLNames.documents) Then
+            sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.documents) & ".id_doc"
+        ElseIf sql.header.ContainsKey(TBLNames.prop_vals) Then
+            sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.prop_vals) & ".id_doc"
+        ElseIf sql.header.ContainsKey(TBLNames.int_vals) Then
+            sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.int_vals) & ".id_doc"
         End If
 
         sql.AddTerm(innerquery)

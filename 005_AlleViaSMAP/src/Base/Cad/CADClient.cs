@@ -40,7 +40,7 @@ namespace AlleVia.SMAP.Base.Cad
 					withEventsField_cad.AfterDocOpen -= cad_AfterDocOpen;
 					withEventsField_cad.BeforePeerVars -= cad_BeforePeerVars;
 					withEventsField_cad.AfterDocumentClose -= cad_AfterDocumentClose;
-					withEventsField_cad.AfterDrawingViewUpdate -= cad_AfterDrawingViewUpdate;
+					((ICadEvents)withEventsField_cad).OnAfterDrawingViewUpdate -= cad_AfterDrawingViewUpdate;
 					withEventsField_cad.BeforeInPlaceEdit -= cad_BeforeInPlaceEdit;
 					withEventsField_cad.AfterInPlaceEdit -= cad_AfterInPlaceEdit;
 					withEventsField_cad.AfterActiveDocumentChange -= cad_AfterActiveDocumentChange;
@@ -63,7 +63,7 @@ namespace AlleVia.SMAP.Base.Cad
 					withEventsField_cad.AfterDocOpen += cad_AfterDocOpen;
 					withEventsField_cad.BeforePeerVars += cad_BeforePeerVars;
 					withEventsField_cad.AfterDocumentClose += cad_AfterDocumentClose;
-					withEventsField_cad.AfterDrawingViewUpdate += cad_AfterDrawingViewUpdate;
+					((ICadEvents)withEventsField_cad).OnAfterDrawingViewUpdate += cad_AfterDrawingViewUpdate;
 					withEventsField_cad.BeforeInPlaceEdit += cad_BeforeInPlaceEdit;
 					withEventsField_cad.AfterInPlaceEdit += cad_AfterInPlaceEdit;
 					withEventsField_cad.AfterActiveDocumentChange += cad_AfterActiveDocumentChange;
@@ -465,7 +465,8 @@ namespace AlleVia.SMAP.Base.Cad
 
         protected void createSWXInstance()
         {
-			cad = new SolidWorks();
+			// The SolidWorks back end is not part of this build.
+			throw new NotSupportedException("SolidWorks");
 		}
 		protected void createSEInstance()
 		{
@@ -473,7 +474,8 @@ namespace AlleVia.SMAP.Base.Cad
 		}
 		protected void createINInstance()
 		{
-			cad = new Inventor();
+			// The Inventor back end is not part of this build.
+			throw new NotSupportedException("Inventor");
 		}
 
 		#endregion

@@ -297,10 +297,18 @@ namespace AlleVia.SMAP.Base.Streams
 			xmlNode.InnerText = System.Convert.ToString( xSymmetryAxis);
 			xmlDocumentRoot.AppendChild( xmlNode);
 
+			//create node "PARTNAME"
+			xmlNode = xmlParentDoc.CreateNode( XmlNodeType.Element, XML_PARTNAME,"");
+			xmlNode.InnerText = xPartName;
+			xmlDocumentRoot.AppendChild( xmlNode);
+
+			//create node "FILENAME"
+			xmlNode = xmlParentDoc.CreateNode( XmlNodeType.Element, XML_FILENAME,"");
+			xmlNode.InnerText = xFileName;
+			xmlDocumentRoot.AppendChild( xmlNode);
+
 			//create node "CATEGORY"
 			xmlNode = xmlParentDoc.CreateNode( XmlNodeType.Element, XML_CATEGORY,"");
-			// PARTNAME and FILENAME are never written, though Deserialize reads them, so both are
-			// lost in a save and reload.
 			xmlNode.InnerText = xCategory;
 			xmlDocumentRoot.AppendChild( xmlNode);
 			

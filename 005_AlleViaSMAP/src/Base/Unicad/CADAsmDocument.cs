@@ -5,7 +5,6 @@ using Microsoft.VisualBasic;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Unicad;
 using AlleVia.SMAP.Base.Streams;
-using AlleVia.SMAP.Base.BaseC;
 
 
 namespace AlleVia.SMAP.Base.Unicad

@@ -3,11 +3,10 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using AlleVia.SMAP.Base;
 using AlleVia.Common.Streams;
-using AlleVia.SMAP.Base.PDMCad;
+using static AlleVia.SMAP.Base.PDMCad;
 using AlleVia.SMAP.Base.Streams;
 using System.Xml;
 using Strings = Microsoft.VisualBasic.Strings;
-using AlleVia.Common.IO;
 using AlleVia.SMAP.Base.DotNetMessageFilter;
 
 
@@ -124,12 +123,14 @@ namespace AlleVia.SMAP.Base.Unicad
 
         protected void createSWXInstance()
         {
-            xCADSlave = SolidWorks.Instance;
+            // The SolidWorks slave is not part of this build.
+            throw new NotSupportedException("SolidWorks");
         }
 
         protected void createINInstance()
         {
-            xCADSlave = Inventor.Instance;
+            // The Inventor slave is not part of this build.
+            throw new NotSupportedException("Inventor");
         }
 
         #region "Implements IDisposable"

@@ -6,7 +6,6 @@ using Microsoft.VisualBasic;
 using AlleVia.SMAP.Base.Streams;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Unicad;
-using AlleVia.SMAP.Base.BaseC;
 
 
 namespace AlleVia.SMAP.Base.Unicad
@@ -64,7 +63,7 @@ namespace AlleVia.SMAP.Base.Unicad
 			{
 				// Compares full paths ignoring case, so paths that differ only in letter case
 				// count as the same document.
-				return (string.Compare(this.CADMaster.ActiveDocument.FullName, this.Parent.FullName, true) == 0);
+				return (string.Compare(this.CADMaster.ActiveDocument.FullName, ((CADDocumentBase)this.Parent).FullName, true) == 0);
 			}
 		}
 

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using AlleVia.SMAP.Base;
-using AlleVia.Base.Data;
 using AlleVia.Common;
 
 namespace AlleVia.SMAP.Base.Unicad

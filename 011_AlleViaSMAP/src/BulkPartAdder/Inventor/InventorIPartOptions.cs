@@ -18,7 +18,7 @@ using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Cad;
 using AlleVia.SMAP.Base.FileServer;
 using static AlleVia.SMAP.Base.Cad.InvUtilities;
-using AlleVia.SMAP.Base.Cad.CADClient;
+using static AlleVia.SMAP.Base.Cad.CADClient;
 
 using Microsoft.VisualBasic;
 

@@ -45,7 +45,7 @@ Namespace Global.AlleVia.SMAP.GUIDS
       conn = New MySqlConnection
       cmd = New MySqlCommand
       Adapt = New MySqlDataAdapter
-      Dim CN As String = "database=" & DBName & ";data source=" & Server & ";user id=" & User & ";password=" & PWD
+      Dim CN As String = "database=" & DBName & ";data source=" & Server & ";user id=" & User & ";password=" & PWD & ";SslMode=None"
       conn.ConnectionString = CN
       conn.Open()
       cmd.Connection = conn
@@ -295,7 +295,7 @@ Namespace Global.AlleVia.SMAP.GUIDS
     End Sub
     Public Overrides ReadOnly Property Type() As Base.GUID_DB
       Get
-        Return Base.GUID_DB.MSAccess
+        Return Base.GUID_DB.ACCESS97
       End Get
     End Property
     Private Shared Function EscapeLiteral(ByVal s As String) As String
@@ -438,7 +438,7 @@ Namespace Global.AlleVia.SMAP.GUIDS
 
     Public Overrides ReadOnly Property Type() As Base.GUID_DB
       Get
-        Return Base.GUID_DB.Oracle
+        Return Base.GUID_DB.ORACLE8I
       End Get
     End Property
     Private Shared Function EscapeLiteral(ByVal s As String) As String

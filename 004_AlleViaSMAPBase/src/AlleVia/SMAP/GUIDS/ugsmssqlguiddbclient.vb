@@ -7,7 +7,7 @@ Public Class ugsmssqlguiddbclient
 Inherits mssqlguiddbclient
     Public Overrides ReadOnly Property Type As Base.GUID_DB
         Get
-            Return Base.GUID_DB.USDM
+            Return Base.GUID_DB.UGS
         End Get
     End Property
     Public Sub New(ByVal serv As String, ByVal dbname As String, ByVal auser As String, ByVal apwd As String)

@@ -5,9 +5,9 @@ using C1.Win.C1FlexGrid;
 using System.Drawing;
 using System.ComponentModel;
 using System.Linq;
-using AlleVia.JALREFEN.Base;
+using AlleVia.SMAP.Base;
 
-namespace AlleVia.JALREFEN.Controls
+namespace AlleVia.SMAP.Controls
 {
     /// <summary>
     /// C1FlexGrid 확장
@@ -23,7 +23,7 @@ namespace AlleVia.JALREFEN.Controls
 
             // The minimum row height is 15 pixels scaled by the screen ratio. For example, a ratio
             // of 1.5 gives 22.
-            Rows.MinSize = (int)(15 * AlleVia.JALREFEN.Base.Utils.GetScreenRatioY2());
+            Rows.MinSize = (int)(15 * AlleVia.SMAP.Base.Utils.GetScreenRatioY2());
         }
 
         /// <summary>
@@ -167,7 +167,7 @@ namespace AlleVia.JALREFEN.Controls
             // widens drop-down columns by 12 pixels scaled to screen width, leaving room for the
             // combo button.
             if (mSortComboCols != null && Array.BinarySearch(mSortComboCols, Cols[col].Name) >= 0)
-                Cols[col].WidthDisplay += Convert.ToInt32(12 * AlleVia.JALREFEN.Base.Utils.GetScreenRatioX());
+                Cols[col].WidthDisplay += Convert.ToInt32(12 * AlleVia.SMAP.Base.Utils.GetScreenRatioX());
         }
 
         #region 확장 및 축소 전체

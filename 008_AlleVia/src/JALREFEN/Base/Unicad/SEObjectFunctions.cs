@@ -3,12 +3,11 @@ using System;
 using System.Reflection;
 
 using System.Windows.Forms;
-using AlleVia.SEInterop.GeometryLib;
+using SolidEdgeAssembly = SolidEdge.Assembly.Interop;
 using SolidEdge.Framework.Interop;
 
 using System.Drawing;
-using static AlleVia.JALREFEN.Base.Unicad.UnicadVariableNamesList;
-namespace AlleVia.JALREFEN.Base.Unicad
+namespace AlleVia.SMAP.Base.Unicad
 {
     //*----------------------------------------------------------------------------------
     //* SE Object Functions
@@ -73,8 +72,8 @@ namespace AlleVia.JALREFEN.Base.Unicad
         }
         public static System.Drawing.Point GetDocumentWindowPosition(dynamic oDoc)
         {
-            int X = oDoc.Windows.Item(1).left;
-            int Y = oDoc.Windows.Item(1).top;
+            int X = oDoc.Windows.Item(1).Left;
+            int Y = oDoc.Windows.Item(1).Top;
             // Negative coordinates are clamped to zero, so a window partly off-screen is reported
             // at the screen edge.
             if (X < 0) { X = 0; }
@@ -83,8 +82,8 @@ namespace AlleVia.JALREFEN.Base.Unicad
         }
         public static void SetDocumentWindowPosition(dynamic oDoc, System.Drawing.Point Position)
         {
-            oDoc.Windows.Item(1).left = Position.X;
-            oDoc.Windows.Item(1).top = Position.Y;
+            oDoc.Windows.Item(1).Left = Position.X;
+            oDoc.Windows.Item(1).Top = Position.Y;
             // Pumps pending messages so the move takes effect before the caller continues.
             System.Windows.Forms.Application.DoEvents();
         }

@@ -92,23 +92,23 @@ namespace AlleVia.SMAP.Base.Cad
                     return false;
                 }
                 // cUnknown means the type is taken from the active document.
-                if (c == CAD_Doc_Type.cUnknown)
+                if (c == CAD_Doc_Type.CAD_DOC_UNKNOWN)
                 {
                     c = DocumentType();
                 }
                 switch (c)
                 {
-                    case CAD_Doc_Type.cDraft:
+                    case CAD_Doc_Type.CAD_DOC_DRAFT:
                         if (sExt == "DOC" | sExt == "XLS" | sExt == "PAR" | sExt == "ASM" | sExt == "PSM" | sExt == "PWD")
                             return true;
                         else
                             return false;
-                    case CAD_Doc_Type.cPartOnly:
+                    case CAD_Doc_Type.CAD_DOC_PART:
                         if (sExt == "PAR" | sExt == "ASM" | sExt == "PSM" | sExt == "PWD")
                             return true;
                         else
                             return false;
-                    case CAD_Doc_Type.cSubAssembly:
+                    case CAD_Doc_Type.CAD_DOC_ASSY:
                         if (sExt == "ASM")
                             return true;
                         else
@@ -172,7 +172,7 @@ namespace AlleVia.SMAP.Base.Cad
             }
             // Replacement is allowed only in a part whose first selected object has one of the
             // three type codes above, and only for the listed file types.
-            if (dType == CAD_Doc_Type.cPartOnly && SelectSetCount > 0)
+            if (dType == CAD_Doc_Type.CAD_DOC_PART && SelectSetCount > 0)
             {
                 int objecttype = SEObjectFunctions.GetObjectType(SEObjectFunctions.GetDocumentSelectSet(oUnicad.ActiveDocument).Item(1));
                 if (objecttype == refPlaneType || objecttype == faceType || objecttype == edgeType)
@@ -261,6 +261,8 @@ namespace AlleVia.SMAP.Base.Cad
             return rvmGetMainLinks(Doc, false, false, null, bDamagedLinksFound, bRelativeLinkCheck);
         }
 
+        private int static_rvmGetMainLinks_iCount;
+
         public override bool rvmGetMainLinks(I_LinkHolder Doc, bool bRestartRM, bool bAbsolutePath, I_DocArray GlogLnkCOll, bool bDamagedLinksFound = false, bool bRelativeLinkCheck = false)
         {
             bool tempRvmGetMainLinks = false;
@@ -278,11 +280,11 @@ namespace AlleVia.SMAP.Base.Cad
                 // says. The other calls use the caller's choice.
                 if (static_rvmGetMainLinks_iCount % 100 == 0)
                 {
-                    Col = oUnicad.REV_GetMainLinks(FileServer.GetCADPath(Doc.FilePath, FileServer.CAD_ACTION.OpenCädDocument), true, bAbsolutePath, false, ref bDamagedLinksFound, ref bRelativeLinkCheck);
+                    Col = oUnicad.REV_GetMainLinks(FileServer.GetCADPath(Doc.FilePath, FileServer.CAD_ACTION.CAD_Open), true, bAbsolutePath, false, ref bDamagedLinksFound, ref bRelativeLinkCheck);
                 }
                 else
                 {
-                    Col = oUnicad.REV_GetMainLinks(FileServer.GetCADPath(Doc.FilePath, FileServer.CAD_ACTION.OpenCädDocument), bRestartRM, bAbsolutePath, false, ref bDamagedLinksFound, ref bRelativeLinkCheck);
+                    Col = oUnicad.REV_GetMainLinks(FileServer.GetCADPath(Doc.FilePath, FileServer.CAD_ACTION.CAD_Open), bRestartRM, bAbsolutePath, false, ref bDamagedLinksFound, ref bRelativeLinkCheck);
                 }
             }
             catch (Exception)
@@ -365,7 +367,7 @@ namespace AlleVia.SMAP.Base.Cad
             switch (fsys)
             {
 
-                case FILE_SYSTEM.DOCUPDATE:
+                case FILE_SYSTEM.LOCAL:
                     // The link is written at position iLink+1. If that single-link write reports
                     // failure, the whole list of display paths is rewritten instead.
                     if (!oUnicad.REV_SaveLink(Doc.FilePath, oldLinkName, iLink+1, ((I_DocDisplay)Doc.Links[iLink]).DisplayPath(), true))
@@ -378,7 +380,7 @@ namespace AlleVia.SMAP.Base.Cad
                         oUnicad.REV_SaveMainLinks(Doc.FilePath, Col, true);
                     }
                     break;
-                case FILE_SYSTEM.PPD:
+                case FILE_SYSTEM.MANAGED:
                     rvmSaveMainLinks(Doc);
                     break;
 
@@ -392,7 +394,7 @@ namespace AlleVia.SMAP.Base.Cad
             switch (fsys)
             {
 
-                case FILE_SYSTEM.DOCUPDATE:
+                case FILE_SYSTEM.LOCAL:
                     foreach (I_DocDisplay doc in Doc.Links)
                     {
                         Col.Add(doc.DisplayPath(), null, null, null);
@@ -405,7 +407,7 @@ namespace AlleVia.SMAP.Base.Cad
                     }
                     oUnicad.REV_SaveMainLinks(Doc.FilePath, Col, true);
                     break;
-                case FILE_SYSTEM.PPD:
+                case FILE_SYSTEM.MANAGED:
                     foreach (I_DocDisplay doc in Doc.Links)
                     {
                         Col.Add(FileServer.GetLocalPath(doc.DisplayPath()), null, null, null);
@@ -885,11 +887,11 @@ namespace AlleVia.SMAP.Base.Cad
                     // saving and, when preserveStatus is true, put back and saved again so it
                     // persists.
                     int stat = (int)((SolidEdgeDocument)oDocReal).Status;
-                    oUnicad.SaveDocumentAs(oDocReal, newname);
+                    oUnicad.SaveDocumentAs(oDocReal, newname, oUnicad.CADAppDisplayAlerts);
                     if (preserveStatus)
                     {
-                        ((SolidEdgeDocument)oDocReal).Status = (DocumentStatus)stat;
-                        oUnicad.SaveDocument(oDocReal);
+                        ((SolidEdgeDocument)oDocReal).Status = (SolidEdgeFramework.DocumentStatus)stat;
+                        oUnicad.SaveDocument(oDocReal, oUnicad.CADAppDisplayAlerts);
                     }
                 }
             }

@@ -260,7 +260,7 @@ namespace AlleVia.SMAP.Base.Cad
         /// starting one if needed. The result is true only if every document succeeds; one failure
         /// does not stop the remaining documents unless an exception is thrown.
         /// </summary>
-        public override bool g_ApplyMaterials(List<(string path, string title, string Material)> PathsAndMaterialDefs)
+        public override bool g_ApplyMaterials(List<(string sPath, string sMaterialName, string sMaterialTable)> PathsAndMaterialDefs)
         {
             var bSuccess = oUnicad.ConnectToCADApplication(true);
             var bAppCreated = false;
@@ -285,11 +285,11 @@ namespace AlleVia.SMAP.Base.Cad
                 {
                     foreach (var spec in PathsAndMaterialDefs)
                     {
-                        var oDoc = oUnicad.GetDocumentCOMObjectByFullName(spec.path);
+                        var oDoc = oUnicad.GetDocumentCOMObjectByFullName(spec.sPath);
                         if (oDoc == null)
                         {
                             //No open doc, use the path version
-                            bSuccess &= oUnicad.SetDocumentMaterial(spec.path, "", spec.Material, true);
+                            bSuccess &= oUnicad.SetDocumentMaterial(spec.sPath, "", spec.sMaterialTable, true);
                         }
                         else
                         {
@@ -300,7 +300,7 @@ namespace AlleVia.SMAP.Base.Cad
                             // it.
                             oUnicad.EventsHandling = false;
                             oUnicad.CADAppDisplayAlerts = false;
-                            bSuccess &= oUnicad.SetDocumentMaterial(oDoc, "", spec.Material, true);
+                            bSuccess &= oUnicad.SetDocumentMaterial(oDoc, "", spec.sMaterialTable, true);
                         }
                     }
                 }

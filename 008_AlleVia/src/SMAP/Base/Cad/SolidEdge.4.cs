@@ -2,8 +2,6 @@ using AlleVia.Base;
 using AlleVia.Common;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
-using AlleVia.SMAP.Base.SMAPIntl;
-using AlleVia.SMAP.Base.SolidEdgeSupport;
 using SolidEdge.Framework.Interop;
 using SolidEdge.Part.Interop;
 using Microsoft.VisualBasic.CompilerServices;
@@ -113,7 +111,7 @@ namespace AlleVia.SMAP.Base.Cad
 		{
 			// Density 0.0 is passed as the last argument here, while the weldment variant passes
 			// BeadDensity in that position.
-			locComputePhProps(oUnicad.ActiveDocument, IndexModel, Density, Accuracy, Volume, Area, Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, RelativeAccuracyAchieved, Status, 0.0);
+			locComputePhProps(oUnicad.ActiveDocument, IndexModel, Density, Accuracy, ref Volume, ref Area, ref Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, ref RelativeAccuracyAchieved, ref Status, 0.0);
 		}
 
 		/// <summary>
@@ -132,13 +130,13 @@ namespace AlleVia.SMAP.Base.Cad
 			}
 			if (val != null)
 			{
-				locComputePhProps(val, IndexModel, Density, Accuracy, Volume, Area, Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, RelativeAccuracyAchieved, status, 0.0);
+				locComputePhProps(val, IndexModel, Density, Accuracy, ref Volume, ref Area, ref Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, ref RelativeAccuracyAchieved, ref status, 0.0);
 			}
 		}
 
 		public override void ActDocComputePhPropsW(int IndexWeldmentModel, double Density, double Accuracy, double BeadDensity, ref double Volume, ref double Area, ref double Mass, ref Array CenterOfGravity, ref Array CenterOfVolume, ref Array GlobalMomentsofInertia, ref Array PrincipalMomentsofInertia, ref Array PrincipalAxes, ref Array RadiiOfGyration, ref double RelativeAccuracyAchieved, ref int Status)
 		{
-			locComputePhProps(oUnicad.ActiveDocument, IndexWeldmentModel, Density, Accuracy, Volume, Area, Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, RelativeAccuracyAchieved, Status, BeadDensity);
+			locComputePhProps(oUnicad.ActiveDocument, IndexWeldmentModel, Density, Accuracy, ref Volume, ref Area, ref Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, ref RelativeAccuracyAchieved, ref Status, BeadDensity);
 		}
 
 		/// <summary>

@@ -1,4 +1,3 @@
-using SolidEdge.Constant.Interop;
 using System;
 using System.Collections.Specialized;
 using SolidEdge.Framework.Interop;
@@ -639,7 +638,7 @@ namespace AlleVia.SMAP.Base.Cad
                         {
                             // Restores a minimised window before opening. Open errors are only
                             // logged.
-                            if (oUnicad.CADAppWindowState == UnicadWindowState.Minimized) { oUnicad.CADAppWindowState = UnicadWindowState.Normal; }
+                            if (oUnicad.CADAppWindowState == (short)WinState.MINIMIZED) { oUnicad.CADAppWindowState = (short)WinState.restored; }
                             ((Application)oUnicad.CADAppCOMObject).Documents.Open(sFileName);
                         }
                         catch (Exception e1)
@@ -647,7 +646,7 @@ namespace AlleVia.SMAP.Base.Cad
 							Debug.WriteLine("Se Open: " + e1.Message);
 						}
                         // Vault documents get extra settling time after opening.
-                        if (FileServer.GetFileSystem(sFileName) == FILE_SYSTEM.FILE_SYSTEM_SE_VAULT)
+                        if (FileServer.GetFileSystem(sFileName) == FILE_SYSTEM.MANAGED)
                         {
                             Utils.Sleep(1500);
                             Utils.MagicWaitFor("edge", 1);
@@ -686,6 +685,8 @@ namespace AlleVia.SMAP.Base.Cad
                 base.DocumentOpen(sFileName, true);
         }
 		#region Open document settings
+
+		private static readonly Dictionary<UNICAD_OPEN_DOCUMENT_PARAMS, UNICAD_OPEN_DOCUMENT_PARAMS> paramApplicators = locGetParamApplicators();
 
 		private static Dictionary<UNICAD_OPEN_DOCUMENT_PARAMS, UNICAD_OPEN_DOCUMENT_PARAMS> locGetParamApplicators()
 		{

@@ -79,7 +79,7 @@ namespace AlleVia.SMAP.Base.Cad
                 {
                     case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igAssemblyDocument:
                     case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncAssemblyDocument:
-                        iRes = CAD_Doc_Type.CAD_DOC_ASM;
+                        iRes = CAD_Doc_Type.CAD_DOC_ASSY;
                         break;
                     case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igDraftDocument:
                         iRes = CAD_Doc_Type.CAD_DOC_DRAFT;
@@ -90,10 +90,10 @@ namespace AlleVia.SMAP.Base.Cad
                         break;
                     case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSheetMetalDocument:
                     case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igSyncSheetMetalDocument:
-                        iRes = CAD_Doc_Type.CAD_DOC_PSM;
+                        iRes = CAD_Doc_Type.CAD_DOC_SHEETMETAL;
                         break;
                     case global::SolidEdge.Framework.Interop.DocumentTypeConstants.igWeldmentDocument:
-                        iRes = CAD_Doc_Type.CAD_DOC_WELDING;
+                        iRes = CAD_Doc_Type.CAD_DOC_WELDMENT;
                         break;
                     default:
                         iRes = CAD_Doc_Type.CAD_DOC_UNKNOWN;
@@ -119,7 +119,7 @@ namespace AlleVia.SMAP.Base.Cad
                         break;
                     }
 
-                case CAD_Doc_Type.CAD_DOC_ASM:
+                case CAD_Doc_Type.CAD_DOC_ASSY:
                     {
                         strRes = "ASM";
                         break;
@@ -131,13 +131,13 @@ namespace AlleVia.SMAP.Base.Cad
                         break;
                     }
 
-                case CAD_Doc_Type.CAD_DOC_PSM:
+                case CAD_Doc_Type.CAD_DOC_SHEETMETAL:
                     {
                         strRes = "PSM";
                         break;
                     }
 
-                case CAD_Doc_Type.CAD_DOC_WELDING:
+                case CAD_Doc_Type.CAD_DOC_WELDMENT:
                     {
                         strRes = "PWD";
                         break;
@@ -199,14 +199,14 @@ namespace AlleVia.SMAP.Base.Cad
             // as locked; any other storage is reported as unlocked.
             switch (FileServer.GetFileSystem(strDFTPath))
             {
-                case FILE_SYSTEM.FS_FILESYSTEM:
+                case FILE_SYSTEM.LOCAL:
                     {
                         return FileServer.IsLocked(strDFTPath);
                     }
 
-                case FILE_SYSTEM.FS_VAULT:
+                case FILE_SYSTEM.MANAGED:
                     {
-                        return FileServer.CheckOutState(strDFTPath) == FileServer.CHECK_OUT_STATE.COS_CHECKED_OUT;
+                        return FileServer.CheckOutState(strDFTPath) == FileServer.CHECK_OUT_STATE.CHK_OUT_ME;
                     }
 
                 default:
@@ -359,6 +359,13 @@ namespace AlleVia.SMAP.Base.Cad
         }
 
         /// <summary>
+        /// The companion .ssd file of a document: its path, and whether it is there.
+        /// </summary>
+        public static string GetSsd(string sFileName) => FileServer.ChangeExtension(sFileName, "ssd");
+
+        public static bool HasSsd(string sFileName) => FileServer.FileExists(GetSsd(sFileName));
+
+        /// <summary>
         /// moves all the files associated to the Document, do not call it on its own
         /// </summary>
         public override void im_Move_file(string OldName, string NewName)
@@ -374,7 +381,7 @@ namespace AlleVia.SMAP.Base.Cad
                 {
                     FileServer.Move(FileServer.ChangeExtension(OldName, "cfg"), FileServer.ChangeExtension(NewName, "cfg"));
                     // The moved companion file is reset to normal attributes.
-                    FileServer.SetFileAttribute(FileServer.ChangeExtension(NewName, "cfg"), FileServer.FILE_ATTRIBUTE.FA_NORMAL);
+                    FileServer.SetFileAttribute(FileServer.ChangeExtension(NewName, "cfg"), FileServer.FILE_ATTRIBUTE.NORMAL);
                 }
                 catch (Exception ex)
                 {
@@ -389,7 +396,7 @@ namespace AlleVia.SMAP.Base.Cad
                 try
                 {
                     FileServer.Move(GetSsd(OldName), GetSsd(NewName));
-                    FileServer.SetFileAttribute(GetSsd(NewName), FileServer.FILE_ATTRIBUTE.FA_NORMAL);
+                    FileServer.SetFileAttribute(GetSsd(NewName), FileServer.FILE_ATTRIBUTE.NORMAL);
                 }
                 catch (Exception ex)
                 {
@@ -766,7 +773,7 @@ namespace AlleVia.SMAP.Base.Cad
             {
                 if (oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                 {
-                    var vErr = UNICAD_ADD_DOCUMENT_ERRORS.ADDDOC_NO_ERROR;
+                    var vErr = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
                     string sCADNewOccFileName = FileServer.GetCADPath(sNewOccFileName);
                     // The local error value is passed but not returned, so the caller of this
                     // overload gets no error report.
@@ -805,6 +812,9 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         /// <param name="co">StandardCommandConstants command</param>
         private void StartCommand(StCommand co) => oUnicad.StartCommand((int)co);
+
+        /// <summary>The Solid Edge commands started through StartCommand.</summary>
+        private enum StCommand { FitWindow, Refresh, Cancel, Actualize, DFTViewBackgroundSheets }
 
         /// <summary>
         /// Actualize the active document
@@ -973,7 +983,7 @@ namespace AlleVia.SMAP.Base.Cad
         /// </summary>
         public override bool IsAssemblyOpen()
         {
-            return DocumentType() == CAD_Doc_Type.CAD_DOC_ASM;
+            return DocumentType() == CAD_Doc_Type.CAD_DOC_ASSY;
         }
 
         #endregion

@@ -1,5 +1,3 @@
-using Core.BaseC;
-using AlleVia.Common.CADProperties;
 using AlleVia.Common.Streams;
 using SolidEdge.Draft.Interop;
 using SolidEdge.Framework.Interop;
@@ -14,6 +12,7 @@ using System;
 using System.Linq;
 using SolidEdgeAssembly = SolidEdge.Assembly.Interop;
 using SolidEdgePart = SolidEdge.Part.Interop;
+using Application = SolidEdge.Framework.Interop.Application;
 
 namespace AlleVia.SMAP.Base.Cad
 {
@@ -73,6 +72,7 @@ namespace AlleVia.SMAP.Base.Cad
 
 		private readonly string[] Prop_STR_C = new[] { "Title", "Subject", "Author", "Keywords", "Comments", "Category", "Company", "Manager", "DocN", "RevN", "ProjName", "Matros" };
 		private readonly string[] AssociatedApps = new[] { "Solid Edge", "Design Manager", "SE Viewer" };
+		private readonly string[] strExtSupp = new[] { "ASM", "DFT", "PAR", "PSM", "PWD" };
 		private string sPendingPath = "";
 		private string sFirmName = "";
 		private string xsClosingDoc = "";
@@ -221,7 +221,7 @@ namespace AlleVia.SMAP.Base.Cad
 		/// </summary>
 		private void oUnicad_OnFileNewUIDoc(int DocumentType, ref string Filename, ref string AppendToTitle)
 		{
-			CAD_Doc_Type dtype = CAD_Doc_Type.CAD_DOC_NULL;
+			CAD_Doc_Type dtype = CAD_Doc_Type.CAD_DOC_UNKNOWN;
 			switch (DocumentType)
 			{
 				case 1:

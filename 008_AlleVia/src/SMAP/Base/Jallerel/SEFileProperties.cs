@@ -1,13 +1,9 @@
-using AlleVia.SEInterop;
 using AlleVia.Common.Streams;
-using Common.CADFileManager;
-using CORE.Base;
-using CORE.BaseC;
 using Microsoft.VisualBasic;
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-namespace AlleVia.SMAP.Base.Jallerel
+namespace AlleVia.SMAP.Base.Unicad
 {
     public class SEFileProperties
     {
@@ -45,7 +41,7 @@ namespace AlleVia.SMAP.Base.Jallerel
         }
 
         /// <summary>
-        /// Maps a FILE_ID, CAD_ID or JALLEREL_SPECIAL_PROPS value to a property set (index or name)
+        /// Maps a FILE_ID, CAD_ID or UNICAD_SPECIAL_PROPS value to a property set (index or name)
         /// and a property ID. Values of other types, or enum members without a case, leave both ref
         /// arguments unchanged, so callers must pass initialised defaults.
         /// </summary>
@@ -122,25 +118,25 @@ namespace AlleVia.SMAP.Base.Jallerel
                 }
 
             }
-            else if (PropertyType.GetType().Equals(typeof(JALLEREL_SPECIAL_PROPS)))
+            else if (PropertyType.GetType().Equals(typeof(UNICAD_SPECIAL_PROPS)))
             {
-                switch ((JALLEREL_SPECIAL_PROPS)PropertyType)
+                switch ((UNICAD_SPECIAL_PROPS)PropertyType)
                 {
-                    case JALLEREL_SPECIAL_PROPS.siCabinetColor:
+                    case UNICAD_SPECIAL_PROPS.siCabinetColor:
                         sParam1 = "1";
                         Param2 = 7;
                         break;
-                    case JALLEREL_SPECIAL_PROPS.siCustomerPartNumber:
+                    case UNICAD_SPECIAL_PROPS.siCustomerPartNumber:
                         sParam1 = "2";
                         Param2 = 3;
                         break;
 
-                    case JALLEREL_SPECIAL_PROPS.siPartApprovalDate:
+                    case UNICAD_SPECIAL_PROPS.siPartApprovalDate:
                         sParam1 = "1";
                         Param2 = 9;
                         break;
 
-                    case JALLEREL_SPECIAL_PROPS.siSpecialPartInstructions:
+                    case UNICAD_SPECIAL_PROPS.siSpecialPartInstructions:
                         sParam1 = "1";
                         Param2 = 14;
                         break;

@@ -3,7 +3,7 @@ using SolidEdge.Assembly.Interop;
 using SolidEdge.Framework.Interop;
 using SolidEdge.Part.Interop;
 
-namespace AlleVia.SMAP.Base.Jallerel
+namespace AlleVia.SMAP.Base.Unicad
 {
     public partial class SEObjectFunctions
     {

@@ -4,7 +4,7 @@ using AlleVia.SMAP.Base;
 using SolidEdge.RevisionManager.Interop;
 using Microsoft.VisualBasic;
 
-namespace AlleVia.SMAP.Base.Jallerel
+namespace AlleVia.SMAP.Base.Unicad
 {
     public class SERMApp
     {
@@ -159,4 +159,7 @@ namespace AlleVia.SMAP.Base.Jallerel
             public object rmDoc;
         }
     }
+
+    /// <summary>Which links of a document rmGetLinkedDocuments lists.</summary>
+    public enum REVMAN_LinkType { rmLinkAll, rmLinkError, rmLinkMissing }
 }

@@ -5,9 +5,8 @@ using SEApp = SolidEdge.Framework.Interop;
 using SEAsm = SolidEdge.Assembly.Interop;
 using AlleVia.SMAP.Base;
 using Microsoft.VisualBasic;
-using AlleVia.SMAP.Base.Jallerel;
 
-namespace AlleVia.SMAP.Base.Jallerel
+namespace AlleVia.SMAP.Base.Unicad
 {
     /// <summary>
     /// Sink object advised on the application and document connection points. It turns the CAD
@@ -487,10 +486,10 @@ namespace AlleVia.SMAP.Base.Jallerel
         {
             // Hide is reported for any object, but Show only for occurrences. The bool passed on
             // is true for hide and false for show.
-            if (Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyChangeEventsHide ||
-                (Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyChangeEventsShow && Object is SEAsm.Occurrence)) 
+            if (Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyComponentHide ||
+                (Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyComponentShow && Object is SEAsm.Occurrence)) 
             {
-                evAfterComponentVisibilityChanged?.Invoke(Object, Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyChangeEventsHide);
+                evAfterComponentVisibilityChanged?.Invoke(Object, Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyComponentHide);
             }
         }
 

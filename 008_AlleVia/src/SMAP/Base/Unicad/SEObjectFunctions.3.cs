@@ -15,7 +15,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                return Convert.ToBoolean(((dynamic)oSEObject).visible);
+                return Convert.ToBoolean(((dynamic)oSEObject).Visible);
             }
             catch (Exception)
             {
@@ -31,7 +31,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                ((dynamic)oSEObject).visible = bValue;
+                ((dynamic)oSEObject).Visible = bValue;
             }
             catch (Exception)
             {

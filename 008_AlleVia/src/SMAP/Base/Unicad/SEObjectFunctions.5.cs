@@ -12,7 +12,7 @@ public partial class SEObjectFunctions
 		try
 		{
 			dynamic obj = oSEObject;
-			return obj.name;
+			return obj.Name;
 		}
 		catch (Exception ex)
 		{
@@ -73,7 +73,7 @@ public partial class SEObjectFunctions
 		try
 		{
 			dynamic obj = oSEObject;
-			return obj.dirty;
+			return obj.Dirty;
 		}
 		catch (Exception ex)
 		{
@@ -86,7 +86,7 @@ public partial class SEObjectFunctions
 		try
 		{
 			dynamic obj = oSEObject;
-			obj.dirty = Value;
+			obj.Dirty = Value;
 		}
 		catch (Exception ex)
 		{
@@ -104,7 +104,7 @@ public partial class SEObjectFunctions
 			if (val2 is global::SolidEdge.Part.Interop.Sketch3D)
 			{
 				dynamic val3 = val2;
-				return val3.parent.parent;
+				return val3.Parent.Parent;
 			}
 			return val.Parent;
 		}
@@ -158,12 +158,12 @@ public partial class SEObjectFunctions
 	public static global::SolidEdge.Part.Interop.Profile GetFeatureProfile(object oFeature)
 	{
 		dynamic obj = oFeature;
-		return obj.profile;
+		return obj.Profile;
 	}
 
 	public static global::SolidEdge.Part.Interop.Model GetModel(object oFeature)
 	{
 		dynamic obj = oFeature;
-		return obj.parent;
+		return obj.Parent;
 	}
 }

@@ -16,7 +16,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                return Convert.ToInt32(oSEObject.index);
+                return Convert.ToInt32(oSEObject.Index);
             }
             catch (System.Exception ex)
             {
@@ -30,7 +30,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                oSEObject.delete();
+                oSEObject.Delete();
                 // The object is released only after delete has succeeded; if delete throws, the
                 // reference stays live and the caller still holds it.
                 General.ReleaseComObject(oSEObject);
@@ -116,7 +116,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                return (DocumentTypeConstants)oDoc.type;
+                return (DocumentTypeConstants)oDoc.Type;
             }
             catch (System.Exception ex)
             {

@@ -3,7 +3,7 @@ using SolidEdge.Framework.Interop;
 
 namespace AlleVia.SMAP.Base.Unicad
 {
-    public class SEObjectFunctions
+    public partial class SEObjectFunctions
     {
         public static HighlightSets GetDocumentHighLightSets(dynamic oDoc)
         {
@@ -147,9 +147,9 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             try
             {
-                // The lowercase member is resolved at run time by the binder. Objects without it,
+                // The member is resolved at run time by the binder. Objects without it,
                 // or with a value that cannot be converted, give 0.
-                return System.Convert.ToInt32(oObject.count);
+                return System.Convert.ToInt32(oObject.Count);
             }
             catch
             {

@@ -1,14 +1,6 @@
 using System;
 using SolidEdge.Part.Interop;
 using SolidEdge.Assembly.Interop;
-using SolidEdge.Part.Interop.Admin;
-using SolidEdge.GeometryAdaptors;
-using CORE.Application;
-using CORE.Application.ApplicationSupport;
-using CORE.Application.Unicad;
-using CORE.Constants;
-using CORE.Data;
-using static CORE.Application.Unicad.SolidEdgeUdfAttributes;
 
 namespace AlleVia.SMAP.Base.Unicad
 {

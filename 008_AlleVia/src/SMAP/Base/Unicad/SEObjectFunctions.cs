@@ -3,7 +3,7 @@ using System;
 
 namespace AlleVia.SMAP.Base.Unicad
 {
-    public class SEObjectFunctions
+    public partial class SEObjectFunctions
     {
         /// <summary>
         /// Create a list of all sub occurence in an assembly

@@ -11,7 +11,6 @@ using System.Drawing;
 using System.Diagnostics;
 using System.Runtime.InteropServices;
 using Microsoft.VisualBasic;
-using AlleVia.SMAP.Base.Data;
 using static AlleVia.SMAP.Base.FileServer;
 
 namespace AlleVia.SMAP.Base.Unicad
@@ -388,7 +387,7 @@ namespace AlleVia.SMAP.Base.Unicad
             }
             return null;
         }
-        public object OpenTopLevelDocument(string FileName, bool OpenAsHidden = false, UNICAD_ADD_DOCUMENT_ERRORS ErrCode = UNICAD_ADD_DOCUMENT_ERRORS.UnicadNoErrorConst)
+        public object OpenTopLevelDocument(string FileName, bool OpenAsHidden = false, UNICAD_ADD_DOCUMENT_ERRORS ErrCode = UNICAD_ADD_DOCUMENT_ERRORS.NONE)
         {
             try
             {

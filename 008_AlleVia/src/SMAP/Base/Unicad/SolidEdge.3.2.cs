@@ -293,6 +293,36 @@ namespace AlleVia.SMAP.Base.Unicad
     }
 
     /// <summary>
+    /// Records the locale id as the document's creation locale (ExtendedSummaryInformation,
+    /// property 9): in the file when a name is given, else in the active document.
+    /// </summary>
+    public bool SetLocale(string sFileName, int ID)
+    {
+      PropertySets oPropSets = null;
+      try
+      {
+        if (string.IsNullOrEmpty(sFileName))
+          oPropSets = (PropertySets)((SolidEdgeDocument)ActiveDocument).Properties;
+        else
+        {
+          oPropSets = (PropertySets)Interaction.CreateObject("SolidEdge.FileProperties", "");
+          ((dynamic)oPropSets).Open(sFileName, false);
+        }
+        locSetStdProperty(oPropSets, "ExtendedSummaryInformation", 9, ID);
+        oPropSets.Save();
+        return true;
+      }
+      catch (Exception)
+      {
+        return false;
+      }
+      finally
+      {
+        if (oPropSets != null) AlleVia.SMAP.Base.General.ReleaseComObject(oPropSets);
+      }
+    }
+
+    /// <summary>
     /// Del one custom properties (which really is there)
     /// </summary>
     public void DelCustomProperty(string sFileName, string PropertyName)
@@ -389,7 +419,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
         foreach (PropValTwin pvt in (System.Collections.IEnumerable)oPropMan)
         {
-          if (oPropMan.GetPropDef(pvt.Id_prop).SmapType == 400)
+          if ((int)oPropMan.GetPropDef(pvt.Id_prop).SmapType == 400)
           {
             // Dictionary.Add throws on a custom name that repeats ignoring case, which aborts the
             // whole write and returns false before saving.

@@ -2,17 +2,13 @@ using System;
 using AlleVia.SMAP.Base;
 using System.Collections.Generic;
 using System.Collections;
-using SolidEdge.Interop;
 using SolidEdge.Framework.Interop;
 using SolidEdge.Part.Interop;
 using SolidEdge.Assembly.Interop;
 using SolidEdge.Draft.Interop;
 using System.Reflection;
-using static AlleVia.SMAP.Base.Globals;
-using Core.Base.Events;
-using SolidEdge.Framework.Support;
 using System.Windows.Forms;
-using SolidEdge.Support;
+using CoordinateSystems = SolidEdge.Part.Interop.CoordinateSystems;
 
 namespace AlleVia.SMAP.Base.Unicad
 {

@@ -307,9 +307,9 @@ namespace AlleVia.SMAP.Base.Unicad
                     oSEFileProperties.OpenPropertySetsForWriting(sFile, true);
                     // The three CAD_ID values are blanked rather than removed. Each is written as
                     // an empty string.
-                    oSEFileProperties.SetProperty(((AlleVia.Common.Streams.CAD_ID)(SEFileProperties.CAD_ID.CAD_ID_IdNumber)), "");
-                    oSEFileProperties.SetProperty(((AlleVia.Common.Streams.CAD_ID)(SEFileProperties.CAD_ID.CAD_ID_RevisionNumber)), "");
-                    oSEFileProperties.SetProperty(((AlleVia.Common.Streams.CAD_ID)(SEFileProperties.CAD_ID.CAD_ID_ObjectUID)), "");
+                    oSEFileProperties.SetProperty(((AlleVia.Common.Streams.CAD_ID)(AlleVia.Common.Streams.CAD_ID.CAD_ID_IdNumber)), "");
+                    oSEFileProperties.SetProperty(((AlleVia.Common.Streams.CAD_ID)(AlleVia.Common.Streams.CAD_ID.CAD_ID_RevisionNumber)), "");
+                    oSEFileProperties.SetProperty(((AlleVia.Common.Streams.CAD_ID)(AlleVia.Common.Streams.CAD_ID.CAD_ID_ObjectUID)), "");
                     oSEFileProperties.Save();
                 }
 
@@ -693,6 +693,34 @@ namespace AlleVia.SMAP.Base.Unicad
             catch
             {
                 return "";
+            }
+            finally
+            {
+                if (oProp != null) AlleVia.SMAP.Base.General.ReleaseComObject(oProp);
+                if (oProps != null) AlleVia.SMAP.Base.General.ReleaseComObject(oProps);
+            }
+        }
+
+        /// <summary>
+        /// Set Standard Property Value: the set is chosen by index (a boxed int) or by name, the
+        /// property by its id. Failures reach the caller.
+        /// </summary>
+        private void locSetStdProperty(global::SolidEdge.Framework.Interop.PropertySets oPropSets, object Param1, int Param2, object Value)
+        {
+            global::SolidEdge.Framework.Interop.Properties oProps = null;
+            global::SolidEdge.Framework.Interop.Property oProp = null;
+            try
+            {
+                if (Param1 is int)
+                {
+                    oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item(System.Convert.ToInt32(Param1));
+                }
+                else
+                {
+                    oProps = (global::SolidEdge.Framework.Interop.Properties)oPropSets.Item(System.Convert.ToString(Param1));
+                }
+                oProp = (global::SolidEdge.Framework.Interop.Property)oProps.PropertyByID(Param2);
+                oProp.Value = Value;
             }
             finally
             {

@@ -1,5 +1,3 @@
-namespace AlleVia.SMAP.Base.Unicad;
-
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -17,6 +15,8 @@ using Microsoft.VisualBasic;
 
 using Document = SolidEdge.RevisionManager.Interop.Document;
 using File = System.IO.File;
+
+namespace AlleVia.SMAP.Base.Unicad;
 
 /// <summary>
 /// Implementation module of the SolidEdge CAD manager
@@ -118,8 +118,8 @@ public partial class SolidEdge : IDisposable, ICAD
                             // A link with no matching earlier duplicate and no destination at its
                             // index makes the indexer throw outside the inner try, which ends the
                             // whole method in the outer catch.
-                            if (GetFileNameWithoutFamily(((Document)oMainLinks[n])._FullName) ==
-                                GetFileNameWithoutFamily(((Document)oMainLinks[j])._FullName))
+                            if (GetFileNameWithoutFamily(((Document)oMainLinks[n]).FullName) ==
+                                GetFileNameWithoutFamily(((Document)oMainLinks[j]).FullName))
                             {
                                 //Add copy to list
                                 cSavePath.Add(cSavePath[n], null, j);
@@ -460,8 +460,8 @@ public partial class SolidEdge : IDisposable, ICAD
             var isCopy = true;
             if (overwriteOlderFiles && FileServer.FileExists(DestinationFullFileName))
             {
-                var srcDt = FileServer.GetFileTime(SourceFullFileName, FileServer.FILE_TIME.LAST_MODIFIED_TIME);
-                var dstDt = FileServer.GetFileTime(DestinationFullFileName, FileServer.FILE_TIME.LAST_MODIFIED_TIME);
+                var srcDt = FileServer.GetFileTime(SourceFullFileName, FileServer.FILE_TIME.LastWriteTime);
+                var dstDt = FileServer.GetFileTime(DestinationFullFileName, FileServer.FILE_TIME.LastWriteTime);
 
                 // A newer or equal destination is kept, except when source and destination are the
                 // same path (compared without case), where the copy still goes ahead.
@@ -548,8 +548,8 @@ public partial class SolidEdge : IDisposable, ICAD
 
                             if (overwriteOlderFiles && FileServer.FileExists(fileName_Dest))
                             {
-                                var srcDt = FileServer.GetFileTime(fileName, FileServer.FILE_TIME.LAST_MODIFIED_TIME);
-                                var dstDt = FileServer.GetFileTime(fileName_Dest, FileServer.FILE_TIME.LAST_MODIFIED_TIME);
+                                var srcDt = FileServer.GetFileTime(fileName, FileServer.FILE_TIME.LastWriteTime);
+                                var dstDt = FileServer.GetFileTime(fileName_Dest, FileServer.FILE_TIME.LastWriteTime);
 
                                 // With overwriteOlderFiles an existing destination is replaced
                                 // only when the source is strictly newer.

@@ -4,6 +4,7 @@ using System.Windows.Forms;
 using SolidEdge.Part.Interop;
 using SolidEdge.Framework.Interop;
 using Application = System.Windows.Forms.Application;
+using Thread = System.Threading.Thread;
 namespace AlleVia.SMAP.Base.Unicad
 {
     public class SolidEdgeCommands

@@ -1,7 +1,7 @@
 // DebugForm.cs – Windows Forms code-behind for the BulkPartAdder Debug Form
 using System.Drawing;
 using System.Windows.Forms;
-using AlleVia.JALREFEN.Controls;
+using AlleVia.SMAP.Controls;
 
 namespace AlleVia.JALREFEN.BulkPartAdder
 {
@@ -44,7 +44,7 @@ namespace AlleVia.JALREFEN.BulkPartAdder
         [System.Diagnostics.DebuggerStepThrough]
         private void InitializeComponent()
         {
-            this.dg = new AlleVia.JALREFEN.Controls.ctrFlexDataGrid();
+            this.dg = new AlleVia.SMAP.Controls.ctrFlexDataGrid();
             this.SuspendLayout();
             this.dg.Location = new System.Drawing.Point(0, 0);
             this.dg.Name = "C1FlexGrid1";

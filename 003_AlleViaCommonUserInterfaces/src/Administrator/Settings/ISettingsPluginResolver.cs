@@ -1,0 +1,6 @@
+namespace AlleVia.Common.UserInterfaces.Administrator.Settings
+{
+	public interface ISettingsPluginResolver : IPluginResolver
+	{
+	}
+}

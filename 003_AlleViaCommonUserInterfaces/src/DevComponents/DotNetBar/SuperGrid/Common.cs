@@ -1,3 +1,0 @@
-namespace DevComponents.DotNetBar.SuperGrid
-{
-}

@@ -1,0 +1,4 @@
+using System.Reflection;
+
+// LoggerUtils shows the title above every message.
+[assembly: AssemblyTitle("Quick DB Loader")]

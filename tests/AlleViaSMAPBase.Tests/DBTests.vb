@@ -1,0 +1,191 @@
+Imports AlleVia.SMAP.Base
+Imports AlleVia.SMAP.Base.DB
+Imports AlleVia.SMAP.Base.DB.Executive
+Imports AlleVia.Common.Streams
+Imports Xunit
+
+''' <summary>
+''' The database layer against the MariaDB server of this machine (127.0.0.1, user smap), through
+''' the MySQL path. Every test makes its own uniquely named databases and drops them.
+''' </summary>
+<Collection("Settings")>
+Public Class DBTests
+    Private Const Server As String = "127.0.0.1"
+    Private Const English As Common.Language = Common.Language.English
+
+    Public Sub New()
+        Settings.DBType = DBType.MySQL
+        Settings.DBServer = Server
+        Settings.DBServerUser = "smap"
+        Settings.DBServerPwd = "smap"
+    End Sub
+
+    ''' <summary>
+    ''' Creates and fills a catalogue; its full name (xsmp95_...) becomes the database in use.
+    ''' </summary>
+    Private Shared Function NewCatalogue() As String
+        Dim name As String = "t" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim errs As String = ""
+        Assert.True(New MySQLDBCreator().CreateDB(Server, name, errs), errs)
+        Administrative.OnNewDBFill(Nothing, Settings.SupportedLanguages, Settings.DefaultLanguage, "")
+        Settings.DBName = "xsmp95_" & name
+        Return Settings.DBName
+    End Function
+
+    Private Shared Sub Drop(ByVal fullName As String)
+        Dim errs As String = ""
+        Assert.True(New MySQLDBCreator().DropDB(Server, fullName, errs), errs)
+    End Sub
+
+    <Fact>
+    Public Sub CatalogueIsCreatedListedAndDropped()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim dt As DataTable = Nothing
+            Assert.Equal(Defaultdbcreatorerr.noerror, New MySQLDBCreator().GetDBList(Server, dt))
+            Assert.Contains(dt.Rows.Cast(Of DataRow), Function(r) CStr(r(0)) = db)
+        Finally
+            Drop(db)
+        End Try
+        Dim dt2 As DataTable = Nothing
+        Call New MySQLDBCreator().GetDBList(Server, dt2)
+        Assert.DoesNotContain(dt2.Rows.Cast(Of DataRow), Function(r) CStr(r(0)) = db)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectsAndSwitchesToAnotherCatalogue()
+        Dim db1 As String = NewCatalogue()
+        Dim db2 As String = NewCatalogue()
+        Try
+            Administrative.TestConn()
+            Assert.Equal(db2, Administrative.Get_Connection().Database)
+            Settings.DBName = db1
+            Assert.True(Administrative.ChangeContext(False))
+            Assert.Equal(db1, Administrative.Get_Connection().Database)
+        Finally
+            Drop(db1)
+            Drop(db2)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConnectingToAMissingDatabaseIsReportedAsCannotConnect()
+        Dim db As String = "xsmp95_missing" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Administrative.DBInfo.SetNewDBInfo(Server, db, DBType.MySQL, "", "")
+        Dim ex As DBCannotConnectException = Assert.Throws(Of DBCannotConnectException)(Sub() Administrative.ResetConn())
+        Assert.Contains(db, ex.Message)
+    End Sub
+
+    ''' <summary>
+    ''' A category, a custom property, a document with a value of it and a project, written and
+    ''' read back.
+    ''' </summary>
+    <Fact>
+    Public Sub DocumentsCategoriesPropertiesAndProjectsComeBack()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim cat As New TCat With {.Branch = "Fasteners\Screws", .Specification = "ISO 4017", .GUIDVer = New GUIDVer(Guid.NewGuid().ToString("N"), 1)}
+            Assert.True(DBCat.WriteCat(cat))
+            Dim cat2 As New TCat
+            Assert.True(DBCat.LoadCat(cat.ID, cat2))
+            Assert.Equal("Fasteners\Screws", cat2.Branch)
+            Assert.Equal(cat.GUIDVer.GUID, cat2.GUIDVer.GUID)
+
+            Dim prop As I_Property = New TProp With {.Name = "Thread", .SmapType = PROP_CLASS.CUSTOM}
+            Assert.Equal(SYNCHRONIZE_CMD.ACTION_EXECUTED_OK, DBProp.Synchronize(prop))
+            Dim props As New TProps
+            DBProp.ReadAllProperties(props)
+            Assert.Equal("Thread", props(prop.ID).Name)
+
+            Dim doc As New TDoc With {.FilePath = "/parts/screw m8.par", .StatusID = STATUS.OK}
+            doc.SetVal(DOCATTRIB.ID_CAT, cat.ID)
+            doc.AddLang("Screw M8", English)
+            DBDoc.WriteDoc(doc)
+            Assert.True(doc.ID > 0)
+            DBProp.WriteVal(doc.ID, New PropValTwin With {.Id_prop = prop.ID, .SmapTyp = PROP_CLASS.CUSTOM, .strVal = "M8"}, cat.ID)
+            Dim doc2 As New TDoc
+            Assert.True(DBDoc.GetDoc(doc.ID, doc2))
+            Assert.Equal(doc.FilePath, doc2.FilePath)
+            Assert.Equal(cat.ID, doc2.ID_Cat)
+            DBDoc.LoadDocML(doc2)
+            Assert.Equal("Screw M8", doc2.PartName)
+            Dim vals As New TVals
+            Assert.True(DBProp.ReadDocProps(doc.ID, vals, False))
+            Assert.Equal("M8", vals(prop.ID).StrVal)
+
+            Dim proj As New TProj With {.GUID = Guid.NewGuid().ToString("N"), .Name = "Gearbox"}
+            DBProj.AddProject(proj)
+            DBDoc.addDocProj(doc.ID, proj.Id_prj)
+            Assert.True(DBProj.IsDocInProject(doc.ID, proj.Id_prj))
+            Dim proj2 As New TProj
+            Assert.True(DBProj.ReadProjectByGUID(proj.GUID, proj2))
+            Assert.Equal(proj.Id_prj, proj2.Id_prj)
+            Assert.Equal("Gearbox", proj2.Name)
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A value filter finds the documents with the value, and the pager reads them one a page.
+    ''' </summary>
+    <Fact>
+    Public Sub FilterFindsDocumentsPageByPage()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim prop As I_Property = New TProp With {.Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(prop)
+            For Each v As String In {"M8", "M10", "M8"}
+                Dim d As New TDoc With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
+                DBDoc.WriteDoc(d)
+                DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = prop.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = v}, 0)
+            Next
+            Dim term As New DNFFilterTerm(New CatListID)
+            term.Add(New FilterClause(prop.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
+            Dim f As New DBFilter With {.ValFilter = New DNFFilter}
+            f.ValFilter.Add(term)
+            Dim tmp As String = DBDoc.ProcessFilter(f)
+            Dim pager As New TPager
+            DBDoc.Loadpager(pager, tmp)
+            Assert.Equal(2, pager.Count)
+            Dim ids As New List(Of Integer)
+            For page As Integer = 0 To 1
+                pager.Data.Clear()
+                DBDoc.pg_LoadPage(pager, tmp, page, 1)
+                Dim d As TDoc = CType(pager.Data.Cast(Of I_Document).Single, TDoc)
+                Assert.Equal("M8", d.Props.GetValue(prop.ID).StrVal)
+                ids.Add(d.ID)
+            Next
+            Assert.Equal(2, ids.Distinct.Count)
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GuidsAreSetAndGotInTheGuidDatabase()
+        Const GuidDB As String = "xCP_localGUIDdb95"
+        Dim creator As New MySQLDBCreator
+        Dim errs As String = ""
+        If creator.GuidDBExists(Server) Then Drop(GuidDB)
+        Assert.True(creator.CreateGuiddb(Server, errs), errs)
+        Try
+            Using c As New GUIDS.mysqlguiddbclient(Server, GuidDB, "smap", "smap")
+                Dim g() As String = Enumerable.Range(0, 4).Select(Function(i) Guid.NewGuid().ToString("N")).ToArray
+                Dim idChar As Integer = c.SetChar("Length", English, g(1), UNIT_CLASS.uccDistance, PROP_CLASS.CUSTOM)
+                Dim idCat As Integer = c.SetCategory(New String() {g(1)}, "Fasteners\Bolts", English, g(0), 1)
+                Assert.Equal(g(0), c.GetCatGUID("Fasteners\Bolts", English))
+                Assert.Equal(g(1), c.GetCharGUID("Length", PROP_CLASS.CUSTOM, English, UNIT_CLASS.uccDistance))
+                Assert.Equal(idChar, c.GetCharID(g(1)))
+                Assert.Equal(New String() {g(1)}, c.GetCatChars(idCat))
+                Assert.Equal(g(2), c.GetPartGUID(c.SetPart(idCat, g(2))))
+                c.SetProp("Material", PROP_CLASS.CUSTOM, g(3))
+                Assert.Equal(g(3), c.GetPropGUID("Material", PROP_CLASS.CUSTOM))
+                c.SetDoc("/parts/bolt.par", g(2))
+                Assert.Equal(g(2), c.GetDocGUID("/parts/bolt.par"))
+            End Using
+        Finally
+            Drop(GuidDB)
+        End Try
+    End Sub
+End Class
