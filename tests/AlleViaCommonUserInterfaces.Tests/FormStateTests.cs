@@ -6,9 +6,6 @@ using AlleVia.Common.Persistence;
 using AlleVia.Common.UserInterfaces.Controls;
 using Xunit;
 
-// The tests share the per-user settings file and WinForms' message loop, so they run one at a time.
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 namespace AlleVia.Common.UserInterfaces.Tests
 {
 	public class FormStateTests

@@ -63,11 +63,9 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
             bo = SaveSetting(APP_THEME_COLOR_EMPTY, styleManager.ManagerColorTint.IsEmpty ? "EMPTY" : "COLOR") || bo;
             bo = SaveSetting(APP_THEME, ((int)styleManager.ManagerStyle).ToString()) || bo;
             bo = SaveSetting(USER_INTERFACE_LANGUAGE_SETTINGS_KEY, language.ToString()) || bo;
-            // The settings stores are saved only when at least one key was reported as handled.
-            if(bo) {
-                SettingsManager.Roaming.Save();
-                SettingsManager.Local.Save();
-            }
+            // The settings stores are saved every time, since the keys no handler took were written to them.
+            SettingsManager.Roaming.Save();
+            SettingsManager.Local.Save();
         }
 
         public static void LoadStyleOptions(DevComponents.DotNetBar.StyleManager styleManager, System.Windows.Forms.Control.ControlCollection controls, out Language language) {
