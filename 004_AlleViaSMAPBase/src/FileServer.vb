@@ -469,7 +469,7 @@ Public Class FileServer
         Return mfm.GetWebPath(U(strPath))
     End Function
 
-    Public Shared Function GetCADPath(ByVal strPath As String, ByVal action As CAD_ACTION) As String
+    Public Shared Function GetCADPath(ByVal strPath As String, Optional ByVal action As CAD_ACTION = CAD_ACTION.NONE) As String
         Select Case action
             Case CAD_ACTION.CAD_Create, CAD_ACTION.CAD_ACTION_GENERATE, CAD_ACTION.CAD_ACTION_GENERATE_COUNT
                 Return GetLocalPath(strPath)

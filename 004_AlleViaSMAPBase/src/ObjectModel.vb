@@ -63,6 +63,8 @@ End Interface
 
 Public Interface I_DocEnumerable
     Inherits IEnumerable
+    Default ReadOnly Property Item(ByVal id As Integer) As I_Document
+    Default ReadOnly Property Item(ByVal Filepath As String) As I_Document
     Sub Add(ByVal value As I_Document)
     Function Contains(ByVal key As String) As Boolean
     Function getNew() As I_Document
@@ -90,8 +92,10 @@ End Interface
 
 #Region " Links "
 Public Interface I_LinkArray
+    Inherits IEnumerable
     Default ReadOnly Property Item(ByVal index As Integer) As I_Document
     Function Count() As Integer
+    Sub Add(ByVal value As I_Document)
     Sub Clear()
     Function getNew() As I_Document
 End Interface
@@ -202,6 +206,7 @@ Public Interface I_PropMan
     Function GetCustom(ByVal name As String) As String
     Sub SetCustom(ByVal name As String, ByVal value As String)
     Function GetPropDef(ByVal id_prop As Integer) As I_Property
+    Property Format() As String
     Sub Clear()
     Function GetEnumerator() As IEnumerator
 End Interface

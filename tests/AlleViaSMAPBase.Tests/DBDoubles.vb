@@ -243,6 +243,7 @@ Public Class TPropMan
     Public Function GetPropDef(ByVal id_prop As Integer) As I_Property Implements I_PropMan.GetPropDef
         Throw New NotSupportedException
     End Function
+    Public Property Format As String Implements I_PropMan.Format
     Public Sub Clear() Implements I_PropMan.Clear
         Vals.Vals.Clear()
     End Sub
