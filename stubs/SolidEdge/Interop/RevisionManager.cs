@@ -11,6 +11,9 @@ using SolidEdge.StandIn;
 
 namespace SolidEdge.RevisionManager.Interop
 {
+    /// <summary>The status a feature reports; the CAD check counts every other value as a failed feature.</summary>
+    public enum FeatureStatusConstants { rmFeatureStatusOK = 1216476310 }
+
     public interface IRMgrApp
     {
         object DisplayAlerts { get; set; }
