@@ -1,12 +1,14 @@
 // Stand-in for the contents of a Solid Edge document file: the stand-in keeps a document's property sets,
-// variables, attribute sets, occurrences and coordinate systems as XML in the file itself, so what one run
-// saves a later open (or the file-properties object) reads back. A file in another format opens empty.
+// variables, attribute sets, occurrences and coordinate systems as XML in one named stream of the file's
+// compound storage, beside the file's other streams (such as the parts data), so what one run saves a later
+// open (or the file-properties object) reads back. A file without that stream opens empty.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Xml;
 using System.Xml.Serialization;
+using OpenMcdf;
 
 namespace SolidEdge.StandIn
 {
@@ -27,7 +29,11 @@ namespace SolidEdge.StandIn
         public int Status;
         public int CreationLocale = CultureInfo.CurrentCulture.LCID;
 
+        private const string StreamName = "StandInDocument";
         private static readonly XmlSerializer serializer = new XmlSerializer(typeof(DocumentFile));
+
+        /// <summary>The file the document was read from; saving it elsewhere copies that file's other streams along.</summary>
+        [XmlIgnore] public string Source;
 
         internal static DocumentFile Load(string path)
         {
@@ -36,11 +42,13 @@ namespace SolidEdge.StandIn
             if (!File.Exists(local)) throw new FileNotFoundException("File not found", path);
             try
             {
-                using (var r = XmlReader.Create(local)) data = (DocumentFile)serializer.Deserialize(r);
+                using (var root = RootStorage.OpenRead(local))
+                    if (root.ContainsEntry(StreamName))
+                        using (var s = root.OpenStream(StreamName)) data = (DocumentFile)serializer.Deserialize(s);
             }
-            catch (InvalidOperationException) { }
-            catch (XmlException) { }
+            catch (Exception) { }
             data = data ?? new DocumentFile();
+            data.Source = local;
             foreach (string name in StandardSets)
                 if (!data.PropertySets.Exists(s => s.Name == name)) data.PropertySets.Add(new PropSetData { Name = name });
             return data;
@@ -56,7 +64,23 @@ namespace SolidEdge.StandIn
         internal void Save(string path)
         {
             LastSavedVersion = Install.Version;
-            using (var w = XmlWriter.Create(LocalPath(path), new XmlWriterSettings { Indent = true })) serializer.Serialize(w, this);
+            string local = LocalPath(path);
+            if (Source != null && File.Exists(Source) && Path.GetFullPath(Source) != Path.GetFullPath(local)) File.Copy(Source, local, true);
+            byte[] xml;
+            using (var m = new MemoryStream())
+            {
+                serializer.Serialize(m, this);
+                xml = m.ToArray();
+            }
+            RootStorage root;
+            try { root = RootStorage.Open(local, FileMode.Open); }
+            catch (Exception) { root = RootStorage.Create(local); }
+            using (root)
+            {
+                if (root.ContainsEntry(StreamName)) root.Delete(StreamName);
+                using (var s = root.CreateStream(StreamName)) s.Write(xml, 0, xml.Length);
+            }
+            Source = local;
         }
 
         internal static string LocalPath(string path) { return path.Replace('\\', Path.DirectorySeparatorChar); }
@@ -67,7 +91,9 @@ namespace SolidEdge.StandIn
             {
                 serializer.Serialize(s, this);
                 s.Position = 0;
-                return (DocumentFile)serializer.Deserialize(s);
+                var copy = (DocumentFile)serializer.Deserialize(s);
+                copy.Source = Source;
+                return copy;
             }
         }
     }
