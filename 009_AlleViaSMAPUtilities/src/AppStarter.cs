@@ -188,7 +188,7 @@ namespace AlleVia.SMAP.Utilities
             }
 
             //Acquire Single instance...
-            if (!Utils.AcquireSingleInstance())
+            if (!Base.Utils.AcquireSingleInstance())
             {
                 return false;
             }
@@ -478,7 +478,6 @@ namespace AlleVia.SMAP.Utilities
                 catch (Exception e)
                 {
                     strMessage += e.Message + "\r\n";
-                    return false;
                 }
 
 
@@ -570,7 +569,7 @@ namespace AlleVia.SMAP.Utilities
                 m_lic = null;
             }
 
-            Utils.ReleaseSingleInstance();
+            Base.Utils.ReleaseSingleInstance();
         }
 
         #endregion

@@ -43,7 +43,7 @@ namespace AlleVia.SMAP.Utilities
 		public MultiEdit()
 		{
 			this.ps.SourceFileName = "MultiEdit.str";
-			this.ps.UseSetting = PropertyStorage.UseSettingEnum.CurrentUser;
+			this.ps.UseSetting = PropertyStorage.UseSettingEnum.None;
 			this.pea = new ProgressEventArgs(this.progress);
 
 			this.fEdit.AllowDocumentEdit += new DBDocument.DocumentCancelEventHandler(this.fEdit_AllowDocumentEdit);
@@ -214,7 +214,7 @@ namespace AlleVia.SMAP.Utilities
 			IEnumerable<int> selectedIDs = null;
 			if (selectedOnly)
 			{
-				selectedIDs = ((I_MultiSelect)viewer).SelectedIDs;
+				selectedIDs = viewer.SelectedIDs;
 			}
 			else
 			{
@@ -274,11 +274,9 @@ namespace AlleVia.SMAP.Utilities
 			{
 				PropDef pd = (PropDef)dePd.Value;
 				PropertyStorageSet.PropRow row = this.ps.GetPropRow(pd.ID);
-				// Relies on the custom property types forming one contiguous enum range.
 				// Non-custom rows leave the storage; hidden custom rows are removed and then
 				// re-added below.
-				if (pd.SmapType >= PROP_TYPE.CustomText
-					&& pd.SmapType <= PROP_TYPE.CustomMaterial)
+				if (pd.SmapType == PROP_CLASS.CUSTOM)
 				{
 					if (row != null
 						&& !row.Visible)

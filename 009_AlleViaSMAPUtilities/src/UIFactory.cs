@@ -57,7 +57,7 @@ namespace AlleVia.SMAP.Utilities
                 sProducts = sProducts.TrimEnd(", ".ToCharArray());
             }
 
-            string sVersion = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().CodeBase.Substring("file:///".Length)).FileVersion;
+            string sVersion = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly().Location).FileVersion;
 
             // SE branding uses its own dialog and receives none of the version, company or product
             // text built above.

@@ -64,6 +64,7 @@ namespace SolidEdge.Framework.Interop
         object Item(object Index);
         object Open(string Filename, object Flags = null);
         object Add(string ProgID, object TemplateDoc = null);
+        string TemplatePath { get; }
     }
 
     public interface SolidEdgeDocument
@@ -267,6 +268,8 @@ namespace SolidEdge.Framework.Interop
         void CheckOutDocumentsFromTeamCenterServerUsingKeyProperties(ref object Attributes, string ItemType, string RevID, bool OnlyDownload);
         void DeleteFilesFromCache(ref System.Array Files);
         void GetErrorMessages(ref object Messages, ref object Status, ref object All);
+        void DoesTeamCenterFileExists(string ItemID, string RevID, ref bool Exists);
+        void DoesTeamCenterFileExistsUsingKeyProperties(string ItemType, ref object Attributes, string RevID, ref bool Exists);
     }
 
     public interface ISEApplicationEvents { }

@@ -6,12 +6,10 @@ using AlleVia.Common;
 using AlleVia.Common.Streams;
 using System.Xml.Serialization;
 using AlleVia.SMAP.Tools;
-using AlleVia.SMAP.RepoClosedBundle;
 using LRS=AlleVia.Common.LRS;
 using AlleVia.SMAP.Base.Cad;
 using AlleVia.SMAP.GUIDS;
 using Microsoft.VisualBasic;
-using XcoreControls;
 
 namespace AlleVia.SMAP
 {
@@ -27,7 +25,7 @@ namespace AlleVia.SMAP
 
             foreach (Language destLang in destLangs)
             {
-                if (FixTranslations(si, LocalLRS.Lang, destLang, lm))
+                if (FixTranslations(si, srcLang, destLang, lm))
                     b = true;
             }
 

@@ -726,7 +726,7 @@ namespace AlleVia.SMAP.PartFinderLib
             {
                 editDoc = (DBDocument)((I_DocEnumerable)this.actDocViewer.DataSource.DataSource)[this.actDocViewer.SelectedID];
             }
-            if (this.partEd.Edit(editDoc, LicMode.partEditMode(editDoc), cat.ID <= 0 ? PART_TYPE.USER_PART : PART_TYPE.STANDARD_PART, "") == EDIT_RESULT.SAVED)
+            if (this.partEd.Edit(editDoc, LicMode.partEditMode(editDoc), PART_TYPE.ANY, "") >= EDIT_RESULT.VAL_CHANGE)
             {
                 this.RefreshDB();
             }

@@ -425,7 +425,7 @@ namespace AlleVia.SMAP.PartFinderLib
 			// overwrite.
 			return doc.StatusID == STATUS.STATUS_CONSTANT
 				? AlleVia.SMAP.PartEditor.EDIT_MODE.EDIT_NONE
-				: AlleVia.SMAP.PartEditor.EDIT_MODE.EDIT_CREATE | AlleVia.SMAP.PartEditor.EDIT_MODE.EDIT_OVER;
+				: AlleVia.SMAP.PartEditor.EDIT_MODE.EDIT_ALL;
 		}
 
 		/// <summary>

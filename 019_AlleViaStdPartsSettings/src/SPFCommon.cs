@@ -10,7 +10,6 @@ using AlleVia.SMAP.Base.DB.Executive;
 using AlleVia.SMAP.Document;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using DB = AlleVia.SMAP.Base.DB.Interface;
 using AlleVia.Common;
 
 namespace AlleVia.StdParts.Settings
@@ -198,6 +197,14 @@ namespace AlleVia.StdParts.Settings
 	public interface IDirty
 	{
 		bool IsDirty { get; }
+	}
+
+	/// <summary>
+	/// Runs the plugin's job from the command line, without a window.
+	/// </summary>
+	public interface ISilentMode
+	{
+		void Run(List<string> args);
 	}
 
 }

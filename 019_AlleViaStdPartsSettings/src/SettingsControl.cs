@@ -1,5 +1,4 @@
 using AlleVia.Common.UserInterfaces.Controls;
-using AlleVia.Document;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Base.DB;
@@ -151,6 +150,11 @@ namespace AlleVia.StdParts.Settings
             bool fillEmptyform = string.IsNullOrEmpty(txtSmapFolder.Text);
             SetControlsAccessibilityConfig(!fillEmptyform);
             NewDBButtonEnableDisable();
+            // Any change after loading leaves unsaved changes until SaveSettings.
+            foreach (Control c in new Control[] { txtSmapFolder, txtPartsFolder, txtWorkingFolder, txtWorkingDB, txtTCItemType, txtTCItemID, txtTCRevision, cmbPartName })
+                c.TextChanged += (s, a) => _dirty = true;
+            foreach (var c in new[] { chkReleaseGenerated, chkAddVersionToGenerated, chkCopyToWrkFolder, chkUseASMFolder })
+                c.CheckedChanged += (s, a) => _dirty = true;
             AlleVia.Common.UserInterfaces.Controls.HelpSettings hs = SMAP.Base.Settings.CreateHelpSettings(
                 "PMAdmin", "User_Interface.htm");
             helpProvider1.HelpNamespace = hs.ProviderNamespaceOffline;
@@ -890,21 +894,21 @@ namespace AlleVia.StdParts.Settings
         }
 
         /// <summary>
-        /// When the list call reports USERZERO, the user is asked for admin credentials, a profile
+        /// When the list call reports cannotconnect, the user is asked for admin credentials, a profile
         /// is created with them, and the list is read once more. Cancelling the dialog, or a
-        /// profile call that still reports USERZERO, returns the first result unchanged.
+        /// profile call that still reports cannotconnect, returns the first result unchanged.
         /// </summary>
         private async Task<System.Tuple<Base.DB.Executive.Defaultdbcreatorerr, DataTable>> GetDbDataTable_Async(string server, bool isLocalServer)
         {
             var result = await GetDBList2(server, isLocalServer);
             var err = result.Item1;
-            if (err == Base.DB.Executive.Defaultdbcreatorerr.USERZERO)
+            if (err == Base.DB.Executive.Defaultdbcreatorerr.cannotconnect)
             {
                 var c = RequestAdminCredentials();
                 if (c == null) return result;
 
                 err = CreateProfile(server, isLocalServer, c.Username, c.Password);
-                if (err == Base.DB.Executive.Defaultdbcreatorerr.USERZERO) return result;
+                if (err == Base.DB.Executive.Defaultdbcreatorerr.cannotconnect) return result;
                 result = await GetDBList2(server, isLocalServer); //Second try
             }
 
@@ -920,7 +924,7 @@ namespace AlleVia.StdParts.Settings
         {
             System.Tuple<Base.DB.Executive.Defaultdbcreatorerr, DataTable> r = GetDBList2(server, isLocalServer, adminUsername, adminPassword).Result;
 
-            if (r.Item1 == Base.DB.Executive.Defaultdbcreatorerr.USERZERO)
+            if (r.Item1 == Base.DB.Executive.Defaultdbcreatorerr.cannotconnect)
             {
                 string u;
                 string p;
@@ -938,7 +942,7 @@ namespace AlleVia.StdParts.Settings
                 }
                 
                 Base.DB.Executive.Defaultdbcreatorerr err = CreateProfile(server, isLocalServer, u, p);
-                if (err == Base.DB.Executive.Defaultdbcreatorerr.USERZERO) return new DataTable();
+                if (err == Base.DB.Executive.Defaultdbcreatorerr.cannotconnect) return new DataTable();
                 // The retry passes no credentials; only profile creation needs them.
                 r = GetDBList2(server, isLocalServer).Result; //Second try
             }
@@ -954,7 +958,7 @@ namespace AlleVia.StdParts.Settings
                 var err = result.Item1;
 
                 // This local shadows the field; the field changes only through SetServerConnected.
-                var serverConnected = err == Base.DB.Executive.Defaultdbcreatorerr.ANY_ERR_NONE;
+                var serverConnected = err == Base.DB.Executive.Defaultdbcreatorerr.noerror;
                 if (!serverConnected) 
                 {
                     SetServerConnected(false, err.ToString());
@@ -1077,9 +1081,7 @@ namespace AlleVia.StdParts.Settings
         private void CreateNewDB(string server, bool isServerLocal, string dbNameWithoutPrefix)
         {
             if (String.IsNullOrEmpty(dbNameWithoutPrefix)) return;
-            // DBExists checks against the _serverName and isServerLocal fields, not against the
-            // server and flag passed to this method.
-            if (DBExists(dbNameWithoutPrefix)) return;
+            if (DBExists(server, isServerLocal, dbNameWithoutPrefix)) return;
 
 
             string dbName = prefix + dbNameWithoutPrefix;
@@ -1186,9 +1188,9 @@ namespace AlleVia.StdParts.Settings
             }
         }
 
-        private bool DBExists(string dbName)
+        private bool DBExists(string server, bool isServerLocal, string dbName)
         {
-            return new Mssqldbcreator().DBExists(_serverName, isServerLocal, prefix + dbName);
+            return new Mssqldbcreator().DBExists(server, isServerLocal, prefix + dbName);
         }
 
         async private Task Connect_Async()
@@ -1350,6 +1352,7 @@ namespace AlleVia.StdParts.Settings
             {
                 string message = LocalLRS.GetStr("stdParts_serverInstanceNotFound", "#Local server instance not found");
                 MsgBox.Create().Show(this, message, FindForm().Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                return string.Empty;
             }
 
             serverName = availInstances[0].Item1;

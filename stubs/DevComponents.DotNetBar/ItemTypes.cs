@@ -78,6 +78,9 @@ namespace DevComponents.DotNetBar
         public int PaddingBottom { get { return Padding.Bottom; } set { Padding = new Padding(Padding.Left, Padding.Top, Padding.Right, value); } }
     }
 
+    public delegate void CheckBoxChangeEventHandler(object sender, CheckBoxChangeEventArgs e);
+    public class CheckBoxChangeEventArgs : EventArgs { }
+
     /// <summary>A check box (or radio button) item that keeps its state.</summary>
     public class CheckBoxItem : BaseItem
     {
@@ -89,7 +92,7 @@ namespace DevComponents.DotNetBar
         public CheckBoxItem(string sName) : this() { Name = sName; }
         public CheckBoxItem(string sName, string ItemText) : this() { Name = sName; Text = ItemText; }
 
-        public event EventHandler CheckedChanged;
+        public event CheckBoxChangeEventHandler CheckedChanged;
 
         public bool Checked
         {
@@ -102,7 +105,7 @@ namespace DevComponents.DotNetBar
                     foreach (BaseItem it in Parent.SubItems)
                         if (it != this && it is CheckBoxItem c && c.CheckBoxStyle == eCheckBoxStyle.RadioButton) c.Checked = false;
                 Invalidate();
-                CheckedChanged?.Invoke(this, EventArgs.Empty);
+                CheckedChanged?.Invoke(this, new CheckBoxChangeEventArgs());
             }
         }
         public eCheckBoxStyle CheckBoxStyle { get; set; }

@@ -205,7 +205,7 @@ namespace DevComponents.DotNetBar
     {
         private readonly List<ICommandSource> _sources = new List<ICommandSource>();
         private string _text;
-        private bool _enabled = true, _checked;
+        private bool _enabled = true, _checked, _visible = true;
         private Image _image;
 
         public Command() { }
@@ -217,6 +217,7 @@ namespace DevComponents.DotNetBar
         public string Text { get { return _text; } set { _text = value; SetValue("Text", value); } }
         public bool Enabled { get { return _enabled; } set { _enabled = value; SetValue("Enabled", value); } }
         public bool Checked { get { return _checked; } set { _checked = value; SetValue("Checked", value); } }
+        public bool Visible { get { return _visible; } set { _visible = value; SetValue("Visible", value); } }
         public Image Image { get { return _image; } set { _image = value; SetValue("Image", value); } }
         public object Parameter { get; set; }
         public string Name { get; set; }
@@ -234,6 +235,7 @@ namespace DevComponents.DotNetBar
             if (_text != null) SetValue(source, "Text", _text);
             if (_image != null) SetValue(source, "Image", _image);
             SetValue(source, "Enabled", _enabled);
+            if (!_visible) SetValue(source, "Visible", false);
         }
         public virtual void CommandSourceUnregistered(ICommandSource source) { _sources.Remove(source); }
 

@@ -1,7 +1,7 @@
 using System;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
-using AlleVia.SMAP.Base.DB.Administrative;
+using static AlleVia.SMAP.Base.DB.Administrative;
 using System.IO;
 using System.Reflection;
 using AlleVia.SMAP.Base.DB.Executive;
@@ -27,7 +27,7 @@ namespace AlleVia.SMAP.Controls
 		{			
 			InitializeComponent();
 			this.bpAcc.Fired += new ctrBrowsePath.FiredEventHandler(bpAcc_Fired);
-			flexDbs.Rows.MinSize = (int)(15 * Utils.GetScreenRatioY2());
+			flexDbs.Rows.MinSize = (int)(15 * AlleVia.SMAP.Base.Utils.GetScreenRatioY2());
 			lblPath.Text = LocalLRS.GetStr("strPath");
             //  Выравнивание для сближения таблиц в горизонтали
             lblDbs.Top = lblUGS.Top;
@@ -187,11 +187,11 @@ namespace AlleVia.SMAP.Controls
 				if(DBInfo.DBName != dbname)
 				{
 					DBInfo.SetNewDBInfo("",dbname,atyp,"appuser","<db-password>","","","",true,true);
-					DBInfo.UseNewDBInfo();
+					UseNewDBInfo();
 				}
 				else
 				{
-					DBInfo.TestConn();
+					TestConn();
 				}
 				
 			}

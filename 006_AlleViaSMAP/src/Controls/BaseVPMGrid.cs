@@ -7,9 +7,6 @@ using C1.Win.C1FlexGrid;
 using C1.Win.C1FlexGrid.Util;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
-using AlleVia.SMAP.Base.DBObjects;
-using AlleVia.SMAP.DB.Export;
-using AlleVia.SMAP.DB.Queries;
 using Utils = AlleVia.SMAP.Base.Controls.Utils;
 
 namespace AlleVia.SMAP.Controls

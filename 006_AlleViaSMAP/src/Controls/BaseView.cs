@@ -133,7 +133,7 @@ namespace AlleVia.SMAP.Controls
             ((System.ComponentModel.ISupportInitialize)(this)).BeginInit();
             this.psProps.DataSetName = "PropertyStorageSet";
             this.psProps.Locale = new System.Globalization.CultureInfo("");
-            this.psProps.UseSetting = AlleVia.SMAP.Document.PropertyStorage.UseSettingEnum.UserSetting;
+            this.psProps.UseSetting = AlleVia.SMAP.Document.PropertyStorage.UseSettingEnum.None;
             this.BorderStyle = C1.Win.C1FlexGrid.Util.BaseControls.BorderStyleEnum.FixedSingle;
             this.ColumnInfo = "0,0,0,0,0,90,Columns:";
             this.ExtendLastCol = true;
@@ -362,7 +362,7 @@ namespace AlleVia.SMAP.Controls
             stlRetStyle = stlNormalStyle;
             switch (eDocType)
             {
-                case DBDocument.PowerInformation.DocumentTypes.mdtPart:
+                case DBDocument.PowerInformation.DocumentTypes.Link:
                     if (bIsOrgLoaded)
                         if (bIsDivided)
                             stlRetStyle = stlDividedBoldStyle;
@@ -374,7 +374,7 @@ namespace AlleVia.SMAP.Controls
                         stlRetStyle = stlNormalStyle;
                     break;
 
-                case DBDocument.PowerInformation.DocumentTypes.mdtDrawing:
+                case DBDocument.PowerInformation.DocumentTypes.RefDraft:
                     if (bIsOrgLoaded)
                         if (bIsDivided)
                             stlRetStyle = stlDividedBoldDraftStyle;
@@ -386,7 +386,7 @@ namespace AlleVia.SMAP.Controls
                         stlRetStyle = stlDraftStyle;
                     break;
 
-                case DBDocument.PowerInformation.DocumentTypes.mdtConnection:
+                case DBDocument.PowerInformation.DocumentTypes.Connection:
                     if (bIsOrgLoaded)
                         if (bIsDivided)
                             stlRetStyle = stlDividedBoldConnectionStyle;
@@ -416,15 +416,15 @@ namespace AlleVia.SMAP.Controls
             stlRetStyle = stlOutOfDateStyle;
             switch (eDocType)
             {
-                case DBDocument.PowerInformation.DocumentTypes.mdtPart:
+                case DBDocument.PowerInformation.DocumentTypes.Link:
                     stlRetStyle = stlOutOfDateStyle;
                     break;
 
-                case DBDocument.PowerInformation.DocumentTypes.mdtDrawing:
+                case DBDocument.PowerInformation.DocumentTypes.RefDraft:
                     stlRetStyle = stlOutOfDateDraftStyle;
                     break;
 
-                case DBDocument.PowerInformation.DocumentTypes.mdtConnection:
+                case DBDocument.PowerInformation.DocumentTypes.Connection:
                     stlRetStyle = stlOutOfDateConnectionStyle;
                     break;
             }
@@ -646,7 +646,7 @@ namespace AlleVia.SMAP.Controls
         /// </summary>
         private void AddStyles()
         {
-            Utils.AddGridStyles(this);
+            AlleVia.SMAP.Base.Controls.Utils.AddGridStyles(this);
 
             stlNormalStyle = this.Styles.Add("NORMAL_STYLE");
             stlDraftStyle = this.Styles.Add("DRAFT");

@@ -6,13 +6,12 @@ using System.Data;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Document;
 using AlleVia.SMAP.Base.Controls;
-using AlleVia.SMAP.Document.repTable;
+using static AlleVia.SMAP.Document.repTable;
 using System.Collections.Generic;
 using System.Linq;
 using Microsoft.VisualBasic;
 using AlleVia.Common.Streams;
 using AlleVia.Common;
-using AlleVia.Common.SmapParts;
 using StringComparer = System.StringComparer;
 
 namespace AlleVia.SMAP.Controls

@@ -7,8 +7,6 @@ using C1.Win.C1FlexGrid;
 using C1.Win.C1FlexGrid.Util;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Document;
-using AlleVia.UserInterfaces;
-using AlleVia.UserInterfaces.C1FlexGridCommon;
 
 
 namespace AlleVia.SMAP.Controls

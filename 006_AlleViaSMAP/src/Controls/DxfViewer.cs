@@ -11,7 +11,6 @@ using WW.Cad.IO;
 using WW.Cad.Model;
 using WW.Cad.Model.Entities;
 using WW.Math;
-using WW.Text;
 using AlleVia.SMAP.Base;
 
 

@@ -622,7 +622,7 @@ namespace AlleVia.SMAP.Controls
 						value = erc.txtWhat.Text;
 				}
 				else
-					value = Utils.ReplaceString(val, erc.txtAction.Text, erc.txtWhat.Text, erc.ComparisonType);
+					value = AlleVia.SMAP.Base.Utils.ReplaceString(val, erc.txtAction.Text, erc.txtWhat.Text, erc.ComparisonType);
 			}
 		}
 
@@ -763,7 +763,7 @@ namespace AlleVia.SMAP.Controls
 			base.Init();
 
 			// Load characteristics
-			foreach (DictionaryEntry de in erc.TargetGrid.DataSource_NEW.DataSource)
+			foreach (DictionaryEntry de in (IEnumerable)erc.TargetGrid.DataSource_NEW.DataSource)
 			{
 				I_Document doc = (I_Document)de.Value;
 				// Only documents with ID_Cat of 0 or more get characteristics. Add throws on a

@@ -107,7 +107,7 @@ public class ExcelOptions : AlleVia.Common.UserInterfaces.Controls.ControlC
 			this.grbExcel.Font = new Font("Tahoma", 8.25f, FontStyle.Regular, global::System.Drawing.GraphicsUnit.Point, Convert.ToByte(238));
 			this.grbExcel.ForeColor = Color.Black;
 			this.grbExcel.Location = new Point(0, 0);
-			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.grbExcel, AlleVia.Common.LRSOption.R1);
+			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.grbExcel, AlleVia.Common.LRSOption.R);
 			this.grbExcel.Name = "grbExcel";
 			this.grbExcel.Size = new Size(308, 136);
 			this.grbExcel.TabIndex = 1;
@@ -121,7 +121,7 @@ public class ExcelOptions : AlleVia.Common.UserInterfaces.Controls.ControlC
             this.chkKillExcel.BackgroundStyle.CornerType = DevComponents.DotNetBar.eCornerType.Square;
 			this.chkKillExcel.Font = new Font("Tahoma", 8.25f, FontStyle.Regular, global::System.Drawing.GraphicsUnit.Point, Convert.ToByte(238));
 			this.chkKillExcel.Location = new Point(16, 104);
-			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.chkKillExcel, AlleVia.Common.LRSOption.R1);
+			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.chkKillExcel, AlleVia.Common.LRSOption.R);
 			this.chkKillExcel.Name = "chkKillExcel";
 			this.chkKillExcel.Size = new Size(101, 16);
 			this.chkKillExcel.Style = DevComponents.DotNetBar.eDotNetBarStyle.Office2007;
@@ -136,7 +136,7 @@ public class ExcelOptions : AlleVia.Common.UserInterfaces.Controls.ControlC
 			this.rdbExcelHidden.CheckBoxStyle = DevComponents.DotNetBar.eCheckBoxStyle.RadioButton;
 			this.rdbExcelHidden.Font = new Font("Tahoma", 8.25f, FontStyle.Regular, global::System.Drawing.GraphicsUnit.Point, Convert.ToByte(238));
 			this.rdbExcelHidden.Location = new Point(16, 76);
-			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.rdbExcelHidden, AlleVia.Common.LRSOption.R1);
+			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.rdbExcelHidden, AlleVia.Common.LRSOption.R);
 			this.rdbExcelHidden.Name = "rdbExcelHidden";
 			this.rdbExcelHidden.Size = new Size(120, 16);
 			this.rdbExcelHidden.Style = DevComponents.DotNetBar.eDotNetBarStyle.Office2007;
@@ -154,7 +154,7 @@ public class ExcelOptions : AlleVia.Common.UserInterfaces.Controls.ControlC
 			this.rdbExcelOperating.CheckValue = "Y";
 			this.rdbExcelOperating.Font = new Font("Tahoma", 8.25f, FontStyle.Regular, global::System.Drawing.GraphicsUnit.Point, Convert.ToByte(238));
 			this.rdbExcelOperating.Location = new Point(16, 52);
-			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.rdbExcelOperating, AlleVia.Common.LRSOption.R1);
+			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.rdbExcelOperating, AlleVia.Common.LRSOption.R);
 			this.rdbExcelOperating.Name = "rdbExcelOperating";
 			this.rdbExcelOperating.Size = new Size(156, 16);
 			this.rdbExcelOperating.Style = DevComponents.DotNetBar.eDotNetBarStyle.Office2007;
@@ -169,7 +169,7 @@ public class ExcelOptions : AlleVia.Common.UserInterfaces.Controls.ControlC
 			this.rdbExcelVisible.CheckBoxStyle = DevComponents.DotNetBar.eCheckBoxStyle.RadioButton;
 			this.rdbExcelVisible.Font = new Font("Tahoma", 8.25f, FontStyle.Regular, global::System.Drawing.GraphicsUnit.Point, Convert.ToByte(238));
 			this.rdbExcelVisible.Location = new Point(16, 28);
-			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.rdbExcelVisible, AlleVia.Common.LRSOption.R1);
+			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this.rdbExcelVisible, AlleVia.Common.LRSOption.R);
 			this.rdbExcelVisible.Name = "rdbExcelVisible";
 			this.rdbExcelVisible.Size = new Size(117, 16);
 			this.rdbExcelVisible.Style = DevComponents.DotNetBar.eDotNetBarStyle.Office2007;
@@ -181,7 +181,7 @@ public class ExcelOptions : AlleVia.Common.UserInterfaces.Controls.ControlC
 			System.Drawing.SizeF AutoScaleDimensions = new System.Drawing.SizeF(96f, 96f);
 			this.AutoScaleDimensions = AutoScaleDimensions;
 			this.Controls.Add(this.grbExcel);
-			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this, AlleVia.Common.LRSOption.R1);
+			this.langRes1.SetLRSable((global::System.ComponentModel.IComponent) this, AlleVia.Common.LRSOption.R);
 			this.Name = "ExcelOptions";
 			this.Size = new Size(308, 136);
 			((System.ComponentModel.ISupportInitialize)this.langRes1).EndInit();

@@ -1,4 +1,3 @@
-using AlleVia.Base.Common;
 using AlleVia.Common;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;

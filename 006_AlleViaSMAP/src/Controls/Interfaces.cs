@@ -96,4 +96,32 @@ namespace AlleVia.SMAP.Controls
 		object this[int index] { get; }
 		bool Contains(object value);
 	}
+
+	/// <summary>The data rows of a grid as a read-only list of their UserData, index 0 being the first row below the fixed ones.</summary>
+	public class FlexList : IReadList
+	{
+		protected readonly C1.Win.C1FlexGrid.C1FlexGrid grid;
+
+		public FlexList(C1.Win.C1FlexGrid.C1FlexGrid grid)
+		{
+			this.grid = grid;
+		}
+
+		public int Count => grid.Rows.Count - grid.Rows.Fixed;
+
+		public virtual object this[int index] => grid.Rows[grid.Rows.Fixed + index].UserData;
+
+		public virtual bool Contains(object value)
+		{
+			for (int i = 0; i < Count; i++)
+				if (Equals(this[i], value)) return true;
+			return false;
+		}
+
+		public IEnumerator GetEnumerator()
+		{
+			for (int i = 0; i < Count; i++)
+				yield return this[i];
+		}
+	}
 }

@@ -278,7 +278,7 @@ namespace AlleVia.SMAP.Controls
 				return;
 			}
 			Defaultdbcreatorerr Dberr = m_db.GetDBList(Server, ref tt, true, "", "", cbLocal.Checked);
-			if (Dberr == Defaultdbcreatorerr.Success)
+			if (Dberr == Defaultdbcreatorerr.noerror)
 			{
 				if (Dberr == Defaultdbcreatorerr.UnsupportedServer)
 				{
@@ -326,7 +326,7 @@ namespace AlleVia.SMAP.Controls
 			Defaultdbcreatorerr retValue = m_db.CreateProfile(Server, cbLocal.Checked, usr, pwd);
 
 			// Everything went well
-			if (retValue == Defaultdbcreatorerr.Success)
+			if (retValue == Defaultdbcreatorerr.noerror)
 			{
 				// A quiet refresh, so a listing failure after creating the profile shows in the
 				// grid, not a dialog.
@@ -392,7 +392,7 @@ namespace AlleVia.SMAP.Controls
 
 				DataTable tt = null;
 				m_db.CreateDB(Server, dlg.txtDBName.Text, ref errs, cbLocal.Checked);
-				if (m_db.GetDBList(Server, ref tt, true, "", "", cbLocal.Checked) == Defaultdbcreatorerr.Success)
+				if (m_db.GetDBList(Server, ref tt, true, "", "", cbLocal.Checked) == Defaultdbcreatorerr.noerror)
 				{
 					// The stored name carries the prefix while txtDB shows the bare one, e.g.
 					// "Demo" is stored as "xsmp95_Demo".
@@ -435,7 +435,7 @@ namespace AlleVia.SMAP.Controls
 				}
 				else
 				{
-					SetErrGrid(Defaultdbcreatorerr.Fatal);
+					SetErrGrid(Defaultdbcreatorerr.cannotcreatesmapdb);
 				}
 			}
 			return false;
@@ -447,7 +447,7 @@ namespace AlleVia.SMAP.Controls
 			Mssqldbcreator m_db = new Mssqldbcreator();
 			DataTable tt = null;
 			// Normal, oder keine Gui
-			if (m_db.GetDBList(Server, ref tt, true, "", "", cbLocal.Checked) == Defaultdbcreatorerr.Success)
+			if (m_db.GetDBList(Server, ref tt, true, "", "", cbLocal.Checked) == Defaultdbcreatorerr.noerror)
 			{
 				SetUpGridSQL(tt, cbLocal.Checked);
 				return true;
@@ -461,7 +461,7 @@ namespace AlleVia.SMAP.Controls
 			var result = m_db.Testdb(Server, cbLocal.Checked, aFullDbName);
 
 			// Only a database that tests fine is connected, using its name without the prefix.
-			if (result == eDBtestResult.eAOK)
+			if (result == eDBtestResult.Noerror)
 			{
 				var dbName = GetDBNameWithoutPrefix(aFullDbName);
 				m_db.ConnectDB(aserver, dbName, (I_PropArray)AlleVia.SMAP.Document.Cache.StdProperties, AlleVia.SMAP.Base.Settings.TargetPlatform, false, cbLocal.Checked);

@@ -7,12 +7,9 @@ using System.Xml.Serialization;
 
 using AlleVia.SMAP.Base;
 using AlleVia.Common;
-using AlleVia.UserInterfaces;
-using AlleVia.XCADUI.UserInterfaces;
 using AlleVia.SMAP.Base.Controls;
-using AlleVia.SMAP.Base.DB.Administrative;
+using static AlleVia.SMAP.Base.DB.Administrative;
 using AlleVia.SMAP.Base.DB.Executive;
-using DataHelper;
 
 namespace AlleVia.SMAP.Controls
 {
@@ -167,7 +164,7 @@ namespace AlleVia.SMAP.Controls
 				
 			DataTable dbs = null;
 			Defaultdbcreatorerr err =  dc.GetDBList(Server, ref dbs);
-			if( err == Defaultdbcreatorerr.DBCE_NoError )
+			if( err == Defaultdbcreatorerr.noerror )
 			{
                SetUpGridSQL(dbs,false);
 				tbNew.Enabled=true;
@@ -201,7 +198,7 @@ namespace AlleVia.SMAP.Controls
 		protected override bool CreateProfil(string usr, string pwd)
 		{
 			MySQLDBCreator dc = new MySQLDBCreator();
-			if(dc.Createprofil(Server, usr,pwd) == Defaultdbcreatorerr.DBCE_NoError)
+			if(dc.Createprofil(Server, usr,pwd) == Defaultdbcreatorerr.noerror)
 			{
 				// The refresh is quiet, so a list error marks the grid without a prompt.
 				GetList(false);
@@ -252,7 +249,7 @@ namespace AlleVia.SMAP.Controls
 				 
 				// The create result is not checked here. Success is judged by whether the list can
 				// be reread afterwards.
-				if ( mysqlCreator.GetDBList(Server, ref dbs) == Defaultdbcreatorerr.DBCE_NoError )
+				if ( mysqlCreator.GetDBList(Server, ref dbs) == Defaultdbcreatorerr.noerror )
 				{
 					// The stored name carries the prefix while the text box shows the bare name,
 					// e.g. "plant" becomes "xsmp95_plant".
@@ -278,7 +275,7 @@ namespace AlleVia.SMAP.Controls
 				}
 				else
 				{
-					this.SetErrGrid( Defaultdbcreatorerr.DBCE_DBCreateErr);
+					this.SetErrGrid( Defaultdbcreatorerr.cannotcreatesmapdb);
 				}
 			}
 			return false;
@@ -288,7 +285,7 @@ namespace AlleVia.SMAP.Controls
 			MySQLDBCreator dc = new MySQLDBCreator();
 
 			DataTable dbs = null;
-			if ( dc.GetDBList(Server, ref dbs)== Defaultdbcreatorerr.DBCE_NoError )
+			if ( dc.GetDBList(Server, ref dbs)== Defaultdbcreatorerr.noerror )
 			{
 				this.SetUpGridSQL(dbs,false);
 				return true;
@@ -298,7 +295,7 @@ namespace AlleVia.SMAP.Controls
 		
 		public override eDBtestResult TestDB(string aserver, string aName)
 		{
-			eDBtestResult rc = eDBtestResult.NoError;
+			eDBtestResult rc = eDBtestResult.Noerror;
 			MySQLDBCreator dc = new MySQLDBCreator();
 			rc = dc.Testdb(Server, false,aName);
 			return rc;

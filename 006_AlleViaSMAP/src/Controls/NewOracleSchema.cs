@@ -4,7 +4,6 @@ using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
-using DevComponents.DotNetBar.Schedule;
 
 namespace AlleVia.SMAP.Controls
 {

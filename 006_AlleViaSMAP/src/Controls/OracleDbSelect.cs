@@ -2,7 +2,7 @@ using System;
 using System.Windows.Forms;
 using System.Data;
 using AlleVia.SMAP.Base.Controls;
-using AlleVia.SMAP.Base.DB.Administrative;
+using static AlleVia.SMAP.Base.DB.Administrative;
 using AlleVia.SMAP.Base.DB.Executive;
 using static AlleVia.SMAP.Base.LocalLRS;
 
@@ -32,7 +32,7 @@ namespace AlleVia.SMAP.Controls
 
 		protected override void FillLangs()
 		{
-			string defaultLanguage;
+			AlleVia.Common.Language defaultLanguage;
 			Oracledbcreator creator = new Oracledbcreator();
 			var languages = creator.GetLanguagesORA(Server, Port, SID, DBName);
 			defaultLanguage = creator.GetDefaultLangORA(Server, Port, SID, DBName);
@@ -41,7 +41,7 @@ namespace AlleVia.SMAP.Controls
 
 		protected override void FillLangs(string _server, string _dbname)
 		{
-			string defaultLanguage;
+			AlleVia.Common.Language defaultLanguage;
 			Oracledbcreator creator = new Oracledbcreator();
 			var languages = creator.GetLanguagesORA(Server, Port, SID, DBName);
 			defaultLanguage = creator.GetDefaultLangORA(Server, Port, SID, DBName);
@@ -50,7 +50,7 @@ namespace AlleVia.SMAP.Controls
 
 		protected void FillLangsORA(string _server, string _port, string _sid, string _dbname)
 		{
-			string defaultLanguage;
+			AlleVia.Common.Language defaultLanguage;
 			Oracledbcreator creator = new Oracledbcreator();
 			var languages = creator.GetLanguagesORA(_server, _port, _sid, _dbname);
 			defaultLanguage = creator.GetDefaultLangORA(_server, _port, _sid, _dbname);
@@ -69,7 +69,7 @@ namespace AlleVia.SMAP.Controls
 			OraSmapTableSpace = default_tablespace;
 			// On failure, a quiet call shows the error in the grid; a verbose call first tries to
 			// prepare the server.
-			if (result == Defaultdbcreatorerr.NoERR)
+			if (result == Defaultdbcreatorerr.noerror)
 			{
 				if (result == Defaultdbcreatorerr.UnsupportedServer)
 				{
@@ -136,9 +136,9 @@ namespace AlleVia.SMAP.Controls
 				if (DBInfo.Server != aserver || DBInfo.DBName != dbname)
 				{
 					DBInfo.SetNewDBInfo(aserver, dbname, atyp, "", "DB_PASSWORD_PLACEHOLDER", port, sid, defaultTableSpace);
-					DBInfo.UseNewDBInfo();
+					UseNewDBInfo();
 				}
-				else DBInfo.TestConn();
+				else TestConn();
 			}
 			
 			m_dbtyp = atyp;
@@ -238,7 +238,7 @@ namespace AlleVia.SMAP.Controls
 				var default_ts_local = OraSmapTableSpace;
 				creator.CreateDB(Server, Port, SID, frm.txtDBName.Text, ref default_ts_local, ref ORA_error, domodel, lang, dept, des, sys);
 				OraSmapTableSpace = default_ts_local;
-				if (creator.GetDBList(Server, Port, SID, ref table) == Defaultdbcreatorerr.NoERR)
+				if (creator.GetDBList(Server, Port, SID, ref table) == Defaultdbcreatorerr.noerror)
 				{
 					// The stored schema name carries the "xsmp95_" prefix while the text box shows
 					// the bare name, e.g. "plant" is stored as "xsmp95_plant".
@@ -263,7 +263,7 @@ namespace AlleVia.SMAP.Controls
 					OnDatabaseChanged();
 					return true;
 				}
-				else SetErrGrid(Defaultdbcreatorerr.RawQueryErr);
+				else SetErrGrid(Defaultdbcreatorerr.cannotcreatesmapdb);
 			}
 			return false;
 		}
@@ -272,7 +272,7 @@ namespace AlleVia.SMAP.Controls
 		{
 			Oracledbcreator creator = new Oracledbcreator();
 			System.Data.DataTable table = null;
-			if (creator.GetDBList(Server, Port, SID, ref table) == Defaultdbcreatorerr.NoERR)
+			if (creator.GetDBList(Server, Port, SID, ref table) == Defaultdbcreatorerr.noerror)
 			{
 				string ORA_error = "";
 				var default_tablespace = OraSmapTableSpace;
@@ -284,7 +284,7 @@ namespace AlleVia.SMAP.Controls
 			return false;
 		}
 
-		public override DBInfo.eDBtestResult TestDB(string aserver, string aName)
+		public override eDBtestResult TestDB(string aserver, string aName)
 		{
 			Oracledbcreator OracleCreator = new Oracledbcreator();
 			return OracleCreator.TestdbORA(Server, Port, SID, aName);

@@ -3,7 +3,6 @@ using System.Data;
 using System.Drawing;
 using System.Windows.Forms;
 using AlleVia.Common.UserInterfaces.Controls;
-using AlleVia.Common.Base;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;

@@ -12,7 +12,7 @@ using C1.Win.C1FlexGrid;
 
 namespace AlleVia.SMAP.Controls
 {
-	public class SQLdbselect : dbSelect
+	public abstract class SQLdbselect : dbSelect
 	{
 		protected LabelC lblServer;
 		protected TextBoxC txtServer;
@@ -272,7 +272,7 @@ namespace AlleVia.SMAP.Controls
 				Mssqldbcreator db = new Mssqldbcreator();
 				DataTable t = null;
 
-				if (!string.IsNullOrWhiteSpace(Server) && db.GetDBList(Server, ref t, false) == Defaultdbcreatorerr.OK)
+				if (!string.IsNullOrWhiteSpace(Server) && db.GetDBList(Server, ref t, false) == Defaultdbcreatorerr.noerror)
 				{
 					foreach (DataRow r in t.Rows)
 					{
@@ -442,7 +442,7 @@ namespace AlleVia.SMAP.Controls
 			else
 			{
 				fr.Dispose();
-				SetErrGrid(Defaultdbcreatorerr.Cancel);
+				SetErrGrid(Defaultdbcreatorerr.cannotconnect);
 				return false;
 			}
 			fr.Dispose();

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
 using AlleVia.Common.UserInterfaces.Controls;
-using AlleVia.Common.Base;
 
 
 

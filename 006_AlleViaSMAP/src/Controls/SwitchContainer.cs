@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Security.Permissions;
 using System.Windows.Forms;
-using AlleVia.SMAP.Controls.Base;
 
 namespace AlleVia.SMAP.Controls
 {

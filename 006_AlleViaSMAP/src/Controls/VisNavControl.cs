@@ -1,4 +1,3 @@
-using ExtendedLocalization;
 using System;
 using System.Collections;
 using System.ComponentModel;
@@ -6,7 +5,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using AlleVia.Common.UserInterfaces.Controls;
-using SMAP_common.Components.Controls.Localization;
 using DevComponents.DotNetBar.Controls;
 using AlleVia.SMAP.Document;
 using AlleVia.SMAP.Base;
@@ -14,7 +12,6 @@ using VisNavSet = AlleVia.SMAP.Document.VisNavSet;
 using Microsoft.VisualBasic;
 using AlleVia.SMAP.Base.DB;
 using AlleVia.SMAP.Controls.WinWrap;
-using AlleVia.Common.WinWrap;
 
 namespace AlleVia.SMAP.Controls
 {
@@ -368,7 +365,7 @@ namespace AlleVia.SMAP.Controls
 				CatDict cd = this.GetSourceCD() ;
 				if (cd == null || !cd.Contains(this.SelectedID)) { return BranchVer.Empty;}
 				I_Category cat = cd[this.SelectedID];
-				return new BranchVer(cat.Branch, cat.GUIDVer.Version, cat.GUIDCat);
+				return new BranchVer(cat.Branch, cat.GUIDVer.Version, cat.GUIDVer.GUID);
 			}
 		}
 		public bool ContainsID_NEW(int ID)

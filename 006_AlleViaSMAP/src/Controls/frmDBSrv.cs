@@ -235,7 +235,7 @@ namespace AlleVia.SMAP.Controls
 			this.Controls.Add(this.pnlMain);
 			this.Controls.Add(this.RibbonMainC1);
 			this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow;
-			this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.FormWithIcon;
+			this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.ToolForm;
 			this.langRes1.SetLRSable(this, Common.LRSOption.Text);
 			this.MaximizeBox = false;
 			this.MaximumSize = new System.Drawing.Size(800, 173);
@@ -267,7 +267,7 @@ namespace AlleVia.SMAP.Controls
 			{
 				try
 				{
-					DsServer1.Server.AddServerRow((dsServer.ServerRow)cmbServer.Items[i]);
+					DsServer1.Server.AddServerRow((string)cmbServer.Items[i]);
 				}
 				catch (System.Exception ex)
 				{

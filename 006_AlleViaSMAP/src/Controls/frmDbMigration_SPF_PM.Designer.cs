@@ -346,7 +346,7 @@ namespace AlleVia.SMAP.Controls
             this.Controls.Add(this.tblMain);
             this.Controls.Add(this.ribbonMainC1);
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow;
-            this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.Modal;
+            this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.ToolForm;
             this.langRes1.SetLRSable(this, AlleVia.Common.LRSOption.locked);
             this.MaximizeBox = false;
             this.MinimizeBox = false;

@@ -83,7 +83,7 @@ namespace AlleVia.SMAP.Controls
             if (!mssqlDbCreator.CreateDB(server, localdbName,ref tempdbName, islocal))
             {
                 var result = mssqlDbCreator.CreateProfile(server, islocal,user,password);
-                if (result != Defaultdbcreatorerr.SMAP_OK)
+                if (result != Defaultdbcreatorerr.noerror)
                     return false;
                 if (!mssqlDbCreator.CreateDB(server, localdbName,ref tempdbName, islocal))
                    return false;

@@ -206,7 +206,7 @@ namespace AlleVia.SMAP.Controls
             this.Controls.Add(this.absolutePanelC1);
             this.Controls.Add(this.ribbonMainC1);
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow;
-            this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.Cad;
+            this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.ToolFormResizable;
             this.langRes1.SetLRSable(this, AlleVia.Common.LRSOption.Yes);
             this.LRSable = AlleVia.Common.LRSOption.Yes;
             this.MinimumSize = new System.Drawing.Size(450, 120);

@@ -3,13 +3,10 @@ using System;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using System.Drawing;
-using AlleVia.Base;
-using AlleVia.Document;
 using coreControls = AlleVia.Common.UserInterfaces.Controls;
 using Database = AlleVia.SMAP.Base.DB;
 using AlleVia.SMAP.Base;
 using System.Diagnostics;
-using AlleVia.Streams;
 using GETCOMMON = AlleVia.SMAP.Base;
 using Application = System.Windows.Forms.Application;
 using Microsoft.VisualBasic;
@@ -247,7 +244,7 @@ namespace AlleVia.SMAP.Controls
             {
                 try
                 {
-                    this.DsServer1.Server.AddServerRow((dsServer.ServerRow)this.cmbServer.Items[i]);
+                    this.DsServer1.Server.AddServerRow((string)this.cmbServer.Items[i]);
                 }
                 catch (System.Exception) { }
             }

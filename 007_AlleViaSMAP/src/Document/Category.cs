@@ -25,7 +25,7 @@ namespace AlleVia.SMAP.Document
     /// after the variant and kept beside the file. Synchronize writes the category, its
     /// characteristics and their values, then the documents.
     /// </summary>
-    public class Category : STDDocArray, I_Category
+    public class Category : MultiCategory, I_Category
     {
         public delegate void Id_ChangedEventHandler(int old_id);
         public event Id_ChangedEventHandler Id_Changed;
@@ -37,8 +37,10 @@ namespace AlleVia.SMAP.Document
         protected int m_ID = -1;
         protected Language m_lang = LocalLRS.Lang;
         protected StringDictionary m_LangStr = new StringDictionary();
-        protected ValueList m_DefArray;
         protected SMAPInfo m_si;
+
+        /// <summary>Set by PFCOM while it registers a generated file.</summary>
+        public static bool PFComRegisterFileFlag;
 
         public bool CheckVersion { get; set; }
         public int WarningCount { get; protected set; }
@@ -113,17 +115,8 @@ namespace AlleVia.SMAP.Document
             DBCat.LoadCatDocProps(id_cat, this);
         }
 
-        public ValueList Defaults
-        {
-            get
-            {
-                if (m_DefArray == null)
-                    m_DefArray = new ValueList();
-                return m_DefArray;
-            }
-        }
-
-        public void DB_Load_Defaults()
+        /// <summary>The default values of this category's documents.</summary>
+        public new void DB_Load_Defaults()
         {
             Defaults.Clear();
             DBCat.LoadCatDefaults(ID, Defaults, this);

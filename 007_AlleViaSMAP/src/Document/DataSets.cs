@@ -291,4 +291,36 @@ namespace AlleVia.SMAP.Document
             public string FilePath { get => Get<string>("FilePath"); set => this["FilePath"] = value; }
         }
     }
+
+    /// <summary>The category branches bookmarked in the category tree.</summary>
+    public class CatBookmarkSet : DataSet
+    {
+        public readonly CatBmkDataTable CatBmk = new CatBmkDataTable();
+
+        public CatBookmarkSet()
+        {
+            DataSetName = "CatBookmarkSet";
+            Tables.Add(CatBmk);
+        }
+
+        public class CatBmkDataTable : TypedTable<CatBmkRow>
+        {
+            public CatBmkDataTable() : base("CatBmk", new[] { "UpPath" }, "UpPath", typeof(string))
+            {
+            }
+
+            public CatBmkRow AddCatBmkRow(string UpPath) => AddRow(UpPath);
+            public void RemoveCatBmkRow(CatBmkRow row) => Rows.Remove(row);
+            public CatBmkRow FindByUpPath(string UpPath) => Find(UpPath);
+        }
+
+        public class CatBmkRow : TypedRow
+        {
+            public CatBmkRow(DataRowBuilder builder) : base(builder)
+            {
+            }
+
+            public string UpPath { get => Get<string>("UpPath"); set => this["UpPath"] = value; }
+        }
+    }
 }

@@ -171,15 +171,17 @@ namespace AlleVia.Base
                     bCreated = false;
                 }
 
+                // The running instance is the one the CAD layer is connected to (Mono finds no
+                // running instance through GetObject).
                 try
                 {
-                    se_app = (Application)Microsoft.VisualBasic.Interaction.GetObject(null, "SolidEdge.Application");
+                    se_app = (Application)se.oUnicad.CADAppCOMObject;
                 }
                 catch (Exception ex2)
                 {
                     bCreated = true;
                     se.Connect(false);
-                    se_app = (Application)Microsoft.VisualBasic.Interaction.GetObject(null, "SolidEdge.Application");
+                    se_app = (Application)se.oUnicad.CADAppCOMObject;
                 }
             }
 

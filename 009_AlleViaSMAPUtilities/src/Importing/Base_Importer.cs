@@ -7,6 +7,7 @@ using AlleVia.SMAP.Base.DB;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;
 using AlleVia.Common.Streams;
+using Unicad = AlleVia.SMAP.Base.Unicad;
 
 namespace AlleVia.SMAP.Utilities.Importing
 {

@@ -13,6 +13,7 @@ using AlleVia.SMAP.Document;
 using AlleVia.SMAP.Utilities;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.GUIDS;
+using DB = AlleVia.SMAP.Base.DB;
 
 namespace AlleVia.SMAP.Utilities.Importing
 {
@@ -314,12 +315,12 @@ namespace AlleVia.SMAP.Utilities.Importing
         public static bool DAT_fileExists(string lnkPath)
         {
             //Standard files may be without DAT file, there is no need to check it
-            string filenameWoExt = FileServer.GetFileNameWithoutExtension(lnkPath).ToLower();
-            if (!filenameWoExt.StartsWith(strLNKPrefix.ToLower()))
+            string filenameWoExt = FileServer.GetFileNameWithoutExtension(lnkPath);
+            if (!filenameWoExt.StartsWith(strLNKPrefix, StringComparison.OrdinalIgnoreCase))
                 return true;
 
 
-            string[] DATF =  FileServer.GetFiles(FileServer.GetParentFolderName(lnkPath), (filenameWoExt + ".*").Replace(strLNKPrefix,strDATPrefix));
+            string[] DATF =  FileServer.GetFiles(FileServer.GetParentFolderName(lnkPath), strDATPrefix + filenameWoExt.Substring(strLNKPrefix.Length) + ".*");
             return DATF.Length > 0;
         }
 

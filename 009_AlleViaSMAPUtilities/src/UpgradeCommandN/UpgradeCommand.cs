@@ -81,7 +81,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
                     index2++;
                     index1++;
                 }
-                else if (comparison == -1)
+                else if (comparison < 0)
                 {
                     context.PartsByCategory.Delete.Add(i);
                     index1++;
@@ -150,7 +150,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
                     index2++;
                     index1++;
                 }
-                else if (comparison == -1)
+                else if (comparison < 0)
                 {
                     deletedParts.Add(i);
                     index1++;
@@ -199,7 +199,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
             return result;
         }
 
-        private List<SimplePart> LoadQuickDbParts(UpgradeCommandContext context)
+        protected virtual List<SimplePart> LoadQuickDbParts(UpgradeCommandContext context)
         {
             var result = new List<SimplePart>();
             var localDb = new LocalDb(context.MdfFilePath);
@@ -220,7 +220,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
             return result;
         }
 
-        private List<string> LoadQuickDbInvalidParts(UpgradeCommandContext context)
+        protected virtual List<string> LoadQuickDbInvalidParts(UpgradeCommandContext context)
         {
             try
             {
@@ -234,7 +234,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
             }
         }
 
-        private List<SimplePart> LoadAppPartsAll()
+        protected virtual List<SimplePart> LoadAppPartsAll()
         {
             var result = new List<SimplePart>();
             var sql = "select d.aguid as guid, d.version as version, c.aguid as guidCategory, d.status " +
@@ -259,7 +259,7 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
             return result;
         }
 
-        private List<SimplePart> LoadAppPartsByCategory(UpgradeCommandContext context)
+        protected virtual List<SimplePart> LoadAppPartsByCategory(UpgradeCommandContext context)
         {
             var result = new List<SimplePart>();
             var ids = string.Join(",", context.CategoryIdList);
@@ -343,14 +343,14 @@ namespace AlleVia.SMAP.Utilities.UpgradeCommandN
                         : context.PartsByCategory.UpdateNotGenerated;
                     break;
                 case UpgradeCommandContext.EUpgradeType.Synchronize:
-                    partsToUpgrade = context.PartsByCategory.Add;
+                    partsToUpgrade = new List<SimplePart>(context.PartsByCategory.Add);
                     var parts = context.UpdateGeneratedParts
                         ? context.PartsByCategory.Update
                         : context.PartsByCategory.UpdateNotGenerated;
                     partsToUpgrade.AddRange(parts);
                     break;
                 case UpgradeCommandContext.EUpgradeType.AddAndUpdate:
-                    partsToUpgrade = context.AddPartList;
+                    partsToUpgrade = new List<SimplePart>(context.AddPartList);
                     var updateOnlyParts = context.UpdateGeneratedParts
                         ? context.UpdatePartList
                         : context.UpdatePartListNotGenerated;

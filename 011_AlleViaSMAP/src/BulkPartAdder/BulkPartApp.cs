@@ -4,11 +4,8 @@ using Win = System.Windows.Forms;
 
 using AlleVia.Common;
 using AlleVia.SMAP;
-using AlleVia.SMAP.Data;
-using AlleVia.SMAP.Schema;
 using AlleVia.SMAP.Document;
 using AlleVia.SMAP.Base;
-using AlleVia.SMAP.Base.TraceEvent;
 
 
 namespace AlleVia.SMAP.BulkPartAdder

@@ -153,7 +153,7 @@ public class EditPartGrid : C1FlexGrid, I_SingleLangConsumer
 			if (BulkPartApp.EditMode && c.Name == "strFileName") c.AllowEditing = false;
 		}
 		// Create combo list for mapping row
-		if (Report.Mapping > InputMappingType.NoMapping)
+		if (Report.Mapping > InputMappingType.None)
 		{
 			// The first entry is the no-mapping text, then every input column but idVar, each
 			// ending in '|'.
@@ -206,14 +206,14 @@ public class EditPartGrid : C1FlexGrid, I_SingleLangConsumer
 			}
 			ValidateFilenames();
 		}
-		if (Report.Mapping > InputMappingType.NoMapping)
+		if (Report.Mapping > InputMappingType.None)
 			if (Rows.Count > 1) Rows[1].Style = Styles["input"];
 		OnResize(new EventArgs());
 	}	// EN: UpdateView
 
 	protected override int DrawCell(PaintEventArgs e, int row, int col)
 	{
-		if ((Report != null) && (Report.Mapping > InputMappingType.NoMapping) && (row == 1))
+		if ((Report != null) && (Report.Mapping > InputMappingType.None) && (row == 1))
 		{
 			// While set, Invalidate calls are ignored, so restyling the mapping row during
 			// painting does not queue another repaint.

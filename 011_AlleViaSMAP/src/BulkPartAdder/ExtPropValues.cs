@@ -7,8 +7,6 @@ using System.Windows.Forms;
 
 using AlleVia.Common;
 using AlleVia.Common.UserInterfaces.Controls;
-using AlleVia.Common.Utilities;
-using AlleVia.Reports.DataSource;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.Common.Streams;
@@ -30,7 +28,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             fxgProps.RowColChange += new System.EventHandler(fxgProps_RowColChange);
             try
             {
-                fxgProps.AddGridStyles();
+                Base.Controls.Utils.AddGridStyles(fxgProps);
             }
             catch (Exception ex)
             {
@@ -217,7 +215,7 @@ namespace AlleVia.SMAP.BulkPartAdder
         private int idpval = -1;
         private int materialIDProp = -1;
         private readonly string sMaterialCombo;
-        private ComboC materialCombo;
+        private ComboBox materialCombo;
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden), Browsable(false)]
         public virtual SingleLangEditReport Report

@@ -19,7 +19,7 @@ using AlleVia.SMAP.Base;
 using C1.Win.C1FlexGrid;
 using static AlleVia.SMAP.Base.Cad.CADClient;
 using static AlleVia.SMAP.Base.Cad.CadServer;
-using AlleVia.SMAP.Base.FileServer;
+using static AlleVia.SMAP.Base.FileServer;
 using System.Runtime.CompilerServices;
 
 namespace AlleVia.SMAP.BulkPartAdder
@@ -28,6 +28,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 	{
 			public enum FAM_STATUS
 			{
+				UNTESTED = -2,
 				NO_CHECKED = -1,
 				NOT_UPTODATE = 0,
 				OK = 1
@@ -364,6 +365,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			{
 				get
 				{
+					if (fi == null) return FAM_STATUS.UNTESTED;
 					bool bSuccess = false;
 					for (int m = 0; m <= (fi.Members.Length) - 1; m++)
 					{
@@ -372,7 +374,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 						if (bChecked)
 						{
 							bSuccess = true;
-							if (fi.Members[m].Status != FamilyInfo.FamilyMemberStatusConstants.fmsUpToDate)
+							if (fi.Members[m].Status != FamilyInfo.FamilyMemberStatusConstants.seStatusUpToDate)
 							{
 								return FAM_STATUS.NOT_UPTODATE;
 							}

@@ -1,15 +1,8 @@
 using AlleVia.Base;
-using AlleVia.BulkPartAdder;
 using AlleVia.Common;
 using AlleVia.Common.Streams;
 using AlleVia.Common.UserInterfaces.Controls;
 using AlleVia.SMAP.Base.Unicad;
-using AlleVia.SMAP.PartFactory.ExistingParts;
-using AlleVia.SMAP.PartFactory.Inventor;
-using AlleVia.SMAP.PartFactory.SolidWorks;
-using AlleVia.SMAP.PartFactory.SolidWorks.SelfPais.ContentCenter;
-using AlleVia.SMAP.ToolPool.BasePnpFormats;
-using AlleVia.SW.Application;
 using DevComponents.DotNetBar.Controls;
 using System.ComponentModel;
 using System.Diagnostics;

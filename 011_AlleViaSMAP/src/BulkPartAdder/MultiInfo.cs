@@ -632,9 +632,9 @@ namespace AlleVia.SMAP.BulkPartAdder
 			originalCatCharGuids = new StringCollection();
 			for (var i = 0; i <= pidl.Count - 1; i++)
 			{
-				var p = (I_SMAPProperty) DBCache.CatProp[cat.ID, pidl[i]];
+				var p = (I_SMAPProperty) DBCache.CatProp[cat.ID, (int)pidl[i]];
 				originalCatCharGuids.Add(p.GUIDProp);
-				DB.DBProp.AddPropLangNames(p);
+				Base.DB.DBProp.AddPropLangNames(p);
 				// Ids come from the current row count, so they match positions only while no
 				// PropDef row has been deleted.
 				var pd = PropDef.AddPropDefRow(GetNewPropID(), (int) p.SmapType, UnitMan.UnitClassToString(p.UnitClass), UnitMan.UnitToString(p.UnitClass, p.Unit), p.Variable, "", p.GUIDProp, "", (int) p.Flags, true, 0, false);
@@ -675,7 +675,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				originalCatCharGuids = new StringCollection();
 				for (var i = 0; i <= pidl.Count - 1; i++)
 				{
-					var p = (I_SMAPProperty) DBCache.CatProp[id_cat, pidl[i]];
+					var p = (I_SMAPProperty) DBCache.CatProp[id_cat, (int)pidl[i]];
 					originalCatCharGuids.Add(p.GUIDProp);
 				}
 
@@ -1569,7 +1569,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 							{
 								// Numbering starts from the original base name each time, so the
 								// names go "x_1", "x_2" rather than "x_1_2".
-								tpl = FileServer.BuildPath(FileServer.GetParentFolderName(tpl), FileServer.GetFileNameWithoutExtension(nnoext) + "_" + c.ToString() + "." + FileServer.GetExtensionName(tpl));
+								tpl = FileServer.BuildPath(FileServer.GetParentFolderName(tpl), nnoext + "_" + c.ToString() + "." + FileServer.GetExtensionName(tpl));
 								c += 1;
 							}
 							FileServer.Copy(vd.strPath, tpl, true);
@@ -1593,10 +1593,10 @@ namespace AlleVia.SMAP.BulkPartAdder
 							}
 							try
 							{
-								var ssdfn = SolidEdge.GetSsd(vd.strPath);
+								var ssdfn = Base.Cad.SolidEdge.GetSsd(vd.strPath);
 								if (FileServer.FileExists(ssdfn))
 								{
-									var ssdfn_new = SolidEdge.GetSsd(tpl);
+									var ssdfn_new = Base.Cad.SolidEdge.GetSsd(tpl);
 									FileServer.Copy(ssdfn, ssdfn_new, true);
 								}
 							}
@@ -1668,10 +1668,6 @@ namespace AlleVia.SMAP.BulkPartAdder
         private static void GenerateInventorIPart(VarDefRow vdr, string npath)
         {
             InvUtilities.GenerateIPartMember(npath, vdr.strConfiguration);
-        }
-        private static void GenerateInventorCoordinateSystems(string displayName, string npath)
-        {
-            InvUtilities.GenerateCoordinateSystems(npath, displayName);
         }
         private string GetInventorPartFromContentCenter(VarDefRow vdr, ref string nfile)
         {
@@ -1765,10 +1761,10 @@ namespace AlleVia.SMAP.BulkPartAdder
 							}
 							try
 							{
-								var ssdfn = SolidEdge.GetSsd(spath);
+								var ssdfn = Base.Cad.SolidEdge.GetSsd(spath);
 								if (FileServer.FileExists(ssdfn))
 								{
-									var ssdfn_new = SolidEdge.GetSsd(dfp);
+									var ssdfn_new = Base.Cad.SolidEdge.GetSsd(dfp);
 									FileServer.Copy(ssdfn, ssdfn_new, true);
 								}
 							}
@@ -1897,10 +1893,10 @@ namespace AlleVia.SMAP.BulkPartAdder
 						}
 						try
 						{
-							var ssdfn = SolidEdge.GetSsd(spath);
+							var ssdfn = Base.Cad.SolidEdge.GetSsd(spath);
 							if (FileServer.FileExists(ssdfn))
 							{
-								var ssdfn_new = SolidEdge.GetSsd(newfp);
+								var ssdfn_new = Base.Cad.SolidEdge.GetSsd(newfp);
 								FileServer.Copy(ssdfn, ssdfn_new, true);
 								FileServer.CheckIn(ssdfn_new);
 							}

@@ -13,7 +13,6 @@ using AlleVia.Common;
 using AlleVia.SMAP.Base.Controls;
 using static AlleVia.SMAP.Base.FileServer;
 using static AlleVia.SMAP.Base.LogMan;
-using RSInterface;
 
 namespace AlleVia.SMAP.BulkPartAdder
 
@@ -644,7 +643,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                     sourceFilepath = er.DataSource.VarDef.FindByidVar(0).strPath;
                 }
 
-                System.Drawing.Bitmap bmp = Utils.ExtractPreview(sourceFilepath, 0, 0);
+                System.Drawing.Bitmap bmp = Base.Utils.ExtractPreview(sourceFilepath, 0, 0);
                 string s = FileServer.BuildPath(FileServer.GetTempDirectory(), "VisNavPreview.png");
 
                 // extraction from the first variant 

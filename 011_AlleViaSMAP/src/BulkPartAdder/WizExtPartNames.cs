@@ -1,17 +1,12 @@
 using System;
 using System.Collections.Generic;
 using DevComponents.DotNetBar.Controls;
-using AlleVia.Controls;
 using AlleVia.Common;
 using AlleVia.Common.UserInterfaces.Controls;
-using cts = AlleVia.SMAP.Base.Camt;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;
 using AlleVia.Common.Streams;
-using AlleVia.SMAP.Base.Properties;
-using AlleVia.Common.Win32;
-using AlleVia.Controls.Tree;
 using System.Text;
 using AlleVia.SMAP.Base.DB;
 using AlleVia.SMAP.GUIDS;
@@ -118,7 +113,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                     case STREAM_TYPE.MULTI:
                         Source = current.ms[stdDoc.iVariant];
                         if (current.gs != null)
-                            Extensions.AddPropsTo(current.gs, currentPM, stdDoc.iVariant);
+                            Document.Extensions.AddPropsTo(current.gs, currentPM, stdDoc.iVariant);
                         break;
                     // Only single- and multi-stream files can be extended.
                     default:

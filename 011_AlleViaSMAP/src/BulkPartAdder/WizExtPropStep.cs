@@ -1,9 +1,7 @@
 using System;
-using DevComponents.DotNetBar.Controls;using AlleVia.Controls.Tree;
+using DevComponents.DotNetBar.Controls;
 using AlleVia.SMAP.Base;
-
-using cts = AlleVia.SMAP.Base.Camt;
-using ct = AlleVia.Controls.Tree;
+using AlleVia.Common.UserInterfaces.Controls;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;
 using AlleVia.SMAP.GUIDS;
@@ -74,7 +72,7 @@ namespace AlleVia.SMAP.BulkPartAdder
         public override bool OnBeforeLoad(System.Windows.Forms.Form parent)
         {
             // Sets a minimum dialog height of 500 units scaled to the screen.
-            int deltaY = System.Convert.ToInt32(500.0 * Utils.GetScreenRatioY());
+            int deltaY = System.Convert.ToInt32(500.0 * Base.Utils.GetScreenRatioY());
             if (parent.Height < deltaY)
                 parent.Height = deltaY;
             return base.OnBeforeLoad(parent);
@@ -176,7 +174,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             // PROPERTIES AND TECHNICAL ONES
             for (int i = 0; i <= plm.Count - 1; i++)
             {
-                I_SMAPProperty pr = DBCache.CatProp[Report.SourceCatID, plm[i]];
+                I_SMAPProperty pr = DBCache.CatProp[Report.SourceCatID, (int)plm[i]];
                 guidList.Add(pr.GUIDProp);
             }
 

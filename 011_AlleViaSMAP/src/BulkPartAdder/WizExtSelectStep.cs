@@ -1,15 +1,12 @@
 using System;
 using System.Collections;
 using DevComponents.DotNetBar.Controls;
-using AlleVia.Controls;
 using AlleVia.Common;
 using AlleVia.Common.UserInterfaces.Controls;
-using cts = AlleVia.SMAP.Base.Camt;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;
 using AlleVia.Common.Streams;
-using AlleVia.SMAP.Base.Properties;
 
 namespace AlleVia.SMAP.BulkPartAdder
 {
@@ -43,7 +40,7 @@ namespace AlleVia.SMAP.BulkPartAdder
         public override WizardStep GetPrevStep(StepHashTable sht)
         {
             // Going back returns to the method step of the active CAD system.
-            switch (Unicad.CADMaster.CADType)
+            switch (Base.Unicad.CADMaster.CADType)
             {
                 case CAD_TYPE.UCCT_SOLIDWORKS:
                     return sht[typeof(WizMethodSolidWorksStep)];
@@ -63,7 +60,7 @@ namespace AlleVia.SMAP.BulkPartAdder
         }
         public override bool OnBeforeLoad(System.Windows.Forms.Form parent)
         {
-            int deltaY = System.Convert.ToInt32(500.0 * Utils.GetScreenRatioY());
+            int deltaY = System.Convert.ToInt32(500.0 * Base.Utils.GetScreenRatioY());
             if (parent.Height < deltaY)
                 parent.Height = deltaY;
             return base.OnBeforeLoad(parent);

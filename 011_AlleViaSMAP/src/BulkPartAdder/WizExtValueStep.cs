@@ -1,19 +1,13 @@
 using System;
 using DevComponents.DotNetBar.Controls;
-using AlleVia.Controls;
 using AlleVia.Common;
 using AlleVia.Common.UserInterfaces.Controls;
-using cts = AlleVia.SMAP.Base.Camt;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Document;
 using AlleVia.Common.Streams;
-using AlleVia.SMAP.Base.Properties;
-using AlleVia.Common.Win32;
-using AlleVia.Controls.Tree;
 using System.Data;
 using System.Linq;
-using AlleVia.Common.Win32.Win32Wnd;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 

@@ -42,7 +42,7 @@ namespace AlleVia.SMAP.BulkPartAdder
         /// </summary>
         public override WizardStep GetNextStep(StepHashTable sht)
         {
-			if(Unicad.CADMaster.CADType ==CAD_TYPE.FEATURE)
+			if(Base.Unicad.CADMaster.CADType ==CAD_TYPE.FEATURE)
 				return sht[typeof(WizFeatureStep)];
 			else
 				return sht[typeof(WizCatPropStep)];
@@ -54,9 +54,9 @@ namespace AlleVia.SMAP.BulkPartAdder
         /// </summary>
         public override WizardStep GetPrevStep(StepHashTable sht)
         {
-            if (Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
+            if (Base.Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
                 return sht[typeof(WizMethodSolidWorksStep)];
-            else if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_INVENTOR)
+            else if (Base.Unicad.CADMaster.CADType == CAD_TYPE.CAD_INVENTOR)
                 return sht[typeof(WizMethodInventorStep)];
             else
 			    return sht[typeof(WizMethodStep)];

@@ -54,7 +54,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			{
 				// The step needs a form at least 510 units tall, scaled by the screen ratio; with
 				// a ratio of 1.5 this is 765.
-				int height = Convert.ToInt32(Utils.GetScreenRatioY()*510);
+				int height = Convert.ToInt32(Base.Utils.GetScreenRatioY()*510);
 
 				// The form only grows here, it is never shrunk, and any error in sizing is
 				// ignored.

@@ -45,7 +45,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		{
 			// The previous step depends on both the CAD system and the chosen input mapping; a
 			// mapping not listed falls through and returns null.
-			if (Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
+			if (Base.Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
 			{
 				switch (Report.Mapping)
 				{
@@ -57,7 +57,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 						return sht[typeof(WizManualStep)];
 				}
 			}
-			else if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_INVENTOR)
+			else if (Base.Unicad.CADMaster.CADType == CAD_TYPE.CAD_INVENTOR)
 			{
 				switch (Report.Mapping)
 				{
@@ -287,14 +287,14 @@ namespace AlleVia.SMAP.BulkPartAdder
 		public override WizardStep GetNextStep(StepHashTable sht)
 		{
 			// PSPICE Has no category step and categories will be defined by sections of the library
-			if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_PSPICE)
+			if (Base.Unicad.CADMaster.CADType == CAD_TYPE.CAD_PSPICE)
 				return sht[typeof(WizFeatureStep)];
 			else
 				return sht[typeof(WizCatPropStep)];
 		}
 		public override WizardStep GetPrevStep(StepHashTable sht)
 		{
-			switch (Unicad.CADMaster.CADType)
+			switch (Base.Unicad.CADMaster.CADType)
 			{
 				case CAD_TYPE.UCCT_SOLIDWORKS:
 					return sht[typeof(WizMethodSolidWorksStep)];

@@ -44,7 +44,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             // pbfAdd
             // 
             pbfAdd.Anchor = AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right;
-            pbfAdd.CounterColor = ctrProgressBarFlat.CounterColors.Lime;
+            pbfAdd.CounterColor = ctrProgressBarFlat.CounterColors.Standard;
             pbfAdd.Font = new Font("Tahoma", 8.25f, FontStyle.Regular, GraphicsUnit.Point, 238);
             pbfAdd.Location = new Point(19, 63);
             langRes1.SetLRSable(pbfAdd, LRSOption.Other);
@@ -52,7 +52,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             pbfAdd.Maximum = 100;
             pbfAdd.Minimum = 0;
             pbfAdd.Name = "pbfAdd";
-            pbfAdd.ProgressColor = ctrProgressBarFlat.ProgressColors.Lime;
+            pbfAdd.ProgressColor = ctrProgressBarFlat.ProgressColors.Green;
             pbfAdd.ProgressValue = 0;
             pbfAdd.ShowBorder = false;
             pbfAdd.ShowBorderOfCounter = false;

@@ -364,7 +364,7 @@ namespace AlleVia.SMAP.PartEditor
 			// 
 			// imlCat
 			// 
-			this.imlCat.ImageStream = ((System.Windows.Forms.ImageListStreamer)(resources.GetObject("imlCat.ImageStream")));
+			this.imlCat.Images.AddRange(new System.Drawing.Image[] { new System.Drawing.Bitmap(16, 16), new System.Drawing.Bitmap(16, 16), new System.Drawing.Bitmap(16, 16) });
 			this.langRes1.SetLRSable(this.imlCat, AlleVia.Common.LRSOption.True);
 			this.imlCat.TransparentColor = System.Drawing.Color.Transparent;
 			this.imlCat.Images.SetKeyName(0, "Category.ico");
@@ -580,7 +580,7 @@ namespace AlleVia.SMAP.PartEditor
 			this.Controls.Add(this.pnlMain);
 			this.Controls.Add(this.RibbonMainC1);
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow;
-            this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.Category;
+            this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.ToolFormResizable;
 			this.hlpCat.SetHelpKeyword(this, "Categorizing.htm");
 			this.hlpCat.SetHelpNavigator(this, System.Windows.Forms.HelpNavigator.Topic);
 			this.Icon = ((System.Drawing.Icon)(resources.GetObject("$this.Icon")));

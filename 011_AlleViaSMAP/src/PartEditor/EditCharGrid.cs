@@ -255,9 +255,9 @@ namespace AlleVia.SMAP.PartEditor
 					else
 						mat["strValue"] = cr.strValueVariable;
 					if (matLib == null)
-						addProp("MaterialLib", Materials.GetMaterialLibraryNameByMaterialName(cr.strValueVariable));
+						addProp("MaterialLib", AlleVia.Common.Streams.Materials.GetMaterialLibraryNameByMaterialName(cr.strValueVariable));
 					else
-						matLib["strValue"] = Materials.GetMaterialLibraryNameByMaterialName(cr.strValueVariable);
+						matLib["strValue"] = AlleVia.Common.Streams.Materials.GetMaterialLibraryNameByMaterialName(cr.strValueVariable);
 
 				}
 			}
@@ -451,7 +451,7 @@ namespace AlleVia.SMAP.PartEditor
 							}
 							else if ((Convert.ToString(Rows[e.Row]["strName"]) == AlleVia.SMAP.Base.LocalLRS.GetMulStr("strMaterial", er.cats.LoadedLang)))
 							{
-								Cols[e.Col].Editor = Materials.GetMaterialsCombo(this);
+								Cols[e.Col].Editor = AlleVia.Common.Streams.Materials.GetMaterialsCombo(this);
 								// The materials combo is used only for the material row; other
 								// rows get the plain editor back.
 								Select(e.Row, e.Col);

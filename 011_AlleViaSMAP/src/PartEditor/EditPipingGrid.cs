@@ -1,7 +1,6 @@
 using System.ComponentModel;
 using System.Diagnostics;
 
-using AlleVia.Common.Cad;
 using AlleVia.Common.Streams;
 using C1.Win.C1FlexGrid;
 using Microsoft.VisualBasic;

@@ -377,7 +377,7 @@ namespace AlleVia.SMAP.PartEditor
             // The upload happens whether or not the individual writes above failed, because each
             // of those failures is only logged.
             AlleVia.SMAP.Base.FileServer.UploadAfterEdit(strFile, false, false);
-            if (em < EDIT_MODE.NEW_CAT) return EDIT_RESULT.VAL_CHANGE;
+            if (em < EDIT_MODE.EDIT_ALL) return EDIT_RESULT.VAL_CHANGE;
             return EDIT_RESULT.NEW_CAT;
         }
 
@@ -598,7 +598,7 @@ namespace AlleVia.SMAP.PartEditor
             for (int i = 0; i <= iANYProps.Count - 1; i++)
             {
                 AlleVia.SMAP.Base.I_SMAPProperty iANYProp =
-                    Document.DBCache.CatProp[CATALOG_ID, iANYProps[i]];
+                    Document.DBCache.CatProp[CATALOG_ID, (int)iANYProps[i]];
                 AddChar(iANYProp);
             }
             //import old_value
@@ -989,7 +989,7 @@ namespace AlleVia.SMAP.PartEditor
             }
         }
 
-        public void SetMode(EDIT_MODE nem, AlleVia.Common.PART_TYPE pt)
+        public void SetMode(EDIT_MODE nem, PART_TYPE pt)
         {
             em = nem;
             foreach (I_EditControl iec in colEditControls)
@@ -1022,7 +1022,7 @@ namespace AlleVia.SMAP.PartEditor
 
         }
 
-        public bool Validate(AlleVia.Common.PART_TYPE pt, AlleVia.SMAP.Base.LogMan lm)
+        public bool Validate(PART_TYPE pt, AlleVia.SMAP.Base.LogMan lm)
         {
             bool bRet = false;
             bRet = true;

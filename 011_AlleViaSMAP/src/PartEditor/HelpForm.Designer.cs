@@ -92,7 +92,7 @@ namespace AlleVia.SMAP.PartEditor
 		this.Controls.Add(this.RibbonMainC1);
 		this.Font = new System.Drawing.Font("Tahoma", 8.25F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, (byte)0);
 		this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow;
-		this.FormType = Common.UserInterfaces.Controls.FormC.eFormType.ToolWindow;
+		this.FormType = Common.UserInterfaces.Controls.FormC.eFormType.ToolForm;
 		this.MaximizeBox = false;
 		this.Name = "HelpForm";
 		this.ShowIcon = false;

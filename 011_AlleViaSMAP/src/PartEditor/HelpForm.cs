@@ -24,7 +24,7 @@ namespace AlleVia.SMAP.PartEditor
 		{
 			// A picture at Annotations\T<partType>.png in the standard folder takes precedence
 			// over the built-in resource and gets a white background.
-			string f = SMAP.Base.FileServer.BuildPath(SMAP.Base.Settings.StandardFolder, "Annotations", "T" + partType + ".png");
+			string f = SMAP.Base.FileServer.BuildPath(SMAP.Base.FileServer.BuildPath(SMAP.Base.Settings.StandardFolder, "Annotations"), "T" + partType + ".png");
 			if (SMAP.Base.FileServer.FileExists(f))
 			{
 				pbox.Image = System.Drawing.Image.FromFile(f);

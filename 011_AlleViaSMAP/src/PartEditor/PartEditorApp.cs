@@ -81,7 +81,7 @@ namespace AlleVia.SMAP.PartEditor
                 // && binds looser than |, so all three protection checks run and any one of them
                 // triggers the prompt when em is above NONE. If the user confirms, the mode is
                 // lowered to EDIT_SMAP_NOCHAR.
-                if (em > EDIT_MODE.NONE && Base.FileServer.IsReadOnly(strPath) | Base.FileServer.IsLocked(strPath) | CADMaster.GetDocumentRWStatus(strPath) == DocumentStatus.READONLY)
+                if (em > EDIT_MODE.EDIT_NONE && Base.FileServer.IsReadOnly(strPath) | Base.FileServer.IsLocked(strPath) | CADMaster.GetDocumentRWStatus(strPath) == DocumentStatus.READONLY)
                 {
                     string strMsg = Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor", "peFileReadOnlyEdit", "#<peFileReadOnly>"];
                     strMsg += "\r\n\r\n" + Base.FileServer.GetDisplayPath(strPath) + "\r\n\r\n";
@@ -195,8 +195,6 @@ namespace AlleVia.SMAP.PartEditor
 
         public EDIT_RESULT Edit(AlleVia.SMAP.Document.DBDocument doc, EDIT_MODE em = EDIT_MODE.EDIT_ALL, PART_TYPE pt = PART_TYPE.ANY, string sLinkedFile="")
         {
-            string rg = "";
-            DataGuide.dg.AssignPropGUID("koko", PROP_CLASS.TABLE_PROPERTY, ref rg);
             if (doc == null)
                 return EDIT_RESULT.FAILED;
             try
@@ -224,8 +222,8 @@ namespace AlleVia.SMAP.PartEditor
                 else
                 {
                     // This relies on enum order: for MULTI_INVALID or GOOD documents, any mode
-                    // above EDIT_SMAP is capped at EDIT_SMAP_NOCHAR.
-                    if (em > EDIT_MODE.EDIT_SMAP && (doc.StatusID == STATUS.MULTI_INVALID || doc.StatusID == STATUS.GOOD))
+                    // above EDIT_SMAP_NOCHAR is capped at EDIT_SMAP_NOCHAR.
+                    if (em > EDIT_MODE.EDIT_SMAP_NOCHAR && (doc.StatusID == STATUS.MULTI_INVALID || doc.StatusID == STATUS.GOOD))
                     {
                         em = EDIT_MODE.EDIT_SMAP_NOCHAR;
                     }
@@ -238,7 +236,7 @@ namespace AlleVia.SMAP.PartEditor
                     {
                         rv = EDIT_RESULT.NEW_CAT;
                     }
-                    else if (em >= EDIT_MODE.EDIT_SMAP && rv == EDIT_RESULT.VAL_CHANGE && doc.ID_Cat < 0 && doc.StatusID != STATUS.NEW)
+                    else if (em >= EDIT_MODE.EDIT_SMAP_NOCHAR && rv == EDIT_RESULT.VAL_CHANGE && doc.ID_Cat < 0 && doc.StatusID != STATUS.NEW)
                     {
                         SMAPInfo s = new SMAPInfo();
                         if (s.HasStream(doc.FilePath))

@@ -5,7 +5,6 @@ using System.Drawing;
 using System.Diagnostics;
 using System.Windows.Forms;
 using C1.Win.C1FlexGrid;
-using AlleVia.Common.Base;
 using AlleVia.Common.Streams;
 using AlleVia.Common.Streams.Datasets;
 using AlleVia.Common.UserInterfaces;

@@ -26,6 +26,9 @@ namespace AlleVia.SMAP.PartEditor
     VAL_PIPING=256+128+2+1,
     VAL_FASTENER_SYSTEM=512+128+4+1,
     VAL_FRAME_PROFILE=1024+128+8+1,
+    SMAP_SW=2048+1,
+    SMAP_SWTABLE=4096+1,
+    SMAP_SW_ONEPART=8192+1,
     /// <summary>
     /// ANY is 15, the four base bits only, so it excludes the validated bits.
     /// </summary>

@@ -453,7 +453,7 @@ namespace AlleVia.SMAP.PartEditor
 			this.Controls.Add(this.pnlMain);
 			this.Controls.Add(this.RibbonMainC1);
 			this.FormBorderStyle = FormBorderStyle.SizableToolWindow;
-			this.FormType = FormC.eFormType.Dialog;
+			this.FormType = FormC.eFormType.ToolFormResizable;
 			this.hlpVisNav.SetHelpKeyword(this, "Visual_Navigation.htm");
 			this.hlpVisNav.SetHelpNavigator(this, HelpNavigator.Topic);
 			this.Icon = ((Icon)(resources.GetObject("$this.Icon")));

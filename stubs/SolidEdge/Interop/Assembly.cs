@@ -32,7 +32,7 @@ namespace SolidEdge.Assembly.Interop
             for (int i = 0; i < 16; i++) Matrix.SetValue(i % 5 == 0 ? 1.0 : 0.0, i);
         }
 
-        public void SeekWriteAccess(ref bool Locked) { Locked = ReadOnly; }
+        public void SeekWriteAccess(ref bool Locked) { Locked = !ReadOnly; }
 
         public void TransferOccurrences(ref Array Occurrences, object TargetAssembly) { throw new NotSupportedException("The Solid Edge stand-in does not restructure assemblies."); }
 

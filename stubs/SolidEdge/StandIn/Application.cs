@@ -1,19 +1,23 @@
 // Stand-in for the Solid Edge application object (ProgId "SolidEdge.Application"), implementing the Framework
 // library's Application interface (part 010): its documents, active document and window, and the settings the
-// project reads and sets. Each instance is a new, empty session; documents persist in their files.
+// project reads and sets, and its events (see Events.cs). Each instance is a new, empty session; documents
+// persist in their files.
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
+using System.Runtime.InteropServices.ComTypes;
 using SolidEdge.Framework.Interop;
 
 namespace SolidEdge.StandIn
 {
     [ProgId("SolidEdge.Application")]
-    public class SolidEdgeApplication : Application
+    public class SolidEdgeApplication : Application, IConnectionPointContainer
     {
         private readonly Dictionary<ApplicationGlobalConstants, object> globals = new Dictionary<ApplicationGlobalConstants, object>();
         private readonly Dictionary<string, bool> options = new Dictionary<string, bool>();
         private readonly SelectSetObject noSelection;
         private int documentNumber;
+        private const int PlacePartCommand = 57637;
+        internal readonly ConnectionPoints Events = new ConnectionPoints();
 
         public SolidEdgeApplication()
         {
@@ -65,8 +69,23 @@ namespace SolidEdge.StandIn
 
         public void Quit() { DocumentsObject.CloseAll(); }
 
-        /// <summary>The stand-in has no interactive commands: starting one does nothing.</summary>
-        public void StartCommand(SolidEdgeCommandConstants CommandID) { }
+        /// <summary>Commands run at once and report their end to the event sinks (AfterCommandRun). The only one
+        /// that does something is placing a part (57637): the file-UI sinks name the file (OnPlacePartUI), which is
+        /// placed in the active assembly.</summary>
+        public void StartCommand(SolidEdgeCommandConstants CommandID)
+        {
+            var asm = DocumentsObject.Active as SolidEdge.Assembly.Interop.AssemblyDocument;
+            if ((int)CommandID == PlacePartCommand && asm != null)
+            {
+                object[] ui = { null, null };
+                Events.Raise("OnPlacePartUI", ui);
+                if (!string.IsNullOrEmpty(ui[0] as string)) asm.Occurrences.AddByFilename((string)ui[0]);
+            }
+            Events.Raise("AfterCommandRun", (int)CommandID);
+        }
+
+        public void FindConnectionPoint(ref System.Guid riid, out IConnectionPoint ppCP) { Events.FindConnectionPoint(ref riid, out ppCP); }
+        public void EnumConnectionPoints(out IEnumConnectionPoints ppEnum) { Events.EnumConnectionPoints(out ppEnum); }
 
         public void SetOLEServerBusyTimeout(int Timeout) { }
         public void SetOLERequestPendingTimeout(int Timeout) { }

@@ -68,7 +68,8 @@ namespace SolidEdge.StandIn
 
         public void Activate() { App.DocumentsObject.Activate(this); }
 
-        public void SeekWriteAccess(out bool Locked) { Locked = ReadOnly; }
+        /// <summary>Locked tells whether write access was obtained: it is, unless the file is read-only.</summary>
+        public void SeekWriteAccess(out bool Locked) { Locked = !ReadOnly; }
     }
 
     public class SummaryInfoObject : SummaryInfo

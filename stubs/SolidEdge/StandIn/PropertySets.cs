@@ -17,19 +17,20 @@ namespace SolidEdge.StandIn
     public class PropertySetsObject : PropertySets, Properties
     {
         private readonly IDataOwner owner;
-        internal PropertySetsObject(IDataOwner owner) { this.owner = owner ?? (IDataOwner)this; }
+        private readonly int first;
+        internal PropertySetsObject(IDataOwner owner, int first = 1) { this.owner = owner ?? (IDataOwner)this; this.first = first; }
 
         public int Count { get { return owner.Data.PropertySets.Count; } }
         public object Parent { get { return owner; } }
 
-        /// <summary>1-based index or set name.</summary>
+        /// <summary>Index (1-based, 0-based for the file-properties object) or set name.</summary>
         public Properties Item(object Index)
         {
             PropSetData set = Index is string
                 ? owner.Data.PropertySets.FirstOrDefault(s => string.Equals(s.Name, (string)Index, StringComparison.OrdinalIgnoreCase))
-                : owner.Data.PropertySets.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
+                : owner.Data.PropertySets.ElementAtOrDefault(Convert.ToInt32(Index) - first);
             if (set == null) throw new COMException("No property set " + Index);
-            return new PropertiesObject(owner, set);
+            return new PropertiesObject(owner, set, first);
         }
 
         [IndexerName("Sets")]
@@ -48,17 +49,18 @@ namespace SolidEdge.StandIn
     {
         private readonly IDataOwner owner;
         private readonly PropSetData set;
-        internal PropertiesObject(IDataOwner owner, PropSetData set) { this.owner = owner; this.set = set; }
+        private readonly int first;
+        internal PropertiesObject(IDataOwner owner, PropSetData set, int first) { this.owner = owner; this.set = set; this.first = first; }
 
         public string Name { get { return set.Name; } }
         public int Count { get { return set.Properties.Count; } }
 
-        /// <summary>1-based index or property name; a missing one throws, as the program does.</summary>
+        /// <summary>Index (as the set's) or property name; a missing one throws, as the program does.</summary>
         public Property Item(object Index)
         {
             ValueData p = Index is string
                 ? set.Properties.FirstOrDefault(v => string.Equals(v.Name, (string)Index, StringComparison.OrdinalIgnoreCase))
-                : set.Properties.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
+                : set.Properties.ElementAtOrDefault(Convert.ToInt32(Index) - first);
             if (p == null) throw new COMException("No property " + Index);
             return new PropertyObject(set, p);
         }
@@ -99,14 +101,14 @@ namespace SolidEdge.StandIn
     }
 
     /// <summary>Stand-in for the file-properties object (ProgId "SolidEdge.FileProperties"): a file's property
-    /// sets without opening the document.</summary>
+    /// sets without opening the document. Its sets and properties count from 0.</summary>
     [ProgId("SolidEdge.FileProperties")]
     public class FileProperties : PropertySetsObject, IDataOwner
     {
         private string path;
         private DocumentFile data;
 
-        public FileProperties() : base(null) { }
+        public FileProperties() : base(null, 0) { }
 
         DocumentFile IDataOwner.Data { get { return data; } }
         void IDataOwner.SaveData() { data.Save(path); }

@@ -1008,7 +1008,7 @@ namespace AlleVia.SMAP.Base.Cad
                 // throws.
                 bOpenAction = true;
                 EventLog.Log("opening '" + sFileName + "'", EventLog.EventSource.CAD, System.Diagnostics.EventLogEntryType.Information, 1, 0);
-                cad.DocumentOpen(FileServer.GetCADPath(sFileName, FileServer.CAD_ACTION.CAD_Open));
+                cad.DocumentOpen(FileServer.GetCADPath(sFileName, FileServer.CAD_ACTION.CAD_Open), false, 0);
                 RemoveFromInPlace(sFileName);
             }
             finally
@@ -1027,11 +1027,11 @@ namespace AlleVia.SMAP.Base.Cad
                 {
                     // Fast open passes the mapped path, two newlines and the value 2 as a single
                     // string. The CAD wrapper receives this combined argument as the path.
-                    cad.DocumentOpen(FileServer.GetCADPath(sFileName, FileServer.CAD_ACTION.CAD_Open) + "\n" + "\n" + 2.ToString(), bSkipExtChecking);
+                    cad.DocumentOpen(FileServer.GetCADPath(sFileName, FileServer.CAD_ACTION.CAD_Open) + "\n" + "\n" + 2.ToString(), bSkipExtChecking, 0);
                 }
                 else
                 {
-                    cad.DocumentOpen(FileServer.GetCADPath(sFileName, FileServer.CAD_ACTION.CAD_Open), bSkipExtChecking);
+                    cad.DocumentOpen(FileServer.GetCADPath(sFileName, FileServer.CAD_ACTION.CAD_Open), bSkipExtChecking, 0);
                 }
                 RemoveFromInPlace(sFileName);
             }

@@ -6,10 +6,10 @@ using System.Globalization;
 using System.Resources;
 using System.Runtime.CompilerServices;
 
-namespace AlleVia.SMAP.Base.Controls
+namespace AlleVia.SMAP.Base
 {
     [GeneratedCode("System.Resources.Tools.StronglyTypedResourceBuilder", "15.0.0.0"), DebuggerNonUserCode(), CompilerGenerated()]
-    internal class Resources
+    public class Resources
     {
         private static ResourceManager resourceMan;
         private static CultureInfo resourceCulture;
@@ -19,7 +19,7 @@ namespace AlleVia.SMAP.Base.Controls
         }
 
         [EditorBrowsable(EditorBrowsableState.Advanced)]
-        internal static ResourceManager ResourceManager
+        public static ResourceManager ResourceManager
         {
             get
             {
@@ -30,7 +30,7 @@ namespace AlleVia.SMAP.Base.Controls
         }
 
         [EditorBrowsable(EditorBrowsableState.Advanced)]
-        internal static CultureInfo Culture
+        public static CultureInfo Culture
         {
             get
             {
@@ -42,7 +42,7 @@ namespace AlleVia.SMAP.Base.Controls
             }
         }
 
-        internal static Icon _16_CaseInsensitive
+        public static Icon _16_CaseInsensitive
         {
             get
             {
@@ -50,7 +50,7 @@ namespace AlleVia.SMAP.Base.Controls
             }
         }
 
-        internal static Icon _16_CaseSensitive
+        public static Icon _16_CaseSensitive
         {
             get
             {
@@ -58,7 +58,7 @@ namespace AlleVia.SMAP.Base.Controls
             }
         }
 
-        internal static Icon _16_Find
+        public static Icon _16_Find
         {
             get
             {
@@ -66,7 +66,7 @@ namespace AlleVia.SMAP.Base.Controls
             }
         }
 
-        internal static Icon _16_MatchNoWholeWord
+        public static Icon _16_MatchNoWholeWord
         {
             get
             {
@@ -74,7 +74,7 @@ namespace AlleVia.SMAP.Base.Controls
             }
         }
 
-        internal static Icon _16_MatchWholeWord
+        public static Icon _16_MatchWholeWord
         {
             get
             {
@@ -82,7 +82,31 @@ namespace AlleVia.SMAP.Base.Controls
             }
         }
 
-        internal static Bitmap Siemens_About_Background
+        public static Icon _16_Help
+        {
+            get
+            {
+                return (Icon)ResourceManager.GetObject("_16_Help", resourceCulture);
+            }
+        }
+
+        public static Icon _16_About
+        {
+            get
+            {
+                return (Icon)ResourceManager.GetObject("_16_About", resourceCulture);
+            }
+        }
+
+        public static Icon _16_Options
+        {
+            get
+            {
+                return (Icon)ResourceManager.GetObject("_16_Options", resourceCulture);
+            }
+        }
+
+        public static Bitmap Siemens_About_Background
         {
             get
             {

@@ -11,12 +11,10 @@ using System.Text;
 using System.Data;
 
 using AlleVia.Common.UserInterfaces.Controls;
-using AlleVia.Streams;
 using AlleVia.Common;
-using AlleVia.UserInterfaces;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Cad;
-using AlleVia.SMAP.Base.FileServer;
+using static AlleVia.SMAP.Base.FileServer;
 using static AlleVia.SMAP.Base.Cad.InvUtilities;
 using static AlleVia.SMAP.Base.Cad.CADClient;
 

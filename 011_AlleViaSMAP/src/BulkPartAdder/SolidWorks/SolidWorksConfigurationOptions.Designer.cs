@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Windows.Forms;
 using C1.Win.C1FlexGrid;
-using AlleVia.Common.Services;
 using AlleVia.Common.UserInterfaces.Controls;
 using AlleVia.SMAP.Base;
 

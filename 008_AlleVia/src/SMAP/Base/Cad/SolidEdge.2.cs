@@ -307,7 +307,7 @@ namespace AlleVia.SMAP.Base.Cad
                 }
                 // The managed path replaces the raw link only when that file exists. Otherwise the
                 // link is kept exactly as the CAD file stores it.
-                string mappedSLink = FileServer.GetManagedPath(sLink, blockUpLoad: false);
+                string mappedSLink = FileServer.GetManagedPath(sLink, false);
                 if (FileServer.FileExists(mappedSLink))
                 {
                     sLink = mappedSLink;

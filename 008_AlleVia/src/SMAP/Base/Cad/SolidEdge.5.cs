@@ -682,7 +682,7 @@ namespace AlleVia.SMAP.Base.Cad
                 }
             }
             else
-                base.DocumentOpen(sFileName, true);
+                base.DocumentOpen(sFileName, true, AssociatedAppIndex);
         }
 		#region Open document settings
 

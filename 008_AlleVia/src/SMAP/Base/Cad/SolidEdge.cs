@@ -194,7 +194,7 @@ namespace AlleVia.SMAP.Base.Cad
 		{
 			// Leaving an environment is treated as the point where the previously closing document
 			// is gone; a transition from no environment carries no pending close.
-			if (Environment != Unicad.UNICAD_ENVIRONMENTS.UNICAD_ENVIRONMENT_NONE)
+			if (Environment != Unicad.UNICAD_ENVIRONMENTS.UNICAD_ENVIRONMENT_nothings)
 			{
 				locOnAfterDocumentClose();
 			}

@@ -200,7 +200,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 case -1879909116:
                 case -1020639365:
                 case -768828720:
-                    return UNICAD_OBJECT_TYPE.uCOMPONENT;
+                    return UNICAD_OBJECT_TYPE.OCCURRENCE;
                 case -1871757644:
                 case -848873917:
                 case 462094706:
@@ -209,9 +209,9 @@ namespace AlleVia.SMAP.Base.Unicad
                 case 462094718:
                 case 462094722:
                 case 462094738:
-                    return UNICAD_OBJECT_TYPE.uFEATURE;
+                    return UNICAD_OBJECT_TYPE.FEATURE;
                 case 1189339109:
-                    return UNICAD_OBJECT_TYPE.uCOORDINATE_SYSTEM;
+                    return UNICAD_OBJECT_TYPE.UCOT_CS;
             }
             return UNICAD_OBJECT_TYPE.uNOTVALID;
         }
@@ -363,7 +363,7 @@ namespace AlleVia.SMAP.Base.Unicad
                         case UNICAD_OBJECT_TYPE.uDRAFT:
                             sARG_TYPE = "SolidEdge.DraftDocument";
                             break;
-                        case UNICAD_OBJECT_TYPE.uASSEMBLY:
+                        case UNICAD_OBJECT_TYPE.UOT_ASSEMBLY:
                             sARG_TYPE = "SolidEdge.AssemblyDocument";
                             break;
                         case UNICAD_OBJECT_TYPE.uPART_SHEETMETAL:
@@ -898,7 +898,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     {
                         case DocumentTypeConstants.igAssemblyDocument:
                         case DocumentTypeConstants.igSyncAssemblyDocument:
-                            return UNICAD_OBJECT_TYPE.uASSEMBLY;
+                            return UNICAD_OBJECT_TYPE.UOT_ASSEMBLY;
                         case DocumentTypeConstants.igPartDocument:
                         case DocumentTypeConstants.igSyncPartDocument:
                             return UNICAD_OBJECT_TYPE.uPART;
@@ -931,7 +931,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 switch (sQuickType)
                 {
                     case "ASM":
-                        return UNICAD_OBJECT_TYPE.uASSEMBLY;
+                        return UNICAD_OBJECT_TYPE.UOT_ASSEMBLY;
 
                     case "PAR":
                         return UNICAD_OBJECT_TYPE.uPART;

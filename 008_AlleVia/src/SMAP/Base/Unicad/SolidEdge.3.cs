@@ -303,7 +303,7 @@ namespace AlleVia.SMAP.Base.Unicad {
                         case UNICAD_ATTRIBUTE_TYPE.uadReal:
                             _AttrType = AttributeTypeConstants.seAttributeReal;
                             break;
-                        case UNICAD_ATTRIBUTE_TYPE.uadString:
+                        case UNICAD_ATTRIBUTE_TYPE.STRING_TYPE:
                             _AttrType = AttributeTypeConstants.seAttributeString;
                             break;
                     }
@@ -330,7 +330,7 @@ namespace AlleVia.SMAP.Base.Unicad {
                 // boolean.
                 case AttributeTypeConstants.igBooleanData:
                 case AttributeTypeConstants.seAttributeString:
-                    return UNICAD_ATTRIBUTE_TYPE.uadString;
+                    return UNICAD_ATTRIBUTE_TYPE.STRING_TYPE;
                 case AttributeTypeConstants.seAttributeReal:
                     return UNICAD_ATTRIBUTE_TYPE.uadReal;
                 case AttributeTypeConstants.seAttributeInteger:

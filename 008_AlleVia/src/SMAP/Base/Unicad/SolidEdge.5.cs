@@ -186,22 +186,22 @@ namespace AlleVia.SMAP.Base.Unicad
             try
             {
                 int iType = SEObjectFunctions.GetObjectType(oOcc);
-                // Only the type values listed here map to block kinds. Any other type, or an
-                // error, gives CAD_OCCTYPE_NONE.
+                // Only the type values listed here map to occurrence kinds. Any other type, or an
+                // error, gives uc_OCC_none.
                 switch (iType)
                 {
                     case -1879909117:
-                        return UNICAD_CAD_OCC_TYPE.CAD_OCCTYPE_CONTINUEBLOCK;
+                        return UNICAD_CAD_OCC_TYPE.UNICAD_OC_PART;
                     case -1879909116:
                     case -1020639365:
-                        return UNICAD_CAD_OCC_TYPE.CAD_OCCTYPE_SIMPLEBLOCK;
+                        return UNICAD_CAD_OCC_TYPE.UNICAD_OC_ASSEMBLY;
                     default:
-                        return UNICAD_CAD_OCC_TYPE.CAD_OCCTYPE_NONE;
+                        return UNICAD_CAD_OCC_TYPE.uc_OCC_none;
                 }
             }
             catch (Exception ex)
             {
-                return UNICAD_CAD_OCC_TYPE.CAD_OCCTYPE_NONE;
+                return UNICAD_CAD_OCC_TYPE.uc_OCC_none;
             }
         }
         public bool ASM_GetOccurrenceVisibility(object oOcc)

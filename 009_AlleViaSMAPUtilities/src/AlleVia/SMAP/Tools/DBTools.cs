@@ -107,12 +107,12 @@ namespace AlleVia.SMAP.Tools {
         /// <returns></returns>
         /// <remarks></remarks>
         [Obsolete("Function is based on SMAP6.0")]
-        public static bool GetSTDDocPropsByGuidVer(string Guid, string Version, string sPartName = "", string sPartFullFileName = "", string sCatPath = "") {
+        public static bool GetSTDDocPropsByGuidVer(string Guid, string Version, ref string sPartName, ref string sPartFullFileName, ref string sCatPath) {
             try {
                 if (!(locConnectToDB()))
                     throw new Exception();
 
-                return locGetSTDDocPropsByGuidVer(Guid, Version, sPartName, sPartFullFileName, sCatPath);
+                return locGetSTDDocPropsByGuidVer(Guid, Version, ref sPartName, ref sPartFullFileName, ref sCatPath);
             }
             catch (Exception) {
                 return false;
@@ -129,12 +129,12 @@ namespace AlleVia.SMAP.Tools {
         /// <returns></returns>
         /// <remarks></remarks>
         [Obsolete("Function is based on SMAP6.0")]
-        public static bool GetSTDDocPropsByGuidVer(Guid Guid, Version Version, string sPartName = "", string sPartFullFileName = "", string sCatPath = "") {
+        public static bool GetSTDDocPropsByGuidVer(Guid Guid, Version Version, ref string sPartName, ref string sPartFullFileName, ref string sCatPath) {
             try {
                 if (!(locConnectToDB()))
                     throw new Exception();
 
-                return locGetSTDDocPropsByGuidVer(Guid, Version, sPartName, sPartFullFileName, sCatPath);
+                return locGetSTDDocPropsByGuidVer(Guid, Version, ref sPartName, ref sPartFullFileName, ref sCatPath);
             }
             catch (Exception) {
                 return false;
@@ -150,12 +150,12 @@ namespace AlleVia.SMAP.Tools {
         /// <param name="sCatPath">OUTPUT category path</param>
         /// <returns></returns>
         /// <remarks></remarks>
-        public static string GetSTDCatSpecByGuidVer(string Guid, string Version, string sPartName = "", string sPartFullFileName = "", string sCatPath = "") {
+        public static string GetSTDCatSpecByGuidVer(string Guid, string Version, ref string sPartName, ref string sPartFullFileName, ref string sCatPath) {
             try {
                 if (!(locConnectToDB()))
                     throw new Exception();
 
-                return locGetSTDCatSpecByGuidVer(Guid, Version, sPartName, sPartFullFileName, sCatPath);
+                return locGetSTDCatSpecByGuidVer(Guid, Version, ref sPartName, ref sPartFullFileName, ref sCatPath);
             }
             catch (Exception) {
                 return "";
@@ -171,12 +171,12 @@ namespace AlleVia.SMAP.Tools {
         /// <param name="sCatPath">OUTPUT category path</param>
         /// <returns></returns>
         /// <remarks></remarks>
-        public static string GetSTDCatSpecByGuidVer(Guid Guid, Version Version, string sPartName = "", string sPartFullFileName = "", string sCatPath = "") {
+        public static string GetSTDCatSpecByGuidVer(Guid Guid, Version Version, ref string sPartName, ref string sPartFullFileName, ref string sCatPath) {
             try {
                 if (!(locConnectToDB()))
                     throw new Exception();
 
-                return locGetSTDCatSpecByGuidVer(Guid, Version, sPartName, sPartFullFileName, sCatPath);
+                return locGetSTDCatSpecByGuidVer(Guid, Version, ref sPartName, ref sPartFullFileName, ref sCatPath);
             }
             catch (Exception) {
                 return "";
@@ -456,7 +456,7 @@ namespace AlleVia.SMAP.Tools {
                         oCat.DB_Load(catID);
 
                         Base.DocDNFTerm docTerm = new Base.DocDNFTerm();
-                        docTerm.AddDocClause(Base.DOCATTRIB.DOC_CAT_ID, Base.Comparation.C_EQUAL, catID);
+                        docTerm.AddDocClause(Base.DOCATTRIB.ID_CAT, Base.Comparation.C_EQUAL, catID);
 
                         Base.DNFFilter vfilter = new Base.DNFFilter();
                         // All clauses go into one term, which is added to the value filter once.
@@ -557,7 +557,7 @@ namespace AlleVia.SMAP.Tools {
                         oCat.DB_Load(catID);
 
                         Base.DocDNFTerm docTerm = new Base.DocDNFTerm();
-                        docTerm.AddDocClause(Base.DOCATTRIB.DOC_CAT_ID, Base.Comparation.C_EQUAL, catID);
+                        docTerm.AddDocClause(Base.DOCATTRIB.ID_CAT, Base.Comparation.C_EQUAL, catID);
 
                         Base.DNFFilter vfilter = new Base.DNFFilter();
                         Base.DNFFilterTerm cTerm = new Base.DNFFilterTerm(new Base.CatListGUID());
@@ -735,7 +735,7 @@ namespace AlleVia.SMAP.Tools {
         /// <param name="Version">Standard Document Version</param>
         /// <returns></returns>
         /// <remarks></remarks>
-        protected static string locGetSTDCatSpecByGuidVer(object Guid, object Version, string sPartName = "", string sPartFullFileName = "", string sCatPath = "") {
+        protected static string locGetSTDCatSpecByGuidVer(object Guid, object Version, ref string sPartName, ref string sPartFullFileName, ref string sCatPath) {
             try {
                 Document.Category oCat = new Document.Category();
             Document.StdDocument oSTD = null;
@@ -766,7 +766,7 @@ namespace AlleVia.SMAP.Tools {
         /// <param name="Version">Standard Document Version</param>
         /// <returns></returns>
         /// <remarks></remarks>
-        protected static bool locGetSTDDocPropsByGuidVer(object Guid, object Version, string sPartName = "", string sPartFullFileName = "", string sCatPath = "") {
+        protected static bool locGetSTDDocPropsByGuidVer(object Guid, object Version, ref string sPartName, ref string sPartFullFileName, ref string sCatPath) {
             try {
                 Document.Category oCat = new Document.Category();
 

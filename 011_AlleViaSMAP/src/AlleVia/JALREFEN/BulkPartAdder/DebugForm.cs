@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Windows.Forms;
 using AlleVia.SMAP.Controls;
 
-namespace AlleVia.JALREFEN.BulkPartAdder
+namespace AlleVia.SMAP.BulkPartAdder
 {
     [Microsoft.VisualBasic.CompilerServices.DesignerGenerated]
     public class DebugForm : Form

@@ -3,9 +3,9 @@ using System.Windows.Forms;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
 using AlleVia.Common.UserInterfaces.Controls;
-using AlleVia.JALREFEN.Base.Controls.ToolTip;
+using AlleVia.SMAP.Base.Controls.ToolTip;
 
-namespace AlleVia.JALREFEN.BulkPartAdder.Inventor
+namespace AlleVia.SMAP.BulkPartAdder.Inventor
 {
 	[global::Microsoft.VisualBasic.CompilerServices.DesignerGenerated()]
 	public partial class InventorContentCenterForm : Form
@@ -58,7 +58,7 @@ namespace AlleVia.JALREFEN.BulkPartAdder.Inventor
 			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(InventorContentCenterForm));
 			System.Windows.Forms.TreeNode treeNode2 = new System.Windows.Forms.TreeNode("Loading...");
 			this.Panel1 = new AbsolutePanelC();
-			this.onlyCheckedCheckBox = new AlleVia.JALREFEN.Base.Controls.ToolTip.CheckBox();
+			this.onlyCheckedCheckBox = new AlleVia.SMAP.Base.Controls.ToolTip.CheckBox();
 			this.Label3 = new LabelC();
 			this.generateButton = new ButtonC();
 			this.cancelButton = new ButtonC();
@@ -533,7 +533,7 @@ namespace AlleVia.JALREFEN.BulkPartAdder.Inventor
 		internal LabelC familyGridViewLoadingLabel;
 		internal LabelC familyListViewLoadingLabel;
 		internal LabelC Label3;
-        internal AlleVia.JALREFEN.Base.Controls.ToolTip.CheckBox onlyCheckedCheckBox;
+        internal AlleVia.SMAP.Base.Controls.ToolTip.CheckBox onlyCheckedCheckBox;
         internal MenuStrip layoutMenuStrip;
 		internal ToolStripMenuItem layoutMenuItem;
 		internal ToolStripMenuItem thumbnailsMenuItem;

@@ -1,6 +1,6 @@
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
-using AlleVia.JALREFEN.Base.Controls.ToolTip;
+using AlleVia.SMAP.Base.Controls.ToolTip;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -8,11 +8,11 @@ using Inventor;
 using System.Drawing;
 using System.Threading;
 using System.Windows.Forms;
-using AlleVia.JALREFEN.Base.Cad;
-using AlleVia.JALREFEN.Base.Controls;
+using AlleVia.SMAP.Base.Cad;
+using AlleVia.SMAP.Base.Controls;
 using View = System.Windows.Forms.View;
 
-namespace AlleVia.JALREFEN.BulkPartAdder.Inventor
+namespace AlleVia.SMAP.BulkPartAdder.Inventor
 {
 
 	public partial class InventorContentCenterForm
@@ -227,7 +227,7 @@ namespace AlleVia.JALREFEN.BulkPartAdder.Inventor
                                     foreach (ContentTableRow cr in cf.TableRows)
                                     {
                                         List<string> items = new List<string>();
-                                        for (var curColumn = 1; curColumn <= cf.TableColumns.Count - 1; curColumn++)
+                                        for (var curColumn = 1; curColumn <= cf.TableColumns.Count; curColumn++)
                                         {
                                             items.Add(cr[curColumn].Value);
                                         }

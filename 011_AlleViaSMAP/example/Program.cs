@@ -1,0 +1,40 @@
+using System;
+using System.Windows.Forms;
+using AlleVia.SMAP.Base;
+using AlleVia.SMAP.Base.Licensing;
+using AlleVia.SMAP.BulkPartAdder;
+using AlleVia.SMAP.Utilities;
+
+namespace BulkPartAdderExample
+{
+    /// <summary>
+    /// Starts the Bulk Part Adder wizard as a program of the suite would: the start check with its
+    /// licence gate first, then the wizard; the files it wrote are listed at the end.
+    /// Usage: BulkPartAdderExample.exe
+    /// </summary>
+    internal static class Program
+    {
+        [STAThread]
+        private static int Main()
+        {
+            Application.EnableVisualStyles();
+            LocalLRS.CommonInit();
+            LicenseClient lic = new LicenseClient(true);
+            if (!AppStarter.StartCheck(lic, true, true, "Bulk Part Adder example"))
+                return 1;
+            try
+            {
+                var app = new BulkPartApp(null);
+                if (app.AddParts() != BulkPartApp.BulkAddResult.Finish)
+                    return 2;
+                foreach (string file in app.FilesToAdd)
+                    Console.WriteLine(file);
+                return 0;
+            }
+            finally
+            {
+                lic.ReleaseLicense();
+            }
+        }
+    }
+}

@@ -1,0 +1,67 @@
+using System;
+using System.IO;
+using AlleVia.SMAP.Base;
+using AlleVia.SMAP.Base.Unicad;
+using Xunit;
+using CadSolidEdge = AlleVia.SMAP.Base.Cad.SolidEdge;
+
+// Part 008's CAD client for Solid Edge (Cad.SolidEdge) as the CAD layer drives it, connected to the
+// Solid Edge stand-in; the documents are files in a fresh temp folder.
+public class SolidEdgeCadTests : IDisposable
+{
+    private readonly string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+    private readonly CadSolidEdge cad = new CadSolidEdge();
+
+    public SolidEdgeCadTests()
+    {
+        Directory.CreateDirectory(dir);
+        Assert.True(cad.Connect());
+    }
+
+    public void Dispose()
+    {
+        while (cad.DocumentsCount > 0) cad.ActDocClose(false, DisplayAlerts.CADApp);
+        Directory.Delete(dir, true);
+    }
+
+    private string NewFile(string name)
+    {
+        string path = Path.Combine(dir, name);
+        File.WriteAllText(path, "");
+        return path;
+    }
+
+    [Fact]
+    public void PropertyWrittenThroughCadReadsBackAfterReopen()
+    {
+        string part = NewFile("bolt.par");
+        cad.DocumentOpen(part, false, 0);
+        cad.ActDocSetCustomPropByName("Norm", "DIN 933");
+        Assert.True(cad.ActDocSave(DisplayAlerts.CADApp));
+        cad.ActDocClose(false, DisplayAlerts.CADApp);
+        Assert.Equal(0, cad.DocumentsCount);
+
+        cad.DocumentOpen(part, false, 0);
+        Assert.Equal("DIN 933", cad.ActDocGetCustomPropByName("Norm"));
+    }
+
+    [Fact]
+    public void PlacedOccurrenceIsListed()
+    {
+        string part = NewFile("nut.par");
+        cad.DocumentOpen(NewFile("frame.asm"), false, 0);
+        var err = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
+        Assert.Equal(1, cad.pf_Place(part, false, false, ref err));
+        Assert.Equal(1, cad.OccurrenceCount(1));
+    }
+
+    [Fact]
+    public void OpeningAMissingFileOpensNothingAndKeepsTheActiveDocument()
+    {
+        string part = NewFile("washer.par");
+        cad.DocumentOpen(part, false, 0);
+        cad.DocumentOpen(Path.Combine(dir, "missing.par"), false, 0);
+        Assert.Equal(1, cad.DocumentsCount);
+        Assert.Equal(part, cad.ActDocFullName);
+    }
+}

@@ -1,0 +1,113 @@
+using System;
+using System.IO;
+using System.Linq;
+using AlleVia.Common;
+using AlleVia.Common.Streams;
+using AlleVia.SMAP.Base;
+using AlleVia.SMAP.Base.DB;
+using AlleVia.SMAP.GUIDS;
+using Xunit;
+
+namespace AlleVia.SMAP.Document.Tests
+{
+    [Collection("Settings")]
+    public class DocumentTests
+    {
+        [Fact]
+        public void StandardPartFileIsSynchronizedAndReadBack()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                string file = c.PartFile("screw m8.par", "Norm", "ISO 4017");
+                StdDocument doc = new StdDocument(file) { PriorityID = 1 };
+                doc.Synchronize();
+                Assert.True(doc.ID > 0);
+
+                DBDocument back = new DBDocument();
+                back.DB_Read(doc.ID);
+                back.DB_ReadPropVals(true);
+                Assert.Equal(file, back.FilePath);
+                Assert.Equal("ISO 4017", back.Properties.GetCustom("Norm"));
+            }
+        }
+
+        /// <summary>A generation from a template that is gone only records MissingSource, in the document and in the database.</summary>
+        [Fact]
+        public void GeneratingFromAMissingTemplateMarksTheDocument()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                StdDocument doc = new StdDocument(c.PartFile("bolt m10.par")) { PriorityID = 1 };
+                doc.Synchronize();
+                doc.SourceFP = Path.Combine(c.Folder, "gone.par");
+                doc.Generate(new EmptyLogMan(false), false);
+                Assert.Equal(STATUS.MissingSource, doc.StatusID);
+                DBDocument back = new DBDocument();
+                back.DB_Read(doc.ID);
+                Assert.Equal(STATUS.MissingSource, back.StatusID);
+            }
+        }
+
+        [Fact]
+        public void VariantIsGeneratedFromItsTemplate()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                string mother = c.PartFile("washer.par");
+                SMAPInfo si = GuidTests.NewInfo(@"Fasteners\Washers", "Diameter", STREAM_TYPE.MULTI);
+                si.ms.LD(Settings.DefaultLanguage, 0).strPartFileName = "washer m8";
+                si.Write(mother);
+                Category cat = new Category();
+                bool abort = false;
+                Assert.True(cat.ReadSmapInfo(mother, ref abort));
+                cat.Synchronize(ref abort);
+                StdDocument variant = (StdDocument)cat.DocbyID.Values.Cast<StdDocument>().Single();
+                variant.Properties.SetCustom("Finish", "zinc");
+                variant.DB_Write_PropVals();
+
+                variant.Generate(new EmptyLogMan(false), false);
+
+                Assert.True(File.Exists(variant.FilePath));
+                PropMan pm = new PropMan();
+                pm.ReadFile(variant.FilePath);
+                Assert.Equal("zinc", pm.GetCustom("Finish"));
+            }
+        }
+
+        /// <summary>Import checks the file and the working folder; a file that is not there is refused.</summary>
+        [Fact]
+        public void UserFileIsImported()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                string dest = Path.Combine(c.Folder, "work");
+                string err = "";
+                UserDocument doc = new UserDocument(c.PartFile("bracket.par"));
+                Assert.True(doc.Import(null, false, false, dest, "bracket.par", FileServer.FILE_ATTRIBUTE.NORMAL, ref err), err);
+                Assert.True(Directory.Exists(dest));
+
+                UserDocument gone = new UserDocument(Path.Combine(c.Folder, "gone.par"));
+                Assert.False(gone.Import(null, false, false, dest, "gone.par", FileServer.FILE_ATTRIBUTE.NORMAL, ref err));
+                Assert.Contains("gone.par", err);
+            }
+        }
+
+        /// <summary>Changing the status writes the managed properties into the file and makes it read-only.</summary>
+        [Fact]
+        public void UserFileStatusIsChanged()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                string file = c.PartFile("plate.par");
+                UserDocument doc = new UserDocument(file);
+                string err = "";
+                Assert.True(doc.ChangeStatus(file, new SmapManagProperties(FunctionTypes.NewDoc), ref err), err);
+                Assert.True(File.GetAttributes(file).HasFlag(FileAttributes.ReadOnly));
+                PropMan pm = new PropMan();
+                pm.ReadFile(file);
+                Assert.Equal(StatusResolver.GetStatus(STATUS.NEW), pm.GetCustom(UserDocument.strStatus));
+                Assert.Equal("0", pm.GetCustom(UserDocument.strRevision));
+            }
+        }
+    }
+}
