@@ -448,12 +448,11 @@ Public Class FileServer
     End Function
 
     ''' <summary>
-    ''' bCheckIn also checks the file in; bKeepLocal keeps the local copy of a checked-in file.
+    ''' The file managers here keep no server-side properties or release state apart from the file,
+    ''' so the two overwrite flags change nothing.
     ''' </summary>
-    Public Shared Sub UploadAfterEdit(ByVal strPath As String, Optional ByVal bCheckIn As Boolean = False, Optional ByVal bKeepLocal As Boolean = True)
+    Public Shared Sub UploadAfterEdit(ByVal strPath As String, Optional ByVal overwrite_props_on_server As Boolean = False, Optional ByVal overwrite_release_state_on_server As Boolean = False)
         FM(strPath).UploadAfterEdit(U(strPath))
-        If bCheckIn Then CheckIn(strPath)
-        If Not bKeepLocal Then ClearLocal(strPath)
     End Sub
 
     Public Shared Sub ClearLocal(ByVal strPath As String)

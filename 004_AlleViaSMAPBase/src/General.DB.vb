@@ -7,15 +7,15 @@ Partial Public Class General
 
 
     ''' <summary>
-    ''' The array is built on first read and cached. It has 23 slots filled with every value
-    ''' GetValues returns except the last.
+    ''' The array is built on first read and cached. It has 23 slots filled with the values
+    ''' GetValues returns before Doc_nothing.
     ''' </summary>
     Public Shared ReadOnly Property DocAll() As DOCATTRIB()
         Get
             If _Docall Is Nothing Then
                 Dim temp As DOCATTRIB() = CType([Enum].GetValues(GetType(DOCATTRIB)), DOCATTRIB())
                 _Docall = DirectCast(Array.CreateInstance(GetType(DOCATTRIB), 23), DOCATTRIB())
-                For A As Integer = 0 To temp.Length - 2
+                For A As Integer = 0 To _Docall.Length - 1
                     _Docall(A) = temp(A)
                 Next
             End If

@@ -4,7 +4,7 @@ Imports AlleVia.Common.Streams
 ' The document model as the base library and the CAD connectors see it; the model classes
 ' implement these interfaces.
 
-Public Delegate Sub ID_ChangedEventHandler(ByVal old_id As Integer, ByVal newID As Integer)
+Public Delegate Sub ID_ChangedEventHandler(ByVal old_id As Integer)
 
 #Region " Documents "
 Partial Public Interface I_Document
@@ -45,9 +45,11 @@ Public Interface I_SMAPDocument
 End Interface
 
 Public Interface I_DocArray
+    Inherits IEnumerable
     Default ReadOnly Property Item(ByVal key As String) As I_Document
     Sub Add(ByVal value As I_Document)
     Function Contains(ByVal key As String) As Boolean
+    Function Contains(ByVal id As Integer) As Boolean
     ReadOnly Property Count() As Integer
     Function getNew() As I_Document
 End Interface
@@ -65,9 +67,6 @@ Public Interface I_DocEnumerable
     Inherits IEnumerable
     Default ReadOnly Property Item(ByVal id As Integer) As I_Document
     Default ReadOnly Property Item(ByVal Filepath As String) As I_Document
-    Sub Add(ByVal value As I_Document)
-    Function Contains(ByVal key As String) As Boolean
-    Function getNew() As I_Document
 End Interface
 
 Public Interface I_PRDocArray
@@ -75,9 +74,9 @@ Public Interface I_PRDocArray
 End Interface
 
 Public Interface I_RegUserDoc
-    Function IsInDB() As Boolean
-    ReadOnly Property NewFilename() As String
-    Sub CancelRegistration()
+    WriteOnly Property IsInDB() As Boolean
+    Function NewFilename(ByVal path As String) As String
+    ReadOnly Property CancelRegistration() As Boolean
     ReadOnly Property CancelDetails() As String
 End Interface
 
@@ -91,6 +90,10 @@ End Interface
 #End Region
 
 #Region " Links "
+Public Enum INTERPARTLINK_STATUS
+    NONE
+End Enum
+
 Public Interface I_LinkArray
     Inherits IEnumerable
     Default ReadOnly Property Item(ByVal index As Integer) As I_Document
@@ -132,14 +135,7 @@ Public Interface I_Property
     Property Name() As String
     Property SmapType() As PROP_CLASS
     Property UnitClass() As UNIT_CLASS
-    Property Unit() As UNIT
     Property Lang() As Language
-    Property Variable() As String
-    Property CustomUnit() As String
-    Property Flags() As PROP_FLAG
-    Property Label() As String
-    Property Order() As Short
-    Property id_cat() As Integer
     Function DBLoaded() As Boolean
     Function Loaded() As Boolean
     Sub AddLangName(ByVal cName As String, ByVal id_lang As Language)
@@ -149,6 +145,13 @@ End Interface
 
 Public Interface I_SMAPProperty
     Inherits I_Property
+    Property Unit() As UNIT
+    Property Variable() As String
+    Property CustomUnit() As String
+    Property Flags() As PROP_FLAG
+    Property Label() As String
+    Property Order() As Short
+    Property id_cat() As Integer
     Shadows Function getNew() As I_SMAPProperty
 End Interface
 

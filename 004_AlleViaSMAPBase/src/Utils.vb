@@ -117,6 +117,14 @@ Public Class Utils
     End Sub
 
     ''' <summary>
+    ''' Waits nMilliseconds, then handles the pending window messages.
+    ''' </summary>
+    Public Shared Sub MagicWait(ByVal nMilliseconds As Integer)
+        Threading.Thread.Sleep(nMilliseconds)
+        MagicWait()
+    End Sub
+
+    ''' <summary>
     ''' Waits until the named processes are idle (at most nMilliseconds each).
     ''' </summary>
     Public Shared Sub WaitFor(ByVal strProcess As String, ByVal nMilliseconds As Integer)

@@ -147,7 +147,7 @@ namespace AlleVia.SMAP
 				var d = new Base.DocDNFTerm();
 				// The database filter only narrows candidates by a Like on the part name. The
 				// regex below then applies the whole-word and case options.
-				d.AddDocClause(Base.DOCATTRIB._DOCNAME, Base.Comparation.C_LIKE, "*" + query + "*");
+				d.AddDocClause(Base.DOCATTRIB.partfile, Base.Comparation.C_LIKE, "*" + query + "*");
 				docAr.Filter.DocFilter.Add(d);
 				docAr.Filter.Order = Convert.ToInt32(Base.DOCATTRIB.ID_CAT);
 				docAr.Filter.UpdateFilterContent();

@@ -126,7 +126,7 @@ namespace AlleVia.SMAP
                         }
                         else
                         {
-                            pd = DBCache.Properties[pd.ID];
+                            pd = (PropDef)DBCache.Properties[pd.ID];
                             // Name depends on Lang, so switching Lang reads each translation in
                             // turn. Both the source and destination names are replaced by the
                             // database text. Lang is then set back to LocalLRS.Lang.

@@ -11,13 +11,14 @@ using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Cad;
 using static AlleVia.SMAP.Base.Cad.CadServer;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.Base.FileServer;
+using static AlleVia.SMAP.Base.FileServer;
 using AlleVia.SMAP.Base.Licensing;
 using AlleVia.SMAP.Base.Types;
 using AlleVia.SMAP.Base.Controls.ToolTip;
 using AlleVia.SMAP.Document;
 using AlleVia.SMAP.Controls;
 using AlleVia.SMAP.Utilities;
+using Unicad = AlleVia.SMAP.Base.Unicad;
 
 namespace AlleVia.SMAP.PartFinderLib
 {
@@ -155,30 +156,30 @@ namespace AlleVia.SMAP.PartFinderLib
 		#endregion flags
 
 		#region event trappers
-		public event DocumentCancelEventHandler BeforeDocumentOpen;
-		public event DocumentEventHandler AfterDocumentOpen;
-		public event DocumentCancelEventHandler BeforeDocumentPlace;
-		public event DocumentEventHandler AfterDocumentPlace;
-		public event DocumentCancelEventHandler BeforeDocumentReplace;
-		public event DocumentEventHandler AfterDocumentReplace;
+		public event DBDocument.DocumentCancelEventHandler BeforeDocumentOpen;
+		public event DBDocument.DocumentEventHandler AfterDocumentOpen;
+		public event DBDocument.DocumentCancelEventHandler BeforeDocumentPlace;
+		public event DBDocument.DocumentEventHandler AfterDocumentPlace;
+		public event DBDocument.DocumentCancelEventHandler BeforeDocumentReplace;
+		public event DBDocument.DocumentEventHandler AfterDocumentReplace;
 
 		protected bool BeforeDocOpen(DBDocument doc)
 		{
-			DocumentCancelEventArgs e = new DocumentCancelEventArgs(doc);
+			DBDocument.DocumentCancelEventArgs e = new DBDocument.DocumentCancelEventArgs(doc);
 			OnBeforeDocumentOpen(e);
 			return (!e.Cancel);
 		}
 
 		protected bool BeforeDocPlace(DBDocument doc)
 		{
-			DocumentCancelEventArgs e = new DocumentCancelEventArgs(doc);
+			DBDocument.DocumentCancelEventArgs e = new DBDocument.DocumentCancelEventArgs(doc);
 			OnBeforeDocumentPlace(e);
 			return (!e.Cancel);
 		}
 
 		protected bool BeforeDocReplace(DBDocument doc)
 		{
-			DocumentCancelEventArgs e = new DocumentCancelEventArgs(doc);
+			DBDocument.DocumentCancelEventArgs e = new DBDocument.DocumentCancelEventArgs(doc);
 			OnBeforeDocumentReplace(e);
 			return (!e.Cancel);
 		}
@@ -187,32 +188,32 @@ namespace AlleVia.SMAP.PartFinderLib
 		#region event proxies
 		// Event proxies, so we can do event handling in derived classes and
 		// use the appropriate event args associated with a base class
-		protected virtual void OnBeforeDocumentOpen(DocumentCancelEventArgs e)
+		protected virtual void OnBeforeDocumentOpen(DBDocument.DocumentCancelEventArgs e)
 		{
 			if (BeforeDocumentOpen != null)
 				BeforeDocumentOpen(this, e);
 		}
-		protected virtual void OnAfterDocumentOpen(DocumentEventArgs e)
+		protected virtual void OnAfterDocumentOpen(DBDocument.DocumentEventArgs e)
 		{
 			if (AfterDocumentOpen != null)
 				AfterDocumentOpen(this, e);
 		}
-		protected virtual void OnBeforeDocumentPlace(DocumentCancelEventArgs e)
+		protected virtual void OnBeforeDocumentPlace(DBDocument.DocumentCancelEventArgs e)
 		{
 			if (BeforeDocumentPlace != null)
 				BeforeDocumentPlace(this, e);
 		}
-		protected virtual void OnAfterDocumentPlace(DocumentEventArgs e)
+		protected virtual void OnAfterDocumentPlace(DBDocument.DocumentEventArgs e)
 		{
 			if (AfterDocumentPlace != null)
 				AfterDocumentPlace(this, e);
 		}
-		protected virtual void OnBeforeDocumentReplace(DocumentCancelEventArgs e)
+		protected virtual void OnBeforeDocumentReplace(DBDocument.DocumentCancelEventArgs e)
 		{
 			if (BeforeDocumentReplace != null)
 				BeforeDocumentReplace(this, e);
 		}
-		protected virtual void OnAfterDocumentReplace(DocumentEventArgs e)
+		protected virtual void OnAfterDocumentReplace(DBDocument.DocumentEventArgs e)
 		{
 			if (AfterDocumentReplace != null)
 				AfterDocumentReplace(this, e);
@@ -376,7 +377,7 @@ namespace AlleVia.SMAP.PartFinderLib
 				{
 					// In folder mode the dialog returns a folder, so the original file name is
 					// added back to it.
-					if (cbpPartPath.BrowseStyle == ctrBrowsePath.browseStyle.BROWSE_ASM_FOLDER
+					if (cbpPartPath.BrowseStyle == ctrBrowsePath.browseStyle.bpPath
 						&& cbpPartPath.bOK)
 					{
 						cbpPartPath.txtPath.Text = FileServer.BuildPath(cbpPartPath.txtPath.Text, FileServer.GetFileName(cbpPartPath.sfdFile.FileName));
@@ -643,15 +644,15 @@ namespace AlleVia.SMAP.PartFinderLib
 
 				// Subassemblies are copied into a folder, so only a folder can be chosen and the
 				// file name is appended when browsing ends.
-				if (PDMCad.CADMaster.GetDocumentType(cbpPartPath.filePath) == UNICAD_OBJECT_TYPE.SUBASSEMBLY)
+				if (PDMCad.CADMaster.GetDocumentType(cbpPartPath.filePath) == UNICAD_OBJECT_TYPE.UOT_ASSEMBLY)
 				{	
 					cbpPartPath.txtPath.ReadOnly = true;
-					cbpPartPath.BrowseStyle = ctrBrowsePath.browseStyle.BROWSE_ASM_FOLDER;
+					cbpPartPath.BrowseStyle = ctrBrowsePath.browseStyle.bpPath;
 				}
 				else
 				{
 					cbpPartPath.txtPath.ReadOnly = !cbpPartPath.btnBrowse.Enabled;
-					cbpPartPath.BrowseStyle = ctrBrowsePath.browseStyle.BROWSE_SAVE_FILE;
+					cbpPartPath.BrowseStyle = ctrBrowsePath.browseStyle.bpFileSave;
 				}
 			}
 			else
@@ -814,7 +815,7 @@ namespace AlleVia.SMAP.PartFinderLib
 			// CADrefresh replaces mCADSelStd, so the old ID must be read before the call.
 			int oldDocId = mCADSelStd.ID;
 			CADrefresh();
-			bool isSameDoc = (oldDocId != mCADSelStd.ID);
+			bool isSameDoc = (oldDocId == mCADSelStd.ID);
 			if (mCADSelStd.ID > 0)
 				pfc.SelectDocument(mCADSelStd);
 			RefreshButtons();
@@ -1000,7 +1001,7 @@ namespace AlleVia.SMAP.PartFinderLib
 					startingLicID = -1;
 				}
 				postAction();
-				OnAfterDocumentOpen(new DocumentEventArgs(actDoc));
+				OnAfterDocumentOpen(new DBDocument.DocumentEventArgs(actDoc));
 			}
 			catch (Exception oExcept)
 			{
@@ -1033,7 +1034,7 @@ namespace AlleVia.SMAP.PartFinderLib
 				CadServer.CADMan.DocumentOpen(actDoc.DisplayPath(), appIdx);
 
 				postActionWindowState();
-				OnAfterDocumentOpen(new DocumentEventArgs(actDoc));
+				OnAfterDocumentOpen(new DBDocument.DocumentEventArgs(actDoc));
 			}
 			catch (Exception oExcept)
 			{
@@ -1096,7 +1097,7 @@ namespace AlleVia.SMAP.PartFinderLib
 
 				startingLicID = -1;
 				postAction();
-				OnAfterDocumentPlace(new DocumentEventArgs(actDoc));
+				OnAfterDocumentPlace(new DBDocument.DocumentEventArgs(actDoc));
 			}
 			catch (CADPlaceException oExcept)
 			{
@@ -1575,7 +1576,7 @@ namespace AlleVia.SMAP.PartFinderLib
 					
 					ReplaceInSelSet();
 					postAction();
-					OnAfterDocumentReplace(new DocumentEventArgs(actDoc));
+					OnAfterDocumentReplace(new DBDocument.DocumentEventArgs(actDoc));
 				}
 			}
 			catch (CADPlaceException oExcept)
@@ -1948,11 +1949,11 @@ namespace AlleVia.SMAP.PartFinderLib
 		/// <returns></returns>
 		protected static ICollection<ValueCVC<StdDocument>> GetDocsWVarChars(ICollection<ValueCVC<StdDocument>> iclDocs)
 		{
-			// Keeps only entries whose document has HasVariant false.
+			// Keeps only entries whose document has variants.
 			ICollection<ValueCVC<StdDocument>> oService = new List<ValueCVC<StdDocument>>();
 			foreach (ValueCVC<StdDocument> docGUID_CVC in iclDocs)
 			{
-				if (!((FileDocument)docGUID_CVC.Value).HasVariant)
+				if (((FileDocument)docGUID_CVC.Value).HasVariant)
 					oService.Add(docGUID_CVC);
 			}
 			return oService;
@@ -2019,12 +2020,12 @@ namespace AlleVia.SMAP.PartFinderLib
 
 		protected void RemoveLic(int licID)
 		{
-			// Keys are LIC_PRODUCTS values stored as boxed enums. Looking up a boxed int may not
-			// find them, because Hashtable compares boxed types with Equals.
-			if (!catalogLics.Contains(licID))
+			// Keys are LIC_PRODUCTS values stored as boxed enums, so the ID is looked up as one.
+			LIC_PRODUCTS product = (LIC_PRODUCTS)licID;
+			if (!catalogLics.Contains(product))
 				return;
-			((LicenseClient)catalogLics[licID]).ReleaseLicense();
-			catalogLics.Remove(licID);
+			((LicenseClient)catalogLics[product]).ReleaseLicense();
+			catalogLics.Remove(product);
 		}
 
 		protected int startingLicID = -1;

@@ -340,7 +340,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.langRes1.ControlClass = "ActionControl";
             this.cbpPartPath.Anchor = (AnchorStyles.Top | AnchorStyles.Left | AnchorStyles.Right);
             this.cbpPartPath.BackColor = Color.Transparent;
-            this.cbpPartPath.BrowseStyle = SMAP.Controls.ctrBrowsePath.browseStyle.showFileTextbox;
+            this.cbpPartPath.BrowseStyle = SMAP.Controls.ctrBrowsePath.browseStyle.bpFileOpen;
             this.cbpPartPath.Font = new Font("Tahoma", 8.25f, FontStyle.Regular, GraphicsUnit.Point, 238);
             this.cbpPartPath.Location = new Point(4, 4);
             this.langRes1.SetLRSable(this.cbpPartPath, LRSOption.ContentAlignment);

@@ -232,7 +232,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.Controls.Add(this.pnlMain);
             this.Controls.Add(this.RibbonMainC1);
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow;
-            this.FormType = Common.UserInterfaces.Controls.FormC.eFormType.Tool;
+            this.FormType = Common.UserInterfaces.Controls.FormC.eFormType.ToolFormResizable;
             this.HelpKeyword = "PartFinder_Overview.htm";
             this.langRes1.SetLRSable(this, AlleVia.Common.LRSOption.LRSable);
             this.MaximizeBox = false;

@@ -114,7 +114,7 @@ protected static string DecodeCategory(string codedBranch)
 		if (start >= codedBranch.Length)
 			break;
 
-		for (int i = 0; i <= htmlCategoryCodePairs.GetUpperBound(1); i++)
+		for (int i = 0; i <= htmlCategoryCodePairs.GetUpperBound(0); i++)
 		{
 			if (codedBranch.Substring(start).StartsWith(htmlCategoryCodePairs[i, 1]))
 			{

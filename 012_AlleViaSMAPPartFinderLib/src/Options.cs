@@ -8,6 +8,7 @@ using AlleVia;
 using AlleVia.SMAP.Base;
 using RadioButtonC = AlleVia.Common.UserInterfaces.Controls.RadioButtonC;
 using HelpSettings = AlleVia.Common.UserInterfaces.Controls.HelpSettings;
+using Unicad = AlleVia.SMAP.Base.Unicad;
 
 namespace AlleVia.SMAP.PartFinderLib
 {
@@ -471,7 +472,7 @@ namespace AlleVia.SMAP.PartFinderLib
 	        this.Controls.Add(this.pnlMain);
 	        this.Controls.Add(this.RibbonMainC1);
 	        this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow;
-	        this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.FixedPopup;
+	        this.FormType = AlleVia.Common.UserInterfaces.Controls.FormC.eFormType.ToolForm;
 	        this.HelpKeyword = "Other_Options.htm";
 	        this.HelpNavigator = System.Windows.Forms.HelpNavigator.Topic;
 	        this.Icon = ((System.Drawing.Icon)(resources.GetObject("$this.Icon")));

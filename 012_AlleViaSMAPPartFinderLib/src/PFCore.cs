@@ -3,7 +3,7 @@ using AlleVia.Common.UserInterfaces.Controls;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Controls;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.Base.DB.Administrative;
+using static AlleVia.SMAP.Base.DB.Administrative;
 using AlleVia.SMAP.Base.Licensing;
 using AlleVia.SMAP.Base.Unicad;
 using AlleVia.SMAP.Controls;
@@ -855,7 +855,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.dtStdPart = cMultiCat.Categories.Select(cat =>
             {
                 var term = new DocDNFTerm();
-                term.AddDocClause(DOCATTRIB.CatID, Comparation.C_EQUAL, cat.ID);
+                term.AddDocClause(DOCATTRIB.ID_CAT, Comparation.C_EQUAL, cat.ID);
                 term.Add(this.fcPriority);
                 return term;
             }).ToArray();
@@ -1313,7 +1313,7 @@ namespace AlleVia.SMAP.PartFinderLib
                 // With a standard-parts-only filter, user-part bookmarks (category ID 0) are
                 // hidden. The document term is cloned first, so this clause does not leak into the
                 // shared filter.
-                this.baDocBmk.DocTerm.AddDocClause(DOCATTRIB.CatID, Comparation.C_UNEQUAL, 0);
+                this.baDocBmk.DocTerm.AddDocClause(DOCATTRIB.ID_CAT, Comparation.C_UNEQUAL, 0);
             }
             this.baDocBmk.GUIDArray = this.guidFilter;
             this.baDocBmk.DB_Load();
@@ -1458,7 +1458,7 @@ namespace AlleVia.SMAP.PartFinderLib
             // Priority filtering keeps documents whose priority is at most the selected value; one
             // clause object is shared by all category terms and the query term, so changing its
             // Value affects them all.
-            this.fcPriority = new DocClause(DOCATTRIB.Priority, Comparation.C_LESS_OR_EQUAL, PriorityCombo.DefaultValue);
+            this.fcPriority = new DocClause(DOCATTRIB.PRIORITY, Comparation.C_LESS_OR_EQUAL, PriorityCombo.DefaultValue);
         }
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
@@ -1929,13 +1929,13 @@ namespace AlleVia.SMAP.PartFinderLib
         public void EvalDocByFilter()
         {
             if (doc.ID_Cat <= 0) return;
-            // The check against the filter is skipped when the license allows queries.
-            if (LicMode.allowQuery()) return;
+            // The check against the filter runs only when the license allows queries.
+            if (!LicMode.allowQuery()) return;
             MultiDocArray docs = new MultiDocArray();
             DBFilter filter = this.GetStdPartFilter(this.DocumentCategory);
             foreach (DocDNFTerm term in filter.DocFilter)
             {
-                term.AddDocClause(DOCATTRIB.DocID, Comparation.C_EQUAL, doc.ID);
+                term.AddDocClause(DOCATTRIB.ID, Comparation.C_EQUAL, doc.ID);
             }
             docs.Filter = filter;
             docs.onFilterChanged();
@@ -2225,7 +2225,7 @@ namespace AlleVia.SMAP.PartFinderLib
                     Application.DoEvents();
 
                     Settings.LoadSettings(true);
-                    DBInfo.SetNewDBInfo(Settings.DBServer, Settings.DBName, Settings.DBType, "PLACEHOLDER_DB_SECRET_1", "PLACEHOLDER_DB_SECRET_2", "", "", "", true, Settings.IsServerLocal);
+                    DBInfo.SetNewDBInfo(Settings.DBServer, Settings.DBName, Settings.DBType, Settings.DBServerUser, Settings.DBServerPwd, "", "", "", true, Settings.IsServerLocal);
                     this.updateDBNameInGroupHeader();
                     DBProp.RefreshProperties();
                     // Turning the cache off and on again discards the cached data so the
@@ -2349,7 +2349,7 @@ namespace AlleVia.SMAP.PartFinderLib
 
                     if (docID > 0)
                     {
-                        I_DocumentViewer viewer = null;
+                        I_DocumentListViewer viewer = null;
                         // The document is selected in whichever view the parts checkbox makes
                         // current: the parts list when checked, otherwise the variant view.
                         if (this.sbStdPartVPMBtns.chkShowParts.Checked)
@@ -2646,7 +2646,7 @@ namespace AlleVia.SMAP.PartFinderLib
 
         public string GetCatBranch(int id_cat)
         {
-            if (this.cdStdCats != null & this.cdStdCats.Contains(id_cat))
+            if (this.cdStdCats != null && this.cdStdCats.Contains(id_cat))
             {
                 return this.cdStdCats[id_cat].Branch;
             }

@@ -880,7 +880,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.pfc.Name = "pfc";
             this.pfc.Size = new System.Drawing.Size(816, 324);
             this.pfc.TabIndex = 3;
-            this.pfc.VersionBranchesMode = AlleVia.SMAP.Controls.CatViewer.VersionBranchesModeEnum.None;
+            this.pfc.VersionBranchesMode = AlleVia.SMAP.Controls.CatViewer.VersionBranchesModeEnum.Original;
             // 
             // PFForm
             // 

@@ -7,7 +7,6 @@ using System.IO;
 using AlleVia.SMAP.Document;
 using AlleVia.SMAP.Base.DB;
 
-using AlleVia.SMAP.Document.Options;
 
 namespace AlleVia.SMAP.PartFinderLib
 {
@@ -197,7 +196,7 @@ namespace AlleVia.SMAP.PartFinderLib
 		/// </summary>
 		public override bool allowDocMan()
 		{
-			return AlleVia.SMAP.Base.Jallerel.CADMaster.CADType != AlleVia.Common.Streams.CAD_TYPE.CAD_TYPE_NX;
+			return AlleVia.SMAP.Base.Unicad.CADMaster.CADType != AlleVia.Common.Streams.CAD_TYPE.CAD_TYPE_NX;
 		}
 		/// <summary>
 		/// Export in not deprecated
@@ -437,12 +436,12 @@ namespace AlleVia.SMAP.PartFinderLib
 		{
 			
 			// On a managed platform the index flag is always set. Otherwise it follows the same
-			// UG_PART and overwrite-mode rule as getCopyPath. This method does not read the
+			// part-file and overwrite-mode rule as getCopyPath. This method does not read the
 			// computed value afterwards.
 			if (Settings.ManagedPlatform)
 				useIndex = true;
 			else
-				useIndex = AlleVia.SMAP.Base.PDMCad.CADMaster.GetDocumentType(whereFilePath) != AlleVia.SMAP.Base.Jallerel.JALLEREL_OBJECT_TYPE.UG_PART
+				useIndex = AlleVia.SMAP.Base.PDMCad.CADMaster.GetDocumentType(whereFilePath) != AlleVia.SMAP.Base.Unicad.UNICAD_OBJECT_TYPE.uPART
 					&& useIndex | Settings.OverwritePartsMode == Settings.EOverwritePartsMode.RU_OW_Create;
 
             string newNamePath = whereFilePath;
@@ -539,10 +538,10 @@ namespace AlleVia.SMAP.PartFinderLib
 				}
 			}
 
-			// UG_PART files never get an index from this flag. For other types, the caller's flag
+			// Part files never get an index from this flag. For other types, the caller's flag
 			// is ORed with the Create overwrite mode. Because & binds tighter than &&, the
 			// right-hand side is (useIndex | mode == Create).
-			useIndex = AlleVia.SMAP.Base.PDMCad.CADMaster.GetDocumentType(whereFilePath) != AlleVia.SMAP.Base.Jallerel.JALLEREL_OBJECT_TYPE.UG_PART
+			useIndex = AlleVia.SMAP.Base.PDMCad.CADMaster.GetDocumentType(whereFilePath) != AlleVia.SMAP.Base.Unicad.UNICAD_OBJECT_TYPE.uPART
 				&& useIndex | Settings.OverwritePartsMode == Settings.EOverwritePartsMode.RU_OW_Create;
             return FileServer.GetUniqueFileName(whereFilePath
 							, Settings.SeparatorPrefix

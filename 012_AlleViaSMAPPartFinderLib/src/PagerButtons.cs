@@ -366,7 +366,7 @@ namespace AlleVia.SMAP.PartFinderLib
             chkExpandCollapse.Enabled = enable;
             // Setting Checked raises CheckedChanged before the new panel is stored, so that
             // handler still sees the previous panel.
-            if(enable) chkExpandCollapse.Checked = pendingEMPanel.Visible;
+            if(enable) chkExpandCollapse.Checked = !pendingEMPanel.Visible;
             this.mExpandManagedPanel = pendingEMPanel;
         }
 

@@ -5,7 +5,6 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using AlleVia.Common;
 using AlleVia.SMAP.Base;
-using AlleVia.SMAP.Base.FS;
 using AlleVia.SMAP.Controls;
 using AlleVia.SMAP.Controls.Visibility;
 using AlleVia.SMAP.Document;
@@ -436,7 +435,7 @@ namespace AlleVia.SMAP.PartFinderLib
                 }
 				catch(Exception ex)
 				{
-					MsgBox.Create().Show(LocalLRS.GetStr("strErrHtmlOpen")+ "\r\n" + htmlPath + "\r\n" + ex.Message, System.Windows.Forms.MessageBoxIcon.Warning, PFCore.AppName);
+					AlleVia.SMAP.Base.Controls.MsgBox.Create().Show(LocalLRS.GetStr("strErrHtmlOpen")+ "\r\n" + htmlPath + "\r\n" + ex.Message, System.Windows.Forms.MessageBoxIcon.Warning, PFCore.AppName);
 				}
 			}
 		}

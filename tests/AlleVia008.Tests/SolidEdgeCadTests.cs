@@ -20,7 +20,7 @@ public class SolidEdgeCadTests : IDisposable
 
     public void Dispose()
     {
-        while (cad.DocumentsCount > 0) cad.ActDocClose(false, DisplayAlerts.CADApp);
+        for (int i = cad.DocumentsCount; i > 0; i--) cad.ActDocClose(false, DisplayAlerts.CADApp);
         Directory.Delete(dir, true);
     }
 

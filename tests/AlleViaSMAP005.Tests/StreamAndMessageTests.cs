@@ -1,21 +1,58 @@
-using System.Xml;
+using System.Collections;
+using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Streams;
 using Xunit;
 
-// Part 005 without the CAD program: the mirror object's xml and the message exchange.
+// Part 005 without the CAD program: CS names and the message exchange between controls.
 public class StreamAndMessageTests
 {
-    [Fact]
-    public void MirrorObjectKeepsPartAndFileNameOverXml()
+    [Theory]
+    [InlineData("CS_12", "CS")]
+    [InlineData("Hole(3)", "Hole")]
+    [InlineData("Top", "Top")]
+    public void CSNameDropsTrailingIndex(string fullName, string name)
     {
-        var mirror = new MirrorObject { PartName = "DIN 933 M8x20", FileName = @"C:\parts\din933.par", Category = "Screws", SymmetryAxis = MirrorObject.SYMMETRYAXISTYPE.Y_AXIS };
-        var doc = new XmlDocument();
-        XmlNode node = mirror.Serialize(doc);
+        Assert.Equal(name, CS.GetNameFromFullName(fullName));
+    }
 
-        var back = (MirrorObject)new MirrorObject().Deserialize(node);
-        Assert.Equal("DIN 933 M8x20", back.PartName);
-        Assert.Equal(@"C:\parts\din933.par", back.FileName);
-        Assert.Equal("Screws", back.Category);
-        Assert.Equal(MirrorObject.SYMMETRYAXISTYPE.Y_AXIS, back.SymmetryAxis);
+    private class Board : IMessageExchange
+    {
+        public event evMessageSentEventHandler evMessageSent;
+        public object Received;
+        public object Reply;
+
+        public Hashtable Send(object data)
+        {
+            var replies = new Hashtable();
+            evMessageSent(this, data, null, MsgExchange.MSG_TYPE.Change, 0, replies);
+            return replies;
+        }
+
+        public object MsgProc(object Sender, object Data, object Data2, MsgExchange.MSG_TYPE MessageType, int UserType)
+        {
+            Received = Data;
+            return Reply;
+        }
+    }
+
+    [Fact]
+    public void MessageReachesTheOtherControlAndItsReplyComesBack()
+    {
+        var ex = new MsgExchange();
+        var a = new Board();
+        var b = new Board { Reply = "ok" };
+        Assert.True(ex.RegisterControl(a));
+        Assert.True(ex.RegisterControl(b));
+        Assert.False(ex.RegisterControl(b));
+
+        Hashtable replies = a.Send("part changed");
+        Assert.Equal("part changed", b.Received);
+        Assert.Null(a.Received);
+        Assert.Equal("ok", replies[a]);
+
+        Assert.True(ex.UnregisterControl(b));
+        b.Received = null;
+        a.Send("again");
+        Assert.Null(b.Received);
     }
 }

@@ -21,6 +21,7 @@ namespace AlleVia.SMAP.Document.Tests
         public Catalogue()
         {
             Directory.CreateDirectory(Folder);
+            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
             Settings.DBType = DBType.MySQL;
             Settings.DBServer = GuidTests.Server;
             Settings.DBServerUser = "smap";

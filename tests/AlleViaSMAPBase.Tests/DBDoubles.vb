@@ -148,6 +148,9 @@ Public Class TDocs
     Public Function Contains(ByVal key As String) As Boolean Implements I_DocArray.Contains
         Return Item(key) IsNot Nothing
     End Function
+    Public Function Contains(ByVal id As Integer) As Boolean Implements I_DocArray.Contains
+        Return Item(id) IsNot Nothing
+    End Function
     Public Function getNew() As I_Document Implements I_DocArray.getNew
         Return New TDoc
     End Function
@@ -297,14 +300,7 @@ Public Class TProp
     Public Property Name As String = "" Implements I_Property.Name
     Public Property SmapType As PROP_CLASS Implements I_Property.SmapType
     Public Property UnitClass As UNIT_CLASS Implements I_Property.UnitClass
-    Public Property Unit As UNIT Implements I_Property.Unit
     Public Property Lang As Language Implements I_Property.Lang
-    Public Property Variable As String = "" Implements I_Property.Variable
-    Public Property CustomUnit As String = "" Implements I_Property.CustomUnit
-    Public Property Flags As PROP_FLAG Implements I_Property.Flags
-    Public Property Label As String = "" Implements I_Property.Label
-    Public Property Order As Short Implements I_Property.Order
-    Public Property id_cat As Integer Implements I_Property.id_cat
     Public Function DBLoaded() As Boolean Implements I_Property.DBLoaded
         Return False
     End Function

@@ -156,7 +156,8 @@ namespace AlleVia.Common.Streams
 		siCADSummaryInformationComments = 24,
 		stdUgItemID1 = 25,
 		stdUgItemID2 = 26,
-		stdUgItemID3 = 27
+		stdUgItemID3 = 27,
+		CAD_ID_RevisionNumber = 28
 	}
 
 	/// <summary>CAD systems; 0..5 index CadServer's CAD names.</summary>

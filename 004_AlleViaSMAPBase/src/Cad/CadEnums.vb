@@ -90,4 +90,8 @@ Namespace Unicad
     Public Enum UNICAD_ADD_DOCUMENT_ERRORS
         NONE
     End Enum
+
+    Public Enum AccessRight
+        NONE
+    End Enum
 End Namespace

@@ -36,6 +36,10 @@ Partial Public Interface I_PropArray
     Inherits IEnumerable
 End Interface
 
+Public Delegate Sub OnFirstPageEventHandler()
+Public Delegate Sub OnLastPageEventHandler()
+Public Delegate Sub PageChangedEventHandler()
+
 ''' <summary>
 ''' A document list read page by page: the sort by a property or a document attribute, the number
 ''' of documents found and the documents of the page.

@@ -42,26 +42,27 @@ Public Enum TblPrefix
 End Enum
 
 ''' <summary>
-''' The columns of a document row, in the order of the documents table; Doc_nothing (the last
-''' value) stands for "no attribute".
+''' The values of a document row, in the order of the document's row (partfile holds the part
+''' name, DisplayFileName the linkfn column); Doc_nothing stands for "no attribute". The members
+''' after it are report columns that are not in the row.
 ''' </summary>
 Public Enum DOCATTRIB
     ID
+    partfile
     FILEPATH
     sourcefilepath
     STATUS
     TYPE
     ID_CAT
+    PRIORITY
     REVISION
     VERSION
-    PRIORITY
     ivariant
-    Last_rev
     origdoc
     parentdoc
+    Last_rev
     GUIDDOC
-    partfile
-    linkfn
+    DisplayFileName
     filename
     LASTMODIFICATION
     haslinks
@@ -70,10 +71,26 @@ Public Enum DOCATTRIB
     checked_out_to
     copy_to_wf
     Doc_nothing
+    PATH
+    NAME
+    EXTENSION
+    ID_TYPE
+    DOCATTRIB_TREE
+    DOCATTRIB_INTS
+    DOCATTRIB_IS_LOCKED
 End Enum
 
+''' <summary>
+''' The document attributes a report shows; ListChange is raised by AddFrom.
+''' </summary>
 Public Class DocAttribList
     Inherits List(Of DOCATTRIB)
+    Public Event ListChange()
+
+    Public Sub AddFrom(ByVal L As DocAttribList)
+        AddRange(L)
+        RaiseEvent ListChange()
+    End Sub
 End Class
 
 Public Enum SYNCHRONIZE_CMD
@@ -208,7 +225,7 @@ Namespace SqlHelper
     ''' DOCATTRIB.
     ''' </summary>
     Public Class DocSQLSelect
-        Private Shared ReadOnly Columns() As String = {"id_doc", "filepath", "sourcefilepath", "status", "type", "id_cat", "revision", "version", "priority", "ivariant", "lastrev", "origdoc", "parentdoc", "aguid", "partfile", "linkfn", "filename", "lastmodified", "haslinks", "hasrefs", "check_status", "checked_out_to", "copy_to_wf"}
+        Private Shared ReadOnly Columns() As String = {"id_doc", "partfile", "filepath", "sourcefilepath", "status", "type", "id_cat", "priority", "revision", "version", "ivariant", "origdoc", "parentdoc", "lastrev", "aguid", "linkfn", "filename", "lastmodified", "haslinks", "hasrefs", "check_status", "checked_out_to", "copy_to_wf"}
 
         Public Shared Function ColumnName(ByVal att As DOCATTRIB) As String
             Return Columns(att)

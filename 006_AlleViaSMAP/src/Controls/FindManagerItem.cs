@@ -163,9 +163,9 @@ namespace AlleVia.SMAP.Controls
             var clause = new DocDNFTerm();
             // The database filter narrows rows by a wildcard substring first. The regex then
             // applies the whole-word and case rules to what comes back.
-            clause.AddDocClause(DOCATTRIB._DOCNAME, Comparation.C_CONTAINS, "*" + query + "*");
+            clause.AddDocClause(DOCATTRIB.partfile, Comparation.C_CONTAINS, "*" + query + "*");
             a.Filter.DocFilter.Add(clause);
-            a.Filter.Order = Convert.ToInt32(DOCATTRIB._DOCNAME);
+            a.Filter.Order = Convert.ToInt32(DOCATTRIB.partfile);
             a.Filter.UpdateFilterContent();
             //Regex
             var r = GetRegEx(Regex.Escape(query ?? string.Empty), wholeWord, caseSens);

@@ -104,7 +104,7 @@ namespace AlleVia.SMAP.Document
                     //doc zafindrovan
                     doc = new DBDocument();
                     doc.DB_Read(row.FilePath);
-                    clause = new DocClause(DOCATTRIB.ATTRIB_ID, Comparation.C_EQUAL, doc.ID);
+                    clause = new DocClause(DOCATTRIB.ID, Comparation.C_EQUAL, doc.ID);
                     //nastaveno filtrovani bmk
                     if ((DocTerm != null) && (DocTerm.Count > 0))
                     {
@@ -149,7 +149,7 @@ namespace AlleVia.SMAP.Document
                     {
                         doc = new DBDocument();
                         doc.DB_Read(testpath);
-                        clause = new DocClause(DOCATTRIB.ATTRIB_ID, Comparation.C_EQUAL, doc.ID);
+                        clause = new DocClause(DOCATTRIB.ID, Comparation.C_EQUAL, doc.ID);
                         //nastaveno filtrovani bmk
                         if ((DocTerm != null) && (DocTerm.Count > 0))
                         {

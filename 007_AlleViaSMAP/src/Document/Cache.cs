@@ -24,21 +24,21 @@ namespace AlleVia.SMAP.Document
     }
 
     /// <summary>
-    /// Standard file properties under their FILE_ID (up to CADPropsStartID), the CAD's properties from CADPropsStartID + 1
-    /// in the order the CAD lists them, and the virtual properties from VirtualStartPos + 1.
+    /// Standard file properties under their FILE_ID (up to CADPropsStartID), the CAD's properties (CAD_ID 1 to
+    /// GetCadIDMaximum - 1) under CADPropsStartID + CAD_ID, and the virtual properties from VirtualStartPos + 1.
     /// </summary>
     public class StdPropsDict : PropsDict
     {
-        private readonly CAD_ID[] m_Cad;
+        private readonly int m_CadMax;
         private static readonly string[] VirtualNames = { "strFileName", "strExtension", "strUser", "strCreated", "strModified", "strLastAccess" };
 
         public StdPropsDict()
         {
             foreach (FILE_ID fid in PropMan.StdProps())
                 AddDef(FileStartPos + (int)fid, PropMan.StdName(fid), PROP_CLASS.STANDARD);
-            m_Cad = AlleVia.SMAP.Base.Cad.CadServer.CADMan.GetCAD_PropertyNames();
-            for (int i = 0; i < m_Cad.Length; i++)
-                AddDef(General.CADPropsStartID + 1 + i, PropMan.CadName(m_Cad[i]), PROP_CLASS.CAD);
+            m_CadMax = AlleVia.SMAP.Base.Cad.CadServer.CADMan.GetCadIDMaximum();
+            for (int i = 1; i < m_CadMax; i++)
+                AddDef(General.CADPropsStartID + i, PropMan.CadName((CAD_ID)i), PROP_CLASS.CAD);
             for (int i = 0; i < VirtualNames.Length; i++)
                 AddDef(VirtualStartPos + 1 + i, LocalLRS.GetStr(VirtualNames[i]), PROP_CLASS.VIRTUAL);
         }
@@ -65,8 +65,7 @@ namespace AlleVia.SMAP.Document
         /// <summary>The ID of a CAD property, -1 when the CAD has no such property.</summary>
         public int CadID(CAD_ID cid)
         {
-            int i = Array.IndexOf(m_Cad, cid);
-            return i < 0 ? -1 : General.CADPropsStartID + 1 + i;
+            return (int)cid >= 1 && (int)cid < m_CadMax ? General.CADPropsStartID + (int)cid : -1;
         }
     }
 

@@ -70,9 +70,8 @@ namespace AlleVia.SMAP.Document
 
         protected Document()
         {
-            // Row array is sized for 24 attributes; any DOCATTRIB index of 24 or more would throw
-            // IndexOutOfRangeException.
-            m_Row = (object[])Array.CreateInstance(typeof(Object), 24);
+            // Row array has a slot for every DOCATTRIB.
+            m_Row = (object[])Array.CreateInstance(typeof(Object), Enum.GetValues(typeof(Base.DOCATTRIB)).Length);
             ID = -1;
             ID_Cat = -1;
             // Minus one marks "no status yet"; it is not a named STATUS value.

@@ -8,6 +8,7 @@ using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Cad;
 using static AlleVia.SMAP.Base.PDMCad;
 using Microsoft.VisualBasic;
+using FeatureStatusConstants = global::SolidEdge.RevisionManager.Interop.FeatureStatusConstants;
 
 namespace AlleVia.SMAP.Document
 {

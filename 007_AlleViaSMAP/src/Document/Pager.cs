@@ -32,7 +32,7 @@ namespace AlleVia.SMAP.Document
 
         private Base.DBFilter m_Filter;
 
-        private Base.DOCATTRIB m_SortDocAtt = Base.DOCATTRIB.CHANGE_DATE_STRING;
+        private Base.DOCATTRIB m_SortDocAtt = Base.DOCATTRIB.Doc_nothing;
 		private Base.PagerSortIDInfo m_SortIDP = null;
 		
 		protected int m_DocPerPage = 100;
@@ -45,7 +45,7 @@ namespace AlleVia.SMAP.Document
 		{
 			_TempTableFilter = "";
 			_TempTableSort = "";
-			m_SortDocAtt = Base.DOCATTRIB.CHANGE_DATE_STRING;
+			m_SortDocAtt = Base.DOCATTRIB.Doc_nothing;
 			m_SortIDP = null;
 			_PageLoaded = false;
 			_DuringLoad = false;
@@ -242,9 +242,9 @@ namespace AlleVia.SMAP.Document
 
 				string proptemptable = null;
 				// The offset is reversed only for descending order when sorting by an ID property
-				// or by a document attribute other than change date; the change date order always
-				// uses the forward offset.
-				if (SortByID_Prop != null || SortBYDOC != Base.DOCATTRIB.CHANGE_DATE_STRING)
+				// or by a document attribute; without a sort (Doc_nothing) the forward offset is
+				// always used.
+				if (SortByID_Prop != null || SortBYDOC != Base.DOCATTRIB.Doc_nothing)
 				{
 					if (!SortOrderASC)
 					{
@@ -466,11 +466,11 @@ namespace AlleVia.SMAP.Document
 
                 m_SortDocAtt = value;
 
-                // ID_TYPE is stored as ID_DOCTYPE. Choosing an attribute clears any ID property
+                // ID_TYPE is stored as TYPE. Choosing an attribute clears any ID property
                 // sort, and setting an ID property resets the attribute, so only one of them is in
                 // effect.
                 if (value == Base.DOCATTRIB.ID_TYPE)
-                    m_SortDocAtt = Base.DOCATTRIB.ID_DOCTYPE;
+                    m_SortDocAtt = Base.DOCATTRIB.TYPE;
 
             }
 		}
@@ -484,7 +484,7 @@ namespace AlleVia.SMAP.Document
 			}
 			set
 			{
-				m_SortDocAtt = Base.DOCATTRIB.CHANGE_DATE_STRING;
+				m_SortDocAtt = Base.DOCATTRIB.Doc_nothing;
 				m_SortIDP = value;
 			}
 		}

@@ -19,7 +19,7 @@ namespace AlleVia.SMAP.Document
     /// Base collection of documents indexed twice: by ID (as a string key) and by FilePath. Both
     /// tables must stay in step; every add and delete touches both.
     /// </summary>
-    public abstract class DocArray : Component, I_DocArray, I_DocCountable
+    public abstract class DocArray : Component, I_DocArray, I_DocCountable, I_DocEnumerable
     {
         /// <summary>
         /// Placeholder IDs start here and count downward, so new, unsaved documents get -2, -3, -4

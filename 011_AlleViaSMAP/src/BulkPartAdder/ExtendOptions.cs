@@ -238,7 +238,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 			// This keeps only documents whose category equals the selected node.
 			DocDNFTerm docFilter = new DocDNFTerm();
-			docFilter.AddDocClause(DOCATTRIB.CATEGORY, Comparation.C_EQUAL, cnode.ID);
+			docFilter.AddDocClause(DOCATTRIB.ID_CAT, Comparation.C_EQUAL, cnode.ID);
 			stdDocs.Filter.DocFilter.Add(docFilter);
 
 			stdDocs.Filter.UpdateFilterContent();

@@ -81,7 +81,7 @@ namespace AlleVia.SMAP.PartEditor
                 // && binds looser than |, so all three protection checks run and any one of them
                 // triggers the prompt when em is above NONE. If the user confirms, the mode is
                 // lowered to EDIT_SMAP_NOCHAR.
-                if (em > EDIT_MODE.EDIT_NONE && Base.FileServer.IsReadOnly(strPath) | Base.FileServer.IsLocked(strPath) | CADMaster.GetDocumentRWStatus(strPath) == DocumentStatus.READONLY)
+                if (em > EDIT_MODE.EDIT_NONE && Base.FileServer.IsReadOnly(strPath) | Base.FileServer.IsLocked(strPath) | CADMaster.GetDocumentRWStatus(strPath) == DocumentStatus.OPEN_READ_ONLY)
                 {
                     string strMsg = Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor", "peFileReadOnlyEdit", "#<peFileReadOnly>"];
                     strMsg += "\r\n\r\n" + Base.FileServer.GetDisplayPath(strPath) + "\r\n\r\n";

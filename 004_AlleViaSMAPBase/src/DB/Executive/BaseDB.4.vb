@@ -248,8 +248,25 @@ Namespace DB.Executive
                 ExecParams("insert into alanguage (id_lang) values ({0})", CInt(l))
             Next
             If PA Is Nothing Then Return
-            For Each p As I_Property In PA
-                synchronizestdcustproperty(p)
+            For Each e As DictionaryEntry In PA
+                Dim p As I_Property = CType(e.Value, I_Property)
+                If p.SmapType = PROP_CLASS.CUSTOM Then
+                    synchronizestdcustproperty(p)
+                Else
+                    addpropwithid(p, langs)
+                End If
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' A standard, CAD or virtual property under its own ID, named in every language.
+        ''' </summary>
+        Private Shared Sub addpropwithid(ByVal p As I_Property, ByVal langs As ArrSupportedLanguages)
+            If Administrative.DBInfo.Typ = DBType.MSSQL Then ExecQuery("set identity_insert properties on")
+            ExecParams("insert into properties (id_prop, smap_type, aguid, unitclass, visible) values ({0}, {1}, {2}, {3}, 1)", p.ID, CInt(p.SmapType), p.GUIDProp, CInt(p.UnitClass))
+            If Administrative.DBInfo.Typ = DBType.MSSQL Then ExecQuery("set identity_insert properties off")
+            For Each l As Language In langs
+                ExecParams("insert into lngprop (id_prop, id_lang, name) values ({0}, {1}, {2})", p.ID, CInt(l), p.Name)
             Next
         End Sub
 

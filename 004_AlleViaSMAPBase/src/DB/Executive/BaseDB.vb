@@ -223,7 +223,7 @@ Namespace DB.Executive
         sqlcmd = String.Format(sqlcmd, id,
                                ResolveStr(d.FilePath), ResolveStr(d.SourceFP), CInt(d.StatusID), ResolveStr(ext.ToUpper),
                                d.ID_Cat, d.Revision.ToInteger(), d.GUIDVer.Version.ToInteger, d.PriorityID, d.VariantID, lastrev, ResolveStr(d.GetVal(DOCATTRIB.origdoc)), ResolveStr(d.GetVal(DOCATTRIB.parentdoc)),
-                               d.GUIDVer.GUID, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@" & General.RemoveWhiteSpace(ResolveStr(d.FileNameWE), " _"), ResolveStr(d.GetVal(DOCATTRIB.linkfn)), ResolveStr(d.FileNameWE), d.LastModified, haslinks, hasrefs, g, ResolveStr(userName), CInt(d.CopyToWorkingFolder))
+                               d.GUIDVer.GUID, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@" & General.RemoveWhiteSpace(ResolveStr(d.FileNameWE), " _"), ResolveStr(d.GetVal(DOCATTRIB.DisplayFileName)), ResolveStr(d.FileNameWE), d.LastModified, haslinks, hasrefs, g, ResolveStr(userName), CInt(d.CopyToWorkingFolder))
       Else
         Dim co_status As Integer = 0
         Dim userName As String = FileServer.CurrentIdentity
@@ -241,7 +241,7 @@ Namespace DB.Executive
 
             sqlcmd = String.Format(sqlcmd, newID.ToString, ResolveStr(d.FilePath), ResolveStr(d.SourceFP), CInt(d.StatusID), ResolveStr(ext.ToUpper),
                                    d.ID_Cat, d.Revision.ToInteger(), d.GUIDVer.Version.ToInteger, d.PriorityID, d.VariantID, 1, ResolveStr(d.GetVal(DOCATTRIB.origdoc)), ResolveStr(d.GetVal(DOCATTRIB.parentdoc)),
-                                   d.GUIDVer.GUID, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@" & General.RemoveWhiteSpace(ResolveStr(d.FileNameWE), " _"), ResolveStr(d.GetVal(DOCATTRIB.linkfn)), ResolveStr(d.FileNameWE), d.LastModified, 0, 0, co_status, ResolveStr(userName), CInt(d.CopyToWorkingFolder))
+                                   d.GUIDVer.GUID, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@" & General.RemoveWhiteSpace(ResolveStr(d.FileNameWE), " _"), ResolveStr(d.GetVal(DOCATTRIB.DisplayFileName)), ResolveStr(d.FileNameWE), d.LastModified, 0, 0, co_status, ResolveStr(userName), CInt(d.CopyToWorkingFolder))
           End If
         Else 'other DBMS
           sqlcmd = "insert into documents( filepath, sourcefilepath,   status, type, id_cat, revision, version, priority, ivariant, lastrev,origdoc, parentdoc, aguid, partfile, linkfn, filename, lastmodified, haslinks, hasrefs, check_status, checked_out_to, copy_to_wf) values ("
@@ -249,7 +249,7 @@ Namespace DB.Executive
           sqlcmd &= ", {2}, '{3}', {4}, {5},{6}, {7}, {8}, {9},'{10}','{11}','{12}', " & DBUnicodeStr(13) & ", " & DBUnicodeStr(14) & ", " & DBUnicodeStr(15) & ", {16},{17}, {18}, {19}, '{20}', {21} )"
           sqlcmd = String.Format(sqlcmd, ResolveStr(d.FilePath), ResolveStr(d.SourceFP), CInt(d.StatusID), ResolveStr(ext.ToUpper),
                                  d.ID_Cat, d.Revision.ToInteger(), d.GUIDVer.Version.ToInteger, d.PriorityID, d.VariantID, 1, ResolveStr(d.GetVal(DOCATTRIB.origdoc)), ResolveStr(d.GetVal(DOCATTRIB.parentdoc)),
-                                 d.GUIDVer.GUID, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@" & General.RemoveWhiteSpace(ResolveStr(d.FileNameWE), " _"), ResolveStr(d.GetVal(DOCATTRIB.linkfn)), ResolveStr(d.FileNameWE), d.LastModified, 0, 0, co_status, ResolveStr(userName), CInt(d.CopyToWorkingFolder))
+                                 d.GUIDVer.GUID, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@" & General.RemoveWhiteSpace(ResolveStr(d.FileNameWE), " _"), ResolveStr(d.GetVal(DOCATTRIB.DisplayFileName)), ResolveStr(d.FileNameWE), d.LastModified, 0, 0, co_status, ResolveStr(userName), CInt(d.CopyToWorkingFolder))
         End If
       End If
       If id > 0 Then

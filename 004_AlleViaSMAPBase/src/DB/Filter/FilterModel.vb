@@ -75,6 +75,47 @@ Public Class FilterClause
 End Class
 
 ''' <summary>
+''' A condition on the value of the property with the ID aProp.
+''' </summary>
+Public Class FilterClauseID
+    Inherits FilterClause
+
+    Public Sub New(ByVal aProp As Integer, ByVal aType As PROP_CLASS, ByVal aComparator As Comparation, ByVal aValue As Object)
+        MyBase.New(aProp, aType, aComparator, aValue)
+    End Sub
+End Class
+
+''' <summary>
+''' A condition on the lastver column of the categories (1: the highest version).
+''' </summary>
+Public Class CatLastVerClause
+    Inherits FilterClause
+
+    Public Sub New(ByVal aComparator As Comparation, ByVal aValue As Object)
+        MyBase.New(0, PROP_CLASS.PROP_DESCR, aComparator, aValue)
+    End Sub
+
+    Public Overrides Function ToSQL(ByVal f As I_SQLFactory) As String
+        Return String.Format("{0}.lastver {1} {2}", General.GetTblPrefixStr(TBLNames.categories), ComparToStr(Comparator), CInt(Value))
+    End Function
+End Class
+
+''' <summary>
+''' A condition on the version of the categories.
+''' </summary>
+Public Class CatVerClause
+    Inherits FilterClause
+
+    Public Sub New(ByVal aComparator As Comparation, ByVal aVersion As AlleVia.Common.SmapVersion)
+        MyBase.New(0, PROP_CLASS.PROP_DESCR, aComparator, aVersion)
+    End Sub
+
+    Public Overrides Function ToSQL(ByVal f As I_SQLFactory) As String
+        Return String.Format("{0}.version {1} {2}", General.GetTblPrefixStr(TBLNames.categories), ComparToStr(Comparator), CType(Value, AlleVia.Common.SmapVersion).ToInteger)
+    End Function
+End Class
+
+''' <summary>
 ''' A condition on a column of the documents table.
 ''' </summary>
 Public Class DocClause
@@ -260,6 +301,21 @@ Public Class DocDNFTerm
 End Class
 
 ''' <summary>
+''' A conjunction of conditions on the categories.
+''' </summary>
+Public Class CatDNFTerm
+    Inherits DNFFilterTerm
+
+    Public Sub New()
+        MyBase.New(New CatListID)
+    End Sub
+
+    Protected Overrides Function NewTerm() As FilterTerm
+        Return New CatDNFTerm
+    End Function
+End Class
+
+''' <summary>
 ''' The document terms of a DBFilter.
 ''' </summary>
 Public Class DocDNFFilter
@@ -310,12 +366,35 @@ End Class
 ''' </summary>
 Public Class CatListID
     Inherits CatList
+    Implements I_Reportable_NEW, IEnumerable(Of Integer)
 
     Private ReadOnly ids As New List(Of Integer)
 
+    Public Event DataChange As EventHandler Implements I_Reportable_NEW.DataChange
+
+    Public ReadOnly Property Data As Object Implements I_Reportable_NEW.Data
+        Get
+            Return Me
+        End Get
+    End Property
+
     Public Sub Add(ByVal id As Integer)
         If Not ids.Contains(id) Then ids.Add(id)
+        RaiseEvent DataChange(Me, EventArgs.Empty)
     End Sub
+
+    Public Sub Remove(ByVal id As Integer)
+        ids.Remove(id)
+        RaiseEvent DataChange(Me, EventArgs.Empty)
+    End Sub
+
+    Public Function GetEnumerator() As IEnumerator(Of Integer) Implements IEnumerable(Of Integer).GetEnumerator
+        Return ids.GetEnumerator
+    End Function
+
+    Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return ids.GetEnumerator
+    End Function
 
     Public Overloads Function Contains(ByVal id As Integer) As Boolean
         Return ids.Contains(id)

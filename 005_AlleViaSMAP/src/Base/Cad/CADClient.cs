@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using Microsoft.VisualBasic.CompilerServices;
 using Microsoft.VisualBasic;
+using FeatureStatusConstants = global::SolidEdge.RevisionManager.Interop.FeatureStatusConstants;
 
 
 

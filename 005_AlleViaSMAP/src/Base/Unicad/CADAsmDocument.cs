@@ -44,7 +44,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		{
 			// Marks the wrapper as an assembly document so callers can tell it from occurrences
 			// and other document types.
-			xType = UNICAD_OBJECT_TYPE.uc_documentAsm;
+			xType = UNICAD_OBJECT_TYPE.UOT_ASSEMBLY;
 		}
 
 
@@ -279,7 +279,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
 				// Adding only works when the active document is an assembly; in any other case the
 				// call returns null without touching ErrCode.
-				if (this.CADMaster.ActiveDocument.Type != UNICAD_OBJECT_TYPE.uc_documentAsm)
+				if (this.CADMaster.ActiveDocument.Type != UNICAD_OBJECT_TYPE.UOT_ASSEMBLY)
 					return null;
 
 				// Use InteropComplemento specific method to add a document with GUI, because the standard application object AddDocument method

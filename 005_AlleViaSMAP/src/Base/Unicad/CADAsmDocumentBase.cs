@@ -251,7 +251,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             CADOccurrence cChild = null;
 
-            if (Type == UNICAD_OBJECT_TYPE.UNICAD_OT_ASM_OCCURRENCE && ((CADOccurrence)this).OccurrenceType == UNICAD_CAD_OCC_TYPE.UNICAD_OC_PART)
+            if (Type == UNICAD_OBJECT_TYPE.OCCURRENCE && ((CADOccurrence)this).OccurrenceType == UNICAD_CAD_OCC_TYPE.UNICAD_OC_PART)
             {
                 if (bReturnCOMObjects)
                 {

@@ -916,7 +916,7 @@ namespace AlleVia.SMAP.Base.Unicad
         {
             if (xCADSlave.SaveActiveDocument(bWarnings, bUseStartCommand))
             {
-                if (ActiveDocument.Type == UNICAD_OBJECT_TYPE.UCOT_ASSEMBLY)
+                if (ActiveDocument.Type == UNICAD_OBJECT_TYPE.UOT_ASSEMBLY)
                 {
                     ASM_CleanAllDirtyObjects((CADAsmDocument)ActiveDocument);
                 }
@@ -1247,13 +1247,13 @@ namespace AlleVia.SMAP.Base.Unicad
                 vDocObj = xCADSlave.ASM_GetOccurrenceDocument(oCOMOcc);
                 switch ((UNICAD_OBJECT_TYPE)CADSlave.GetDocumentType(vDocObj))
                 {
-                    case UNICAD_OBJECT_TYPE.UCOT_ASSEMBLY:
+                    case UNICAD_OBJECT_TYPE.UOT_ASSEMBLY:
                         xRetDoc = new CADAsmDocument(this, vDocObj);
                         break;
-                    case UNICAD_OBJECT_TYPE.UCOT_PART:
+                    case UNICAD_OBJECT_TYPE.uPART:
                         xRetDoc = new CADPartDocument(this, vDocObj);
                         break;
-                    case UNICAD_OBJECT_TYPE.UCOT_DRAFT:
+                    case UNICAD_OBJECT_TYPE.uDRAFT:
                         xRetDoc = new CADPartDocument(this, vDocObj);
                         break;
                 }
@@ -1300,13 +1300,13 @@ namespace AlleVia.SMAP.Base.Unicad
                     // null is returned.
                     switch ((UNICAD_OBJECT_TYPE)CADSlave.GetDocumentType(oCOMDoc))
                     {
-                        case UNICAD_OBJECT_TYPE.UCOT_ASSEMBLY:
+                        case UNICAD_OBJECT_TYPE.UOT_ASSEMBLY:
                             xRetDoc = new CADAsmDocument(this, oCOMDoc);
                             break;
-                        case UNICAD_OBJECT_TYPE.UCOT_PART:
+                        case UNICAD_OBJECT_TYPE.uPART:
                             xRetDoc = new CADPartDocument(this, oCOMDoc);
                             break;
-                        case UNICAD_OBJECT_TYPE.UCOT_DRAFT:
+                        case UNICAD_OBJECT_TYPE.uDRAFT:
                             xRetDoc = new CADPartDocument(this, oCOMDoc);
                             break;
                     }

@@ -37,7 +37,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		// Constructor
 		public CADOccurrence(CADAsmDocumentBase oParent, Object CADObject) : base (oParent.CADMaster, CADObject)
 		{
-			xType = UNICAD_OBJECT_TYPE.uc_occurrence;
+			xType = UNICAD_OBJECT_TYPE.OCCURRENCE;
 			xParent = oParent;
 		}
 

@@ -61,7 +61,7 @@ namespace AlleVia.SMAP.Base.Unicad
             xCADMaster = CADMaster;
             xCADSlave = xCADMaster.CADSlave;
             xCoordinateSystems = new CADCoordinateSystems(this);
-			xType = UNICAD_OBJECT_TYPE.DRAWING;
+			xType = UNICAD_OBJECT_TYPE.uPART;
 
 			// The model collection starts empty. CADPartModel adds itself to it when it is
 			// constructed, so models must be created with this document as their parent.

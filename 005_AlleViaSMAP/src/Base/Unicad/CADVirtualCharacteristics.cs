@@ -20,7 +20,7 @@ namespace AlleVia.SMAP.Base.Unicad
             get
             {
                 object oVal = null;
-                UNICAD_ATTRIBUTE_TYPE tType = UNICAD_ATTRIBUTE_TYPE.INTEGER_TYPE;
+                UNICAD_ATTRIBUTE_TYPE tType = UNICAD_ATTRIBUTE_TYPE.uadInteger;
                 xParent.GetDynamicAttribute("SMAPVirtualCharSettings", "DefaultLanguage", ref tType, ref oVal);
                 if (oVal != null)
                     return (Language)Convert.ToInt32(oVal);
@@ -28,7 +28,7 @@ namespace AlleVia.SMAP.Base.Unicad
             }
             set
             {
-                xParent.SetDynamicAttribute("SMAPVirtualCharSettings", "DefaultLanguage", UNICAD_ATTRIBUTE_TYPE.INTEGER_TYPE, value);
+                xParent.SetDynamicAttribute("SMAPVirtualCharSettings", "DefaultLanguage", UNICAD_ATTRIBUTE_TYPE.uadInteger, value);
             }
         }
 
@@ -252,7 +252,7 @@ namespace AlleVia.SMAP.Base.Unicad
             if (!String.IsNullOrEmpty(sAttSetName))
             {
                 VirtualCharacteristic vChar = new VirtualCharacteristic();
-                UNICAD_ATTRIBUTE_TYPE tType = UNICAD_ATTRIBUTE_TYPE.NO_TYPE;
+                UNICAD_ATTRIBUTE_TYPE tType = UNICAD_ATTRIBUTE_TYPE.uadUndefined;
                 object oVal = null;
                 if (xParent.GetDynamicAttribute(sAttSetName, sName, ref tType, ref oVal))
                 {

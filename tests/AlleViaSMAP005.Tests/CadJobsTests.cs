@@ -1,0 +1,165 @@
+using System;
+using System.Collections;
+using System.IO;
+using AlleVia.Common;
+using AlleVia.Common.Streams;
+using AlleVia.SMAP.Base;
+using AlleVia.SMAP.Base.Cad;
+using AlleVia.SMAP.Base.Streams;
+using AlleVia.SMAP.Base.Unicad;
+using Xunit;
+
+// Part 005's CAD layer as the suite joins it (CadServer.CADMan, PDMCad.CADMaster) over the Solid Edge
+// stand-in; documents are files in a fresh temp folder.
+public class CadJobsTests : IDisposable
+{
+    private readonly string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+
+    public CadJobsTests()
+    {
+        BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
+        Directory.CreateDirectory(dir);
+    }
+
+    public void Dispose()
+    {
+        CADClient cm = CadServer.CADMan;
+        while (cm.IsConnected() && cm.DocumentsCount > 0) cm.ActDocClose(false);
+        Directory.Delete(dir, true);
+    }
+
+    private string NewFile(string name)
+    {
+        string path = Path.Combine(dir, name);
+        File.WriteAllText(path, "");
+        return path;
+    }
+
+    [Fact]
+    public void ClientConnectsOpensSavesAndCloses()
+    {
+        CADClient cm = CadServer.CADMan;
+        string part = NewFile("bolt.par");
+        Assert.True(cm.Connect(false));
+        cm.DocumentOpen(part);
+        Assert.True(cm.IsDocOpen(part));
+        cm.ActDocSetCustomPropByName("Norm", "DIN 933");
+        Assert.True(cm.ActDocSave());
+        cm.ActDocClose(false);
+        Assert.False(cm.IsDocOpen(part));
+        Assert.Equal("DIN 933", cm.GetCustomProperty(part, "Norm"));
+    }
+
+    // The suite's property managers keep file, CAD and custom values; this one only what the jobs use.
+    private class PropBag : I_PropMan
+    {
+        public readonly System.Collections.Generic.Dictionary<string, string> Values = new System.Collections.Generic.Dictionary<string, string>();
+        public string Format { get; set; }
+        public void NewStd(FILE_ID fid, string val) { Values["std" + fid] = val; }
+        public void NewCad(CAD_ID cid, string val) { Values["cad" + cid] = val; }
+        public void NewCustom(string name, string val) { Values[name] = val; }
+        public string GetStd(FILE_ID fid) { return Get("std" + fid); }
+        public string GetCad(CAD_ID cid) { return Get("cad" + cid); }
+        public void SetCad(CAD_ID cid, string value) { NewCad(cid, value); }
+        public string GetCustom(string name) { return Get(name); }
+        public void SetCustom(string name, string value) { NewCustom(name, value); }
+        public I_Property GetPropDef(int id_prop) { return null; }
+        public I_Value GetValue(int id_prop) { return null; }
+        public void Add(int id_doc, int id_prop, double numval, string strval, VAL_FORMAT valfor) { }
+        public void Add(int id_doc, int id_prop, double minVal, double maxVal, string strval) { }
+        public void Clear() { Values.Clear(); }
+        public IEnumerator GetEnumerator() { return new ArrayList().GetEnumerator(); }
+        private string Get(string key) { string v; return Values.TryGetValue(key, out v) ? v : null; }
+    }
+
+    [Fact]
+    public void PropertiesReadIntoManagerAndWrittenBackSurviveReopen()
+    {
+        CADClient cm = CadServer.CADMan;
+        string part = NewFile("washer.par");
+        Assert.True(cm.Connect(false));
+        cm.DocumentOpen(part);
+        cm.ActDocSetCustomPropByName("Norm", "DIN 125");
+        Assert.True(cm.ActDocSave());
+
+        var pm = new PropBag();
+        Assert.True(cm.ReadAllProps(pm, part));
+        Assert.Equal("DIN 125", pm.GetCustom("Norm"));
+        pm.NewStd(FILE_ID.siFileSummTitle, "Washer A 8,4");
+        pm.NewStd(FILE_ID.AUTHOR, "K. Weber");
+        Assert.True(cm.WriteAllProps(part, pm, false));
+        cm.ActDocClose(true);
+
+        cm.DocumentOpen(part);
+        var back = new PropBag();
+        Assert.True(cm.ReadAllProps(back, part));
+        Assert.Equal("Washer A 8,4", back.GetStd(FILE_ID.siFileSummTitle));
+        Assert.Equal("K. Weber", back.GetStd(FILE_ID.AUTHOR));
+        Assert.Equal("DIN 125", back.GetCustom("Norm"));
+    }
+
+    [Fact]
+    public void ActiveAssemblyListsOccurrencesWithTheirVirtualCharacteristics()
+    {
+        CADMaster master = PDMCad.CADMaster;
+        Assert.True(master.CreateCADApplication());
+        string bolt = NewFile("bolt.par");
+        var asm = (CADAsmDocument)master.OpenTopLevelDocument(NewFile("frame.asm"));
+        var err = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
+        Assert.NotNull(asm.AddOccurrence(bolt, false, ref err));
+
+        var active = (CADAsmDocumentBase)master.ActiveDocument;
+        CADOccurrence occ = Assert.Single(active.GetAllOccurrences());
+        Assert.Equal(bolt, occ.FullName, true);
+        Assert.True(occ.VirtualCharacteristics.PutCharacteristic("d", "8", Language.English));
+        Assert.Equal("8", occ.VirtualCharacteristics.GetCharacteristic("d", Language.English).ActiveValue);
+        Assert.Equal(Language.English, Assert.Single(occ.VirtualCharacteristics.GetLanguages()));
+    }
+
+    [Fact]
+    public void CoordinateSystemStreamSavedAndLoaded()
+    {
+        CADMaster master = PDMCad.CADMaster;
+        string part = NewFile("flange.par");
+        var stream = new CSStream();
+        var cs = new CS("Pipe_1") { Type = "PIPE" };
+        cs.Position.X = 10; cs.Position.Rz = 90;
+        stream.CSystems.Add(cs, cs.FullName);
+        stream.Mirror.PartName = "Flange DN50";
+        Assert.True(master.SaveCSStream(part, stream));
+
+        CSStream back = master.LoadCSStream(part);
+        var csBack = (CS)back.CSystems["Pipe_1"];
+        Assert.Equal("PIPE", csBack.Type);
+        Assert.Equal("Pipe", csBack.DispName);
+        Assert.Equal(10, csBack.Position.X);
+        Assert.Equal(90, csBack.Position.Rz);
+        Assert.Equal("Flange DN50", back.Mirror.PartName);
+        Assert.Null(master.LoadCSStream(NewFile("empty.par")));
+    }
+
+    [Fact]
+    public void BackEndNotInTheBuildFailsTheWayTheCodeReports()
+    {
+        BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDWORKS;
+        Assert.Equal("Cannot create instance of SolidWorks", Assert.Throws<CADException>(() => new CADClient()).Message);
+        Assert.Throws<System.Exception>(() => new CADMaster());
+        BaseSettings.CADType = (int)CAD_TYPE.UCCT_EMPTY;
+        Assert.Equal(CAD_TYPE.UCCT_EMPTY, new CADClient().nCadType);
+        Assert.Throws<CADException>(() => CadServer.CadFromString("Catia"));
+        BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
+    }
+
+    [Fact]
+    public void OnlyCustomPropertiesWithForbiddenNamesAreDropped()
+    {
+        var props = new System.Collections.Generic.List<CADProperty>
+        {
+            new CADProperty { PropClass = (int)PROP_CLASS.CUSTOM, Name = "CSStream" },
+            new CADProperty { PropClass = (int)PROP_CLASS.STANDARD, Name = "CSSTREAM" },
+            new CADProperty { PropClass = (int)PROP_CLASS.CUSTOM, Name = "Norm" },
+        };
+        PDMCad.CADMaster.DeleteForbiddenCustomPropertiesFromList(props);
+        Assert.Equal(new[] { "CSSTREAM", "Norm" }, props.ConvertAll(p => p.Name));
+    }
+}
