@@ -16,7 +16,7 @@ using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.Base.Cad;
 using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.Base.DB.Administrative;
+using static AlleVia.SMAP.Base.DB.Administrative;
 using AlleVia.SMAP.Base.DB.Executive;
 using AlleVia.SMAP.Base.Licensing;
 using AlleVia.SMAP.Document;
@@ -868,8 +868,8 @@ namespace AlleVia.SMAP.PFCOM
             Settings.OverwritePartsMode = _useIdenticalParts ? Settings.EOverwritePartsMode.Replace : Settings.EOverwritePartsMode.AlternativeUnique;
             Settings.PlaceToDraftMode = _isObjectInDraftEmbedded ? Settings.EPlaceToDraftMode.Embed : Settings.EPlaceToDraftMode.Link;
             Settings.UseHTML = _useCategoryDescription;
-            Settings.CopyToWorkingFolder = _copyToWorkingFolderEnabled ? 2 : (_copyToWorkingFolder ? 1 : 0);
-            Settings.UseASMWorkingFolder = _useAsmWorkingFolderEnabled ? 2 : (_useAsmWorkingFolder ? 1 : 0);
+            Settings.CopyToWorkingFolder = _copyToWorkingFolderEnabled ? EConfigCheckBoxAccess.EDITABLE : (_copyToWorkingFolder ? EConfigCheckBoxAccess.FIXED_ON : EConfigCheckBoxAccess.FIXED_OFF);
+            Settings.UseASMWorkingFolder = _useAsmWorkingFolderEnabled ? EConfigCheckBoxAccess.EDITABLE : (_useAsmWorkingFolder ? EConfigCheckBoxAccess.FIXED_ON : EConfigCheckBoxAccess.FIXED_OFF);
             Settings.WritePartNameInStandard = _propertyPartNameIndex;
             Settings.ReadOnlyAfterGenerate = _readonlyAfterGenerate;
             
@@ -932,7 +932,7 @@ namespace AlleVia.SMAP.PFCOM
 
             if (_wrapperActivated)
             {
-                int? wrapperResult = InvokeWrappedMethod<int?>("LoadSettings", null, _smapFolder);
+                int? wrapperResult = InvokeWrappedMethod<int?>("LoadSettings", null, SMAPFolder);
 
                 if (wrapperResult == null) return 2;
 
@@ -1018,10 +1018,10 @@ namespace AlleVia.SMAP.PFCOM
             _dbServerUser = Settings.DBServerUser;
             _dbServerPassword = Settings.DBServerPwd;
             _isServerLocal = Settings.IsServerLocal;
-            _copyToWorkingFolder = Settings.CopyToWorkingFolder == 1;
-            _copyToWorkingFolderEnabled = Settings.CopyToWorkingFolder == 2;
-            _useAsmWorkingFolder = Settings.UseASMWorkingFolder == 1;
-            _useAsmWorkingFolderEnabled = Settings.UseASMWorkingFolder == 2;
+            _copyToWorkingFolder = Settings.CopyToWorkingFolder == EConfigCheckBoxAccess.FIXED_ON;
+            _copyToWorkingFolderEnabled = Settings.CopyToWorkingFolder == EConfigCheckBoxAccess.EDITABLE;
+            _useAsmWorkingFolder = Settings.UseASMWorkingFolder == EConfigCheckBoxAccess.FIXED_ON;
+            _useAsmWorkingFolderEnabled = Settings.UseASMWorkingFolder == EConfigCheckBoxAccess.EDITABLE;
             _useCategoryDescription = Settings.UseHTML;
             _useIdenticalParts = Settings.OverwritePartsMode == Settings.EOverwritePartsMode.Replace;
             _isObjectInDraftEmbedded = Settings.PlaceToDraftMode == Settings.EPlaceToDraftMode.Embed;
@@ -1385,7 +1385,7 @@ namespace AlleVia.SMAP.PFCOM
         public void Close()
         {
             if (_wrapperActivated) { InvokeWrappedMethod("Close"); return; }
-            _pfApp.Quit();
+            if (_pfApp != null) _pfApp.Quit();
         }
 
         private void EnsureDBConnection()
@@ -1456,7 +1456,7 @@ namespace AlleVia.SMAP.PFCOM
         private void SetupDBInfo()
         {
             DBInfo.SetNewDBInfo(_dbServer, _dbNameWithoutPrefix, AlleVia.SMAP.Base.DB.Executive.DBType.MSSQL, _dbServerUser, _dbServerPassword, "", "", "", false, _isServerLocal);
-            DBInfo.UseNewDBInfo();
+            UseNewDBInfo();
             _dbNameChanged = false;
         }
         private string[] GetDocInfoFromDoc(DBDocument doc, Category cat, bool inclCatSpec = false)
@@ -1794,7 +1794,7 @@ namespace AlleVia.SMAP.PFCOM
                                    ref string guidCustom)
         {
             EnsureDBConnection();
-            return DataGuide.dg.AssignPropGUID(strName, PROP_CLASS.CUSTOM, ref guidCustom);
+            return DataGuide.dg.AssignPropGUID(strName, (PROP_CLASS)(Int16)nPropClass, ref guidCustom);
         }
 
         /// <summary>
@@ -1806,7 +1806,7 @@ namespace AlleVia.SMAP.PFCOM
         [DispId(52)]
         public bool CreateDatabase(string dbServer, string dbName)
         {
-            if (!_wrapperActivated) return false;
+            if (_wrapperActivated) return InvokeWrappedMethod("CreateDatabase", false, dbServer, dbName);
 
             try
             {
@@ -1829,7 +1829,7 @@ namespace AlleVia.SMAP.PFCOM
         [DispId(49)]
         public void FinishRegisterFile(string localPath)
         {
-            if (!_wrapperActivated) return;
+            if (_wrapperActivated) { InvokeWrappedMethod("FinishRegisterFile", localPath); return; }
             if (_multipartCache.ContainsKey(localPath)) FinishMultiPart(localPath);
         }
 
@@ -1843,7 +1843,7 @@ namespace AlleVia.SMAP.PFCOM
         public bool RegisterFile(string localPath, Guid variant)
         {
             // магический фокус - для каждого ID варианта возвращается либо новый экземпляр двойника документа, либо объект, который был найден в кэшированном экземпляре UGSMultipart
-            if (!_wrapperActivated) return false;
+            if (_wrapperActivated) return InvokeWrappedMethod("RegisterFile", false, localPath, variant);
             EnsureDBConnection();
 
             UGSDocument doc = null;
@@ -1878,7 +1878,7 @@ namespace AlleVia.SMAP.PFCOM
         [DispId(51)]
         public bool UnRegisterFile(Guid guid)
         {
-            if (!_wrapperActivated) return false;
+            if (_wrapperActivated) return InvokeWrappedMethod("UnRegisterFile", false, guid);
             EnsureDBConnection();
 
             string sguid = guid.ToString("N");

@@ -88,7 +88,7 @@ namespace AlleVia.SMAP.Document.Tests
 
                 UserDocument gone = new UserDocument(Path.Combine(c.Folder, "gone.par"));
                 Assert.False(gone.Import(null, false, false, dest, "gone.par", FileServer.FILE_ATTRIBUTE.NORMAL, ref err));
-                Assert.Contains("gone.par", err);
+                Assert.Equal(string.Format(LocalLRS.GetStr("strFileNotFound", null, Language.Czech), gone.FilePath), err);
             }
         }
 

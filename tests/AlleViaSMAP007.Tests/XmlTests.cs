@@ -39,11 +39,12 @@ namespace AlleVia.SMAP.Document.Tests
 
                 PropertyStorage ps = new PropertyStorage { SourceFileName = key + ".str" };
                 ps.Load();
-                ps.AddPropRow((PropDef)DBCache.Properties[material], true);
+                int column = (int)ps.GetPropList()[0];
+                ps.GetPropRow(column).Visible = false;
                 ps.Store();
                 PropertyStorage ps2 = new PropertyStorage { SourceFileName = key + ".str" };
                 ps2.Load();
-                Assert.True(ps2.GetPropList().Contains(material));
+                Assert.False(ps2.GetPropList().Contains(column));
             }
         }
     }

@@ -93,15 +93,19 @@ Public Class DocAttribList
     End Sub
 End Class
 
+''' <summary>
+''' The outcome of a synchronization; Added and SYNCHRONIZE_DONE are the names callers give
+''' ACTION_EXECUTED_OK, the outcome of one that was carried out.
+''' </summary>
 Public Enum SYNCHRONIZE_CMD
     [Nothing]
     ACTION_EXECUTED_OK
     NO_SYNCHRONIZATION_NEEDED
     OY_SYNCHRONIZATION_ERROR
     GENERIC_ERROR
-    Added
     Updated
-    SYNCHRONIZE_DONE
+    Added = ACTION_EXECUTED_OK
+    SYNCHRONIZE_DONE = ACTION_EXECUTED_OK
 End Enum
 
 Public Enum PagerSortType

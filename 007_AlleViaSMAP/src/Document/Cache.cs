@@ -24,18 +24,19 @@ namespace AlleVia.SMAP.Document
     }
 
     /// <summary>
-    /// Standard file properties under their FILE_ID (up to CADPropsStartID), the CAD's properties (CAD_ID 1 to
+    /// Standard file properties under their number (1 to CADPropsStartID, as the file properties are read), the CAD's properties (CAD_ID 1 to
     /// GetCadIDMaximum - 1) under CADPropsStartID + CAD_ID, and the virtual properties from VirtualStartPos + 1.
     /// </summary>
     public class StdPropsDict : PropsDict
     {
         private readonly int m_CadMax;
-        private static readonly string[] VirtualNames = { "strFileName", "strExtension", "strUser", "strCreated", "strModified", "strLastAccess" };
+        // The IDs up to VirtualStartPos + 8 are standard or virtual (PropMan.GetPropDef); 7 and 8 are held free.
+        private static readonly string[] VirtualNames = { "strFileName", "strExtension", "strUser", "strCreated", "strModified", "strLastAccess", "strVirtual7", "strVirtual8" };
 
         public StdPropsDict()
         {
-            foreach (FILE_ID fid in PropMan.StdProps())
-                AddDef(FileStartPos + (int)fid, PropMan.StdName(fid), PROP_CLASS.STANDARD);
+            for (int i = 1; i <= General.CADPropsStartID; i++)
+                AddDef(FileStartPos + i, PropMan.StdName((FILE_ID)i), PROP_CLASS.STANDARD);
             m_CadMax = AlleVia.SMAP.Base.Cad.CadServer.CADMan.GetCadIDMaximum();
             for (int i = 1; i < m_CadMax; i++)
                 AddDef(General.CADPropsStartID + i, PropMan.CadName((CAD_ID)i), PROP_CLASS.CAD);

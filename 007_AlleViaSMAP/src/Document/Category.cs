@@ -25,7 +25,7 @@ namespace AlleVia.SMAP.Document
     /// after the variant and kept beside the file. Synchronize writes the category, its
     /// characteristics and their values, then the documents.
     /// </summary>
-    public class Category : MultiCategory, I_Category
+    public class Category : MultiCategory, I_Category, I_MultiLang
     {
         public delegate void Id_ChangedEventHandler(int old_id);
         public event Id_ChangedEventHandler Id_Changed;

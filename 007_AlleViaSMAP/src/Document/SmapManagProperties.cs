@@ -22,8 +22,7 @@ namespace AlleVia.SMAP.Document
 		private SmapManagProperty pSourceFile;
 		private readonly SmapManagProperty pPowerPipType;
 		/// <summary>
-		/// Never assigned here, so Collaboration stays null and the list and KeepAllValues see a
-		/// null entry.
+		/// Always kept (KeepValue): no function type changes it.
 		/// </summary>
 		private readonly SmapManagProperty pCollaboration;
 
@@ -94,6 +93,7 @@ namespace AlleVia.SMAP.Document
 			pUserGUID = new SmapManagProperty(sUserGUID);
 			pSourceFile = new SmapManagProperty(sSourceFile);
 			pPowerPipType = new SmapManagProperty(sPowerPipType);
+			pCollaboration = new SmapManagProperty("Collaboration");
 
 			// SyncRevision sets only origin, parent and a fresh UserGUID. Status, revision,
 			// version and the rest keep their current values.

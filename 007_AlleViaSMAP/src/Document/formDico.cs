@@ -195,9 +195,9 @@ namespace AlleVia.SMAP.Document
         #region IEnumerable Members
 
         /// <summary>
-        /// Enumerates DocbyID directly, so each item is a DictionaryEntry whose Value is the
-        /// document, not the document itself. Changing the collection during enumeration makes the
-        /// underlying Hashtable enumerator throw.
+        /// Enumerates a copy of DocbyID, so each item is a DictionaryEntry whose Value is the
+        /// document, not the document itself; documents re-keyed during the enumeration (a new
+        /// document gets its database ID) do not disturb it.
         /// </summary>
         public IEnumerator GetEnumerator()
         {
@@ -214,7 +214,7 @@ namespace AlleVia.SMAP.Document
             public DocDictEnumerator(DocArray aowner)
             {
                 owner = aowner;
-                ve = owner.DocbyID.GetEnumerator();
+                ve = ((Hashtable)owner.DocbyID.Clone()).GetEnumerator();
             }
 
             #region IEnumerator Members
