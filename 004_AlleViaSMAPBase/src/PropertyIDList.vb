@@ -13,7 +13,7 @@ Public Class PropertyIDList
     ''' </summary>
     Public Shadows Event ListChange()
 
-    Public Shadows Property Item(ByVal index As Integer) As Integer
+    Default Public Shadows Property Item(ByVal index As Integer) As Integer
         Get
             ' CInt throws if an element that is not numeric was stored through the inherited
             ' ArrayList members.

@@ -584,7 +584,7 @@ namespace AlleVia.SMAP.Utilities
 			{
 				if (cat.GetISmapDoc(-2) != null)
 				{
-					cat.GetISmapDoc(-2).SourceFP = Doc.SourceFP;
+					((DBDocument)cat.GetISmapDoc(-2)).SourceFP = Doc.SourceFP;
 				}
 			}
 			Dictionary<string, string> preTreeLocal = new Dictionary<string, string>();

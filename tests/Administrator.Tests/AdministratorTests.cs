@@ -14,6 +14,12 @@ namespace AlleVia.PartsManagement.Administrator.Tests
 	{
 		private readonly string root = Path.Combine(Path.GetTempPath(), "Administrator-" + Guid.NewGuid());
 
+		public AdministratorTests()
+		{
+			// The machine's CAD, which the installer registers.
+			BaseSettings.CADType = (int)AlleVia.Common.Streams.CAD_TYPE.UCCT_SOLIDEDGE;
+		}
+
 		public void Dispose()
 		{
 			if (Directory.Exists(root)) Directory.Delete(root, true);

@@ -27,6 +27,7 @@ namespace AlleVia.SMAP.Document.Tests
                 back.DB_Read(doc.ID);
                 back.DB_ReadPropVals(true);
                 Assert.Equal(file, back.FilePath);
+                Assert.Equal(1, back.PriorityID);
                 Assert.Equal("ISO 4017", back.Properties.GetCustom("Norm"));
             }
         }

@@ -586,7 +586,7 @@ namespace AlleVia.SMAP.Controls
                     eClass == PROP_CLASS.SMAP_PROP_CLASS_TEMP_PUBLIC)
                 {
                     Cols.Count += 1;
-                    base[0, Cols.Count - 1] = DBCache.Properties[pPropList[i]].AliasName;
+                    base[0, Cols.Count - 1] = ((PropDef)DBCache.Properties[pPropList[i]]).AliasName;
                     // The header cell takes a grid style named after the property class.
                     // Utils.AddGridStyles is expected to have registered those names in AddStyles.
                     SetCellStyle(0, Cols.Count - 1, this.Styles[eClass.ToString()]);

@@ -94,8 +94,25 @@ namespace AlleVia.SMAP.Controls
 					mReport.EndLoadData += Report_DataChanged;
 					mReport.AfterReportDataChanged += Report_DataChanged;
 				}
-				SetGrid_NEW();
+				// Filled once the setter (and a subclass's override of it) has returned.
+				gridPending = true;
+				if (IsHandleCreated)
+					BeginInvoke(new Action(SetGridIfPending));
 			}
+		}
+
+		private bool gridPending;
+
+		private void SetGridIfPending()
+		{
+			if (gridPending)
+				SetGrid_NEW();
+		}
+
+		protected override void OnHandleCreated(EventArgs e)
+		{
+			base.OnHandleCreated(e);
+			SetGridIfPending();
 		}
 
 		I_Report_NEW I_ReportViewer.DataSource
@@ -156,6 +173,7 @@ namespace AlleVia.SMAP.Controls
 		/// <summary>Fills the grid from the report's table and keeps the selected row.</summary>
 		protected virtual void SetGrid_NEW()
 		{
+			gridPending = false;
 			int id = SelectedID;
 			bool redraw = Redraw;
 			Redraw = false;

@@ -536,6 +536,13 @@ Public Class DBFilter
         End Set
     End Property
 
+    ''' <summary>
+    ''' Tells the listeners that the filter's terms were changed in place.
+    ''' </summary>
+    Public Sub UpdateFilterContent()
+        RaiseEvent AfterUpdate()
+    End Sub
+
     Public Function Clone() As DBFilter
         Dim f As New DBFilter
         f.DocFilter = CType(DocFilter.Clone, DocDNFFilter)
