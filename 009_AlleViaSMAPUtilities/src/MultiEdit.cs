@@ -400,7 +400,7 @@ namespace AlleVia.SMAP.Utilities
 
 			foreach (DictionaryEntry de in mda)
 			{
-				StdDocument stdDoc = (StdDocument)de.Value;
+				DBDocument stdDoc = (DBDocument)de.Value;
 				// Only file-status documents that hold a material property can need the material
 				// applied to the model.
 				if (stdDoc.StatusID == STATUS.FILE

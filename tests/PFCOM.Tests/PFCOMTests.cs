@@ -5,7 +5,11 @@ using AlleVia.Common;
 using AlleVia.Common.LangResImpl;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
+using AlleVia.SMAP.Base.Cad;
+using AlleVia.SMAP.Base.DB;
+using AlleVia.SMAP.Base.DB.Executive;
 using AlleVia.SMAP.Base.Licensing;
+using AlleVia.SMAP.Document;
 using AlleVia.SMAP.GUIDS;
 using Microsoft.VisualBasic;
 using Xunit;
@@ -28,6 +32,7 @@ namespace AlleVia.SMAP.PFCOM.Tests
             RegServer.SaveUserSetting(LicenseClient.REG_LICENSE, LicenseClient.REG_LICENSE_SERVER, "localhost:" + server.Port);
             BaseSettings.InititializeSettings();
             BaseSettings.ConfigFolder = folder;
+            Settings.DBServer = "127.0.0.1"; // no SQL Server listens there
             Settings.GUIDAuthorityMode = GUID_AUTHORITY.TEST_AUTHORITY;
             Assert.True(Settings.SaveSettings());
         }
@@ -58,20 +63,28 @@ namespace AlleVia.SMAP.PFCOM.Tests
         [Fact]
         public void SettingsPropertiesRoundTripThroughTheConfigFolder()
         {
-            var pf = new PFCOM { SMAPFolder = folder, Prefix = "#", Suffix = "~", UseIdenticalParts = true, EmbedObjectInDraft = false,
-                CopyToWorkingFolder = true, AccessCopyToWorkingFolder = false, UseAssemblyAsWorkingFolder = false, AccessUseAssemblyAsWorkingFolder = true };
+            string smap = Path.Combine(folder, "smap");
+            var pf = new PFCOM();
+            Assert.Equal(32768, pf.LoadSettings(folder));
+            pf.SMAPFolder = smap;
+            pf.Prefix = "#";
+            pf.Suffix = "~";
+            pf.UseIdenticalParts = true;
+            pf.EmbedObjectInDraft = false;
+            pf.CopyToWorkingFolder = true;
+            pf.AccessCopyToWorkingFolder = false;
             Assert.Equal(0, pf.SaveSettings(true));
-            Assert.Equal(folder, BaseSettings.ConfigFolder);
+            Assert.Equal(smap, BaseSettings.ConfigFolder);
             // the folder tree is made and the values go to the settings; no SQL Server takes the database profile
             Assert.Equal(4, pf.SaveSettings());
             Assert.True(Directory.Exists(pf.ParentPartsSubfolder));
             Assert.True(Settings.SaveSettings());
 
             var back = new PFCOM();
-            Assert.Equal(32768, back.LoadSettings(folder));
-            Assert.Equal(new object[] { "#", "~", true, false, true, false, false, true, Path.Combine(folder, "Working folder") },
+            Assert.Equal(32768, back.LoadSettings(smap));
+            Assert.Equal(new object[] { "#", "~", true, false, true, false, true, Path.Combine(smap, "Working folder") },
                 new object[] { back.Prefix, back.Suffix, back.UseIdenticalParts, back.EmbedObjectInDraft, back.CopyToWorkingFolder,
-                    back.AccessCopyToWorkingFolder, back.UseAssemblyAsWorkingFolder, back.AccessUseAssemblyAsWorkingFolder, back.WorkingFolder });
+                    back.AccessCopyToWorkingFolder, back.AccessUseAssemblyAsWorkingFolder, back.WorkingFolder });
         }
 
         [Fact]
@@ -102,10 +115,61 @@ namespace AlleVia.SMAP.PFCOM.Tests
             Assert.Equal(3, new[] { ch, cat, part }.Distinct().Count());
 
             Assert.False(pf.AssignPropGUID("Process time", (int)PROP_CLASS.PROCESS, ref prop));
-            Assert.Equal(DataGuide.GetProcessPropGUID(Document.PROCESS_ID.PID1), prop);
+            Assert.Equal(DataGuide.GetProcessPropGUID(PROCESS_ID.PID1), prop);
             prop = "";
             Assert.False(pf.AssignPropGUID("Process time", (int)PROP_CLASS.CUSTOM, ref prop));
-            Assert.NotEqual(DataGuide.GetProcessPropGUID(Document.PROCESS_ID.PID1), prop);
+            Assert.NotEqual(DataGuide.GetProcessPropGUID(PROCESS_ID.PID1), prop);
+        }
+
+        /// <summary>
+        /// PFCOM's configuration names no database here, so it keeps the catalogue the host has open: a MariaDB
+        /// catalogue made for the test, holding a part of catalogue 1 (Fasteners).
+        /// </summary>
+        [Fact]
+        public void CataloguePartIsFoundRegisteredAndItsLicenceRefused()
+        {
+            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
+            Settings.DBType = DBType.MySQL;
+            Settings.DBServer = "127.0.0.1";
+            Settings.DBServerUser = Settings.DBServerPwd = "smap";
+            string name = "t" + Guid.NewGuid().ToString("N").Substring(0, 12), errs = "";
+            Assert.True(new MySQLDBCreator().CreateDB(Settings.DBServer, name, ref errs), errs);
+            try
+            {
+                Administrative.OnNewDBFill(Cache.StdProperties, Settings.SupportedLanguages, Settings.DefaultLanguage, "");
+                Assert.True(Settings.SaveSettings());
+                DBCache.UseDB = true;
+                string file = Path.Combine(folder, "pin.par"), plain = Path.Combine(folder, "plain.par");
+                File.WriteAllText(file, "");
+                Assert.True(CadServer.CADMan.WriteAllProps(file, new PropMan(), true));
+                File.Copy(file, plain);
+                var si = new SMAPInfo(STREAM_TYPE.SINGLE_STREAM);
+                si.ss.SH.nCatalogID = (CATALOG_ID)1;
+                si.ss.SH.PartVersion = new SmapVersion(1, 0);
+                si.ss.SH.guidCat = Guid.NewGuid().ToString("N");
+                si.ss.SD.guidPart = Guid.NewGuid().ToString("N");
+                si.ss.LH(Language.English).strCatPath = @"Fasteners\Pins";
+                si.ss.LD(Language.English).strPartName = "Pin 8";
+                si.ss.SD.nPriority = 1;
+                si.Write(file);
+                var cat = new Category();
+                bool abort = false;
+                Assert.True(cat.ReadSmapInfo(file, ref abort));
+                cat.Synchronize(ref abort);
+
+                var pf = new PFCOM();
+                string[] doc = pf.FindOriginDoc(file);
+                Assert.Equal(new[] { file, @"Fasteners\Pins" }, new[] { doc[2], doc[7] });
+                Assert.Equal(PFCOM.LICENSE_RESULT.LIC_ERROR_ML, pf.GetLicense(int.Parse(doc[0])));
+                Assert.Equal(PFCOM.LICENSE_RESULT.LIC_INVALID_DOC, pf.GetLicense(int.MaxValue));
+                Assert.True(pf.RegisterFile(file, Guid.Empty));
+                Assert.False(pf.RegisterFile(plain, Guid.Empty));
+            }
+            finally
+            {
+                DBCache.UseDB = false;
+                new MySQLDBCreator().DropDB(Settings.DBServer, "xsmp95_" + name, ref errs);
+            }
         }
 
         [Fact]

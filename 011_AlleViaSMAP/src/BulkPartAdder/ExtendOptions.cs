@@ -28,7 +28,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		protected AlleVia.SMAP.Document.CatDictReport catRep;
 		protected AlleVia.SMAP.Document.DocGroupReport docRep;
 		protected AlleVia.SMAP.Document.MultiDocArray stdDocs;
-		private readonly AlleVia.SMAP.Base.DOCATTRIB[] docAttrs = new AlleVia.SMAP.Base.DOCATTRIB[] {DOCATTRIB.ID, DOCATTRIB.DOCNO, DOCATTRIB.DOCNAME, DOCATTRIB.REV, DOCATTRIB.INWORK, DOCATTRIB.STATUS, DOCATTRIB.UPDDATE, DOCATTRIB.CREDATE, DOCATTRIB.OWNER, DOCATTRIB.DESCR};
+		private readonly AlleVia.SMAP.Base.DOCATTRIB[] docAttrs = new AlleVia.SMAP.Base.DOCATTRIB[] {DOCATTRIB.ID, DOCATTRIB.partfile, DOCATTRIB.NAME, DOCATTRIB.REVISION, DOCATTRIB.check_status, DOCATTRIB.STATUS, DOCATTRIB.LASTMODIFICATION, DOCATTRIB.checked_out_to};
 
 		/// <summary>
 		/// Clean up any resources being used.
@@ -234,7 +234,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			GC.Collect();
 
 			// Redo doc filter
-			stdDocs.Filter.Clear();
+			stdDocs.Filter.DocFilter.Clear();
 
 			// This keeps only documents whose category equals the selected node.
 			DocDNFTerm docFilter = new DocDNFTerm();
