@@ -6,7 +6,8 @@ namespace AlleVia.SMAP.Controls.Tests
 {
 	public class EditPropertyGridTests
 	{
-		/// <summary>A length property: text of another unit class is refused with a message and the edit stays open.</summary>
+		/// <summary>A length property: text of another unit class is refused with a message and the edit stays open;
+		/// an accepted value raises AfterEdit for its cell.</summary>
 		[Fact]
 		public void RefusesAValueOutsideThePropertysUnitClass()
 		{
@@ -23,6 +24,8 @@ namespace AlleVia.SMAP.Controls.Tests
 				grid.Select(1, 1);
 				Assert.NotNull(grid.Editor);
 
+				int editedRow = -1, editedCol = -1;
+				grid.AfterEdit += (s, e) => { editedRow = e.Row; editedCol = e.Col; };
 				string message = null;
 				grid.Editor.Text = "5 kg";
 				UI.Answer(f => { message = string.Join(" ", UI.Texts(f)); UI.Click(f, "OK"); });
@@ -35,6 +38,7 @@ namespace AlleVia.SMAP.Controls.Tests
 				grid.FinishEditing();
 				Assert.Null(grid.Editor);
 				Assert.Equal(12.5, System.Convert.ToDouble(grid[1, 1]));
+				Assert.Equal(new[] { 1, 1 }, new[] { editedRow, editedCol });
 			}
 		}
 	}
