@@ -70,6 +70,10 @@ namespace DevComponents.DotNetBar
             }
         }
 
+        /// <summary>Called when the item (or the control it hosts) takes or loses the focus; nothing to do by default.</summary>
+        protected virtual void OnGotFocus(EventArgs e) { }
+        protected virtual void OnLostFocus(EventArgs e) { }
+
         /// <summary>Raises Click as a mouse click on the item would.</summary>
         public void RaiseClick() { OnClick(EventArgs.Empty); }
 

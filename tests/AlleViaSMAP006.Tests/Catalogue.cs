@@ -25,6 +25,7 @@ namespace AlleVia.SMAP.Controls.Tests
 		public Catalogue()
 		{
 			Directory.CreateDirectory(Folder);
+			Settings.StandardFolder = Folder;
 			BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
 			Settings.DBType = DBType.MySQL;
 			Settings.DBServer = Settings.GUIDServer = Server;

@@ -22,6 +22,7 @@ namespace AlleVia.SMAP.Controls.Tests
 				Assert.Equal(new[] { "Hex bolt M8", "Hex bolts M10" }, Found("BOLT", false, false));
 				Assert.Empty(Found("BOLT", false, true));
 				Assert.Empty(Found("bol", true, false));
+				Assert.Equal(new[] { "Hex bolt M8" }, Found("bolt", true, false));
 			}
 		}
 	}

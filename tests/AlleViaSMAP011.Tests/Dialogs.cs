@@ -1,19 +1,26 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 
 namespace AlleVia.SMAP.Tests
 {
-    /// <summary>Runs an action on the first modal dialog of type T once it shows, as a user would.</summary>
+    /// <summary>Runs an action on the dialog of type T once it shows, as a user would; message boxes on the way are answered with their default and their texts kept.</summary>
     internal static class Dialogs
     {
-        public static void On<T>(Action<T> user, Action showDialog) where T : Form
+        public static List<string> On<T>(Action<T> user, Action showDialog) where T : Form
         {
+            var said = new List<string>();
             bool done = false;
             using (Timer t = new Timer { Interval = 50 })
             {
                 t.Tick += (s, e) =>
                 {
+                    foreach (Form box in Application.OpenForms.Cast<Form>().Where(x => x.Modal && x.GetType().Name == "MessageBoxForm").ToList())
+                    {
+                        said.Add(string.Join("\n", box.Controls.Cast<Control>().Select(c => c.Text)));
+                        box.Close();
+                    }
                     T f = Application.OpenForms.OfType<T>().FirstOrDefault(x => x.Visible);
                     if (done || f == null)
                         return;
@@ -24,6 +31,7 @@ namespace AlleVia.SMAP.Tests
                 t.Start();
                 showDialog();
             }
+            return said;
         }
 
         public static TC Find<TC>(Control c, string name) where TC : Control => (TC)c.Controls.Find(name, true).Single();

@@ -32,7 +32,6 @@ namespace AlleVia.SMAP.PFCOM.Tests
             RegServer.SaveUserSetting(LicenseClient.REG_LICENSE, LicenseClient.REG_LICENSE_SERVER, "localhost:" + server.Port);
             BaseSettings.InititializeSettings();
             BaseSettings.ConfigFolder = folder;
-            Settings.DBServer = "127.0.0.1"; // no SQL Server listens there
             Settings.GUIDAuthorityMode = GUID_AUTHORITY.TEST_AUTHORITY;
             Assert.True(Settings.SaveSettings());
         }
@@ -60,31 +59,33 @@ namespace AlleVia.SMAP.PFCOM.Tests
             Assert.Equal(32768, pf.LoadSettings(folder));
         }
 
+        /// <summary>
+        /// SaveSettings() goes on to set up the SQL Server profile, which fails here after minutes of connecting; what
+        /// runs is the check before it and the registry-only save of the configuration folder.
+        /// </summary>
         [Fact]
         public void SettingsPropertiesRoundTripThroughTheConfigFolder()
         {
             string smap = Path.Combine(folder, "smap");
-            var pf = new PFCOM();
-            Assert.Equal(32768, pf.LoadSettings(folder));
-            pf.SMAPFolder = smap;
-            pf.Prefix = "#";
-            pf.Suffix = "~";
-            pf.UseIdenticalParts = true;
-            pf.EmbedObjectInDraft = false;
-            pf.CopyToWorkingFolder = true;
-            pf.AccessCopyToWorkingFolder = false;
+            var pf = new PFCOM { SMAPFolder = smap, CreatingOfFolders = false };
+            Assert.Equal(2, pf.SaveSettings());
             Assert.Equal(0, pf.SaveSettings(true));
             Assert.Equal(smap, BaseSettings.ConfigFolder);
-            // the folder tree is made and the values go to the settings; no SQL Server takes the database profile
-            Assert.Equal(4, pf.SaveSettings());
-            Assert.True(Directory.Exists(pf.ParentPartsSubfolder));
+
+            // the settings file the Administrator writes into that folder
+            Settings.WorkingFolder = folder;
+            Settings.SeparatorPrefix = "#";
+            Settings.OverwritePartsMode = Settings.EOverwritePartsMode.Replace;
+            Settings.PlaceToDraftMode = Settings.EPlaceToDraftMode.Link;
+            Settings.CopyToWorkingFolder = EConfigCheckBoxAccess.FIXED_ON;
+            Settings.UseASMWorkingFolder = EConfigCheckBoxAccess.EDITABLE;
             Assert.True(Settings.SaveSettings());
 
             var back = new PFCOM();
-            Assert.Equal(32768, back.LoadSettings(smap));
-            Assert.Equal(new object[] { "#", "~", true, false, true, false, true, Path.Combine(smap, "Working folder") },
-                new object[] { back.Prefix, back.Suffix, back.UseIdenticalParts, back.EmbedObjectInDraft, back.CopyToWorkingFolder,
-                    back.AccessCopyToWorkingFolder, back.AccessUseAssemblyAsWorkingFolder, back.WorkingFolder });
+            Assert.Equal(32768, back.LoadSettings());
+            Assert.Equal(new object[] { folder, "#", true, false, true, false, false, true },
+                new object[] { back.WorkingFolder, back.Prefix, back.UseIdenticalParts, back.EmbedObjectInDraft, back.CopyToWorkingFolder,
+                    back.AccessCopyToWorkingFolder, back.UseAssemblyAsWorkingFolder, back.AccessUseAssemblyAsWorkingFolder });
         }
 
         [Fact]

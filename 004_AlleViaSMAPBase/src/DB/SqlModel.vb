@@ -241,7 +241,14 @@ Namespace SqlHelper
             s.header.Add(TBLNames.documents)
             Dim l As New List(Of String)
             For Each a As DOCATTRIB In atts
-                If a <> DOCATTRIB.Doc_nothing Then l.Add(String.Format("{0}.{1} as {2}", doc, ColumnName(a), a))
+                If a = DOCATTRIB.partfile Then
+                    ' The row's partfile is the part name in the local language (documents.partfile
+                    ' keeps "name@file" without blanks for look-ups).
+                    s.header.Add(TBLNames.lngdoc)
+                    l.Add(String.Format("{0}.partname as {1}", General.GetTblPrefixStr(TBLNames.lngdoc), a))
+                ElseIf a <> DOCATTRIB.Doc_nothing Then
+                    l.Add(String.Format("{0}.{1} as {2}", doc, ColumnName(a), a))
+                End If
             Next
             s.sel = String.Join(", ", l)
             Return s

@@ -69,7 +69,7 @@ namespace AlleVia.SMAP.Document
         {
             // The first name added for a language is kept; later calls for that language do not
             // replace it. The local-language name is still written to column 1 every time.
-            if (!HasLang(id_lang))
+            if (!LangStr.ContainsKey("PARTNAME@" + Convert.ToInt32(id_lang).ToString()))
             {
                 LangStr.Add("PARTNAME@" + Convert.ToInt32(id_lang).ToString(), aPartname);
             }

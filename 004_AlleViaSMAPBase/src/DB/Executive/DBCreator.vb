@@ -19,6 +19,9 @@ Namespace DB.Executive
 		End Sub
 		Protected Overrides Sub ConnectORA(ByVal server As String, ByVal port As String, ByVal sid As String, ByVal dbName As String, ByVal passw As String)
 		End Sub
+		Protected Overrides Sub ConnectSMAP(ByVal server As String, ByVal dbname As String, ByVal isLocalServer As Boolean, Optional ByVal timeout As Integer = 0)
+			Connect(server, dbname, Settings.DBServerUser, Settings.DBServerPwd)
+		End Sub
 #End Region
 
 #Region "GuidDB"

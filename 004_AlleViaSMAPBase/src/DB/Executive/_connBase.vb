@@ -26,7 +26,7 @@ Namespace DB.Executive
 		''' thrown together in one AggregateException, and an empty list throws one with no inner
 		''' exceptions.
 		''' </summary>
-		Protected Sub ConnectSMAP(server As String, dbname As String, isLocalServer As Boolean, Optional timeout As Integer = 0)
+		Protected Overridable Sub ConnectSMAP(server As String, dbname As String, isLocalServer As Boolean, Optional timeout As Integer = 0)
             If (isLocalServer) Then
                 Connect(server, dbname, "", "")
             Else
