@@ -20,7 +20,7 @@ namespace AlleVia.SMAP.PartFinderLib
 		protected DocGroupReport mReport;
 		protected int selID;
 		protected CheckState sortingType;
-		internal readonly CheckBox ctrlShowAlternatives = new CheckBox { Name = "chkShowAlternatives", Dock = DockStyle.Bottom, Text = "Show alternatives" };
+		internal readonly CheckBox ctrlShowAlternatives = new CheckBox { Name = "chkShowAlternatives", Width = 140, Text = "Show alternatives" };
 
 		public event EventHandler SelectedIDChanged;
 
@@ -36,9 +36,17 @@ namespace AlleVia.SMAP.PartFinderLib
 			get { return mReport; }
 			set
 			{
-				if (mReport != null) mReport.EndLoadData -= Report_EndLoadData;
+				if (mReport != null)
+				{
+					mReport.EndLoadData -= Report_EndLoadData;
+					mReport.AfterReportDataChanged -= Report_EndLoadData;
+				}
 				mReport = value;
-				if (mReport != null) mReport.EndLoadData += Report_EndLoadData;
+				if (mReport != null)
+				{
+					mReport.EndLoadData += Report_EndLoadData;
+					mReport.AfterReportDataChanged += Report_EndLoadData;
+				}
 			}
 		}
 
@@ -97,6 +105,13 @@ namespace AlleVia.SMAP.PartFinderLib
 			SelectedIDChanged?.Invoke(this, EventArgs.Empty);
 		}
 
+		/// <summary>The check box sits in the bottom left corner.</summary>
+		protected override void OnSizeChanged(EventArgs e)
+		{
+			base.OnSizeChanged(e);
+			ctrlShowAlternatives.Location = new System.Drawing.Point(2, ClientSize.Height - ctrlShowAlternatives.Height - 2);
+		}
+
 		private void Report_EndLoadData(object sender, EventArgs e)
 		{
 			RebindData();
@@ -113,7 +128,8 @@ namespace AlleVia.SMAP.PartFinderLib
 
 		protected override DataColumn GetNum0Col(int propID) => mReport.IsSortDouble(propID) ? mReport.DataNum0Column(propID) : null;
 
-		protected override bool IsValidProp(int propID) => propID > 0 && mReport.ContainsProp(propID);
+		/// <summary>Only the characteristics of the parts (SMAP properties, type below 300) are offered.</summary>
+		protected override bool IsValidProp(int propID) => propID > 0 && mReport.ContainsProp(propID) && (int)DBCache.Properties[propID].SmapType < 300;
 
 		protected override void OnSetAllowance(DataRow row, bool allow) => DocGroupReport.SetDocVisible(row, allow);
 

@@ -164,6 +164,12 @@ namespace AlleVia.SMAP.PartFinderLib
             this.mitExportText = new DevComponents.DotNetBar.ButtonItem();
             this.mitDocAddBookmark = new DevComponents.DotNetBar.ButtonItem();
             this.mitDocRemoveBookmark = new DevComponents.DotNetBar.ButtonItem();
+            this.cdrStdCats.BeginInit();
+            this.vnrStdCats.BeginInit();
+            this.dgrStdCat.BeginInit();
+            this.dgrStdQueryRes.BeginInit();
+            this.dgrDocBmk.BeginInit();
+            this.qbStdQueryBuilder.qrReport.BeginInit();
             this.spcPF.BeginInit();
             this.spcPart.BeginInit();
             this.spcStd.BeginInit();
@@ -248,8 +254,9 @@ namespace AlleVia.SMAP.PartFinderLib
             this.ccStdCatQuery.Controls.Add(this.swcStdCatQuery);
             this.ccStdCatQuery.Controls.Add(this.swbStdCatQuery);
             this.ccStdCatQuery.Dock = System.Windows.Forms.DockStyle.Left;
+            this.ccStdCatQuery.MinSize = new System.Drawing.Size(200, 25);
             this.ccStdCatQuery.Name = "ccStdCatQuery";
-            this.ccStdCatQuery.Width = 260;
+            this.ccStdCatQuery.Width = 230;
             // 
             // the parts of the category: characteristics (vpmStdParts) or list (dlvStdParts)
             // 
@@ -295,6 +302,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.spcStd.Controls.Add(this.ccStdCatQuery);
             this.spcStd.Dock = System.Windows.Forms.DockStyle.Fill;
             this.spcStd.Name = "spcStd";
+            this.spcStd.Size = new System.Drawing.Size(530, 290);
             // 
             // tcFinder: the tab of the standard parts
             // 
@@ -317,7 +325,7 @@ namespace AlleVia.SMAP.PartFinderLib
             // gbPart: the preview above the properties of the selected part
             // 
             this.ptPart.Dock = System.Windows.Forms.DockStyle.Top;
-            this.ptPart.Height = 200;
+            this.ptPart.Height = 140;
             this.ptPart.Name = "ptPart";
             this.dcpPart.Dock = System.Windows.Forms.DockStyle.Fill;
             this.dcpPart.Name = "dcpPart";
@@ -326,6 +334,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.spcPart.Controls.Add(this.ptPart);
             this.spcPart.Dock = System.Windows.Forms.DockStyle.Fill;
             this.spcPart.Name = "spcPart";
+            this.spcPart.Size = new System.Drawing.Size(266, 300);
             this.gbPart.Controls.Add(this.spcPart);
             this.gbPart.Dock = System.Windows.Forms.DockStyle.Fill;
             this.gbPart.Name = "gbPart";
@@ -334,6 +343,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.spcPF.Controls.Add(this.gbFinder);
             this.spcPF.Dock = System.Windows.Forms.DockStyle.Fill;
             this.spcPF.Name = "spcPF";
+            this.spcPF.Size = new System.Drawing.Size(816, 324);
             // 
             // commands
             // 
@@ -392,6 +402,12 @@ namespace AlleVia.SMAP.PartFinderLib
             this.spcPart.EndInit();
             this.spcPF.EndInit();
             this.pbStdQueryBtns.EndInit();
+            this.cdrStdCats.EndInit();
+            this.vnrStdCats.EndInit();
+            this.dgrStdCat.EndInit();
+            this.dgrStdQueryRes.EndInit();
+            this.dgrDocBmk.EndInit();
+            this.qbStdQueryBuilder.qrReport.EndInit();
             this.ResumeLayout(false);
         }
     }

@@ -138,13 +138,13 @@ namespace C1.Win.C1FlexGrid
 
         public int Count => order.Count;
 
-        /// <summary>Throws ArgumentException when no style has this name.</summary>
+        /// <summary>Null when no style has this name.</summary>
         public CellStyle this[string name]
         {
             get
             {
                 if (name != null && styles.TryGetValue(name, out var s)) return s;
-                throw new ArgumentException("No cell style named '" + name + "'.");
+                return null;
             }
         }
 

@@ -436,6 +436,8 @@ namespace DevComponents.DotNetBar.Controls
     /// <summary>A progress bar.</summary>
     public class ProgressBarX : ProgressBar
     {
+        /// <summary>Like the original, it may have a transparent background.</summary>
+        public ProgressBarX() { SetStyle(ControlStyles.SupportsTransparentBackColor, true); }
         public eDotNetBarStyle Style { get; set; }
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
     }

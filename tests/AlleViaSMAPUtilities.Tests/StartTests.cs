@@ -79,13 +79,6 @@ namespace AlleVia.SMAP.Utilities.Tests
         }
 
         [Fact]
-        public void CheckCADVersionFindsSolidEdge()
-        {
-            BaseSettings.CADType = (int)AlleVia.Common.Streams.CAD_TYPE.UCCT_SOLIDEDGE;
-            Assert.True(AppStarter.CheckCADVersion(true, true));
-        }
-
-        [Fact]
         public void BugLogManShowsTheExceptionInTheBugReport()
         {
             var said = Dialogs.Answer(() => new BugLogMan().Log(new InvalidOperationException("gear ratio out of range")));

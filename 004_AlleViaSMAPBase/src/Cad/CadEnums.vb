@@ -44,9 +44,9 @@ Public Enum CheckSelectSetMode
 End Enum
 
 Public Enum VersionSupport
-    CADNotFound
     Supported
     NotSupported
+    CADNotFound
 End Enum
 
 ''' <summary>

@@ -78,6 +78,9 @@ Public Enum DOCATTRIB
     DOCATTRIB_TREE
     DOCATTRIB_INTS
     DOCATTRIB_IS_LOCKED
+    CATEGORY
+    USERCATEGORY
+    NCF_DownLinkPath
 End Enum
 
 ''' <summary>

@@ -54,7 +54,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			btnNext = new ButtonC { Name = "btnNext", Text = "Next >", Anchor = AnchorStyles.Top | AnchorStyles.Right, Location = new Point(296, 8), Size = new Size(80, 25) };
 			btnFinish = new ButtonC { Name = "btnFinish", Text = "Finish", Anchor = AnchorStyles.Top | AnchorStyles.Right, Location = new Point(380, 8), Size = new Size(80, 25) };
 			btnCancel = new ButtonC { Name = "btnCancel", Text = "Cancel", DialogResult = DialogResult.Cancel, Anchor = AnchorStyles.Top | AnchorStyles.Right, Location = new Point(464, 8), Size = new Size(80, 25) };
-			pnlButtons = new Panel { Name = "pnlButtons", Dock = DockStyle.Bottom, Height = 40 };
+			pnlButtons = new Panel { Name = "pnlButtons", Dock = DockStyle.Bottom, Size = new Size(552, 40) };
 			pnlButtons.Controls.AddRange(new Control[] { btnBack, btnNext, btnFinish, btnCancel });
 			Controls.Add(pnlMain);
 			Controls.Add(pnlTop);
@@ -149,7 +149,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>Next takes the step's entries and checks them; Back only takes them.</summary>
-		internal void Go(bool next)
+		private void Go(bool next)
 		{
 			Cursor = Cursors.WaitCursor;
 			try
@@ -187,7 +187,5 @@ namespace AlleVia.SMAP.BulkPartAdder
 		private void OnAllowPrev(bool bAllow) { btnBack.Enabled = bAllow && !current.IsFirst; }
 		private void OnAllowCancel(bool bAllow) { btnCancel.Enabled = bAllow && !(current.IsLast && DisableCancelOnFinish); }
 
-		internal WizardStep CurrentStep { get { return current; } }
-		internal SingleLangEditReport Report { get { return er; } }
 	}
 }

@@ -133,7 +133,7 @@ public class EditPartGrid : C1FlexGrid, I_SingleLangConsumer
 				// source ending in ".ipt" becomes "bolt.ipt".
 				if (!String.IsNullOrEmpty(strExtOld) && (strExtOld.ToLower() != strExtNew.ToLower()))
 					strTmp = strTmp + '.' + strExtOld;
-                this[r, "strFilename"] = strTmp;
+                this[r, "strFileName"] = strTmp;
 			}
 		}
 	}	// EN: ValidateFilenames

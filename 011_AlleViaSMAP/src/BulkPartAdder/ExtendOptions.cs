@@ -30,6 +30,16 @@ namespace AlleVia.SMAP.BulkPartAdder
 		protected AlleVia.SMAP.Document.MultiDocArray stdDocs;
 		private readonly AlleVia.SMAP.Base.DOCATTRIB[] docAttrs = new AlleVia.SMAP.Base.DOCATTRIB[] {DOCATTRIB.ID, DOCATTRIB.partfile, DOCATTRIB.NAME, DOCATTRIB.REVISION, DOCATTRIB.check_status, DOCATTRIB.STATUS, DOCATTRIB.LASTMODIFICATION, DOCATTRIB.checked_out_to};
 
+		public ExtendOptions()
+		{
+			InitializeComponent();
+			catRep = new AlleVia.SMAP.Document.CatDictReport();
+			docRep = new AlleVia.SMAP.Document.DocGroupReport();
+			stdDocs = new AlleVia.SMAP.Document.MultiDocArray();
+			docRep.DAfilter.AddRange(docAttrs);
+			ctrCatTree.EndCategorySelected += ctrCatTree_EndCategorySelected;
+		}
+
 		/// <summary>
 		/// Clean up any resources being used.
 		/// </summary>

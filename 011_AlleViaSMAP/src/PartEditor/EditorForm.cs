@@ -68,7 +68,7 @@ namespace AlleVia.SMAP.PartEditor
 			btnDelChar = new ButtonC { Name = "btnDelChar", Text = "Delete" };
 			btnAddProp = new ButtonC { Name = "btnAddProp", Text = "Add" };
 			btnDelProp = new ButtonC { Name = "btnDelProp", Text = "Delete" };
-			var pnlButtons = new Panel { Name = "pnlButtons", Dock = DockStyle.Bottom, Height = 40 };
+			var pnlButtons = new Panel { Name = "pnlButtons", Dock = DockStyle.Bottom, Size = new Size(516, 40) };
 			pnlButtons.Controls.AddRange(new Control[] { chkCheckVersion, btnInfo, btnOK, btnCancel });
 			tabHeader.Controls.Add(ctrEditHeader);
 			tabChars.Controls.Add(fxgChars);
