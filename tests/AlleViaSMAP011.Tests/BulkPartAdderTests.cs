@@ -1,9 +1,13 @@
+using System;
+using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using AlleVia.Common.Streams;
 using AlleVia.Common.UserInterfaces.Controls;
 using AlleVia.SMAP.Base;
 using AlleVia.SMAP.BulkPartAdder;
+using AlleVia.SMAP.BulkPartAdder.Inventor;
+using AlleVia.SMAP.Document;
 using AlleVia.SMAP.EditControls;
 using Xunit;
 
@@ -16,12 +20,18 @@ namespace AlleVia.SMAP.Tests
 
         private static void Next(Form f) => Dialogs.Find<ButtonC>(f, "btnNext").PerformClick();
 
-        /// <summary>Two parts entered by hand get the category, a characteristic and its values written into their files.</summary>
+        /// <summary>Two parts entered by hand get the category chosen, with its characteristic, and their values written into their files.</summary>
         [Fact]
         public void ManualInputWritesBothParts()
         {
             using (Catalogue c = new Catalogue())
             {
+                string std = c.PartFile("pin c.par");
+                Catalogue.Info(@"Fasteners\Pins", "Length", "8").Write(std);
+                bool abort = false;
+                Category cat = new Category();
+                cat.ReadSmapInfo(std, ref abort);
+                cat.Synchronize(ref abort);
                 string[] files = { c.PartFile("pin a.par"), c.PartFile("pin b.par") };
                 var app = new BulkPartApp(null);
                 BulkPartApp.BulkAddResult result = BulkPartApp.BulkAddResult.Cancel;
@@ -33,17 +43,12 @@ namespace AlleVia.SMAP.Tests
                     manual.Report.DataSource.LoadVars(files);
                     manual.RebindReport();
                     Next(f);
-                    var cat = (CatPropEditor)Step(f);
-                    SingleLangEditReport er = cat.Report;
-                    Dialogs.Find<CatTreeEditor>(f, "ctrCatEdit").SelectNode(@"Fasteners\Pins", true);
-                    Dialogs.Find<TextBoxC>(f, "txtSpecification").Text = "DIN 7";
-                    er.DataSource.AddChar(UnitMan.UnitClassToString(UNIT_CLASS.uccDistance), UnitMan.UnitToString(UNIT_CLASS.uccDistance, UNIT.MM), "", true);
+                    SingleLangEditReport er = ((CatPropEditor)Step(f)).Report;
+                    Dialogs.Find<CatTreeEditor>(f, "ctrCatEdit").SelectNode(@"Fasteners\Pins");
                     Next(f);
-                    string col = er.Props.Cast<SingleLangEditSet.PropsRow>().Single(p => p._nPropClass == (int)PROP_CLASS.SMAP).strName;
-                    er.PartVal.FindBy_idPart(0)[col] = "10";
-                    er.PartVal.FindBy_idPart(1)[col] = "12";
-                    for (int i = 0; i < 3 && !Dialogs.Find<ButtonC>(f, "btnFinish").Enabled; i++)
-                        Next(f);
+                    er.PartVal.FindBy_idPart(0)["Length"] = "10";
+                    er.PartVal.FindBy_idPart(1)["Length"] = "12";
+                    Next(f);
                     Dialogs.Find<ButtonC>(f, "btnFinish").PerformClick();
                 }, () => result = app.AddParts());
                 Assert.Equal(BulkPartApp.BulkAddResult.Finish, result);
@@ -81,6 +86,39 @@ namespace AlleVia.SMAP.Tests
                 Assert.Equal("pin b", mi.InputMap.FindByidVar(1)["Name"]);
                 Assert.Equal("12", mi.InputMap.FindByidVar(1)["Length"]);
             }
+        }
+
+        /// <summary>The Content Center dialog shows every column of a family's rows.</summary>
+        [Fact]
+        public void ContentCenterRowsCarryEveryColumn()
+        {
+            string lib = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Inventor", "ContentCenter", "AA" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(lib);
+            File.WriteAllText(Path.Combine(lib, "ISO 2338.csv"), "Name,Diameter,Length\npin 4x20,4,20\n");
+            try
+            {
+                object last = null;
+                Dialogs.On<InventorContentCenterForm>(f =>
+                {
+                    for (int i = 0; i < 20; i++)
+                        Application.DoEvents();
+                    DataGridView grid = Dialogs.Find<DataGridView>(f, "tableDataGridView");
+                    last = grid.Rows[0].Cells[grid.ColumnCount - 1].Value;
+                }, () => new InventorContentCenterForm().ShowDialog());
+                Assert.Equal("20", last);
+            }
+            finally
+            {
+                Directory.Delete(lib, true);
+            }
+        }
+
+        [Fact]
+        public void VariantSuffixCountsInBase36()
+        {
+            Assert.Equal("000", BulkPartApp.GetVarSuffix(0));
+            Assert.Equal("02S", BulkPartApp.GetVarSuffix(100));
+            Assert.Equal("", BulkPartApp.GetVarSuffix(-1));
         }
 
         /// <summary>A fastener part without a value for one of its attributes is refused.</summary>

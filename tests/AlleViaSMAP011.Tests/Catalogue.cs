@@ -22,7 +22,9 @@ namespace AlleVia.SMAP.Tests
 
         public Catalogue()
         {
-            Directory.CreateDirectory(Folder);
+            Directory.CreateDirectory(Path.Combine(Folder, "Navigation"));
+            using (var template = new System.Drawing.Bitmap(16, 16))
+                template.Save(Path.Combine(Folder, "Navigation", "template.png"));
             Settings.StandardFolder = Folder;
             Settings.DBType = DBType.MySQL;
             Settings.DBServer = Server;
@@ -56,7 +58,9 @@ namespace AlleVia.SMAP.Tests
             Language l = Settings.DefaultLanguage;
             SMAPInfo si = new SMAPInfo(STREAM_TYPE.SINGLE_STREAM);
             si.stream.SH.PartVersion = new SmapVersion(1, 0);
+            si.stream.SH.dtPartDate = DateTime.Today;
             si.stream.LH(l).strCatPath = catPath;
+            si.stream.LH(l).strCatSpec = "DIN 7";
             si.ss.LD(l).strPartName = charName + " " + value;
             si.ss.SD.nPriority = 1;
             PropItem p = si.pm.NewItem(0, l);

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 
 namespace AlleVia.SMAP.Tests
@@ -12,15 +13,20 @@ namespace AlleVia.SMAP.Tests
         {
             var said = new List<string>();
             bool done = false;
+            // Two timers: the boxes are answered also while the user's action waits on one.
+            using (Timer boxes = new Timer { Interval = 50 })
             using (Timer t = new Timer { Interval = 50 })
             {
-                t.Tick += (s, e) =>
+                boxes.Tick += (s, e) =>
                 {
                     foreach (Form box in Application.OpenForms.Cast<Form>().Where(x => x.Modal && x.GetType().Name == "MessageBoxForm").ToList())
                     {
-                        said.Add(string.Join("\n", box.Controls.Cast<Control>().Select(c => c.Text)));
+                        said.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(box));
                         box.Close();
                     }
+                };
+                t.Tick += (s, e) =>
+                {
                     T f = Application.OpenForms.OfType<T>().FirstOrDefault(x => x.Visible);
                     if (done || f == null)
                         return;
@@ -28,6 +34,7 @@ namespace AlleVia.SMAP.Tests
                     try { user(f); }
                     finally { if (f.Visible) f.Close(); }
                 };
+                boxes.Start();
                 t.Start();
                 showDialog();
             }

@@ -43,5 +43,18 @@ namespace AlleVia.SMAP.Tests
                 Assert.Equal("black", pm.GetCustom("Finish"));
             }
         }
+
+        /// <summary>A file that is not there is refused, with a message naming it.</summary>
+        [Fact]
+        public void MissingFileFails()
+        {
+            using (PartEditorApp app = new PartEditorApp())
+            {
+                EDIT_RESULT rv = EDIT_RESULT.NO_CHANGE;
+                var said = Dialogs.On<EditorForm>(f => { }, () => rv = app.Edit("/tmp/gone.par"));
+                Assert.Equal(EDIT_RESULT.FAILED, rv);
+                Assert.Contains(said, t => t.Contains("gone.par"));
+            }
+        }
     }
 }
