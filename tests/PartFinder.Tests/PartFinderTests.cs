@@ -1,0 +1,282 @@
+using System.Data;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using AlleVia.SMAP.Base;
+using AlleVia.SMAP.Controls;
+using AlleVia.SMAP.Document;
+using Xunit;
+
+namespace AlleVia.SMAP.PartFinderLib.Tests
+{
+    public class PartFinderTests
+    {
+        private static Category Bolts(Catalogue c) =>
+            c.AddCategory(@"Fasteners\Bolts\Hex bolts", "Length", new[] { "Hex bolt M8x20", "Hex bolt M8x30", "Hex bolt M10x40" }, new[] { 20.0, 30, 40 });
+
+        /// <summary>Choosing a category lists its parts; the first is selected with its picture and its properties.</summary>
+        [Fact]
+        public void CategoryListsItsPartsWithPreviewAndProperties()
+        {
+            using (var c = new Catalogue())
+            {
+                Category bolts = Bolts(c);
+                c.AddCategory(@"Fasteners\Nuts\Hex nuts", "Width", new[] { "Hex nut M8" }, new[] { 13.0 });
+                using (var pic = new Bitmap(8, 8))
+                    pic.Save(Path.Combine(Settings.StandardFolder, "Hex bolt M8x20.png"));
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    Assert.Equal(2, f.Core.Categories.Count);
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+
+                    Assert.Equal(3, f.Get<DocumentListView>("dlvStdParts").GetCount());
+                    DBDocument doc = f.Form.SelectedDocument;
+                    Assert.Equal("Hex bolt M8x20", doc.PartName);
+                    Preview preview = f.Get<PreviewTab>("ptPart").PreviewControl;
+                    Assert.Same(doc, preview.Document);
+                    Assert.NotNull(Finder.Get<PictureBox>(preview, "pbPicture").Image);
+                    DataTable props = Finder.Get<DocValsReport>(f.Get<DocumentCatProps>("dcpPart"), "dvrProps").Table;
+                    Assert.Contains(props.Rows.Cast<DataRow>(), r => (string)r["Name"] == "Length" && ((string)r["StrVal"]).StartsWith("20"));
+                }
+            }
+        }
+
+        /// <summary>Find first and find next go through the parts whose names match, category by category, and start again.</summary>
+        [Fact]
+        public void FindGoesThroughMatchingParts()
+        {
+            using (var c = new Catalogue())
+            {
+                Bolts(c);
+                c.AddCategory(@"Fasteners\Nuts\Hex nuts", "Width", new[] { "Hex nut M8", "Hex nut M10" }, new[] { 13.0, 17 });
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    var e = new FindManagerItem.FindEventArgs { Query = "M8" };
+                    f.Core.FindFirst(null, e);
+                    Assert.Equal(3, e.ResultsFound);
+                    var names = new[] { f.Form.SelectedDocument.PartName }.ToList();
+                    for (int i = 0; i < 3; i++)
+                    {
+                        f.Core.FindNext(null, e);
+                        names.Add(f.Form.SelectedDocument.PartName);
+                    }
+                    Assert.Equal(new[] { "Hex bolt M8x20", "Hex bolt M8x30", "Hex nut M8", "Hex bolt M8x20" }, names);
+                }
+            }
+        }
+    
+
+        /// <summary>The options dialog keeps what the user chose for the next time.</summary>
+        [Fact]
+        public void OptionsKeepTheirValues()
+        {
+            using (var c = new Catalogue())
+            using (var f = new Finder(new PFRTviewMode()))
+            {
+                Finder.Answer(o =>
+                {
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.CheckBoxC>(o, "chkRecall").Checked = false;
+                    var show = Finder.Get<AlleVia.Common.UserInterfaces.Controls.RadioButtonC>(o, "rbShow");
+                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(show, new object[] { System.EventArgs.Empty });
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ComboC>(o, "cmbDocPerPage").SelectedIndex = 0;
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(o, "btnOK").PerformClick();
+                });
+                f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdToolOptions").Execute();
+
+                using (var back = new Options())
+                {
+                    Assert.False(Finder.Get<AlleVia.Common.UserInterfaces.Controls.CheckBoxC>(back, "chkRecall").Checked);
+                    Assert.Equal(Options.AfterActionEnum.SHOW, back.AfterAction);
+                    Assert.Equal(50, back.DocPerPage);
+                }
+            }
+        }
+    
+
+        /// <summary>A part is bookmarked once and listed with the bookmarks until it is removed again.</summary>
+        [Fact]
+        public void PartBookmarksAreAddedAndRemoved()
+        {
+            using (var c = new Catalogue())
+            {
+                Category bolts = Bolts(c);
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    DBDocument doc = f.Form.SelectedDocument;
+                    var bookmarks = f.Get<DocumentListView>("dlvBookmarks");
+                    Assert.True(f.Core.CanDocBookmark());
+
+                    f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocAddBookmark").Execute();
+                    Assert.Equal(new[] { doc.ID }, bookmarks.GetVisibleIDs());
+                    Assert.False(f.Core.CanDocBookmark());
+
+                    f.Core.RemoveDocBookmarks(new[] { doc.ID });
+                    Assert.Empty(bookmarks.GetVisibleIDs());
+                }
+            }
+        }
+
+        /// <summary>The part list is exported to HTML and text, where the licence mode allows export.</summary>
+        [Fact]
+        public void PartListIsExportedWhereTheModeAllows()
+        {
+            using (var c = new Catalogue())
+            {
+                Category bolts = Bolts(c);
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    Assert.False(f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocExport").Enabled);
+                }
+                using (var f = new Finder(new PFSmode()))
+                {
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    Assert.True(f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocExport").Enabled);
+                    foreach (string ext in new[] { "html", "txt" })
+                    {
+                        string file = Path.Combine(c.Folder, "parts." + ext);
+                        Finder.Answer(d =>
+                        {
+                            d.Controls.OfType<ComboBox>().First(x => x.DropDownStyle == ComboBoxStyle.DropDown).Text = file;
+                            d.Controls.OfType<Button>().First(b => b.Text == "Save").PerformClick();
+                        });
+                        f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>(ext == "html" ? "cmdDocExportHTML" : "cmdDocExportText").Execute();
+                        Assert.Contains("Hex bolt M10x40", File.ReadAllText(file));
+                    }
+                }
+            }
+        }
+    
+
+        /// <summary>
+        /// A query on a characteristic of the checked categories lists the matching parts page by
+        /// page, with the number of parts per page the options give.
+        /// </summary>
+        [Fact]
+        public void QueryByPropertyListsTheMatchesPageByPage()
+        {
+            using (var c = new Catalogue())
+            {
+                var names = Enumerable.Range(1, 60).Select(i => "Pin 4x" + i).ToArray();
+                Category pins = c.AddCategory(@"Fasteners\Pins", "Length", names, Enumerable.Range(1, 60).Select(i => (double)i).ToArray());
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ComboC>(f.Core.PFCoreOptions, "cmbDocPerPage").SelectedIndex = 0;
+                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
+                    var cats = f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat");
+                    cats.SelectNode(pins.Branch).Checked = true;
+                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
+                    QueryBuilder qb = f.Get<QueryBuilder>("qbStdQueryBuilder");
+                    ReportQuerySet.ClauseRow clause = Finder.Get<QueryReport_NEW>(qb, "qrReport").DataSet.Clause.Cast<ReportQuerySet.ClauseRow>().Single(r => r.PropRow.Name == "Length");
+                    clause.Use = true;
+                    clause.Comparator = "<=";
+                    clause.StrVal = "55";
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(qb, "btnSearch").PerformClick();
+
+                    var results = f.Get<DocumentListView>("dlvStdRes");
+                    Pager pages = f.Get<Pager>("pgStdQueryRes");
+                    Assert.Equal(2, pages.PageCount);
+                    Assert.Equal(50, results.GetCount());
+                    pages.NextPage();
+                    Assert.Equal(5, results.GetCount());
+                }
+            }
+        }
+    
+
+        /// <summary>
+        /// The CAD actions against the Solid Edge stand-in: a part is opened; placed into the active
+        /// assembly with the variant values the user confirms written into its file; the selected
+        /// occurrence is replaced by another part, and its variant is modified.
+        /// </summary>
+        [Fact]
+        public void PartIsOpenedPlacedReplacedAndModifiedInTheCad()
+        {
+            using (var c = new Catalogue())
+            {
+                Category bolts = c.AddCategory(@"Fasteners\Bolts\Hex bolts", "Length", new[] { "Hex bolt M8x20", "Hex bolt M8x30" }, new[] { 20.0, 30 }, "L");
+                Catalogue.Generate(bolts);
+                string asm = Path.Combine(Settings.WorkingFolder, "frame.asm");
+                File.WriteAllText(asm, "");
+                var cad = AlleVia.SMAP.Base.Cad.CadServer.CADMan;
+                using (var f = new Finder(new PFSmode()))
+                {
+                    var act = (ActionCAD)f.Form.ActionControl;
+                    var parts = f.Get<DocumentListView>("dlvStdParts");
+                    System.Func<string, AlleVia.SMAP.Base.Controls.ToolTip.Button> button = name => Finder.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>(act, name);
+                    System.Action<string> variant = value => Finder.Answer(d =>
+                    {
+                        var v = (EditVariant)d;
+                        if (value != null) v.VarCharTable[0]["strVal"] = value;
+                        Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(v, "btnOK").PerformClick();
+                    });
+                    System.Func<string, string> length = file => { var pm = new PropMan(); pm.ReadFile(file); return pm.GetCustom("Length"); };
+
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    string m8x20 = f.Form.SelectedDocument.FilePath;
+                    button("btnOpen").PerformClick();
+                    Assert.Equal(m8x20, cad.ActDocFullName, true);
+
+                    cad.DocumentOpen(asm);
+                    act.RefreshButtons();
+                    variant(null);
+                    button("btnPlace").PerformClick();
+                    var asmDoc = (AlleVia.SMAP.Base.Unicad.CADAsmDocumentBase)AlleVia.SMAP.Base.PDMCad.CADMaster.ActiveDocument;
+                    var occ = Assert.Single(asmDoc.GetAllOccurrences());
+                    Assert.Equal(m8x20, occ.FullName, true);
+                    Assert.StartsWith("20", length(occ.FullName));
+
+                    occ.AddToSelectSet(true);
+                    parts.SelectDoc(parts.GetVisibleIDs()[1]);
+                    string m8x30 = f.Form.SelectedDocument.FilePath;
+                    act.RefreshButtons();
+                    variant(null);
+                    button("btnReplace").PerformClick();
+                    occ = Assert.Single(asmDoc.GetAllOccurrences());
+                    Assert.Equal(m8x30, occ.FullName, true);
+
+                    occ.AddToSelectSet(true);
+                    f.Form.OnCADRefresh();
+                    Assert.True(act.IsModify);
+                    variant("35");
+                    button("btnModify").PerformClick();
+                    Assert.StartsWith("35", length(Assert.Single(asmDoc.GetAllOccurrences()).FullName));
+                }
+            }
+        }
+
+        /// <summary>The Part Editor command edits the selected part where the licence mode allows editing.</summary>
+        [Fact]
+        public void PartEditorCommandFollowsTheMode()
+        {
+            using (var c = new Catalogue())
+            {
+                Category bolts = Bolts(c);
+                Catalogue.Generate(bolts);
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    Assert.False(f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdToolPartEd").Enabled);
+                }
+                using (var f = new Finder(new PFSmode()))
+                {
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    var edit = f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdToolPartEd");
+                    Assert.True(edit.Enabled);
+                    Form editor = null;
+                    Finder.Answer(e =>
+                    {
+                        e.Close();
+                        if (!(e is AlleVia.SMAP.PartEditor.EditorForm)) return false;
+                        editor = e;
+                        return true;
+                    });
+                    edit.Execute();
+                    Assert.NotNull(editor);
+                }
+            }
+        }
+    }
+}
