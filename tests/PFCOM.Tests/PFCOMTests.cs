@@ -60,8 +60,8 @@ namespace AlleVia.SMAP.PFCOM.Tests
         }
 
         /// <summary>
-        /// SaveSettings() goes on to set up the SQL Server profile, which fails here after minutes of connecting; what
-        /// runs is the check before it and the registry-only save of the configuration folder.
+        /// A full SaveSettings() goes on to set up its SQL Server profile, which fails here only after some 100 s of
+        /// connecting; what runs is the folder check before it and the save of the configuration folder alone.
         /// </summary>
         [Fact]
         public void SettingsPropertiesRoundTripThroughTheConfigFolder()
