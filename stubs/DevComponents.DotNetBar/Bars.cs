@@ -82,6 +82,8 @@ namespace DevComponents.DotNetBar
         public RibbonBar() { LayoutStyle = ToolStripLayoutStyle.HorizontalStackWithOverflow; AutoSize = false; Padding = new Padding(2, 2, 2, 16); }
 
         public bool AutoOverflowEnabled { get; set; }
+        public void BeginUpdate() { SuspendLayout(); }
+        public void EndUpdate() { ResumeLayout(); }
         public bool ContainerControlProcessDialogKey { get; set; }
         public bool DragDropSupport { get; set; }
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();

@@ -56,6 +56,7 @@ namespace DevComponents.DotNetBar
     public class ButtonX : Button
     {
         private bool _checked;
+        public bool ShowSubItems { get; set; }
         private eImagePosition _imagePosition;
         private int _imageTextSpacing, _mouseDownX;
         private ItemPopup _popup;
@@ -172,6 +173,7 @@ namespace DevComponents.DotNetBar
     public class ExpandableSplitter : Splitter
     {
         private bool _expanded = true;
+        public bool Expandable { get; set; } = true;
 
         public event ExpandChangeEventHandler ExpandedChanged;
 

@@ -40,6 +40,7 @@ namespace DevComponents.DotNetBar
     public class SuperTabStrip
     {
         public bool UseHook { get; set; }
+        public bool TabStop { get; set; }
     }
 
     /// <summary>Tells which tab is about to be selected; Cancel keeps the old one.</summary>
@@ -139,7 +140,12 @@ namespace DevComponents.DotNetBar
 
         public void Add(BaseItem item, int index) { Insert(Math.Max(0, Math.Min(index, Count)), item); }
 
-        protected override void InsertItem(int index, BaseItem item) { base.InsertItem(index, item); _control.SyncPages(); }
+        protected override void InsertItem(int index, BaseItem item)
+        {
+            base.InsertItem(index, item);
+            if ((item as SuperTabItem)?.AttachedControl is TabPage p && !_control.TabPages.Contains(p)) _control.TabPages.Add(p);
+            _control.SyncPages();
+        }
         protected override void RemoveItem(int index)
         {
             var t = this[index] as SuperTabItem;

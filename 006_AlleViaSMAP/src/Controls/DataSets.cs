@@ -108,6 +108,7 @@ namespace AlleVia.SMAP.Controls
 				string OneAllowedVal, int VisibleFlag) => AddRow(ID, DispName, DispUnit, SelVal, Collapsed, DisAllowCollapsed, OneAllowedVal, VisibleFlag, Count);
 
 			public CharactRow FindByID(int ID) => Find(ID);
+			public void RemoveCharactRow(CharactRow row) => Rows.Remove(row);
 		}
 
 		public class CharactRow : TypedRow

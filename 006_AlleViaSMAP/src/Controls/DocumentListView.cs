@@ -187,6 +187,14 @@ namespace AlleVia.SMAP.Controls
 			return SelectedID;
 		}
 
+		/// <summary>Selects the first of the documents the list holds; -1 when it holds none of them.</summary>
+		public int SelectDoc(int[] docIDs)
+		{
+			foreach (int id in docIDs)
+				if (ContainsID(id)) return SelectDoc(id);
+			return -1;
+		}
+
 		public int GetCount() => GetVisibleIDs().Length;
 
 		public int[] GetVisibleIDs()

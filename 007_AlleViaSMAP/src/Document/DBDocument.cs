@@ -340,6 +340,7 @@ namespace AlleVia.SMAP.Document
             this.m_dbPropsDefLoaded = SMAP.Base.DB.DBProp.ReadDocProps(this.ID, ref x, !clearVals);
             Properties.vd = (ValsDict)x;
             this.m_FilePropsloaded = this.m_dbPropsDefLoaded;
+            Properties.ID_Prj = Math.Max(id_proj, 0);
             // Project values are read after the document values, so for the same property a
             // project value overwrites the document one.
             if (id_proj > 0)

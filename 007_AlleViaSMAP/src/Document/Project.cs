@@ -15,6 +15,9 @@ namespace AlleVia.SMAP.Document
         public ProjectPropMan(ref PropsDict pd) : base(ref pd)
         {
         }
+
+        /// <summary>The project whose values were read last (0: none).</summary>
+        public int ID_Prj { get; set; }
     }
 
     /// <summary>A project of the catalogue: its state, its file and its property values.</summary>

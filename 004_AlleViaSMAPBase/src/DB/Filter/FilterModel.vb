@@ -295,6 +295,16 @@ Public Class DocDNFTerm
         Add(New DocClause(att, comp, value))
     End Sub
 
+    ''' <summary>
+    ''' A new term holding the clauses of both terms, limited to the categories of a.
+    ''' </summary>
+    Public Shared Function Join(ByVal a As DocDNFTerm, ByVal b As DocDNFTerm) As DocDNFTerm
+        Dim t As DocDNFTerm = CType(a.Clone, DocDNFTerm)
+        If a.Cats IsNot Nothing Then t.Cats = a.Cats.NewList
+        b.CloneClauses(t)
+        Return t
+    End Function
+
     Protected Overrides Function NewTerm() As FilterTerm
         Return New DocDNFTerm
     End Function
