@@ -24,6 +24,7 @@ static class Program
 		dynamic pf = Interaction.CreateObject("AlleVia.SMAP.PFCOM.PFCOM");
 
 		Console.WriteLine("Init(false): " + pf.Init(false));
+		Console.WriteLine("LoadSettings(): " + pf.LoadSettings("") + " (2: no settings file, 32768: licence refused)");
 		Console.WriteLine("LastError: " + pf.LastError + " " + pf.LastErrorDescription);
 		Console.WriteLine("TargetPlatform: " + pf.TargetPlatform + ", DBType: " + pf.DBType + ", DBServer: " + pf.DBServer + ", DBName: " + pf.DBName);
 		Console.WriteLine("SMAPFolder: " + pf.SMAPFolder + ", WorkingFolder: " + pf.WorkingFolder + ", StandardFolder: " + pf.StandardFolder);

@@ -28,6 +28,28 @@ Namespace DB.Executive
         Public Shared Sub Kill()
             m_File = Nothing
         End Sub
+
+        ''' <summary>
+        ''' Removes the rows of this GUID from cs_def and cs_val_sec.
+        ''' </summary>
+        Public Shared Sub cs_Remove(ByVal guid As String)
+            BaseDB.ExecParams("delete from cs_def where aguid = {0}", guid)
+            BaseDB.ExecParams("delete from cs_val_sec where aguid = {0}", guid)
+        End Sub
+
+        ''' <summary>
+        ''' Removes the rows of fw that belong to the standard of the category with this GUID.
+        ''' </summary>
+        Public Shared Sub FW_Remove(ByVal guid As String)
+            BaseDB.ExecParams("delete from fw where id_norm in (select id_norm from categories where aguid = {0})", guid)
+        End Sub
+
+        ''' <summary>
+        ''' Removes the rows of bc of the category with this GUID.
+        ''' </summary>
+        Public Shared Sub BC_Remove(ByVal guid As String)
+            BaseDB.ExecParams("delete from bc where CatGUID = {0}", guid)
+        End Sub
     End Class
 
 End Namespace

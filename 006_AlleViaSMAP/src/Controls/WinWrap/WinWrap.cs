@@ -12,7 +12,7 @@ namespace AlleVia.SMAP.Controls.WinWrap {
         private const int LVM_SETICONSPACING = (LVM_FIRST + 53);
         private const int LVM_ENSUREVISIBLE = (LVM_FIRST + 19);
         private const int WM_PAINT = 15;
-        private bool isCreated;
+        private bool isCreated, isPainting;
         protected Size mIconSpace = Size.Empty;
         protected bool mHideIconSelection = true;
 
@@ -62,10 +62,14 @@ namespace AlleVia.SMAP.Controls.WinWrap {
         /// frames are drawn on top of the items.
         /// </summary>
         protected override void OnPaint(PaintEventArgs e) {
+            // On Mono the base handler paints through OnPaint again: that inner call runs the default paint.
+            if (isPainting) { base.OnPaint(e); return; }
             Message msg = new Message();
             msg.HWnd = this.Handle;
             msg.Msg = WM_PAINT;
+            isPainting = true;
             base.WndProc(ref msg);
+            isPainting = false;
             DrawIconSelections(e);
         }
         protected override void WndProc(ref System.Windows.Forms.Message m) {
