@@ -638,6 +638,9 @@ namespace AlleVia.StdParts.Settings
         {
             try
             {
+                // No working database chosen: ValidateDB has marked it, and ConnectDB would
+                // create a database named by the prefix alone.
+                if (String.IsNullOrEmpty(_fullDbName)) return false;
                 HighlightControlClear(txtWorkingDB);
 
                 try

@@ -23,7 +23,8 @@ namespace DevComponents.DotNetBar
         public int ItemSpacing { get; set; }
 
         protected override SubItemsCollection CreateSubItems() { return new SubItemsCollection(this, _bar); }
-        protected override Control HostedControl { get { return _bar; } }
+        // The bar takes the size of its sub-items when it is placed: a hosted control keeps its own size.
+        protected override Control HostedControl { get { _bar.Size = _bar.GetPreferredSize(Size.Empty); return _bar; } }
     }
 
     /// <summary>A text box on a bar.</summary>
@@ -45,7 +46,7 @@ namespace DevComponents.DotNetBar
         public TextBoxItem(string sName) : this() { Name = sName; }
 
         public override string Text { get { return _box.Text; } set { _box.Text = value; } }
-        public int TextBoxWidth { get { return _box.Width; } set { _box.Width = value; } }
+        public int TextBoxWidth { get { return _box.Width; } set { _box.Width = value; _box.MinimumSize = new Size(value, 0); } } // a hosted box is laid out at its minimum width
         public int TextBoxHeight { get { return _box.Height; } set { _box.Height = value; } }
         public TextBox TextBox { get { return _box; } }
         public string WatermarkText { get; set; }

@@ -24,8 +24,11 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
 
         public Catalogue()
         {
-            foreach (string sub in new[] { "smap", "work", "std" })
+            foreach (string sub in new[] { "smap", "work", "std/Navigation" })
                 Directory.CreateDirectory(Path.Combine(Folder, sub));
+            // The standard folder's picture for categories without one of their own.
+            using (var template = new System.Drawing.Bitmap(16, 16))
+                template.Save(Path.Combine(Folder, "std/Navigation/template.png"));
             Settings.SMAPFolder = Path.Combine(Folder, "smap");
             Settings.WorkingFolder = Path.Combine(Folder, "work");
             Settings.StandardFolder = Path.Combine(Folder, "std");
@@ -53,14 +56,23 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             string mother = Path.Combine(Settings.StandardFolder, Guid.NewGuid().ToString("N") + ".par");
             File.WriteAllText(mother, "");
             Assert.True(AlleVia.SMAP.Base.Cad.CadServer.CADMan.WriteAllProps(mother, new PropMan(), true));
+            if (variable != "")
+            {
+                var part = (SolidEdge.StandIn.Document)new SolidEdge.StandIn.SolidEdgeApplication().Documents.Open(mother);
+                ((SolidEdge.StandIn.VariablesObject)part.Variables).Add(variable, "0");
+                part.Save();
+                part.Close();
+            }
             SMAPInfo si = new SMAPInfo(STREAM_TYPE.MULTI);
             si.stream.SH.PartVersion = new SmapVersion(1, 0);
+            si.stream.SH.dtPartDate = DateTime.Today;
             si.stream.LH(l).strCatPath = branch;
             PropItem p = si.pm.NewItem(0, l);
             p.strName = charName;
             p.nUnitClass = UNIT_CLASS.uccDistance;
             p.guidProp = Guid.NewGuid().ToString("N");
             p.strVariable = variable;
+            p.nPropClass = variable == "" ? PROP_CLASS.SMAP : PROP_CLASS.SMAPVAR;
             si.pm.SetItem(p);
             for (int i = 0; i < names.Length; i++)
             {

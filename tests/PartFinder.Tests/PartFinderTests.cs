@@ -209,10 +209,17 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                     System.Action<string> variant = value => Finder.Answer(d =>
                     {
                         var v = (EditVariant)d;
-                        if (value != null) v.VarCharTable[0]["strVal"] = value;
+                        if (value != null)
+                        {
+                            var grid = Finder.Get<EditPropertyGrid>(v, "epgVariant");
+                            grid.StartEditing(grid.Rows.Fixed, grid.Cols[grid.ValueColumn].Index);
+                            grid.Editor.Text = value;
+                        }
                         Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(v, "btnOK").PerformClick();
                     });
                     System.Func<string, string> length = file => { var pm = new PropMan(); pm.ReadFile(file); return pm.GetCustom("Length"); };
+                    // A part with variants is placed as a copy in the working folder.
+                    System.Func<string, string> copy = file => Path.Combine(Settings.WorkingFolder, Path.GetFileName(file));
 
                     f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
                     string m8x20 = f.Form.SelectedDocument.FilePath;
@@ -225,7 +232,7 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                     button("btnPlace").PerformClick();
                     var asmDoc = (AlleVia.SMAP.Base.Unicad.CADAsmDocumentBase)AlleVia.SMAP.Base.PDMCad.CADMaster.ActiveDocument;
                     var occ = Assert.Single(asmDoc.GetAllOccurrences());
-                    Assert.Equal(m8x20, occ.FullName, true);
+                    Assert.Equal(copy(m8x20), occ.FullName, true);
                     Assert.StartsWith("20", length(occ.FullName));
 
                     occ.AddToSelectSet(true);
@@ -235,7 +242,7 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                     variant(null);
                     button("btnReplace").PerformClick();
                     occ = Assert.Single(asmDoc.GetAllOccurrences());
-                    Assert.Equal(m8x30, occ.FullName, true);
+                    Assert.Equal(copy(m8x30), occ.FullName, true);
 
                     occ.AddToSelectSet(true);
                     f.Form.OnCADRefresh();

@@ -289,6 +289,8 @@ namespace AlleVia.SMAP.Document
                 pd.ID = 0;
                 try
                 {
+                    I_Property bp = pd;
+                    DBProp.Synchronize(ref bp);
                     pd.Synchronize();
                 }
                 catch (Exception ex)

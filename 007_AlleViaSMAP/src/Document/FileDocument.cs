@@ -1005,7 +1005,7 @@ namespace AlleVia.SMAP.Document
 			{
 				foreach (PropValTwin prop in this.Properties)
 				{
-					if (prop.SmapTyp == PROP_CLASS.PT_VARIANT)
+					if (prop.SmapTyp == PROP_CLASS.SMAPVAR)
 						return true;
 				}
 				return false;

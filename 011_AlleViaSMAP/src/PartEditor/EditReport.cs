@@ -154,7 +154,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
+                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.FILE);
             }
             switch (iSMAP.nStreamType)
             {
@@ -182,7 +182,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
+                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.FILE);
                 // A null bc or pip means "no such stream". Load skips it, Save ignores it, and
                 // Write removes the stream from the file.
                 bc = null;
@@ -195,7 +195,7 @@ namespace AlleVia.SMAP.PartEditor
             }
             catch (Exception e)
             {
-                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.ALL);
+                lm.Log(e, AlleVia.SMAP.Base.LogMan.LOG_MODE.FILE);
                 pip = null;
             }
 

@@ -33,6 +33,7 @@ namespace SolidEdge.Assembly.Interop
         }
 
         public void SeekWriteAccess(ref bool Locked) { Locked = !ReadOnly; }
+        public void SeekWriteAccess(bool Locked) { } // as late binding calls it, the flag by value
 
         public void TransferOccurrences(ref Array Occurrences, object TargetAssembly) { throw new NotSupportedException("The Solid Edge stand-in does not restructure assemblies."); }
 
@@ -88,7 +89,7 @@ namespace SolidEdge.Assembly.Interop
         public bool Visible { get { return o.Visible; } set { o.Visible = value; } }
         public bool Locatable { get { return o.Locatable; } set { o.Locatable = value; } }
         public FaceStyle FaceStyle { get { return new FaceStyleObject(o.FaceStyle); } set { o.FaceStyle = value == null ? "" : value.StyleName; } }
-        public ObjectType Type { get { return default(ObjectType); } }
+        public int Type { get { return -1020639365; } } // the occurrence type code, a number as late binding reads it
         public int Index { get { return doc.Data.Occurrences.IndexOf(o) + 1; } }
         public bool Subassembly { get { return o.FileName.EndsWith(".asm", StringComparison.OrdinalIgnoreCase); } }
         public bool UseSimplified { get; set; }

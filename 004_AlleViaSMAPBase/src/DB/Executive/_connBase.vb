@@ -28,13 +28,13 @@ Namespace DB.Executive
 		''' </summary>
 		Protected Overridable Sub ConnectSMAP(server As String, dbname As String, isLocalServer As Boolean, Optional timeout As Integer = 0)
             If (isLocalServer) Then
-                Connect(server, dbname, "", "")
+                Connect(server, dbname, "", "", timeout)
             Else
                 Dim userPassords = Administrative.DBInfo.UserPasswordLoginList
                 Dim exceptions As New List(Of Exception)
                 For Each userPass In userPassords
                     Try
-                        Connect(server, dbname, userPass.Item1, userPass.Item2)
+                        Connect(server, dbname, userPass.Item1, userPass.Item2, timeout)
                         Return
                     Catch ex As Exception
                         exceptions.Add(ex)

@@ -646,7 +646,7 @@ Friend Class SQLFactory
     ''' </summary>
     Public Function ClauseToStr(ByVal id As Integer, ByVal q As FilterClause) As String Implements I_SQLFactory.ClauseToStr
         Select Case q.Smap_type
-            Case Streams.PROP_CLASS.PROP_DESCR, Streams.PROP_CLASS.PROP_PATH
+            Case Streams.PROP_CLASS.PROP_DESCR, Streams.PROP_CLASS.PROP_PATH, Streams.PROP_CLASS.SMAP, Streams.PROP_CLASS.SMAPVAR
                 Return Smaptosql(id, q)
             Case Streams.PROP_CLASS.PROP_FLTVAL, Streams.PROP_CLASS.PROP_DATETIMEVAL, Streams.PROP_CLASS.PROP_ENUMVAL, Streams.PROP_CLASS.PROP_LANG
                 Return Stdtosql(id, q)

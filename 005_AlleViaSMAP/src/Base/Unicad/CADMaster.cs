@@ -1584,7 +1584,7 @@ namespace AlleVia.SMAP.Base.Unicad
             {
                 //'В первом узле - тип объекта.
                 UObjType = (UNICAD_OBJECT_TYPE)xCADSlave.CADToUnicadObjectTypeConvertor(aObjPath[0]);
-                if (UObjType == UNICAD_OBJECT_TYPE.UCOT_CS)
+                if (UObjType == UNICAD_OBJECT_TYPE.OCCURRENCE || UObjType == UNICAD_OBJECT_TYPE.UCOT_CS)
                 {
                     //Документ верхнего уровня.
                     oParentObj = GetTopLevelDocument(aObjPath[aObjPath.Count - 1]);
@@ -1596,7 +1596,7 @@ namespace AlleVia.SMAP.Base.Unicad
                         oOcc = ASM_GetOccurrence((CADAsmDocumentBase)oParentObj, aObjPath[ind], "");
                         oParentObj = oOcc;
                     }
-                    if (UObjType == UNICAD_OBJECT_TYPE.UCOT_CS)
+                    if (UObjType == UNICAD_OBJECT_TYPE.OCCURRENCE)
                     {
                         oOcc = ASM_GetOccurrence((CADAsmDocumentBase)oParentObj, aObjPath[0], "");
                         if (oOcc != null)

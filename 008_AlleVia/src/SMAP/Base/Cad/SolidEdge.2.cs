@@ -103,12 +103,12 @@ namespace AlleVia.SMAP.Base.Cad
                             return true;
                         else
                             return false;
-                    case CAD_Doc_Type.CAD_DOC_PART:
+                    case CAD_Doc_Type.CAD_DOC_ASSY:
                         if (sExt == "PAR" | sExt == "ASM" | sExt == "PSM" | sExt == "PWD")
                             return true;
                         else
                             return false;
-                    case CAD_Doc_Type.CAD_DOC_ASSY:
+                    case CAD_Doc_Type.CAD_DOC_WELDMENT:
                         if (sExt == "ASM")
                             return true;
                         else
@@ -170,9 +170,9 @@ namespace AlleVia.SMAP.Base.Cad
             {
                 return false;
             }
-            // Replacement is allowed only in a part whose first selected object has one of the
-            // three type codes above, and only for the listed file types.
-            if (dType == CAD_Doc_Type.CAD_DOC_PART && SelectSetCount > 0)
+            // Replacement is allowed only in an assembly whose first selected object has one of
+            // the three occurrence type codes above, and only for the listed file types.
+            if (dType == CAD_Doc_Type.CAD_DOC_ASSY && SelectSetCount > 0)
             {
                 int objecttype = SEObjectFunctions.GetObjectType(SEObjectFunctions.GetDocumentSelectSet(oUnicad.ActiveDocument).Item(1));
                 if (objecttype == refPlaneType || objecttype == faceType || objecttype == edgeType)
