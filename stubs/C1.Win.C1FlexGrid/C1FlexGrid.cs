@@ -146,7 +146,6 @@ namespace C1.Win.C1FlexGrid
         public AllowMergingEnum AllowMerging { get; set; }
         public bool AllowAddNew { get; set; }
         public bool AllowDelete { get; set; }
-        public bool AllowResizing { get; set; } = true;
         public bool AutoClipboard { get; set; }
         public new SelectionModeEnum SelectionMode { get; set; }
         public FocusRectEnum FocusRect { get; set; } = FocusRectEnum.Light;
@@ -423,11 +422,9 @@ namespace C1.Win.C1FlexGrid
         {
             object v = this[row, col];
             string format = GetCellStyleDisplay(row, col).Format;
-            if (format.Length == 0) format = cols[col].Format;
             return v is IFormattable f && format.Length > 0 ? f.ToString(format, CultureInfo.CurrentCulture) : Convert.ToString(v, CultureInfo.CurrentCulture);
         }
 
-        public CellRange GetCellRange(int row, int col) => new CellRange(this, row, col, row, col);
         public CellRange GetCellRange(int r1, int c1, int r2, int c2) => new CellRange(this, r1, c1, r2, c2);
 
         public bool IsCellValid(int row, int col) => row >= 0 && col >= 0 && row < rows.Count && col < cols.Count;
@@ -492,7 +489,6 @@ namespace C1.Win.C1FlexGrid
         public int Row { get => row; set => SetSelection(value, col, value, col); }
         public int Col { get => col; set => SetSelection(row, value, row, value); }
         public int RowSel { get => rowSel; set => SetSelection(row, col, value, colSel); }
-        public int ColSel { get => colSel; set => SetSelection(row, col, rowSel, value); }
         public CellRange Selection => new CellRange(this, row, col, rowSel, colSel);
 
         public int MouseRow => mouseRow;
@@ -535,7 +531,7 @@ namespace C1.Win.C1FlexGrid
 
         bool IsHighlighted(int r, int c)
         {
-            if (HighLight == HighLightEnum.Never || (HighLight == HighLightEnum.WithFocus && !Focused) || r < rows.Fixed || c < cols.Fixed) return false;
+            if (HighLight == HighLightEnum.Never || r < rows.Fixed || c < cols.Fixed) return false;
             if (rows[r].Selected) return true;
             CellRange s = Selection;
             if (row < 0) return false;
@@ -553,22 +549,16 @@ namespace C1.Win.C1FlexGrid
         /// <summary>Sorts the scrollable rows on a column's values; bound rows keep their DataIndex.</summary>
         public void Sort(SortFlags order, int col)
         {
-            var e = new SortColEventArgs(col, order);
-            OnBeforeSort(e);
-            if (e.Cancel) return;
-            if (!e.Handled)
-            {
-                var data = rows.items.GetRange(rows.Fixed, rows.Count - rows.Fixed);
-                Column key = cols[col];
-                var sorted = new System.Collections.Generic.List<RowCol>(System.Linq.Enumerable.OrderBy(data, x => ((Row)x).GetValue(key), System.Collections.Generic.Comparer<object>.Create(Comparer.Default.Compare)));
-                if ((order & SortFlags.Descending) != 0) sorted.Reverse();
-                rows.items.RemoveRange(rows.Fixed, sorted.Count);
-                rows.items.AddRange(sorted);
-                rows.Renumber(rows.Fixed);
-                SyncGrid();
-            }
+            var data = rows.items.GetRange(rows.Fixed, rows.Count - rows.Fixed);
+            Column key = cols[col];
+            var sorted = new System.Collections.Generic.List<RowCol>(System.Linq.Enumerable.OrderBy(data, x => ((Row)x).GetValue(key), System.Collections.Generic.Comparer<object>.Create(Comparer.Default.Compare)));
+            if ((order & SortFlags.Descending) != 0) sorted.Reverse();
+            rows.items.RemoveRange(rows.Fixed, sorted.Count);
+            rows.items.AddRange(sorted);
+            rows.Renumber(rows.Fixed);
+            SyncGrid();
             sortCol = col; sortOrder = order;
-            OnAfterSort(new SortColEventArgs(col, order));
+            OnAfterSort(new SortColEventArgs(col));
         }
 
         int sortCol = -1;
@@ -627,7 +617,6 @@ namespace C1.Win.C1FlexGrid
         }
 
         public void FinishEditing() => EndEditor(false);
-        public void FinishEditing(bool cancel) => EndEditor(cancel);
 
         /// <summary>
         /// Ends an edit: unless cancelled, raises ValidateEdit, stores the editor's text (converted
@@ -739,9 +728,6 @@ namespace C1.Win.C1FlexGrid
             if (c == tree.Column && rows[r].isNode && e.X >= rc.X + TreeIndent(r, c) - tree.Indent && e.X < rc.X + TreeIndent(r, c))
             {
                 Node n = rows[r].Node;
-                var ce = new RowColEventArgs(r, c);
-                OnBeforeCollapse(ce);
-                if (ce.Cancel) return;
                 n.Collapsed = !n.Collapsed;
                 OnAfterCollapse(new RowColEventArgs(r, c));
                 return;
@@ -768,7 +754,7 @@ namespace C1.Win.C1FlexGrid
         /// <summary>The column whose right edge in a fixed row is under (x, y), or -1.</summary>
         int ResizeTarget(int x, int y)
         {
-            if (!AllowResizing || dirty) return -1;
+            if (dirty) return -1;
             DataGridView.HitTestInfo h = base.HitTest(x, y);
             if (h.RowIndex < 0 || h.RowIndex >= rows.Fixed || h.ColumnIndex < 0) return -1;
             Rectangle rc = GetCellDisplayRectangle(h.ColumnIndex, h.RowIndex, false);
@@ -899,35 +885,25 @@ namespace C1.Win.C1FlexGrid
 
         #region Events
         public event RowColEventHandler BeforeEdit;
-        public event RowColEventHandler StartEdit;
-        public event ValidateEditEventHandler ValidateEdit;
         public event RowColEventHandler AfterEdit;
-        public event RowColEventHandler CellButtonClick;
         public event RangeEventHandler AfterRowColChange;
         public event EventHandler RowColChange;
         public event EventHandler EnterCell;
         public event EventHandler SelChange;
-        public event RowColEventHandler BeforeCollapse;
-        public event RowColEventHandler AfterCollapse;
-        public event RowColEventHandler BeforeResizeColumn;
-        public event RowColEventHandler AfterResizeColumn;
-        public event SortColEventHandler BeforeSort;
         public event SortColEventHandler AfterSort;
 
         protected virtual void OnBeforeEdit(RowColEventArgs e) => BeforeEdit?.Invoke(this, e);
-        protected virtual void OnStartEdit(RowColEventArgs e) => StartEdit?.Invoke(this, e);
-        protected virtual void OnValidateEdit(ValidateEditEventArgs e) => ValidateEdit?.Invoke(this, e);
+        protected virtual void OnStartEdit(RowColEventArgs e) { }
+        protected virtual void OnValidateEdit(ValidateEditEventArgs e) { }
         protected virtual void OnAfterEdit(RowColEventArgs e) => AfterEdit?.Invoke(this, e);
-        protected virtual void OnCellButtonClick(RowColEventArgs e) => CellButtonClick?.Invoke(this, e);
+        protected virtual void OnCellButtonClick(RowColEventArgs e) { }
         protected virtual void OnAfterRowColChange(RangeEventArgs e) => AfterRowColChange?.Invoke(this, e);
         protected virtual void OnRowColChange(EventArgs e) => RowColChange?.Invoke(this, e);
         protected virtual void OnEnterCell(EventArgs e) => EnterCell?.Invoke(this, e);
         protected virtual void OnSelChange(EventArgs e) => SelChange?.Invoke(this, e);
-        protected virtual void OnBeforeCollapse(RowColEventArgs e) => BeforeCollapse?.Invoke(this, e);
-        protected virtual void OnAfterCollapse(RowColEventArgs e) => AfterCollapse?.Invoke(this, e);
-        protected virtual void OnBeforeResizeColumn(RowColEventArgs e) => BeforeResizeColumn?.Invoke(this, e);
-        protected virtual void OnAfterResizeColumn(RowColEventArgs e) => AfterResizeColumn?.Invoke(this, e);
-        protected virtual void OnBeforeSort(SortColEventArgs e) => BeforeSort?.Invoke(this, e);
+        protected virtual void OnAfterCollapse(RowColEventArgs e) { }
+        protected virtual void OnBeforeResizeColumn(RowColEventArgs e) { }
+        protected virtual void OnAfterResizeColumn(RowColEventArgs e) { }
         protected virtual void OnAfterSort(SortColEventArgs e) => AfterSort?.Invoke(this, e);
         #endregion
     }

@@ -5,16 +5,16 @@ namespace C1.Win.C1FlexGrid
 {
     public enum AllowSortingEnum { None, SingleColumn, MultiColumn }
     public enum AllowDraggingEnum { None, Rows }
-    [Flags] public enum AllowMergingEnum { None = 0, RestrictRows = 2, RestrictCols = 4, FixedOnly = 8 }
+    [Flags] public enum AllowMergingEnum { RestrictRows = 2, RestrictCols = 4, FixedOnly = 8 }
     public enum SelectionModeEnum { Default, Cell, CellRange, Row, ListBox }
     public enum FocusRectEnum { None, Light }
     public enum ShowButtonsEnum { WithFocus, Always }
-    public enum ShowSortPositionEnum { Top, Bottom }
+    public enum ShowSortPositionEnum { Top }
     public enum KeyActionEnum { None, MoveDown }
-    public enum HighLightEnum { Always, WithFocus, Never }
-    [Flags] public enum EditFlags { None = 0, All = 0xFFFF }
+    public enum HighLightEnum { Always, Never }
+    [Flags] public enum EditFlags { All = 0xFFFF }
     [Flags] public enum ClearFlags { Content = 1, Style = 2, UserData = 4, All = 7 }
-    [Flags] public enum SortFlags { None = 0, Ascending = 1, Descending = 2 }
+    [Flags] public enum SortFlags { Ascending = 1, Descending = 2 }
     public enum NodeTypeEnum { Parent, FirstChild, LastChild, FirstSibling, NextSibling, PreviousSibling }
     public enum BorderStyleEnum { None, Flat }
     public enum BorderDirEnum { Both, Horizontal, Vertical }

@@ -6,7 +6,6 @@ namespace C1.Win.C1FlexGrid
 {
     public delegate void RowColEventHandler(object sender, RowColEventArgs e);
     public delegate void RangeEventHandler(object sender, RangeEventArgs e);
-    public delegate void ValidateEditEventHandler(object sender, ValidateEditEventArgs e);
     public delegate void SortColEventHandler(object sender, SortColEventArgs e);
 
     /// <summary>A cell (row and column) an event is about; Cancel stops the action where it can be stopped.</summary>
@@ -32,10 +31,8 @@ namespace C1.Win.C1FlexGrid
 
     public class SortColEventArgs : CancelEventArgs
     {
-        public SortColEventArgs(int col, SortFlags order) { Col = col; Order = order; }
+        public SortColEventArgs(int col) { Col = col; }
         public int Col { get; }
-        public SortFlags Order { get; }
-        public bool Handled { get; set; }
     }
 
     /// <summary>A block of cells from (r1, c1) to (r2, c2).</summary>

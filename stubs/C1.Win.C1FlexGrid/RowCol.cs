@@ -47,7 +47,6 @@ namespace C1.Win.C1FlexGrid
         internal readonly Dictionary<Column, object> data = new Dictionary<Column, object>();
         internal Dictionary<Column, CellStyle> cellStyles;
         internal Dictionary<Column, Image> images;
-        internal int height = -1;
         internal bool bound, isNode, collapsed;
         internal int level, dataIndex = -1;
         bool selected;
@@ -58,14 +57,10 @@ namespace C1.Win.C1FlexGrid
         public object this[int col] { get => grid[index, col]; set => grid[index, col] = value; }
         public object this[string colName] { get => grid[index, colName]; set => grid[index, colName] = value; }
 
-        /// <summary>The data item shown in this row, or null for an unbound row.</summary>
-        public object DataSource => bound ? grid.ItemOf(this) : null;
-
         /// <summary>The index of the row's item in the bound list (kept when the grid sorts), or -1.</summary>
         public int DataIndex => bound ? dataIndex : -1;
 
-        public int Height { get => height; set { height = value; grid?.SyncGrid(); } }
-        public int HeightDisplay { get => height > 0 ? height : grid.Rows.DefaultSize; set => Height = value; }
+        public int HeightDisplay => grid.Rows.DefaultSize;
 
         /// <summary>The style the row's cells are drawn with when they have no style of their own.</summary>
         public CellStyle StyleDisplay => grid.GetCellStyleDisplay(index, grid.Cols.Fixed < grid.Cols.Count ? grid.Cols.Fixed : 0);
@@ -118,7 +113,6 @@ namespace C1.Win.C1FlexGrid
         public bool AllowResizing { get; set; } = true;
         public bool AllowDragging { get; set; } = true;
         public Type DataType { get; set; }
-        public string Format { get; set; } = "";
 
         internal ImageAlignEnum? imageAlign;
         /// <summary>Where images sit in this column's cells; unless set, their style decides.</summary>

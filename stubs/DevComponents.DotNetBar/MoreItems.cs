@@ -10,7 +10,7 @@ namespace DevComponents.DotNetBar
     /// <summary>Lays out its sub-items in a row or a column.</summary>
     public class ItemContainer : BaseItem
     {
-        private readonly Bar _bar = new Bar { Dock = DockStyle.None, AutoSize = true, BackColor = Color.Transparent };
+        private readonly Bar _bar = new ItemBar { Dock = DockStyle.None, AutoSize = true, BackColor = Color.Transparent };
 
         public eOrientation LayoutOrientation
         {
@@ -23,8 +23,18 @@ namespace DevComponents.DotNetBar
         public int ItemSpacing { get; set; }
 
         protected override SubItemsCollection CreateSubItems() { return new SubItemsCollection(this, _bar); }
-        // The bar takes the size of its sub-items when it is placed: a hosted control keeps its own size.
-        protected override Control HostedControl { get { _bar.Size = _bar.GetPreferredSize(Size.Empty); return _bar; } }
+        protected override Control HostedControl { get { return _bar; } }
+
+        /// <summary>A bar that always takes the size of its items, centred where it is placed (a hosted control keeps its own size).</summary>
+        private sealed class ItemBar : Bar
+        {
+            protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
+            {
+                Size p = GetPreferredSize(Size.Empty);
+                base.SetBoundsCore(x + (Width - p.Width) / 2, y + (Height - p.Height) / 2, p.Width, p.Height, specified);
+            }
+            protected override void OnLayout(LayoutEventArgs e) { SetBoundsCore(Left, Top, Width, Height, BoundsSpecified.None); base.OnLayout(e); }
+        }
     }
 
     /// <summary>A text box on a bar.</summary>

@@ -115,12 +115,11 @@ namespace SolidEdge.Assembly.Interop
     }
 
     /// <summary>The stand-in keeps no family of assemblies.</summary>
-    public class AssemblyFamilyMembers : IEnumerable
+    public class AssemblyFamilyMembers
     {
         public int Count { get { return 0; } }
         public AssemblyFamilyMember Item(object Index) { throw new ArgumentOutOfRangeException("Index"); }
         public void ActivateMember(string MemberName) { throw new ArgumentException("No member " + MemberName); }
-        public IEnumerator GetEnumerator() { return new object[0].GetEnumerator(); }
     }
 
     public class AssemblyFamilyMember { public string MemberName { get { return ""; } } }

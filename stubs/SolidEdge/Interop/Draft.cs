@@ -27,7 +27,6 @@ namespace SolidEdge.Draft.Interop
     {
         private readonly DraftDocument doc;
         internal Sections(DraftDocument doc) { this.doc = doc; }
-        public int Count { get { return 2; } }
         /// <summary>1 or "Sections1" is the working section, 2 or "Backgrounds" the background one.</summary>
         public Section Item(object Index) { return new Section(doc, Index is string ? (string)Index == "Backgrounds" : Convert.ToInt32(Index) == 2); }
     }
@@ -40,7 +39,7 @@ namespace SolidEdge.Draft.Interop
         public Sheets Sheets { get { return new Sheets(doc, background); } }
     }
 
-    public class Sheets : IEnumerable
+    public class Sheets
     {
         private readonly DraftDocument doc;
         private readonly bool background;
@@ -55,15 +54,6 @@ namespace SolidEdge.Draft.Interop
             if (s == null) throw new ArgumentOutOfRangeException("Index");
             return new Sheet(doc, s);
         }
-
-        public Sheet AddSheet(string Name)
-        {
-            var s = new SheetData { Name = Name, IsBackground = background };
-            doc.Data.Sheets.Add(s);
-            return new Sheet(doc, s);
-        }
-
-        public IEnumerator GetEnumerator() { return List.Select(s => new Sheet(doc, s)).ToList().GetEnumerator(); }
     }
 
     public class Sheet
@@ -109,11 +99,10 @@ namespace SolidEdge.Draft.Interop
     }
 
     /// <summary>The stand-in keeps no drawing views.</summary>
-    public class DrawingViews : IEnumerable
+    public class DrawingViews
     {
         public int Count { get { return 0; } }
         public DrawingView Item(object Index) { throw new ArgumentOutOfRangeException("Index"); }
-        public IEnumerator GetEnumerator() { return new object[0].GetEnumerator(); }
     }
 
     public class DrawingView
@@ -132,11 +121,10 @@ namespace SolidEdge.Draft.Interop
     }
 
     /// <summary>The stand-in keeps no parts lists.</summary>
-    public class PartsLists : IEnumerable
+    public class PartsLists
     {
         public int Count { get { return 0; } }
         public PartsList Item(object Index) { throw new ArgumentOutOfRangeException("Index"); }
-        public IEnumerator GetEnumerator() { return new object[0].GetEnumerator(); }
     }
 
     public class PartsList { public void Update() { } }

@@ -66,7 +66,7 @@ namespace SolidEdge.Part.Interop
     }
 
     /// <summary>A family of parts: the member names are kept in the document file.</summary>
-    public class FamilyMembers : IEnumerable
+    public class FamilyMembers
     {
         private readonly Document doc;
         internal FamilyMembers(Document doc) { this.doc = doc; }
@@ -84,8 +84,6 @@ namespace SolidEdge.Part.Interop
             doc.Data.FamilyMembers.Add(Name);
             return new FamilyMember(doc, Name);
         }
-
-        public IEnumerator GetEnumerator() { return doc.Data.FamilyMembers.Select(n => new FamilyMember(doc, n)).ToList().GetEnumerator(); }
     }
 
     /// <summary>A member varies no variables in the stand-in; applying it changes nothing.</summary>
@@ -104,11 +102,10 @@ namespace SolidEdge.Part.Interop
     }
 
     /// <summary>The stand-in keeps no geometry: there are no models, and none can be added.</summary>
-    public class Models : IEnumerable
+    public class Models
     {
         public int Count { get { return 0; } }
         public Model Item(object Index) { throw new ArgumentOutOfRangeException("Index"); }
-        public IEnumerator GetEnumerator() { return new object[0].GetEnumerator(); }
         public object AddCopiedPart(string FileName, object a1 = null, object a2 = null, object a3 = null, object a4 = null, object a5 = null, object a6 = null, object a7 = null) { throw new NotSupportedException("The Solid Edge stand-in keeps no geometry."); }
         public void AddAssemblyWeldmentByFile(string FileName, AssemblyWeldmentOccurrencesOptionsConstants Option, object a1, object a2, object a3, ref object Result1, ref object Result2) { throw new NotSupportedException("The Solid Edge stand-in keeps no geometry."); }
     }
@@ -127,18 +124,16 @@ namespace SolidEdge.Part.Interop
 
     public class Features : EmptyCollection { }
 
-    public class Threads : IEnumerable
+    public class Threads
     {
         public int Count { get { return 0; } }
         public Thread Item(object Index) { throw new ArgumentOutOfRangeException("Index"); }
-        public IEnumerator GetEnumerator() { return new object[0].GetEnumerator(); }
     }
 
     public enum AssemblyWeldmentOccurrencesOptionsConstants { igAlignToOrigin }
     public class Thread { public string Name { get { return ""; } } public HoleData HoleData { get { return null; } } }
     public class HoleData { public string ThreadDescription { get; set; } public string ThreadDataByDescription { get; set; } }
     public class Profile { }
-    public class Sketch { }
     public class Sketch3D { }
     public enum PhysicalPropertiesStatusConstants { igPhysicalPropertiesStatusUserDefinedValues = 1 }
 }

@@ -95,7 +95,6 @@ namespace SolidEdge.RevisionManager.Interop
 
         public int Count { get { return links.Length; } }
         public Document get_Item(int Index) { return links[Index - 1]; }
-        public Document Item(int Index) { return links[Index - 1]; }
         [System.Runtime.CompilerServices.IndexerName("Links")]
         public Document this[int Index] { get { return links[Index - 1]; } }
         object ILinkedDocsAuto.this[int Index] { get { return links[Index - 1]; } }

@@ -31,7 +31,6 @@ namespace SolidEdge.StandIn
         public bool DisplayAlerts { get; set; } = true;
         public string Name { get { return "Solid Edge"; } }
         public string Caption { get; set; } = "Solid Edge";
-        public string Version { get { return Install.Version; } }
         public string RegistryPath { get { return @"Software\Unigraphics Solutions\Solid Edge\Version " + Install.Version.Split('.')[0]; } }
         public Documents Documents { get { return DocumentsObject; } }
         public object ActiveDocument { get { return DocumentsObject.Active; } }

@@ -4,7 +4,6 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.Linq;
 using System.Runtime.InteropServices;
 using SolidEdge.Framework.Interop;
 
@@ -50,13 +49,12 @@ namespace SolidEdge.StandIn
         }
     }
 
-    public class RefPlanesObject : IEnumerable
+    public class RefPlanesObject
     {
         private readonly Document doc;
         internal RefPlanesObject(Document doc) { this.doc = doc; }
         public int Count { get { return 3; } }
         public RefPlaneObject Item(object Index) { int i = Convert.ToInt32(Index); if (i < 1 || i > 3) throw new ArgumentOutOfRangeException("Index"); return new RefPlaneObject(doc, i); }
-        public IEnumerator GetEnumerator() { return Enumerable.Range(1, 3).Select(i => Item(i)).GetEnumerator(); }
     }
 
     /// <summary>A base reference plane; its attribute sets live in the document.</summary>

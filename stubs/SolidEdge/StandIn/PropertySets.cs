@@ -52,7 +52,6 @@ namespace SolidEdge.StandIn
         private readonly int first;
         internal PropertiesObject(IDataOwner owner, PropSetData set, int first) { this.owner = owner; this.set = set; this.first = first; }
 
-        public string Name { get { return set.Name; } }
         public int Count { get { return set.Properties.Count; } }
 
         /// <summary>Index (as the set's) or property name; a missing one throws, as the program does.</summary>
@@ -95,7 +94,6 @@ namespace SolidEdge.StandIn
         internal PropertyObject(PropSetData set, ValueData p) { this.set = set; this.p = p; }
 
         public string Name { get { return p.Name; } }
-        public int ID { get { return p.Id; } }
         public object Value { get { return p.Value; } set { p.Value = value; } }
         public void Delete() { set.Properties.Remove(p); }
     }
