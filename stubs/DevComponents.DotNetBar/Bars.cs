@@ -25,7 +25,6 @@ namespace DevComponents.DotNetBar
     public class Bar : ToolStrip, ISupportInitialize
     {
         public Bar() { Items = new SubItemsCollection(this); GripStyle = ToolStripGripStyle.Hidden; }
-        public Bar(string text) : this() { Text = text; }
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public new SubItemsCollection Items { get; }
@@ -59,7 +58,6 @@ namespace DevComponents.DotNetBar
         private readonly System.Collections.Generic.Dictionary<Control, BaseItem> _menus = new System.Collections.Generic.Dictionary<Control, BaseItem>();
 
         public ContextMenuBar() { Visible = false; }
-        public ContextMenuBar(IContainer container) : this() { }
 
         public void SetContextMenuEx(Control control, BaseItem value)
         {

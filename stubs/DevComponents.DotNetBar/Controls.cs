@@ -227,9 +227,6 @@ namespace DevComponents.DotNetBar
         private readonly System.Collections.Generic.Dictionary<object, SuperTooltipInfo> _infos = new System.Collections.Generic.Dictionary<object, SuperTooltipInfo>();
         private Control _shownOn;
 
-        public SuperTooltip() { }
-        public SuperTooltip(IContainer container) { container?.Add(this); }
-
         public string LicenseKey { get; set; }
         public int TooltipDuration { get; set; }
         public bool CheckTooltipPosition { get; set; }
@@ -312,7 +309,6 @@ namespace DevComponents.DotNetBar
     /// <summary>Manages the bars and dock sites of a form.</summary>
     public class DotNetBarManager : Component
     {
-        public DotNetBarManager() { }
         public DotNetBarManager(IContainer container) { container?.Add(this); }
 
         public ShortcutsCollection AutoDispatchShortcuts { get; } = new ShortcutsCollection();
@@ -345,9 +341,7 @@ namespace DevComponents.DotNetBar.Metro.ColorTables
     /// <summary>The two colours a Metro colour table is made from.</summary>
     public class MetroColorGeneratorParameters
     {
-        public MetroColorGeneratorParameters(Color canvasColor, Color baseColor) { CanvasColor = canvasColor; BaseColor = baseColor; }
-        public Color CanvasColor { get; }
-        public Color BaseColor { get; }
+        public MetroColorGeneratorParameters(Color canvasColor, Color baseColor) { }
     }
 }
 

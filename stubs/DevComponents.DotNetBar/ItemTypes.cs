@@ -14,7 +14,6 @@ namespace DevComponents.DotNetBar
         private Icon _icon;
 
         public ButtonItem() { }
-        public ButtonItem(string sName) : base(sName) { }
         public ButtonItem(string sName, string ItemText) : base(sName, ItemText) { }
 
         public event EventHandler CheckedChanged;
@@ -69,7 +68,6 @@ namespace DevComponents.DotNetBar
     public class LabelItem : BaseItem
     {
         public LabelItem() { }
-        public LabelItem(string sName) : base(sName) { }
         public LabelItem(string sName, string ItemText) : base(sName, ItemText) { }
 
         public int PaddingLeft { get { return Padding.Left; } set { Padding = new Padding(value, Padding.Top, Padding.Right, Padding.Bottom); } }
@@ -89,7 +87,6 @@ namespace DevComponents.DotNetBar
         private Size _signSize;
 
         public CheckBoxItem() { CheckSignSize = new Size(12, 12); }
-        public CheckBoxItem(string sName) : this() { Name = sName; }
         public CheckBoxItem(string sName, string ItemText) : this() { Name = sName; Text = ItemText; }
 
         public event CheckBoxChangeEventHandler CheckedChanged;
@@ -131,11 +128,7 @@ namespace DevComponents.DotNetBar
     }
 
     /// <summary>A separating line between items.</summary>
-    public class Separator : BaseItem
-    {
-        public Separator() { }
-        public Separator(string sName) : base(sName) { }
-    }
+    public class Separator : BaseItem { }
 
     /// <summary>The caption buttons item of a ribbon's quick access toolbar.</summary>
     public class SystemCaptionItem : BaseItem { }

@@ -19,7 +19,6 @@ namespace DevComponents.DotNetBar
         private ToolStripDropDown _popup;
 
         public BaseItem() { }
-        public BaseItem(string sName) { Name = sName; }
         public BaseItem(string sName, string ItemText) { Name = sName; Text = ItemText; }
 
         /// <summary>Items shown in this item's popup.</summary>
@@ -96,7 +95,6 @@ namespace DevComponents.DotNetBar
             ExpandChange?.Invoke(this, EventArgs.Empty);
             ((ItemPopup)_popup).Show(SubItems, p);
         }
-        public virtual void Popup(int x, int y) { Popup(new Point(x, y)); }
         public void ClosePopup() { _popup?.Close(); }
 
         public virtual void Refresh() { Invalidate(); }
@@ -167,7 +165,6 @@ namespace DevComponents.DotNetBar
         {
             get { foreach (BaseItem it in this) if (it.Name == name) return it; return null; }
         }
-        public bool Contains(string name) { return this[name] != null; }
         public void AddRange(BaseItem[] items) { foreach (BaseItem it in items) Add(it); }
 
         protected override void InsertItem(int index, BaseItem item)
@@ -214,7 +211,6 @@ namespace DevComponents.DotNetBar
 
         public Command() { }
         public Command(IContainer container) { container?.Add(this); }
-        public Command(IContainer container, EventHandler executed) : this(container) { Executed += executed; }
 
         public event EventHandler Executed;
 

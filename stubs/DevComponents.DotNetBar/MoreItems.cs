@@ -53,7 +53,6 @@ namespace DevComponents.DotNetBar
         public event KeyPressEventHandler KeyPress;
         public event EventHandler GotFocus;
         public event EventHandler LostFocus;
-        public TextBoxItem(string sName) : this() { Name = sName; }
 
         public override string Text { get { return _box.Text; } set { _box.Text = value; } }
         public int TextBoxWidth { get { return _box.Width; } set { _box.Width = value; _box.MinimumSize = new Size(value, 0); } } // a hosted box is laid out at its minimum width
@@ -71,7 +70,6 @@ namespace DevComponents.DotNetBar
         private ComboBox _combo;
 
         public ComboBoxItem() { }
-        public ComboBoxItem(string sName) : base(sName) { }
         public ComboBoxItem(string sName, string ItemText) : base(sName, ItemText) { }
 
         public event EventHandler SelectedIndexChanged;
@@ -228,9 +226,6 @@ namespace DevComponents.DotNetBar
     public class BalloonTip : Component
     {
         private readonly ToolTip _tip = new ToolTip { IsBalloon = true };
-
-        public BalloonTip() { }
-        public BalloonTip(IContainer container) { container?.Add(this); }
 
         public eBallonStyle Style { get; set; }
         public eAlertAnimation AlertAnimation { get; set; }

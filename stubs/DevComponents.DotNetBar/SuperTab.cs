@@ -43,21 +43,11 @@ namespace DevComponents.DotNetBar
         public bool TabStop { get; set; }
     }
 
-    /// <summary>Tells which tab is about to be selected; Cancel keeps the old one.</summary>
-    public class SuperTabStripSelectedTabChangingEventArgs : CancelEventArgs
-    {
-        public SuperTabStripSelectedTabChangingEventArgs(BaseItem oldValue, BaseItem newValue) { OldValue = oldValue; NewValue = newValue; }
-        public BaseItem OldValue { get; }
-        public BaseItem NewValue { get; }
-    }
+    /// <summary>Raised before another tab is selected; Cancel keeps the old one.</summary>
+    public class SuperTabStripSelectedTabChangingEventArgs : CancelEventArgs { }
 
-    /// <summary>Tells which tab was selected.</summary>
-    public class SuperTabStripSelectedTabChangedEventArgs : EventArgs
-    {
-        public SuperTabStripSelectedTabChangedEventArgs(BaseItem oldValue, BaseItem newValue) { OldValue = oldValue; NewValue = newValue; }
-        public BaseItem OldValue { get; }
-        public BaseItem NewValue { get; }
-    }
+    /// <summary>Raised when a tab was selected.</summary>
+    public class SuperTabStripSelectedTabChangedEventArgs : EventArgs { }
 
     /// <summary>The close and menu boxes of a tab strip.</summary>
     public class SuperTabControlBox : BaseItem
@@ -69,23 +59,16 @@ namespace DevComponents.DotNetBar
     /// <summary>A tab control whose tabs are SuperTabItems.</summary>
     public class SuperTabControl : TabControl, ISupportInitialize
     {
-        private SuperTabItem _lastSelected;
-
         public SuperTabControl()
         {
             Tabs = new SuperTabsCollection(this);
             Selecting += (s, e) =>
             {
-                var args = new SuperTabStripSelectedTabChangingEventArgs(_lastSelected, TabOf(e.TabPage));
+                var args = new SuperTabStripSelectedTabChangingEventArgs();
                 SelectedTabChanging?.Invoke(this, args);
                 e.Cancel = args.Cancel;
             };
-            Selected += (s, e) =>
-            {
-                SuperTabItem old = _lastSelected;
-                _lastSelected = SelectedTab;
-                SelectedTabChanged?.Invoke(this, new SuperTabStripSelectedTabChangedEventArgs(old, _lastSelected));
-            };
+            Selected += (s, e) => SelectedTabChanged?.Invoke(this, new SuperTabStripSelectedTabChangedEventArgs());
         }
 
         public event EventHandler<SuperTabStripSelectedTabChangingEventArgs> SelectedTabChanging;

@@ -10,20 +10,12 @@ namespace DevComponents.DotNetBar.Validator
     public enum eHighlightColor { None, Red }
 
     /// <summary>A rule a control's value must keep.</summary>
-    public abstract class ValidatorBase : Component
-    {
-        public string ErrorMessage { get; set; }
-        public eHighlightColor HighlightColor { get; set; } = eHighlightColor.Red;
-        public abstract bool Validate(Control input);
-    }
+    public abstract class ValidatorBase : Component { }
 
-    /// <summary>Runs up to three validators per control; a failing one sets the error and the highlight of its control.</summary>
+    /// <summary>Holds up to three validators per control.</summary>
     public class SuperValidator : Component
     {
         private readonly Dictionary<Control, ValidatorBase>[] _validators = { new Dictionary<Control, ValidatorBase>(), new Dictionary<Control, ValidatorBase>(), new Dictionary<Control, ValidatorBase>() };
-
-        public SuperValidator() { }
-        public SuperValidator(IContainer container) { container?.Add(this); }
 
         public Control ContainerControl { get; set; }
         public ErrorProvider ErrorProvider { get; set; }
@@ -33,30 +25,8 @@ namespace DevComponents.DotNetBar.Validator
         public ValidatorBase GetValidator1(Control c) { return Get(0, c); }
         public ValidatorBase GetValidator2(Control c) { return Get(1, c); }
         public ValidatorBase GetValidator3(Control c) { return Get(2, c); }
-        public void SetValidator1(Control c, ValidatorBase v) { Set(0, c, v); }
-        public void SetValidator2(Control c, ValidatorBase v) { Set(1, c, v); }
-        public void SetValidator3(Control c, ValidatorBase v) { Set(2, c, v); }
-
-        /// <summary>Validates every control; true when all validators pass.</summary>
-        public bool Validate()
-        {
-            bool ok = true;
-            var controls = new HashSet<Control>();
-            foreach (var d in _validators) controls.UnionWith(d.Keys);
-            foreach (Control c in controls)
-            {
-                ValidatorBase failed = null;
-                foreach (var d in _validators)
-                    if (d.TryGetValue(c, out ValidatorBase v) && !v.Validate(c)) { failed = v; break; }
-                ErrorProvider?.SetError(c, failed?.ErrorMessage ?? "");
-                Highlighter?.SetHighlightColor(c, failed?.HighlightColor ?? eHighlightColor.None);
-                ok &= failed == null;
-            }
-            return ok;
-        }
 
         private ValidatorBase Get(int i, Control c) { return _validators[i].TryGetValue(c, out ValidatorBase v) ? v : null; }
-        private void Set(int i, Control c, ValidatorBase v) { if (v == null) _validators[i].Remove(c); else _validators[i][c] = v; }
     }
 
     /// <summary>Draws a coloured frame around the controls given a highlight colour.</summary>
@@ -64,9 +34,6 @@ namespace DevComponents.DotNetBar.Validator
     {
         private readonly Dictionary<Control, eHighlightColor> _colors = new Dictionary<Control, eHighlightColor>();
         private readonly HashSet<Control> _hooked = new HashSet<Control>();
-
-        public Highlighter() { }
-        public Highlighter(IContainer container) { container?.Add(this); }
 
         public Control ContainerControl { get; set; }
         public eHighlightColor FocusHighlightColor { get; set; }

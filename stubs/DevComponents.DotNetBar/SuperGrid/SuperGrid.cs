@@ -500,7 +500,6 @@ namespace DevComponents.DotNetBar.SuperGrid
             if (!normal.TextColor.IsEmpty) s.ForeColor = normal.TextColor;
             if (!selected.Background.Color1.IsEmpty) s.SelectionBackColor = selected.Background.Color1;
             if (!selected.TextColor.IsEmpty) s.SelectionForeColor = selected.TextColor;
-            if (normal.Alignment != Alignment.NotSet) s.Alignment = (DataGridViewContentAlignment)Enum.Parse(typeof(DataGridViewContentAlignment), normal.Alignment.ToString());
         }
     }
 }
