@@ -5,45 +5,18 @@ using System.Reflection;
 using AlleVia.Common;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
-using AlleVia.SMAP.Base.DB;
-using AlleVia.SMAP.Base.DB.Executive;
 using AlleVia.SMAP.Document;
-using Xunit;
 
-namespace AlleVia.SMAP.PartFinderLib.Tests
+namespace AlleVia.SMAP
 {
-    /// <summary>
-    /// A catalogue database on the MariaDB server of this machine (user smap), made for one test
-    /// through the MySQL path and dropped after it, with its folders in a temporary folder.
-    /// </summary>
-    internal sealed class Catalogue : IDisposable
+    /// <summary>With its folders in the temporary folder.</summary>
+    partial class Catalogue
     {
-        public const string Server = "127.0.0.1";
-        public readonly string Name;
-        public readonly string Folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-
-        public Catalogue()
+        partial void Setup()
         {
-            foreach (string sub in new[] { "smap", "work", "std/Navigation" })
-                Directory.CreateDirectory(Path.Combine(Folder, sub));
-            // The standard folder's picture for categories without one of their own.
-            using (var template = new System.Drawing.Bitmap(16, 16))
-                template.Save(Path.Combine(Folder, "std/Navigation/template.png"));
-            Settings.SMAPFolder = Path.Combine(Folder, "smap");
-            Settings.WorkingFolder = Path.Combine(Folder, "work");
-            Settings.StandardFolder = Path.Combine(Folder, "std");
-            Settings.DBType = DBType.MySQL;
-            Settings.DBServer = Server;
-            Settings.DBServerUser = "smap";
-            Settings.DBServerPwd = "smap";
-            Settings.GUIDAuthorityMode = GUID_AUTHORITY.TEST_AUTHORITY;
-            string name = "t" + Guid.NewGuid().ToString("N").Substring(0, 12);
-            string errs = "";
-            Assert.True(new MySQLDBCreator().CreateDB(Server, name, ref errs), errs);
-            Administrative.OnNewDBFill(Cache.StdProperties, Settings.SupportedLanguages, Settings.DefaultLanguage, "");
-            Name = Settings.DBName = "xsmp95_" + name;
-            DBCache.UseDB = false;
-            DBCache.UseDB = true;
+            Directory.CreateDirectory(Settings.SMAPFolder = Path.Combine(Folder, "smap"));
+            Directory.CreateDirectory(Settings.WorkingFolder = Path.Combine(Folder, "work"));
+            Template(Settings.StandardFolder = Path.Combine(Folder, "std"));
         }
 
         /// <summary>
@@ -53,9 +26,7 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
         public Category AddCategory(string branch, string charName, string[] names, double[] values, string variable = "")
         {
             Language l = Settings.DefaultLanguage;
-            string mother = Path.Combine(Settings.StandardFolder, Guid.NewGuid().ToString("N") + ".par");
-            File.WriteAllText(mother, "");
-            Assert.True(AlleVia.SMAP.Base.Cad.CadServer.CADMan.WriteAllProps(mother, new PropMan(), true));
+            string mother = PartFile(Path.Combine(Settings.StandardFolder, Guid.NewGuid().ToString("N") + ".par"));
             if (variable != "")
             {
                 var part = (SolidEdge.StandIn.Document)new SolidEdge.StandIn.SolidEdgeApplication().Documents.Open(mother);
@@ -63,10 +34,8 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                 part.Save();
                 part.Close();
             }
-            SMAPInfo si = new SMAPInfo(STREAM_TYPE.MULTI);
-            si.stream.SH.PartVersion = new SmapVersion(1, 0);
+            SMAPInfo si = Info(STREAM_TYPE.MULTI, branch);
             si.stream.SH.dtPartDate = DateTime.Today;
-            si.stream.LH(l).strCatPath = branch;
             PropItem p = si.pm.NewItem(0, l);
             p.strName = charName;
             p.nUnitClass = UNIT_CLASS.uccDistance;
@@ -84,11 +53,7 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                 si.pm.SetItem(v);
             }
             si.Write(mother);
-            Category cat = new Category();
-            bool abort = false;
-            Assert.True(cat.ReadSmapInfo(mother, ref abort));
-            cat.Synchronize(ref abort);
-            return cat;
+            return Synchronized(mother);
         }
 
         /// <summary>Makes the part files of the category from its part file.</summary>
@@ -97,18 +62,11 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             foreach (System.Collections.DictionaryEntry e in cat.DocbyID)
                 ((StdDocument)e.Value).Generate(new EmptyLogMan(false), false);
         }
-
-        public void Dispose()
-        {
-            DBCache.UseDB = false;
-            string errs = "";
-            new MySQLDBCreator().DropDB(Server, Name, ref errs);
-            foreach (string f in Directory.GetFiles(Folder, "*", SearchOption.AllDirectories))
-                File.SetAttributes(f, FileAttributes.Normal);
-            Directory.Delete(Folder, true);
-        }
     }
+}
 
+namespace AlleVia.SMAP.PartFinderLib.Tests
+{
     /// <summary>The Part Finder window in CAD mode in a given licence mode, shown, with access to its parts.</summary>
     internal sealed class Finder : IDisposable
     {

@@ -1,18 +1,25 @@
 using System;
-using System.Collections;
 using System.Data;
 
 namespace AlleVia.Common.Streams.Datasets
 {
-	/// <summary>Base of the typed tables: named columns with defaults (no DBNull), typed rows.</summary>
-	public abstract class TypedTable<TRow> : DataTable, IEnumerable where TRow : DataRow
+	/// <summary>Base of the typed tables: named columns with defaults (no DBNull), typed rows, LINQ over the rows.</summary>
+	public abstract class TypedTable<TRow> : TypedTableBase<TRow> where TRow : DataRow
 	{
-		protected TypedTable(string name, string[] key, params object[] cols) : base(name)
+		protected TypedTable(string name, string[] key, params object[] cols) : this(name, key, new string[0], cols)
 		{
+		}
+
+		/// <summary>cols: name, type pairs; a column named in nullCols keeps DBNull as its default.</summary>
+		protected TypedTable(string name, string[] key, string[] nullCols, params object[] cols)
+		{
+			TableName = name;
 			for (int i = 0; i < cols.Length; i += 2)
 			{
 				var t = (Type)cols[i + 1];
-				Columns.Add((string)cols[i], t).DefaultValue = t == typeof(string) ? "" : t == typeof(DateTime) ? (object)DateTime.MinValue : Activator.CreateInstance(t);
+				var c = Columns.Add((string)cols[i], t);
+				if (Array.IndexOf(nullCols, c.ColumnName) < 0)
+					c.DefaultValue = t == typeof(string) ? "" : t == typeof(DateTime) ? (object)DateTime.MinValue : Activator.CreateInstance(t);
 			}
 			if (key.Length > 0) PrimaryKey = Array.ConvertAll(key, k => Columns[k]);
 		}
@@ -20,8 +27,6 @@ namespace AlleVia.Common.Streams.Datasets
 		public int Count => Rows.Count;
 
 		public TRow this[int index] => (TRow)Rows[index];
-
-		public IEnumerator GetEnumerator() => Rows.GetEnumerator();
 
 		protected override Type GetRowType() => typeof(TRow);
 

@@ -1,55 +1,8 @@
-using System;
 using System.Data;
+using AlleVia.Common.Streams.Datasets;
 
 namespace AlleVia.SMAP.BulkPartAdder
 {
-	/// <summary>Base of the typed tables of the wizard and the editor: named columns with defaults, typed rows, LINQ over the rows.</summary>
-	public abstract class SetTable<TRow> : TypedTableBase<TRow> where TRow : DataRow
-	{
-		/// <summary>cols: name, type pairs; a column named in nullCols keeps DBNull as its default.</summary>
-		protected SetTable(string name, string[] key, string[] nullCols, params object[] cols)
-		{
-			TableName = name;
-			for (int i = 0; i < cols.Length; i += 2)
-			{
-				var t = (Type)cols[i + 1];
-				var c = Columns.Add((string)cols[i], t);
-				if (Array.IndexOf(nullCols, c.ColumnName) < 0)
-					c.DefaultValue = t == typeof(string) ? "" : Activator.CreateInstance(t);
-			}
-			if (key.Length > 0) PrimaryKey = Array.ConvertAll(key, k => Columns[k]);
-		}
-
-		public int Count => Rows.Count;
-
-		public TRow this[int index] => (TRow)Rows[index];
-
-		protected override Type GetRowType() => typeof(TRow);
-
-		protected override DataRow NewRowFromBuilder(DataRowBuilder builder) => (TRow)Activator.CreateInstance(typeof(TRow), builder);
-
-		protected override DataTable CreateInstance() => (DataTable)Activator.CreateInstance(GetType());
-
-		protected TRow AddRow(params object[] values)
-		{
-			var r = (TRow)NewRow();
-			for (int i = 0; i < values.Length; i++) r[i] = values[i];
-			Rows.Add(r);
-			return r;
-		}
-
-		protected TRow Find(params object[] key) => (TRow)Rows.Find(key);
-	}
-
-	public class SetRow : DataRow
-	{
-		public SetRow(DataRowBuilder builder) : base(builder)
-		{
-		}
-
-		protected T Get<T>(string column) => (T)this[column];
-	}
-
 	/// <summary>All languages, properties, variants and values of the parts the wizard adds.</summary>
 	public class MultiInfoSet : DataSet
 	{
@@ -81,7 +34,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			Relations.Add(VarDef.Columns["idVar"], InputMap.Columns["idVar"]);
 		}
 
-		public class LangDefDataTable : SetTable<LangDefRow>
+		public class LangDefDataTable : TypedTable<LangDefRow>
 		{
 			public LangDefDataTable() : base("LangDef", new[] { "idLang" }, new string[0], "idLang", typeof(int), "strCatName", typeof(string), "strCatSpec", typeof(string), "extCommonPattern", typeof(string))
 			{
@@ -92,7 +45,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public LangDefRow FindByidLang(int idLang) => Find(idLang);
 		}
 
-		public class LangDefRow : SetRow
+		public class LangDefRow : TypedRow
 		{
 			public LangDefRow(DataRowBuilder builder) : base(builder)
 			{
@@ -104,7 +57,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public string extCommonPattern { get => Get<string>("extCommonPattern"); set => this["extCommonPattern"] = value; }
 		}
 
-		public class HeaderDataTable : SetTable<HeaderRow>
+		public class HeaderDataTable : TypedTable<HeaderRow>
 		{
 			public HeaderDataTable() : base("Header", new string[0], new string[0], "partVersion", typeof(string), "partDate", typeof(string), "strCatalog", typeof(string),
 				"strNorm", typeof(string), "guidCat", typeof(string), "strVNC", typeof(string), "strPreviewCode", typeof(string), "extGenFilenames", typeof(bool))
@@ -115,7 +68,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				AddRow(partVersion, partDate, strCatalog, strNorm, guidCat, strVNC, strPreviewCode, extGenFilenames);
 		}
 
-		public class HeaderRow : SetRow
+		public class HeaderRow : TypedRow
 		{
 			public HeaderRow(DataRowBuilder builder) : base(builder)
 			{
@@ -131,7 +84,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public bool extGenFilenames { get => Get<bool>("extGenFilenames"); set => this["extGenFilenames"] = value; }
 		}
 
-		public class PropDefDataTable : SetTable<PropDefRow>
+		public class PropDefDataTable : TypedTable<PropDefRow>
 		{
 			public PropDefDataTable() : base("PropDef", new[] { "idProp" }, new string[0], "idProp", typeof(int), "nPropClass", typeof(int), "strUnitClass", typeof(string),
 				"strUnit", typeof(string), "strVariable", typeof(string), "strLabel", typeof(string), "guidProp", typeof(string), "strDefault", typeof(string),
@@ -146,7 +99,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public PropDefRow FindByidProp(int idProp) => Find(idProp);
 		}
 
-		public class PropDefRow : SetRow
+		public class PropDefRow : TypedRow
 		{
 			public PropDefRow(DataRowBuilder builder) : base(builder)
 			{
@@ -165,7 +118,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public bool extAddToPartName { get => Get<bool>("extAddToPartName"); set => this["extAddToPartName"] = value; }
 		}
 
-		public class PropNamesDataTable : SetTable<PropNamesRow>
+		public class PropNamesDataTable : TypedTable<PropNamesRow>
 		{
 			public PropNamesDataTable() : base("PropNames", new[] { "idProp", "idLang" }, new string[0], "idProp", typeof(int), "idLang", typeof(int), "strName", typeof(string))
 			{
@@ -176,7 +129,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public PropNamesRow FindByidPropidLang(int idProp, int idLang) => Find(idProp, idLang);
 		}
 
-		public class PropNamesRow : SetRow
+		public class PropNamesRow : TypedRow
 		{
 			public PropNamesRow(DataRowBuilder builder) : base(builder)
 			{
@@ -188,7 +141,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>A variant: the part to write, its source path, its configuration (or iPart member) and the path it was written to.</summary>
-		public class VarDefDataTable : SetTable<VarDefRow>
+		public class VarDefDataTable : TypedTable<VarDefRow>
 		{
 			public VarDefDataTable() : base("VarDef", new[] { "idVar" }, new string[0], "idVar", typeof(int), "strPriority", typeof(string), "guidPart", typeof(string),
 				"strPath", typeof(string), "strConfiguration", typeof(string), "strOutputPath", typeof(string))
@@ -201,7 +154,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public VarDefRow FindByidVar(int idVar) => Find(idVar);
 		}
 
-		public class VarDefRow : SetRow
+		public class VarDefRow : TypedRow
 		{
 			public VarDefRow(DataRowBuilder builder) : base(builder)
 			{
@@ -215,7 +168,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public string strOutputPath { get => Get<string>("strOutputPath"); set => this["strOutputPath"] = value; }
 		}
 
-		public class VarNamesDataTable : SetTable<VarNamesRow>
+		public class VarNamesDataTable : TypedTable<VarNamesRow>
 		{
 			public VarNamesDataTable() : base("VarNames", new[] { "idVar", "idLang" }, new string[0], "idVar", typeof(int), "idLang", typeof(int),
 				"strFolder", typeof(string), "strFile", typeof(string), "strName", typeof(string))
@@ -228,7 +181,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public VarNamesRow FindByidVaridLang(int idVar, int idLang) => Find(idVar, idLang);
 		}
 
-		public class VarNamesRow : SetRow
+		public class VarNamesRow : TypedRow
 		{
 			public VarNamesRow(DataRowBuilder builder) : base(builder)
 			{
@@ -239,7 +192,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public string strName { get => Get<string>("strName"); set => this["strName"] = value; }
 		}
 
-		public class PropValsDataTable : SetTable<PropValsRow>
+		public class PropValsDataTable : TypedTable<PropValsRow>
 		{
 			public PropValsDataTable() : base("PropVals", new[] { "idProp", "idVar" }, new string[0], "idProp", typeof(int), "idVar", typeof(int), "strVal", typeof(string))
 			{
@@ -250,7 +203,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public PropValsRow FindByidPropidVar(int idProp, int idVar) => Find(idProp, idVar);
 		}
 
-		public class PropValsRow : SetRow
+		public class PropValsRow : TypedRow
 		{
 			public PropValsRow(DataRowBuilder builder) : base(builder)
 			{
@@ -260,7 +213,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>Feature data of the parts (fastener class, piping coordinate-system pairs) by property class.</summary>
-		public class FeatPropsDataTable : SetTable<FeatPropsRow>
+		public class FeatPropsDataTable : TypedTable<FeatPropsRow>
 		{
 			public FeatPropsDataTable() : base("FeatProps", new[] { "idPropClass", "idFeatProp" }, new string[0], "idPropClass", typeof(int), "idFeatProp", typeof(int), "strVal", typeof(string))
 			{
@@ -271,7 +224,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public FeatPropsRow FindByidPropClassidFeatProp(int idPropClass, int idFeatProp) => Find(idPropClass, idFeatProp);
 		}
 
-		public class FeatPropsRow : SetRow
+		public class FeatPropsRow : TypedRow
 		{
 			public FeatPropsRow(DataRowBuilder builder) : base(builder)
 			{
@@ -281,7 +234,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>The values an extended property takes, with their norm codes.</summary>
-		public class ExtPropValsDataTable : SetTable<ExtPropValsRow>
+		public class ExtPropValsDataTable : TypedTable<ExtPropValsRow>
 		{
 			public ExtPropValsDataTable() : base("ExtPropVals", new[] { "idProp", "idVal" }, new string[0], "idProp", typeof(int), "idVal", typeof(int),
 				"strValue", typeof(string), "strNormCode", typeof(string))
@@ -293,7 +246,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public ExtPropValsRow FindByidPropidVal(int idProp, int idVal) => Find(idProp, idVal);
 		}
 
-		public class ExtPropValsRow : SetRow
+		public class ExtPropValsRow : TypedRow
 		{
 			public ExtPropValsRow(DataRowBuilder builder) : base(builder)
 			{
@@ -304,7 +257,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>Per language and source file: the original part name and the pattern of the extended part names.</summary>
-		public class ExtVarNamesDataTable : SetTable<ExtVarNamesRow>
+		public class ExtVarNamesDataTable : TypedTable<ExtVarNamesRow>
 		{
 			public ExtVarNamesDataTable() : base("ExtVarNames", new[] { "idLang", "strOrigFileName" }, new string[0], "idLang", typeof(int), "strOrigFileName", typeof(string),
 				"strOldPartName", typeof(string), "strNewPartNamePattern", typeof(string))
@@ -317,7 +270,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public ExtVarNamesRow FindByidLangstrOrigFileName(int idLang, string strOrigFileName) => Find(idLang, strOrigFileName);
 		}
 
-		public class ExtVarNamesRow : SetRow
+		public class ExtVarNamesRow : TypedRow
 		{
 			public ExtVarNamesRow(DataRowBuilder builder) : base(builder)
 			{
@@ -329,7 +282,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>The input source's values per variant: one column per source field (sheet column, family variable) besides idVar.</summary>
-		public class InputMapDataTable : SetTable<InputMapRow>
+		public class InputMapDataTable : TypedTable<InputMapRow>
 		{
 			public InputMapDataTable() : base("InputMap", new[] { "idVar" }, new string[0], "idVar", typeof(int))
 			{
@@ -342,7 +295,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public InputMapRow FindByidVar(int idVar) => Find(idVar);
 		}
 
-		public class InputMapRow : SetRow
+		public class InputMapRow : TypedRow
 		{
 			public InputMapRow(DataRowBuilder builder) : base(builder)
 			{
@@ -365,7 +318,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			Tables.AddRange(new DataTable[] { Header, Props, PartVal });
 		}
 
-		public class HeaderDataTable : SetTable<HeaderRow>
+		public class HeaderDataTable : TypedTable<HeaderRow>
 		{
 			public HeaderDataTable() : base("Header", new string[0], new string[0], "partVersion", typeof(string), "partDate", typeof(string), "strCatalog", typeof(string),
 				"strNorm", typeof(string), "guidCat", typeof(string), "strVNC", typeof(string), "strCatBranch", typeof(string), "strCatSpec", typeof(string),
@@ -378,7 +331,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 				AddRow(partVersion, partDate, strCatalog, strNorm, guidCat, strVNC, strCatBranch, strCatSpec, strPreviewCode);
 		}
 
-		public class HeaderRow : SetRow
+		public class HeaderRow : TypedRow
 		{
 			public HeaderRow(DataRowBuilder builder) : base(builder)
 			{
@@ -396,7 +349,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>The properties in this language; columns starting with "_" are hidden in the grids.</summary>
-		public class PropsDataTable : SetTable<PropsRow>
+		public class PropsDataTable : TypedTable<PropsRow>
 		{
 			public PropsDataTable() : base("Props", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"strVariable", typeof(string), "strUnitClass", typeof(string), "strUnit", typeof(string), "_nSort", typeof(int), "_bOriginal", typeof(bool))
@@ -409,7 +362,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public PropsRow FindBy_idProp(int _idProp) => Find(_idProp);
 		}
 
-		public class PropsRow : SetRow
+		public class PropsRow : TypedRow
 		{
 			public PropsRow(DataRowBuilder builder) : base(builder)
 			{
@@ -425,7 +378,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		}
 
 		/// <summary>One row per part; the property columns follow the first FIRST_PROP_COL columns. Empty cells are null.</summary>
-		public class PartValDataTable : SetTable<PartValRow>
+		public class PartValDataTable : TypedTable<PartValRow>
 		{
 			public PartValDataTable() : base("PartVal", new[] { "_idPart" }, new[] { "strSourceFilePath", "strFileName", "strPartName", "strPriority" }, "_idPart", typeof(int),
 				"strSourceFilePath", typeof(string), "strFileName", typeof(string), "strPartName", typeof(string), "strPriority", typeof(string))
@@ -442,7 +395,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public PartValRow FindBy_idPart(int _idPart) => Find(_idPart);
 		}
 
-		public class PartValRow : SetRow
+		public class PartValRow : TypedRow
 		{
 			public PartValRow(DataRowBuilder builder) : base(builder)
 			{
@@ -474,7 +427,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			Tables.AddRange(new DataTable[] { Header, Props, ExtPropVal, PartNames });
 		}
 
-		public class HeaderDataTable : SetTable<HeaderRow>
+		public class HeaderDataTable : TypedTable<HeaderRow>
 		{
 			public HeaderDataTable() : base("Header", new string[0], new string[0], "guidCat", typeof(string), "partVersion", typeof(string), "strCommonPattern", typeof(string),
 				"bGenFilenames", typeof(bool))
@@ -484,7 +437,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public HeaderRow AddHeaderRow(string guidCat, string partVersion, string strCommonPattern, bool bGenFilenames) => AddRow(guidCat, partVersion, strCommonPattern, bGenFilenames);
 		}
 
-		public class HeaderRow : SetRow
+		public class HeaderRow : TypedRow
 		{
 			public HeaderRow(DataRowBuilder builder) : base(builder)
 			{
@@ -496,7 +449,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public bool bGenFilenames { get => Get<bool>("bGenFilenames"); set => this["bGenFilenames"] = value; }
 		}
 
-		public class PropsDataTable : SetTable<PropsRow>
+		public class PropsDataTable : TypedTable<PropsRow>
 		{
 			public PropsDataTable() : base("Props", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"nExtValCount", typeof(int), "bAddToPartName", typeof(bool), "strVariable", typeof(string), "strUnitClass", typeof(string), "strUnit", typeof(string))
@@ -511,7 +464,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public PropsRow FindBy_idProp(int _idProp) => Find(_idProp);
 		}
 
-		public class PropsRow : SetRow
+		public class PropsRow : TypedRow
 		{
 			public PropsRow(DataRowBuilder builder) : base(builder)
 			{
@@ -527,7 +480,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public string strUnit { get => Get<string>("strUnit"); set => this["strUnit"] = value; }
 		}
 
-		public class ExtPropValDataTable : SetTable<ExtPropValRow>
+		public class ExtPropValDataTable : TypedTable<ExtPropValRow>
 		{
 			public ExtPropValDataTable() : base("ExtPropVal", new[] { "_idProp", "_idVal" }, new string[0], "_idProp", typeof(int), "_idVal", typeof(int),
 				"strValue", typeof(string), "strNormCode", typeof(string))
@@ -539,7 +492,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public ExtPropValRow FindBy_idProp_idVal(int _idProp, int _idVal) => Find(_idProp, _idVal);
 		}
 
-		public class ExtPropValRow : SetRow
+		public class ExtPropValRow : TypedRow
 		{
 			public ExtPropValRow(DataRowBuilder builder) : base(builder)
 			{
@@ -549,7 +502,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public string strNormCode { get => Get<string>("strNormCode"); set => this["strNormCode"] = value; }
 		}
 
-		public class PartNamesDataTable : SetTable<PartNamesRow>
+		public class PartNamesDataTable : TypedTable<PartNamesRow>
 		{
 			public PartNamesDataTable() : base("PartNames", new[] { "_strOrigFileName" }, new string[0], "_strOrigFileName", typeof(string), "strOldPartName", typeof(string),
 				"strNewPartNamePattern", typeof(string))
@@ -561,7 +514,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			public PartNamesRow FindBy_strOrigFileName(string _strOrigFileName) => Find(_strOrigFileName);
 		}
 
-		public class PartNamesRow : SetRow
+		public class PartNamesRow : TypedRow
 		{
 			public PartNamesRow(DataRowBuilder builder) : base(builder)
 			{

@@ -1,5 +1,5 @@
 using System.Data;
-using AlleVia.SMAP.BulkPartAdder;
+using AlleVia.Common.Streams.Datasets;
 
 namespace AlleVia.SMAP.PartEditor
 {
@@ -17,7 +17,7 @@ namespace AlleVia.SMAP.PartEditor
 			Tables.AddRange(new DataTable[] { FileProps, Chars, BC, Piping });
 		}
 
-		public class FilePropsDataTable : SetTable<FilePropsRow>
+		public class FilePropsDataTable : TypedTable<FilePropsRow>
 		{
 			public FilePropsDataTable() : base("FileProps", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"strValue", typeof(string), "_nSort", typeof(int))
@@ -33,7 +33,7 @@ namespace AlleVia.SMAP.PartEditor
 			public FilePropsRow FindBy_idProp(int _idProp) => Find(_idProp);
 		}
 
-		public class FilePropsRow : SetRow
+		public class FilePropsRow : TypedRow
 		{
 			public FilePropsRow(DataRowBuilder builder) : base(builder)
 			{
@@ -47,7 +47,7 @@ namespace AlleVia.SMAP.PartEditor
 		}
 
 		/// <summary>A characteristic: constant value or variable, unit, whether it is a default one; _nPropClass -1 marks an invalid item.</summary>
-		public class CharsDataTable : SetTable<CharsRow>
+		public class CharsDataTable : TypedTable<CharsRow>
 		{
 			public CharsDataTable() : base("Chars", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"strConst", typeof(bool), "strValueVariable", typeof(string), "strUnitClass", typeof(string), "strUnit", typeof(string), "strDefault", typeof(bool),
@@ -62,7 +62,7 @@ namespace AlleVia.SMAP.PartEditor
 			public CharsRow FindBy_idProp(int _idProp) => Find(_idProp);
 		}
 
-		public class CharsRow : SetRow
+		public class CharsRow : TypedRow
 		{
 			public CharsRow(DataRowBuilder builder) : base(builder)
 			{
@@ -78,7 +78,7 @@ namespace AlleVia.SMAP.PartEditor
 		}
 
 		/// <summary>The fastener or piping items of a part.</summary>
-		public abstract class ItemDataTable<TRow> : SetTable<TRow> where TRow : ItemRow
+		public abstract class ItemDataTable<TRow> : TypedTable<TRow> where TRow : ItemRow
 		{
 			protected ItemDataTable(string name) : base(name, new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "strName", typeof(string), "strValue", typeof(string),
 				"strUnitClass", typeof(string), "strUnit", typeof(string))
@@ -106,7 +106,7 @@ namespace AlleVia.SMAP.PartEditor
 			public PipingRow AddPipingRow(int _idProp, string strName, string strValue, string strUnitClass, string strUnit) => AddRow(_idProp, strName, strValue, strUnitClass, strUnit);
 		}
 
-		public class ItemRow : SetRow
+		public class ItemRow : TypedRow
 		{
 			public ItemRow(DataRowBuilder builder) : base(builder)
 			{
