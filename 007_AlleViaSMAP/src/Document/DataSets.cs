@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using AlleVia.Common.Streams;
@@ -10,10 +9,8 @@ namespace AlleVia.SMAP.Document
     /// <summary>The tables of the category, property and value reports.</summary>
     public class repTable : DataSet
     {
-        public class CatDataTable : TypedTable<CatRow>, IEnumerable<CatRow>
+        public class CatDataTable : TypedTable<CatRow>
         {
-            IEnumerator<CatRow> IEnumerable<CatRow>.GetEnumerator() => Rows.Cast<CatRow>().GetEnumerator();
-
             public CatDataTable() : base("Cat", new[] { "id_cat" }, "id_cat", typeof(int), "Branch", typeof(string), "Spec", typeof(string),
                 "aGUID", typeof(string), "norm", typeof(int), "catalog", typeof(int), "SortVersion", typeof(int), "LastCat", typeof(string),
                 "Version", typeof(string), "DocCount", typeof(int))
