@@ -188,11 +188,10 @@ Public Class VisNavHelpSet
     End Sub
 
     Public Class NavTextDataTable
-        Inherits TypedTable(Of NavTextRow)
+        Inherits AlleVia.Common.Streams.Datasets.TypedTable(Of NavTextRow)
 
         Public Sub New()
-            MyBase.New("NavText", "vnc", GetType(String), "lang", GetType(Integer), "text", GetType(String), "library", GetType(Boolean))
-            PrimaryKey = {Columns("vnc"), Columns("lang")}
+            MyBase.New("NavText", {"vnc", "lang"}, "vnc", GetType(String), "lang", GetType(Integer), "text", GetType(String), "library", GetType(Boolean))
         End Sub
 
         Public Function AddNavTextRow(ByVal vnc As String, ByVal lang As Integer, ByVal text As String, ByVal library As Boolean) As NavTextRow
@@ -200,14 +199,14 @@ Public Class VisNavHelpSet
         End Function
 
         Public Function FindByvnclang(ByVal vnc As String, ByVal lang As Integer) As NavTextRow
-            Return FindRow(vnc, lang)
+            Return Find(vnc, lang)
         End Function
     End Class
 
     Public Class NavTextRow
         Inherits DataRow
 
-        Friend Sub New(ByVal rb As DataRowBuilder)
+        Public Sub New(ByVal rb As DataRowBuilder)
             MyBase.New(rb)
         End Sub
 

@@ -149,7 +149,7 @@ namespace DevComponents.DotNetBar
                 _expanded = value;
                 if (!value) { _expandedHeight = Height; Height = TitlePanel.Height; }
                 else if (_expandedHeight > 0) Height = _expandedHeight;
-                ExpandedChanged?.Invoke(this, new ExpandedChangeEventArgs(eEventSource.Code, value));
+                ExpandedChanged?.Invoke(this, new ExpandedChangeEventArgs());
             }
         }
     }
@@ -157,17 +157,10 @@ namespace DevComponents.DotNetBar
     /// <summary>The title bar of an ExpandablePanel.</summary>
     public class PanelExTitle : Label { }
 
-    public enum eEventSource { Code }
-
     public delegate void ExpandChangeEventHandler(object sender, ExpandedChangeEventArgs e);
 
     /// <summary>Tells that a panel or splitter was expanded or collapsed.</summary>
-    public class ExpandedChangeEventArgs : EventArgs
-    {
-        public ExpandedChangeEventArgs(eEventSource source, bool newExpandedValue) { EventSource = source; }
-        public eEventSource EventSource { get; }
-
-    }
+    public class ExpandedChangeEventArgs : EventArgs { }
 
     /// <summary>A splitter that can collapse the control next to it.</summary>
     public class ExpandableSplitter : Splitter
@@ -210,7 +203,7 @@ namespace DevComponents.DotNetBar
                 if (_expanded == value) return;
                 _expanded = value;
                 if (ExpandableControl != null) ExpandableControl.Visible = value;
-                ExpandedChanged?.Invoke(this, new ExpandedChangeEventArgs(eEventSource.Code, value));
+                ExpandedChanged?.Invoke(this, new ExpandedChangeEventArgs());
             }
         }
 

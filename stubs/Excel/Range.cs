@@ -26,12 +26,11 @@ namespace Excel
         }
 
         public int Column { get { return C1; } }
-        public int Row { get { return R1; } }
         public string Address { get { return "$" + CellAddress(1, C1).TrimEnd('1') + "$" + R1 + (R2 > R1 || C2 > C1 ? ":$" + CellAddress(1, C2).TrimEnd('1') + "$" + R2 : ""); } }
 
         public object NumberFormat { get { return Get("NumberFormat") ?? "General"; } set { Set("NumberFormat", value); } }
         public object HorizontalAlignment { get { return Get("HorizontalAlignment") ?? 1; } set { Set("HorizontalAlignment", value); } }
-        public object VerticalAlignment { get { return Get("VerticalAlignment") ?? -4107; } set { Set("VerticalAlignment", value); } }
+        public object VerticalAlignment { set { Set("VerticalAlignment", value); } }
         public object ColumnWidth { get { return Get("ColumnWidth") ?? 8.43; } set { Set("ColumnWidth", value); } }
         public object RowHeight { get { return Get("RowHeight") ?? 15.0; } set { Set("RowHeight", value); } }
         public object Hidden { get { return Get("Hidden") ?? false; } set { Set("Hidden", value); } }
@@ -133,14 +132,14 @@ namespace Excel
         internal Font(Range r) { this.r = r; }
         public object Bold { get { return r.Get("Font.Bold") ?? false; } set { r.Set("Font.Bold", value); } }
         public object Italic { get { return r.Get("Font.Italic") ?? false; } set { r.Set("Font.Italic", value); } }
-        public object ColorIndex { get { return r.Get("Font.ColorIndex") ?? 1; } set { r.Set("Font.ColorIndex", value); } }
+        public object ColorIndex { set { r.Set("Font.ColorIndex", value); } }
     }
 
     public class Interior
     {
         private readonly Range r;
         internal Interior(Range r) { this.r = r; }
-        public object ColorIndex { get { return r.Get("Interior.ColorIndex") ?? -4142; } set { r.Set("Interior.ColorIndex", value); } }
+        public object ColorIndex { set { r.Set("Interior.ColorIndex", value); } }
     }
 
     /// <summary>Edge 0 stands for all edges of the range.</summary>
@@ -150,8 +149,8 @@ namespace Excel
         private readonly int edge;
         internal Borders(Range r, int edge) { this.r = r; this.edge = edge; }
         public Borders this[object Index] { get { return new Borders(r, Convert.ToInt32(Index)); } }
-        public object LineStyle { get { return r.Get("Borders" + edge + ".LineStyle"); } set { r.Set("Borders" + edge + ".LineStyle", value); } }
-        public object Weight { get { return r.Get("Borders" + edge + ".Weight"); } set { r.Set("Borders" + edge + ".Weight", value); } }
+        public object LineStyle { set { r.Set("Borders" + edge + ".LineStyle", value); } }
+        public object Weight { set { r.Set("Borders" + edge + ".Weight", value); } }
     }
 
     public class Validation
@@ -161,24 +160,19 @@ namespace Excel
 
         public void Delete() { r.Sheet.Formats.RemoveAll(l => l.Key.StartsWith("Validation.") && l.R1 >= r.R1 && l.R2 <= r.R2 && l.C1 >= r.C1 && l.C2 <= r.C2); }
 
-        public void Add(object Type, object AlertStyle = null, object Operator = null, object Formula1 = null, object Formula2 = null)
+        public void Add(object Type, object AlertStyle = null, object Operator = null, object Formula1 = null)
         {
             if (r.Get("Validation.Type") != null) throw new System.Runtime.InteropServices.COMException("Application-defined or object-defined error");
             r.Set("Validation.Type", Type);
-            r.Set("Validation.AlertStyle", AlertStyle);
-            r.Set("Validation.Operator", Operator);
-            r.Set("Validation.Formula1", Formula1);
-            r.Set("Validation.Formula2", Formula2);
         }
 
-        public object Formula1 { get { return r.Get("Validation.Formula1"); } }
-        public object IgnoreBlank { get { return r.Get("Validation.IgnoreBlank"); } set { r.Set("Validation.IgnoreBlank", value); } }
-        public object InCellDropdown { get { return r.Get("Validation.InCellDropdown"); } set { r.Set("Validation.InCellDropdown", value); } }
-        public object InputTitle { get { return r.Get("Validation.InputTitle"); } set { r.Set("Validation.InputTitle", value); } }
-        public object ErrorTitle { get { return r.Get("Validation.ErrorTitle"); } set { r.Set("Validation.ErrorTitle", value); } }
-        public object InputMessage { get { return r.Get("Validation.InputMessage"); } set { r.Set("Validation.InputMessage", value); } }
-        public object ErrorMessage { get { return r.Get("Validation.ErrorMessage"); } set { r.Set("Validation.ErrorMessage", value); } }
-        public object ShowInput { get { return r.Get("Validation.ShowInput"); } set { r.Set("Validation.ShowInput", value); } }
-        public object ShowError { get { return r.Get("Validation.ShowError"); } set { r.Set("Validation.ShowError", value); } }
+        public object IgnoreBlank { set { r.Set("Validation.IgnoreBlank", value); } }
+        public object InCellDropdown { set { r.Set("Validation.InCellDropdown", value); } }
+        public object InputTitle { set { r.Set("Validation.InputTitle", value); } }
+        public object ErrorTitle { set { r.Set("Validation.ErrorTitle", value); } }
+        public object InputMessage { set { r.Set("Validation.InputMessage", value); } }
+        public object ErrorMessage { set { r.Set("Validation.ErrorMessage", value); } }
+        public object ShowInput { set { r.Set("Validation.ShowInput", value); } }
+        public object ShowError { set { r.Set("Validation.ShowError", value); } }
     }
 }

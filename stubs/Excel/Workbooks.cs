@@ -1,7 +1,6 @@
 // Stand-in for Excel's Workbooks collection and Workbook: a workbook is a list of worksheets, loaded from and
 // saved to an .xlsx file with DocumentFormat.OpenXml.
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -12,7 +11,7 @@ using X = DocumentFormat.OpenXml.Spreadsheet;
 
 namespace Excel
 {
-    public class Workbooks : IEnumerable
+    public class Workbooks
     {
         private readonly Application app;
         private readonly List<Workbook> books = new List<Workbook>();
@@ -65,8 +64,6 @@ namespace Excel
             app.ActiveWorkbook = wb;
             return wb;
         }
-
-        public IEnumerator GetEnumerator() { return books.ToList().GetEnumerator(); }
     }
 
     public class Workbook
@@ -155,6 +152,6 @@ namespace Excel
             }
         }
 
-        public void Close(object SaveChanges = null) { app.Workbooks.Remove(this); }
+        public void Close() { app.Workbooks.Remove(this); }
     }
 }

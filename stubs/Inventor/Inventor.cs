@@ -16,27 +16,22 @@ namespace Inventor
 {
     public interface Application
     {
-        ObjectTypeEnum Type { get; }
         Documents Documents { get; }
         ContentCenter ContentCenter { get; }
     }
-
-    public enum ObjectTypeEnum { }
 
     [ProgId("Inventor.Application")]
     public class InventorApplication : Application
     {
         internal static readonly string Root = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Inventor", "ContentCenter");
-        public ObjectTypeEnum Type { get { return default(ObjectTypeEnum); } }
         public Documents Documents { get; } = new Documents();
         public ContentCenter ContentCenter { get; } = new ContentCenter();
     }
 
-    public class Documents : IEnumerable
+    public class Documents
     {
         internal readonly System.Collections.Generic.List<PartDocument> open = new System.Collections.Generic.List<PartDocument>();
         public int Count { get { return open.Count; } }
-        public IEnumerator GetEnumerator() { return open.ToArray().GetEnumerator(); }
 
         public PartDocument Open(string FullDocumentName, bool OpenVisible = true)
         {
@@ -50,8 +45,8 @@ namespace Inventor
     public class PartDocument
     {
         private readonly Documents documents;
+        internal readonly string FullFileName;
         internal PartDocument(Documents documents, string file) { this.documents = documents; FullFileName = file; }
-        public string FullFileName { get; }
         public PartComponentDefinition ComponentDefinition { get { return new PartComponentDefinition(this); } }
         public void Close(bool SkipSave = false) { documents.open.Remove(this); }
     }
@@ -60,8 +55,7 @@ namespace Inventor
     {
         private readonly PartDocument doc;
         internal PartComponentDefinition(PartDocument doc) { this.doc = doc; }
-        public bool IsiPartFactory { get { return PartTable.Read(doc.FullFileName) != null; } }
-        public iPartFactory iPartFactory { get { return IsiPartFactory ? new iPartFactory(doc.FullFileName) : null; } }
+        public iPartFactory iPartFactory { get { return PartTable.Read(doc.FullFileName) != null ? new iPartFactory(doc.FullFileName) : null; } }
     }
 
     public class iPartFactory
@@ -173,7 +167,7 @@ namespace Inventor
         private readonly string file;
         internal ContentFamily(string file) { this.file = file; }
 
-        private string[][] Lines { get { return File.ReadAllLines(file).Where(l => l.Length > 0).Select(l => l.Split(',')).ToArray(); } }
+        private string[][] Lines { get { return PartTable.Lines(File.ReadAllText(file)); } }
         public string DisplayName { get { return Path.GetFileNameWithoutExtension(file); } }
         public string InternalName { get { return file.Substring(InventorApplication.Root.Length).TrimStart(Path.DirectorySeparatorChar); } }
         public string Description { get { return ""; } }

@@ -1,5 +1,5 @@
 // Stand-in for the licence server: it answers each request line of 004's LicenseClient with a refusal
-// ("DENIED ..."), offers no products, and so never grants a licence.
+// ("DENIED ..."), so it offers no products and never grants a licence.
 using System;
 using System.IO;
 using System.Net;
@@ -34,8 +34,8 @@ namespace LicenseServer
                     using (var r = new StreamReader(c.GetStream()))
                     using (var w = new StreamWriter(c.GetStream()))
                     {
-                        string request = r.ReadLine() ?? "";
-                        w.WriteLine(request.StartsWith("PRODUCTS") ? "AVAILABLE " : "DENIED no licence is available");
+                        r.ReadLine();
+                        w.WriteLine("DENIED no licence is available");
                         w.Flush();
                     }
                 }
@@ -45,15 +45,5 @@ namespace LicenseServer
         }
 
         public void Dispose() => listener.Stop();
-
-        /// <summary>Runs the server on the port given (default 27010) until Enter is pressed.</summary>
-        public static void Main(string[] args)
-        {
-            using (var s = new RefusingLicenseServer(args.Length > 0 ? int.Parse(args[0]) : 27010))
-            {
-                Console.WriteLine("Licence server stand-in on localhost:" + s.Port + " refuses every licence. Enter stops it.");
-                Console.ReadLine();
-            }
-        }
     }
 }

@@ -36,7 +36,7 @@ namespace interop.sldWorks
                 using (var root = RootStorage.OpenRead(FileName))
                 using (var s = root.OpenStream("Configurations"))
                 using (var r = new StreamReader(s))
-                    return new ModelDoc2(FileName, r.ReadToEnd().Split('\n').Select(l => l.TrimEnd('\r')).Where(l => l.Length > 0).Select(l => l.Split(',')).ToArray());
+                    return new ModelDoc2(r.ReadToEnd().Split('\n').Select(l => l.TrimEnd('\r')).Where(l => l.Length > 0).Select(l => l.Split(',')).ToArray());
             }
             catch (Exception)
             {
@@ -50,10 +50,8 @@ namespace interop.sldWorks
 
     public class ModelDoc2
     {
-        private readonly string file;
         internal readonly string[][] Lines;
-        internal ModelDoc2(string file, string[][] lines) { this.file = file; Lines = lines; }
-        public string GetPathName() { return file; }
+        internal ModelDoc2(string[][] lines) { Lines = lines; }
         public object GetConfigurationNames() { return Lines.Skip(1).Select(l => l[0]).ToArray(); }
         public ModelDocExtension Extension { get { return new ModelDocExtension(this); } }
     }

@@ -98,7 +98,7 @@ namespace WW.Cad.Base
         public static Matrix4D GetScaleTransform(Point3D from1, Point3D from2, Point3D fromCenter, Point3D to1, Point3D to2, Point3D toCenter)
         {
             double sx = (to2.X - to1.X) / (from2.X - from1.X), sy = (to2.Y - to1.Y) / (from2.Y - from1.Y);
-            double s = System.Math.Min(Abs(sx), Abs(sy));
+            double s = System.Math.Min(System.Math.Abs(sx), System.Math.Abs(sy));
             if (double.IsInfinity(s) || double.IsNaN(s)) s = 1;
             var m = Matrix4D.Identity;
             m.M[0, 0] = sx < 0 ? -s : s;
@@ -108,8 +108,6 @@ namespace WW.Cad.Base
             m.M[1, 3] = toCenter.Y - m.M[1, 1] * fromCenter.Y;
             return m;
         }
-
-        private static double Abs(double d) { return double.IsNaN(d) ? double.PositiveInfinity : System.Math.Abs(d); }
     }
 }
 

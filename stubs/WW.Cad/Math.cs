@@ -24,14 +24,14 @@ namespace WW.Math
 
     public class Bounds3D
     {
-        public bool Initialized { get; private set; }
+        private bool initialized;
         public Point3D Corner1 { get; private set; }
         public Point3D Corner2 { get; private set; }
         public Point3D Center { get { return new Point3D((Corner1.X + Corner2.X) / 2, (Corner1.Y + Corner2.Y) / 2, (Corner1.Z + Corner2.Z) / 2); } }
 
         public void Update(Point3D p)
         {
-            if (!Initialized) { Corner1 = Corner2 = p; Initialized = true; return; }
+            if (!initialized) { Corner1 = Corner2 = p; initialized = true; return; }
             Corner1 = new Point3D(System.Math.Min(Corner1.X, p.X), System.Math.Min(Corner1.Y, p.Y), System.Math.Min(Corner1.Z, p.Z));
             Corner2 = new Point3D(System.Math.Max(Corner2.X, p.X), System.Math.Max(Corner2.Y, p.Y), System.Math.Max(Corner2.Z, p.Z));
         }

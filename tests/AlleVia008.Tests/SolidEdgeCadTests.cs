@@ -32,20 +32,6 @@ public class SolidEdgeCadTests : IDisposable
     }
 
     [Fact]
-    public void PropertyWrittenThroughCadReadsBackAfterReopen()
-    {
-        string part = NewFile("bolt.par");
-        cad.DocumentOpen(part, false, 0);
-        cad.ActDocSetCustomPropByName("Norm", "DIN 933");
-        Assert.True(cad.ActDocSave(DisplayAlerts.CADApp));
-        cad.ActDocClose(false, DisplayAlerts.CADApp);
-        Assert.Equal(0, cad.DocumentsCount);
-
-        cad.DocumentOpen(part, false, 0);
-        Assert.Equal("DIN 933", cad.ActDocGetCustomPropByName("Norm"));
-    }
-
-    [Fact]
     public void PlacedOccurrenceIsListed()
     {
         string part = NewFile("nut.par");

@@ -1,5 +1,4 @@
 using System;
-using System.Collections;
 using System.IO;
 using AlleVia.Common;
 using AlleVia.Common.Streams;
@@ -50,28 +49,6 @@ public class CadJobsTests : IDisposable
         Assert.Equal("DIN 933", cm.GetCustomProperty(part, "Norm"));
     }
 
-    // The suite's property managers keep file, CAD and custom values; this one only what the jobs use.
-    private class PropBag : I_PropMan
-    {
-        public readonly System.Collections.Generic.Dictionary<string, string> Values = new System.Collections.Generic.Dictionary<string, string>();
-        public string Format { get; set; }
-        public void NewStd(FILE_ID fid, string val) { Values["std" + fid] = val; }
-        public void NewCad(CAD_ID cid, string val) { Values["cad" + cid] = val; }
-        public void NewCustom(string name, string val) { Values[name] = val; }
-        public string GetStd(FILE_ID fid) { return Get("std" + fid); }
-        public string GetCad(CAD_ID cid) { return Get("cad" + cid); }
-        public void SetCad(CAD_ID cid, string value) { NewCad(cid, value); }
-        public string GetCustom(string name) { return Get(name); }
-        public void SetCustom(string name, string value) { NewCustom(name, value); }
-        public I_Property GetPropDef(int id_prop) { return null; }
-        public I_Value GetValue(int id_prop) { return null; }
-        public void Add(int id_doc, int id_prop, double numval, string strval, VAL_FORMAT valfor) { }
-        public void Add(int id_doc, int id_prop, double minVal, double maxVal, string strval) { }
-        public void Clear() { Values.Clear(); }
-        public IEnumerator GetEnumerator() { return new ArrayList().GetEnumerator(); }
-        private string Get(string key) { string v; return Values.TryGetValue(key, out v) ? v : null; }
-    }
-
     [Fact]
     public void PropertiesReadIntoManagerAndWrittenBackSurviveReopen()
     {
@@ -82,7 +59,7 @@ public class CadJobsTests : IDisposable
         cm.ActDocSetCustomPropByName("Norm", "DIN 125");
         Assert.True(cm.ActDocSave());
 
-        var pm = new PropBag();
+        var pm = new AlleVia.SMAP.Document.PropMan();
         Assert.True(cm.ReadAllProps(pm, part));
         Assert.Equal("DIN 125", pm.GetCustom("Norm"));
         pm.NewStd(FILE_ID.siFileSummTitle, "Washer A 8,4");
@@ -91,7 +68,7 @@ public class CadJobsTests : IDisposable
         cm.ActDocClose(true);
 
         cm.DocumentOpen(part);
-        var back = new PropBag();
+        var back = new AlleVia.SMAP.Document.PropMan();
         Assert.True(cm.ReadAllProps(back, part));
         Assert.Equal("Washer A 8,4", back.GetStd(FILE_ID.siFileSummTitle));
         Assert.Equal("K. Weber", back.GetStd(FILE_ID.AUTHOR));

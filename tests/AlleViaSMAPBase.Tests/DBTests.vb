@@ -2,6 +2,7 @@ Imports AlleVia.SMAP.Base
 Imports AlleVia.SMAP.Base.DB
 Imports AlleVia.SMAP.Base.DB.Executive
 Imports AlleVia.Common.Streams
+Imports AlleVia.SMAP.Document
 Imports Xunit
 
 ''' <summary>
@@ -84,40 +85,40 @@ Public Class DBTests
     Public Sub DocumentsCategoriesPropertiesAndProjectsComeBack()
         Dim db As String = NewCatalogue()
         Try
-            Dim cat As New TCat With {.Branch = "Fasteners\Screws", .Specification = "ISO 4017", .GUIDVer = New GUIDVer(Guid.NewGuid().ToString("N"), 1)}
+            Dim cat As New Category With {.Branch = "Fasteners\Screws", .Specification = "ISO 4017", .GUIDVer = New GUIDVer(Guid.NewGuid().ToString("N"), 1)}
             Assert.True(DBCat.WriteCat(cat))
-            Dim cat2 As New TCat
+            Dim cat2 As New Category
             Assert.True(DBCat.LoadCat(cat.ID, cat2))
             Assert.Equal("Fasteners\Screws", cat2.Branch)
             Assert.Equal(cat.GUIDVer.GUID, cat2.GUIDVer.GUID)
 
-            Dim prop As I_Property = New TProp With {.Name = "Thread", .SmapType = PROP_CLASS.CUSTOM}
+            Dim prop As I_Property = New PropDef With {.ID = -1, .Name = "Thread", .SmapType = PROP_CLASS.CUSTOM}
             Assert.Equal(SYNCHRONIZE_CMD.ACTION_EXECUTED_OK, DBProp.Synchronize(prop))
-            Dim props As New TProps
+            Dim props As New PropsDict
             DBProp.ReadAllProperties(props)
             Assert.Equal("Thread", props(prop.ID).Name)
 
-            Dim doc As New TDoc With {.FilePath = "/parts/screw m8.par", .StatusID = STATUS.OK}
+            Dim doc As New StdDocument With {.FilePath = "/parts/screw m8.par", .StatusID = STATUS.OK}
             doc.SetVal(DOCATTRIB.ID_CAT, cat.ID)
             doc.AddLang("Screw M8", English)
             DBDoc.WriteDoc(doc)
             Assert.True(doc.ID > 0)
             DBProp.WriteVal(doc.ID, New PropValTwin With {.Id_prop = prop.ID, .SmapTyp = PROP_CLASS.CUSTOM, .strVal = "M8"}, cat.ID)
-            Dim doc2 As New TDoc
+            Dim doc2 As New DBDocument
             Assert.True(DBDoc.GetDoc(doc.ID, doc2))
             Assert.Equal(doc.FilePath, doc2.FilePath)
             Assert.Equal(cat.ID, doc2.ID_Cat)
             DBDoc.LoadDocML(doc2)
             Assert.Equal("Screw M8", doc2.PartName)
-            Dim vals As New TVals
+            Dim vals As New ValsDict
             Assert.True(DBProp.ReadDocProps(doc.ID, vals, False))
             Assert.Equal("M8", vals(prop.ID).StrVal)
 
-            Dim proj As New TProj With {.GUID = Guid.NewGuid().ToString("N"), .Name = "Gearbox"}
+            Dim proj As New Project With {.GUID = Guid.NewGuid().ToString("N"), .Name = "Gearbox"}
             DBProj.AddProject(proj)
             DBDoc.addDocProj(doc.ID, proj.Id_prj)
             Assert.True(DBProj.IsDocInProject(doc.ID, proj.Id_prj))
-            Dim proj2 As New TProj
+            Dim proj2 As New Project
             Assert.True(DBProj.ReadProjectByGUID(proj.GUID, proj2))
             Assert.Equal(proj.Id_prj, proj2.Id_prj)
             Assert.Equal("Gearbox", proj2.Name)
@@ -133,10 +134,10 @@ Public Class DBTests
     Public Sub FilterFindsDocumentsPageByPage()
         Dim db As String = NewCatalogue()
         Try
-            Dim prop As I_Property = New TProp With {.Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            Dim prop As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
             DBProp.Synchronize(prop)
             For Each v As String In {"M8", "M10", "M8"}
-                Dim d As New TDoc With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
+                Dim d As New DBDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
                 DBDoc.WriteDoc(d)
                 DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = prop.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = v}, 0)
             Next
@@ -152,8 +153,8 @@ Public Class DBTests
             For page As Integer = 0 To 1
                 pager.Data.Clear()
                 DBDoc.pg_LoadPage(pager, tmp, page, 1)
-                Dim d As TDoc = CType(pager.Data.Cast(Of I_Document).Single, TDoc)
-                Assert.Equal("M8", d.Props.GetValue(prop.ID).StrVal)
+                Dim d As I_Document = CType(pager.Data, DBDocArray).DocbyID.Values.Cast(Of I_Document).Single
+                Assert.Equal("M8", d.Properties.GetValue(prop.ID).StrVal)
                 ids.Add(d.ID)
             Next
             Assert.Equal(2, ids.Distinct.Count)

@@ -20,9 +20,6 @@ namespace AlleVia.Common.Persistence
 	{
 		public SerializedClassAttribute(string name)
 		{
-			Name = name;
 		}
-
-		public string Name { get; private set; }
 	}
 }

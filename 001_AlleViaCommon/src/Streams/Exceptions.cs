@@ -28,11 +28,8 @@ namespace AlleVia.Common.Streams
 	/// <summary>A characteristic has no value in a variant.</summary>
 	public class EmptyCharValueException : Exception
 	{
-		public readonly int idProp;
-
 		public EmptyCharValueException(string name, int idProp) : base(name)
 		{
-			this.idProp = idProp;
 		}
 	}
 

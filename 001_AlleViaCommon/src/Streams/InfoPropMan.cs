@@ -254,17 +254,9 @@ namespace AlleVia.Common.Streams
 			t.nFlags = (int)p.nFlags;
 			t.nMultiValClass = (int)p.nMultiValClass;
 			if (p.strName.Length > 0) setName(p.nLangID, p.iProp, p.strName, false);
-			var part = pds.Part.FindByiPropiPart(p.iProp, p.iPart);
-			if (part == null)
-			{
-				part = (PropertyDataSet.PartRow)pds.Part.NewRow();
-				part["iProp"] = p.iProp;
-				part["iPart"] = p.iPart;
-				pds.Part.Rows.Add(part);
-			}
-			part.bIsDef = p.bIsDefault;
 			AddVal(p.iPart, p.iProp, 0, p.vals[0], p.strDisplayValue(), p.nValFormat);
 			AddVal(p.iPart, p.iProp, 1, p.vals[1], "", p.nValFormat);
+			pds.Part.FindByiPropiPart(p.iProp, p.iPart).bIsDef = p.bIsDefault;
 		}
 
 		/// <summary>Sets one value of a characteristic in a part; an interval keeps its second bound in iVal 1.</summary>

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using AlleVia.Common.Streams.Datasets;
 
@@ -78,8 +77,8 @@ namespace AlleVia.Common.Streams
 			var props = StreamBase.ReadStream(path, PROPS_STREAM);
 			ids = new InfoDataSet();
 			pm = new InfoPropMan();
-			Load(ids, info);
-			Load(pm.pds, props);
+			StreamBase.Load(ids, info);
+			StreamBase.Load(pm.pds, props);
 			gs = null;
 			var g = new GenStream();
 			if (g.HasStream(path))
@@ -94,8 +93,8 @@ namespace AlleVia.Common.Streams
 		public void Write(string path = null, bool bWriteGen = true, Version ver = null)
 		{
 			path = path ?? strStreamFilePath;
-			StreamBase.WriteStream(path, INFO_STREAM, Save(ids));
-			StreamBase.WriteStream(path, PROPS_STREAM, Save(pm.pds));
+			StreamBase.WriteStream(path, INFO_STREAM, StreamBase.Save(ids));
+			StreamBase.WriteStream(path, PROPS_STREAM, StreamBase.Save(pm.pds));
 			if (bWriteGen && gs != null) gs.Write(path);
 			strStreamFilePath = path;
 		}
@@ -137,20 +136,6 @@ namespace AlleVia.Common.Streams
 			ids.Dispose();
 			pm.pds.Dispose();
 			gs?.Dispose();
-		}
-
-		private static void Load(System.Data.DataSet ds, byte[] data)
-		{
-			using (var s = new MemoryStream(data)) ds.ReadXml(s, System.Data.XmlReadMode.IgnoreSchema);
-		}
-
-		private static byte[] Save(System.Data.DataSet ds)
-		{
-			using (var s = new MemoryStream())
-			{
-				ds.WriteXml(s, System.Data.XmlWriteMode.IgnoreSchema);
-				return s.ToArray();
-			}
 		}
 	}
 

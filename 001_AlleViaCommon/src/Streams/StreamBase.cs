@@ -21,20 +21,27 @@ namespace AlleVia.Common.Streams
 		public virtual void Read(string path, bool bQuiet = false)
 		{
 			Data.Clear();
-			using (var s = new MemoryStream(ReadStream(path, StreamName)))
-				Data.ReadXml(s, XmlReadMode.IgnoreSchema);
+			Load(Data, ReadStream(path, StreamName));
 		}
 
-		public virtual void Write(string path)
+		public virtual void Write(string path) => WriteStream(path, StreamName, Save(Data));
+
+		public void Dispose() => Data.Dispose();
+
+		/// <summary>Fills the data set from the XML rows of a stream.</summary>
+		internal static void Load(DataSet ds, byte[] data)
+		{
+			using (var s = new MemoryStream(data)) ds.ReadXml(s, XmlReadMode.IgnoreSchema);
+		}
+
+		internal static byte[] Save(DataSet ds)
 		{
 			using (var s = new MemoryStream())
 			{
-				Data.WriteXml(s, XmlWriteMode.IgnoreSchema);
-				WriteStream(path, StreamName, s.ToArray());
+				ds.WriteXml(s, XmlWriteMode.IgnoreSchema);
+				return s.ToArray();
 			}
 		}
-
-		public void Dispose() => Data.Dispose();
 
 		internal static bool HasStream(string path, string name)
 		{

@@ -31,7 +31,3 @@ namespace AlleVia.Common.UserInterfaces.Controls
 		public static DevComponents.AdvTree.eColorSchemeStyle DotNetBar_TreeColorScheme = DevComponents.AdvTree.eColorSchemeStyle.Office2007;
 	}
 }
-
-// Namespaces the control files import (using Utils; using Localization;); nothing they use lives there.
-namespace AlleVia.Common.UserInterfaces.Controls.Utils { }
-namespace AlleVia.Common.UserInterfaces.Controls.Localization { }

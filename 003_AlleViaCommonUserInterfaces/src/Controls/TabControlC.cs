@@ -5,7 +5,6 @@ using DevComponents.DotNetBar;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
-    using Utils;
 
     /// <summary> Tab control</summary>
     [ToolboxItem(true)]

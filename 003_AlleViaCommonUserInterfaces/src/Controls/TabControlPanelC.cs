@@ -7,7 +7,6 @@ using DevComponents.DotNetBar.Rendering;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
-    using Utils;
 
     /// <summary>Tab control panel</summary>
     [ToolboxItem(true)]

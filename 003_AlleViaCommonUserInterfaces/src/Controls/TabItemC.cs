@@ -4,7 +4,6 @@ using DevComponents.DotNetBar;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
-    using Utils;
 
     /// <summary>
     /// Tab item control

@@ -4,8 +4,6 @@ using System.Windows.Forms;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
-    using Localization;
-    using Utils;
 
     /// <summary>Panel container control that wrap a table layout</summary>
     [ToolboxItem(true)]

@@ -5,7 +5,6 @@ using DevComponents.DotNetBar.Controls;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
-    using Utils;
 
     /// <summary>Textbox control</summary>
     [ToolboxItem(true)]

@@ -3,7 +3,6 @@ using DevComponents.DotNetBar;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
-    using Utils;
 
     /// <summary>Toolbar container control</summary>
     [ToolboxItem(true)]

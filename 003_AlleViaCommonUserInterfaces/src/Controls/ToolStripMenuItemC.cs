@@ -6,7 +6,6 @@ using DevComponents.DotNetBar;
 
 namespace AlleVia.Common.UserInterfaces.Controls
 {
-    using Utils;
     
     /// <summary>Menu container control</summary>
     [ToolboxItem(true)]

@@ -22,7 +22,6 @@ Namespace Licensing
         Public Const REG_LICENSE_SERVER As String = "Server"
         Private Const TIMEOUT_MS As Integer = 5000
 
-        Private ReadOnly m_bSilent As Boolean
         Private ReadOnly m_Granted As New List(Of LIC_PRODUCTS)
 
         Public ReadOnly Property Status As LIC_CLIENT_STATUS = LIC_CLIENT_STATUS.NotAsked
@@ -36,7 +35,6 @@ Namespace Licensing
         ''' bSilent: the client shows no message of its own.
         ''' </summary>
         Public Sub New(ByVal bSilent As Boolean)
-            m_bSilent = bSilent
         End Sub
 
         Public Shared ReadOnly Property Server As String

@@ -10,14 +10,6 @@ using AlleVia.SMAP.GUIDS;
 
 namespace AlleVia.SMAP.Document
 {
-    /// <summary>A category already holds a newer version than the part file being read.</summary>
-    public class OlderVersionException : MultiLangException
-    {
-        public OlderVersionException(string det) : base(det)
-        {
-        }
-    }
-
     /// <summary>
     /// A category of standard parts together with the documents of one part file or of the
     /// database. ReadSmapInfo takes the category and its parts from a file's parts data: a single
@@ -161,7 +153,7 @@ namespace AlleVia.SMAP.Document
             if (CheckVersion)
                 foreach (int v in DBCat.GetCatVersions(Branch))
                     if (v > ver.ToInteger())
-                        throw new OlderVersionException(path + ": " + Branch + " v" + new SmapVersion(v));
+                        throw new MultiLangException(path + ": " + Branch + " v" + new SmapVersion(v));
 
             if (m_si.nStreamType == STREAM_TYPE.SINGLE_STREAM)
                 AddPart(m_si.ss, path, null);

@@ -1,6 +1,5 @@
-using System.Collections.Generic;
 using System.Data;
-using System.Linq;
+using AlleVia.Common.Streams.Datasets;
 
 namespace AlleVia.SMAP.Utilities.Importing
 {
@@ -18,31 +17,18 @@ namespace AlleVia.SMAP.Utilities.Importing
 			Tables.Add(docSTD);
 		}
 
-		public class docSTDDataTable : DataTable
+		public class docSTDDataTable : TypedTable<docSTDRow>
 		{
-			public docSTDDataTable()
+			public docSTDDataTable() : base("Table", new string[0], "id_doc", typeof(int), "filepath", typeof(string), "origdoc", typeof(string), "aguid", typeof(string))
 			{
-				TableName = "Table";
-				Columns.Add("id_doc", typeof(int));
-				Columns.Add("filepath", typeof(string));
-				Columns.Add("origdoc", typeof(string));
-				Columns.Add("aguid", typeof(string));
 			}
-
-			protected override DataRow NewRowFromBuilder(DataRowBuilder builder) => new docSTDRow(builder);
-
-			protected override System.Type GetRowType() => typeof(docSTDRow);
-
-			public int Count => Rows.Count;
-
-			public IEnumerator<docSTDRow> GetEnumerator() => Rows.Cast<docSTDRow>().GetEnumerator();
 		}
 
-		public class docSTDRow : DataRow
+		public class docSTDRow : TypedRow
 		{
-			internal docSTDRow(DataRowBuilder rb) : base(rb) { }
+			public docSTDRow(DataRowBuilder rb) : base(rb) { }
 
-			public int id_doc => (int)this["id_doc"];
+			public int id_doc => Get<int>("id_doc");
 			public string filepath => this["filepath"] as string;
 			public string aguid => this["aguid"] as string;
 		}

@@ -36,7 +36,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class LangDefDataTable : TypedTable<LangDefRow>
 		{
-			public LangDefDataTable() : base("LangDef", new[] { "idLang" }, new string[0], "idLang", typeof(int), "strCatName", typeof(string), "strCatSpec", typeof(string), "extCommonPattern", typeof(string))
+			public LangDefDataTable() : base("LangDef", new[] { "idLang" }, "idLang", typeof(int), "strCatName", typeof(string), "strCatSpec", typeof(string), "extCommonPattern", typeof(string))
 			{
 			}
 
@@ -59,7 +59,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class HeaderDataTable : TypedTable<HeaderRow>
 		{
-			public HeaderDataTable() : base("Header", new string[0], new string[0], "partVersion", typeof(string), "partDate", typeof(string), "strCatalog", typeof(string),
+			public HeaderDataTable() : base("Header", new string[0], "partVersion", typeof(string), "partDate", typeof(string), "strCatalog", typeof(string),
 				"strNorm", typeof(string), "guidCat", typeof(string), "strVNC", typeof(string), "strPreviewCode", typeof(string), "extGenFilenames", typeof(bool))
 			{
 			}
@@ -86,7 +86,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class PropDefDataTable : TypedTable<PropDefRow>
 		{
-			public PropDefDataTable() : base("PropDef", new[] { "idProp" }, new string[0], "idProp", typeof(int), "nPropClass", typeof(int), "strUnitClass", typeof(string),
+			public PropDefDataTable() : base("PropDef", new[] { "idProp" }, "idProp", typeof(int), "nPropClass", typeof(int), "strUnitClass", typeof(string),
 				"strUnit", typeof(string), "strVariable", typeof(string), "strLabel", typeof(string), "guidProp", typeof(string), "strDefault", typeof(string),
 				"nFlags", typeof(int), "bOriginal", typeof(bool), "extValCount", typeof(int), "extAddToPartName", typeof(bool))
 			{
@@ -120,7 +120,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class PropNamesDataTable : TypedTable<PropNamesRow>
 		{
-			public PropNamesDataTable() : base("PropNames", new[] { "idProp", "idLang" }, new string[0], "idProp", typeof(int), "idLang", typeof(int), "strName", typeof(string))
+			public PropNamesDataTable() : base("PropNames", new[] { "idProp", "idLang" }, "idProp", typeof(int), "idLang", typeof(int), "strName", typeof(string))
 			{
 			}
 
@@ -143,7 +143,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// <summary>A variant: the part to write, its source path, its configuration (or iPart member) and the path it was written to.</summary>
 		public class VarDefDataTable : TypedTable<VarDefRow>
 		{
-			public VarDefDataTable() : base("VarDef", new[] { "idVar" }, new string[0], "idVar", typeof(int), "strPriority", typeof(string), "guidPart", typeof(string),
+			public VarDefDataTable() : base("VarDef", new[] { "idVar" }, "idVar", typeof(int), "strPriority", typeof(string), "guidPart", typeof(string),
 				"strPath", typeof(string), "strConfiguration", typeof(string), "strOutputPath", typeof(string))
 			{
 			}
@@ -170,7 +170,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class VarNamesDataTable : TypedTable<VarNamesRow>
 		{
-			public VarNamesDataTable() : base("VarNames", new[] { "idVar", "idLang" }, new string[0], "idVar", typeof(int), "idLang", typeof(int),
+			public VarNamesDataTable() : base("VarNames", new[] { "idVar", "idLang" }, "idVar", typeof(int), "idLang", typeof(int),
 				"strFolder", typeof(string), "strFile", typeof(string), "strName", typeof(string))
 			{
 			}
@@ -194,7 +194,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class PropValsDataTable : TypedTable<PropValsRow>
 		{
-			public PropValsDataTable() : base("PropVals", new[] { "idProp", "idVar" }, new string[0], "idProp", typeof(int), "idVar", typeof(int), "strVal", typeof(string))
+			public PropValsDataTable() : base("PropVals", new[] { "idProp", "idVar" }, "idProp", typeof(int), "idVar", typeof(int), "strVal", typeof(string))
 			{
 			}
 
@@ -215,7 +215,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// <summary>Feature data of the parts (fastener class, piping coordinate-system pairs) by property class.</summary>
 		public class FeatPropsDataTable : TypedTable<FeatPropsRow>
 		{
-			public FeatPropsDataTable() : base("FeatProps", new[] { "idPropClass", "idFeatProp" }, new string[0], "idPropClass", typeof(int), "idFeatProp", typeof(int), "strVal", typeof(string))
+			public FeatPropsDataTable() : base("FeatProps", new[] { "idPropClass", "idFeatProp" }, "idPropClass", typeof(int), "idFeatProp", typeof(int), "strVal", typeof(string))
 			{
 			}
 
@@ -236,7 +236,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// <summary>The values an extended property takes, with their norm codes.</summary>
 		public class ExtPropValsDataTable : TypedTable<ExtPropValsRow>
 		{
-			public ExtPropValsDataTable() : base("ExtPropVals", new[] { "idProp", "idVal" }, new string[0], "idProp", typeof(int), "idVal", typeof(int),
+			public ExtPropValsDataTable() : base("ExtPropVals", new[] { "idProp", "idVal" }, "idProp", typeof(int), "idVal", typeof(int),
 				"strValue", typeof(string), "strNormCode", typeof(string))
 			{
 			}
@@ -259,7 +259,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// <summary>Per language and source file: the original part name and the pattern of the extended part names.</summary>
 		public class ExtVarNamesDataTable : TypedTable<ExtVarNamesRow>
 		{
-			public ExtVarNamesDataTable() : base("ExtVarNames", new[] { "idLang", "strOrigFileName" }, new string[0], "idLang", typeof(int), "strOrigFileName", typeof(string),
+			public ExtVarNamesDataTable() : base("ExtVarNames", new[] { "idLang", "strOrigFileName" }, "idLang", typeof(int), "strOrigFileName", typeof(string),
 				"strOldPartName", typeof(string), "strNewPartNamePattern", typeof(string))
 			{
 			}
@@ -284,7 +284,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// <summary>The input source's values per variant: one column per source field (sheet column, family variable) besides idVar.</summary>
 		public class InputMapDataTable : TypedTable<InputMapRow>
 		{
-			public InputMapDataTable() : base("InputMap", new[] { "idVar" }, new string[0], "idVar", typeof(int))
+			public InputMapDataTable() : base("InputMap", new[] { "idVar" }, "idVar", typeof(int))
 			{
 			}
 
@@ -320,7 +320,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class HeaderDataTable : TypedTable<HeaderRow>
 		{
-			public HeaderDataTable() : base("Header", new string[0], new string[0], "partVersion", typeof(string), "partDate", typeof(string), "strCatalog", typeof(string),
+			public HeaderDataTable() : base("Header", new string[0], "partVersion", typeof(string), "partDate", typeof(string), "strCatalog", typeof(string),
 				"strNorm", typeof(string), "guidCat", typeof(string), "strVNC", typeof(string), "strCatBranch", typeof(string), "strCatSpec", typeof(string),
 				"strPreviewCode", typeof(string))
 			{
@@ -351,7 +351,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		/// <summary>The properties in this language; columns starting with "_" are hidden in the grids.</summary>
 		public class PropsDataTable : TypedTable<PropsRow>
 		{
-			public PropsDataTable() : base("Props", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
+			public PropsDataTable() : base("Props", new[] { "_idProp" }, "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"strVariable", typeof(string), "strUnitClass", typeof(string), "strUnit", typeof(string), "_nSort", typeof(int), "_bOriginal", typeof(bool))
 			{
 			}
@@ -429,7 +429,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class HeaderDataTable : TypedTable<HeaderRow>
 		{
-			public HeaderDataTable() : base("Header", new string[0], new string[0], "guidCat", typeof(string), "partVersion", typeof(string), "strCommonPattern", typeof(string),
+			public HeaderDataTable() : base("Header", new string[0], "guidCat", typeof(string), "partVersion", typeof(string), "strCommonPattern", typeof(string),
 				"bGenFilenames", typeof(bool))
 			{
 			}
@@ -451,7 +451,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class PropsDataTable : TypedTable<PropsRow>
 		{
-			public PropsDataTable() : base("Props", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
+			public PropsDataTable() : base("Props", new[] { "_idProp" }, "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"nExtValCount", typeof(int), "bAddToPartName", typeof(bool), "strVariable", typeof(string), "strUnitClass", typeof(string), "strUnit", typeof(string))
 			{
 			}
@@ -482,7 +482,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class ExtPropValDataTable : TypedTable<ExtPropValRow>
 		{
-			public ExtPropValDataTable() : base("ExtPropVal", new[] { "_idProp", "_idVal" }, new string[0], "_idProp", typeof(int), "_idVal", typeof(int),
+			public ExtPropValDataTable() : base("ExtPropVal", new[] { "_idProp", "_idVal" }, "_idProp", typeof(int), "_idVal", typeof(int),
 				"strValue", typeof(string), "strNormCode", typeof(string))
 			{
 			}
@@ -504,7 +504,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 		public class PartNamesDataTable : TypedTable<PartNamesRow>
 		{
-			public PartNamesDataTable() : base("PartNames", new[] { "_strOrigFileName" }, new string[0], "_strOrigFileName", typeof(string), "strOldPartName", typeof(string),
+			public PartNamesDataTable() : base("PartNames", new[] { "_strOrigFileName" }, "_strOrigFileName", typeof(string), "strOldPartName", typeof(string),
 				"strNewPartNamePattern", typeof(string))
 			{
 			}

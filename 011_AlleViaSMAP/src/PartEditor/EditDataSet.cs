@@ -19,7 +19,7 @@ namespace AlleVia.SMAP.PartEditor
 
 		public class FilePropsDataTable : TypedTable<FilePropsRow>
 		{
-			public FilePropsDataTable() : base("FileProps", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
+			public FilePropsDataTable() : base("FileProps", new[] { "_idProp" }, "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"strValue", typeof(string), "_nSort", typeof(int))
 			{
 			}
@@ -49,7 +49,7 @@ namespace AlleVia.SMAP.PartEditor
 		/// <summary>A characteristic: constant value or variable, unit, whether it is a default one; _nPropClass -1 marks an invalid item.</summary>
 		public class CharsDataTable : TypedTable<CharsRow>
 		{
-			public CharsDataTable() : base("Chars", new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
+			public CharsDataTable() : base("Chars", new[] { "_idProp" }, "_idProp", typeof(int), "_nPropClass", typeof(int), "strName", typeof(string),
 				"strConst", typeof(bool), "strValueVariable", typeof(string), "strUnitClass", typeof(string), "strUnit", typeof(string), "strDefault", typeof(bool),
 				"_nSort", typeof(int), "_nEdited", typeof(int))
 			{
@@ -80,7 +80,7 @@ namespace AlleVia.SMAP.PartEditor
 		/// <summary>The fastener or piping items of a part.</summary>
 		public abstract class ItemDataTable<TRow> : TypedTable<TRow> where TRow : ItemRow
 		{
-			protected ItemDataTable(string name) : base(name, new[] { "_idProp" }, new string[0], "_idProp", typeof(int), "strName", typeof(string), "strValue", typeof(string),
+			protected ItemDataTable(string name) : base(name, new[] { "_idProp" }, "_idProp", typeof(int), "strName", typeof(string), "strValue", typeof(string),
 				"strUnitClass", typeof(string), "strUnit", typeof(string))
 			{
 			}

@@ -1,5 +1,6 @@
 Imports AlleVia.SMAP.GUIDS
 Imports AlleVia.SMAP.Base.DB
+Imports AlleVia.Common.Streams.Datasets
 
 Namespace DB.Executive
 

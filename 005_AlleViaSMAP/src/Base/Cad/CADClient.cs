@@ -1543,7 +1543,7 @@ namespace AlleVia.SMAP.Base.Cad
 			{
 				if (!(Convert.ToInt32(fh.Value) == 1216476310))
 				{
-					lm.Log(new FeatureCheckException(Convert.ToString(fh.Key) + ": " + ((FeatureStatusConstants)fh.Value).ToString()), LogMan.LOG_MODE.ALL | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.MSG);
+					lm.Log(new FeatureCheckException(Convert.ToString(fh.Key) + ": " + ((FeatureStatusConstants)fh.Value).ToString()), LogMan.LOG_MODE.ALL);
 					b = false;
 				}
 
