@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using AlleVia.Common;
 using AlleVia.Common.Streams;
 using AlleVia.SMAP.Base;
@@ -47,6 +48,22 @@ public class CadJobsTests : IDisposable
         cm.ActDocClose(false);
         Assert.False(cm.IsDocOpen(part));
         Assert.Equal("DIN 933", cm.GetCustomProperty(part, "Norm"));
+    }
+
+    [Fact]
+    public void ConnectingFillsTheMaterialDropDownsFromTheCadMaterialLibraries()
+    {
+        string lib = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "SolidEdge", "Preferences", "Materials");
+        Directory.CreateDirectory(lib);
+        string file = Path.Combine(lib, "TestSteels.mtl");
+        File.WriteAllText(file, "S235JR\tSteel\t7850\tStructural steel\n");
+        try
+        {
+            Assert.True(CadServer.CADMan.Connect(false));
+            Assert.Equal("TestSteels", Materials.GetMaterialLibraryNameByMaterialName("s235jr"));
+            Assert.Contains("S235JR", Materials.GetMaterialsCombo(new System.Windows.Forms.Control()).Items.Cast<string>());
+        }
+        finally { File.Delete(file); }
     }
 
     [Fact]

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace AlleVia.Common.Streams
 {
-	/// <summary>The CAD materials, by material library. The CAD layer fills Libraries from its material table.</summary>
+	/// <summary>The CAD materials, by material library. The CAD layer (CADClient.Connect) fills Libraries from the CAD's material table.</summary>
 	public static class Materials
 	{
 		public static readonly Dictionary<string, string[]> Libraries = new Dictionary<string, string[]>(StringComparer.OrdinalIgnoreCase);

@@ -496,6 +496,11 @@ namespace AlleVia.SMAP.Base.Cad
 			{
 				EventLog.Log("connecting", EventLog.EventSource.CAD, System.Diagnostics.EventLogEntryType.Information, 1, 0);
 				ret = cad.Connect(runAsProcess);
+				// The material drop-downs list the connected CAD's material libraries ("#FAV#" holds
+				// the favourites, which are no library).
+				if (ret)
+					foreach (var lib in PDMCad.CADMaster.GetAllMaterials())
+						if (lib.Key != "#FAV#") AlleVia.Common.Streams.Materials.Libraries[lib.Key] = lib.Value.ToArray();
 				if (bVisible)
 					cad.Visible = true;
 			}
