@@ -10,7 +10,6 @@ namespace AlleVia.SMAP
 		partial void Setup()
 		{
 			Settings.StandardFolder = Folder;
-			BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
 			Settings.GUIDServer = Server;
 			nameLength = 10;
 		}

@@ -15,6 +15,7 @@ Public Class DBTests
     Private Const English As Common.Language = Common.Language.English
 
     Public Sub New()
+        BaseSettings.CADType = CAD_TYPE.UCCT_SOLIDEDGE
         Settings.DBType = DBType.MySQL
         Settings.DBServer = Server
         Settings.DBServerUser = "smap"

@@ -18,7 +18,6 @@ namespace AlleVia.SMAP
         partial void Setup()
         {
             Folder = Path.Combine(Path.GetTempPath(), "util009-" + Guid.NewGuid().ToString("N"));
-            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
             Settings.StandardFolder = Folder;
         }
 

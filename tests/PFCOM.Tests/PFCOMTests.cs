@@ -31,6 +31,7 @@ namespace AlleVia.SMAP.PFCOM.Tests
         {
             RegServer.SaveUserSetting(LicenseClient.REG_LICENSE, LicenseClient.REG_LICENSE_SERVER, "localhost:" + server.Port);
             BaseSettings.InititializeSettings();
+            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
             BaseSettings.ConfigFolder = folder;
             Settings.GUIDAuthorityMode = GUID_AUTHORITY.TEST_AUTHORITY;
             Assert.True(Settings.SaveSettings());
@@ -129,7 +130,6 @@ namespace AlleVia.SMAP.PFCOM.Tests
         [Fact]
         public void CataloguePartIsFoundRegisteredAndItsLicenceRefused()
         {
-            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
             Settings.DBType = DBType.MySQL;
             Settings.DBServer = "127.0.0.1";
             Settings.DBServerUser = Settings.DBServerPwd = "smap";

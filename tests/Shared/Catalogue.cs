@@ -13,7 +13,8 @@ namespace AlleVia.SMAP
     /// <summary>
     /// A catalogue database on the MariaDB server of this machine (user smap), made for one test
     /// through the MySQL path and dropped after it, and part files in a temporary folder. Each test
-    /// project's Setup makes its own folders and settings.
+    /// project's Setup makes its own folders and settings. The CAD is Solid Edge (its stand-in), as the installer
+    /// registers it.
     /// </summary>
     internal sealed partial class Catalogue : IDisposable
     {
@@ -24,6 +25,7 @@ namespace AlleVia.SMAP
 
         public Catalogue()
         {
+            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
             Setup();
             Directory.CreateDirectory(Folder);
             Settings.DBType = DBType.MySQL;
