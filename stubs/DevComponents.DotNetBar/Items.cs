@@ -141,7 +141,8 @@ namespace DevComponents.DotNetBar
     /// <summary>Shows items in a popup that closes when one is clicked.</summary>
     internal sealed class ItemPopup : ToolStripDropDown
     {
-        public ItemPopup() { LayoutStyle = ToolStripLayoutStyle.VerticalStackWithOverflow; ItemClicked += (s, e) => Close(); }
+        // Items flow top-down: Mono's stack layout wants the overflow button that a drop-down lacks.
+        public ItemPopup() { ((FlowLayoutSettings)LayoutSettings).FlowDirection = FlowDirection.TopDown; ItemClicked += (s, e) => Close(); }
 
         public void Show(SubItemsCollection items, Point p)
         {
