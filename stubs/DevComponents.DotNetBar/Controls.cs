@@ -117,6 +117,10 @@ namespace DevComponents.DotNetBar
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
+            // Mono leaves out a caption taller than the button less 4 pixels a side; without an image it is shown over the whole button.
+            if (Image == null && TextRenderer.MeasureText(Text, Font).Height > ClientSize.Height - Padding.Vertical - 8)
+                TextRenderer.DrawText(e.Graphics, Text, Font, ClientRectangle, Enabled ? ForeColor : SystemColors.GrayText,
+                    TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine);
             if (SubItems.Count == 0) return;
             int x = Width - SubItemsExpandWidth / 2 - 3, y = Height / 2 - 1;
             e.Graphics.FillPolygon(SystemBrushes.ControlText, new[] { new Point(x, y), new Point(x + 6, y), new Point(x + 3, y + 3) });
