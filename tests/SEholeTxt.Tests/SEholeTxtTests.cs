@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Spreadsheet;
@@ -124,9 +125,15 @@ public class SEholeTxtTests
         Assert.Empty(Directory.GetFiles(Path.Combine(dir, "out")));
     }
 
+    [DllImport("libX11")]
+    static extern IntPtr XOpenDisplay(IntPtr name);
+
     [Fact]
     public void MappingDialogWritesTheIniAndReadsItBack()
     {
+        // Mono's first form starts System.Drawing, which opens and closes the display before WinForms opens its own:
+        // as Xvfb's only client it makes Xvfb reset, and the next open may meet the reset and fail. One client held here.
+        XOpenDisplay(IntPtr.Zero);
         // The Solid Edge stand-in's install, with its translator settings, in a folder of its own.
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", NewDir());
         string ini = "";
