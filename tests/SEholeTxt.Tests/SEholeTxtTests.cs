@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using DocumentFormat.OpenXml.Packaging;
@@ -16,6 +17,13 @@ using Xunit;
 public class SEholeTxtTests
 {
     static readonly string Exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SEholeTxt.exe");
+
+    [DllImport("libX11")]
+    static extern IntPtr XOpenDisplay(IntPtr name);
+
+    // Mono's first form starts System.Drawing, which opens and closes the display before WinForms opens its own:
+    // as Xvfb's only client it makes Xvfb reset, and the next open may meet the reset and fail. One client held here.
+    static SEholeTxtTests() => XOpenDisplay(IntPtr.Zero);
 
     static string NewDir()
     {
@@ -89,6 +97,8 @@ public class SEholeTxtTests
         Assert.Contains("successfully created", Run("en_US.UTF-8", db, outDir, "DIN"));
         // A comma-decimal culture: the numbers still come out right.
         Assert.Contains("successfully created", Run("de_DE.UTF-8", db, outDir, "AI"));
+        // A second run into the same folder leaves the spreadsheet as it is.
+        Assert.Contains("holes_DIN.xlsx: File already exists.", Run("en_US.UTF-8", db, outDir, "DIN"));
 
         string din = Path.Combine(dir, "out", "holes_DIN.xlsx");
         using (SpreadsheetDocument doc = SpreadsheetDocument.Open(din, false))
@@ -125,15 +135,9 @@ public class SEholeTxtTests
         Assert.Empty(Directory.GetFiles(Path.Combine(dir, "out")));
     }
 
-    [DllImport("libX11")]
-    static extern IntPtr XOpenDisplay(IntPtr name);
-
     [Fact]
     public void MappingDialogWritesTheIniAndReadsItBack()
     {
-        // Mono's first form starts System.Drawing, which opens and closes the display before WinForms opens its own:
-        // as Xvfb's only client it makes Xvfb reset, and the next open may meet the reset and fail. One client held here.
-        XOpenDisplay(IntPtr.Zero);
         // The Solid Edge stand-in's install, with its translator settings, in a folder of its own.
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", NewDir());
         string ini = "";
@@ -162,5 +166,42 @@ public class SEholeTxtTests
             ((Button)dialog.Controls.Find("btn_OKINI", true)[0]).PerformClick();
         }
         Assert.Contains("swStandardJIS=JIS holes", File.ReadAllLines(ini));
+    }
+
+    [Fact]
+    public void WindowReportsEachRunOnItsOwn()
+    {
+        // The window's settings and the Solid Edge stand-in's install in a folder of their own.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", NewDir());
+        string dir = NewDir(), db = MakeDb(dir);
+        var said = new List<string>();
+        using (var timer = new Timer { Interval = 50 })
+        using (var form = new HoleDBUI_Form())
+        {
+            // Each box a run shows is read and answered with OK.
+            timer.Tick += (s, e) =>
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToList())
+                {
+                    said.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic)?.GetValue(f) ?? f.Text);
+                    f.DialogResult = DialogResult.OK;
+                }
+            };
+            timer.Start();
+            form.Show();
+            form.Controls.Find("textBox_SWXHoledatabaseFile", true)[0].Text = db;
+            form.Controls.Find("textBox_MigratedSWXDatabaseFile", true)[0].Text = Path.Combine(dir, "out");
+            var run = (Button)form.Controls.Find("btn_Run", true)[0];
+            run.Enabled = true;
+
+            // All standards, as the window ticks them, where the database lacks some; then only DIN.
+            run.PerformClick();
+            Assert.Equal(new[] { "The hole database file is invalid." }, said);
+            foreach (CheckBox c in form.Controls.Find("ChkBoxStd_Panel", true)[0].Controls.OfType<CheckBox>())
+                c.Checked = c.Text == "DIN";
+            said.Clear();
+            run.PerformClick();
+            Assert.Equal("The hole database migration is complete. Standards converted: 1", said.First());
+        }
     }
 }

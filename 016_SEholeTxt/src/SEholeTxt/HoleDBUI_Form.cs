@@ -553,6 +553,9 @@ namespace SEholeTxt
                 string culture_Code = System.Globalization.CultureInfo.CurrentCulture.Name;
 
                 int stdChkCount = 0;
+                // The conversion only ever sets its two failure flags: each run starts with them clear.
+                TxtToXlsxConv.bIsCreateXLSX = false;
+                TxtToXlsxConv.bIsValidFile = false;
                 // Standards are processed in the order the designer added them to ChkBoxStd_Panel,
                 // so Superior runs first and ISO last.
                 foreach (Control chkbox in ChkBoxStd_Panel.Controls)

@@ -1657,7 +1657,7 @@ namespace SEholeTxt
                             System.Console.WriteLine(sMsg);
                             return;
                         }
-                        else if (inchFileFlagOutput == 1)
+                        else if (metricFileFlagOutput == 1)
                         {
                             return;
                         }
@@ -2892,8 +2892,6 @@ namespace SEholeTxt
                     Add_Msg_To_Array(ref aFailed_LogInfo, outDirPath + ": File Invalid - It doesn't end with either EndInch or EndMetric.");
                     bValid = false;
                 }
-                // The form reads bIsValidFile as "the file is invalid": an invalid file sets it too.
-                bIsValidFile |= !bValid;
 
                 if (bValid)
                 {
