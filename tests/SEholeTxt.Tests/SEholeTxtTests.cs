@@ -4,7 +4,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Spreadsheet;
@@ -17,13 +16,6 @@ using Xunit;
 public class SEholeTxtTests
 {
     static readonly string Exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SEholeTxt.exe");
-
-    [DllImport("libX11")]
-    static extern IntPtr XOpenDisplay(IntPtr name);
-
-    // Mono's first form starts System.Drawing, which opens and closes the display before WinForms opens its own:
-    // as Xvfb's only client it makes Xvfb reset, and the next open may meet the reset and fail. One client held here.
-    static SEholeTxtTests() => XOpenDisplay(IntPtr.Zero);
 
     static string NewDir()
     {
