@@ -63,9 +63,15 @@ namespace AlleVia.Common.Tests
             var res = new LangRes { ControlClass = "Dlg", Namespace = "Test.Form", CallInEndInit = true };
             res.SetLRSable(a, LRSOption.Yes);
             res.SetLRSable(b, LRSOption.Unlrsable);
+            var c = new Label { Name = "lblC" };
+            res.SetLRSable(c, LRSOption.Yes);
             res.EndInit();
             Assert.Equal("Translated A", a.Text);
             Assert.Equal("B", b.Text);
+            // A text set after a run (here by the owner) is not put back to the empty one of the designer.
+            c.Text = "Set later";
+            res.EndInit();
+            Assert.Equal("Set later", c.Text);
         }
     }
 }

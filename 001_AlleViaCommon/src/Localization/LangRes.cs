@@ -13,6 +13,7 @@ namespace AlleVia.Common
 	{
 		private readonly Dictionary<object, LRSOption> _options = new Dictionary<object, LRSOption>();
 		private readonly Dictionary<object, string> _defaults = new Dictionary<object, string>();
+		private readonly Dictionary<object, string> _localized = new Dictionary<object, string>();
 
 		public LangRes()
 		{
@@ -52,9 +53,11 @@ namespace AlleVia.Common
 				var name = properties["Name"]?.GetValue(component) as string;
 				var text = properties["Text"];
 				if (option.Value == LRSOption.No || string.IsNullOrEmpty(name) || text == null || text.IsReadOnly || text.PropertyType != typeof(string)) continue;
-				// The designer's text stays the default, so a later EndInit in another language starts from it again.
-				if (!_defaults.TryGetValue(component, out var defaultText)) _defaults[component] = defaultText = (string)text.GetValue(component);
-				text.SetValue(component, LRS.Instance[ns, ControlClass + "." + name, defaultText]);
+				// The designer's text stays the default, so a later EndInit in another language starts from it again;
+				// a text set since the last run (e.g. by a command attached later) is the new default.
+				var current = (string)text.GetValue(component);
+				if (!_localized.TryGetValue(component, out var localized) || current != localized) _defaults[component] = current;
+				text.SetValue(component, _localized[component] = LRS.Instance[ns, ControlClass + "." + name, _defaults[component]]);
 			}
 		}
 	}
