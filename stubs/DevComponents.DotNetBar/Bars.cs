@@ -77,7 +77,8 @@ namespace DevComponents.DotNetBar
     /// <summary>A group of items on a ribbon panel, with its title below.</summary>
     public class RibbonBar : Bar
     {
-        public RibbonBar() { LayoutStyle = ToolStripLayoutStyle.HorizontalStackWithOverflow; AutoSize = false; Padding = new Padding(2, 2, 2, 16); }
+        /// <summary>A DotNetBar ribbon bar is a control: it shows in the default control font, not in the larger one of a tool strip.</summary>
+        public RibbonBar() { LayoutStyle = ToolStripLayoutStyle.HorizontalStackWithOverflow; AutoSize = false; Padding = new Padding(2, 2, 2, 16); Font = DefaultFont; }
 
         public bool AutoOverflowEnabled { get; set; }
         public void BeginUpdate() { SuspendLayout(); }
@@ -96,6 +97,20 @@ namespace DevComponents.DotNetBar
         {
             get { return LayoutStyle == ToolStripLayoutStyle.VerticalStackWithOverflow ? eOrientation.Vertical : eOrientation.Horizontal; }
             set { LayoutStyle = value == eOrientation.Vertical ? ToolStripLayoutStyle.VerticalStackWithOverflow : ToolStripLayoutStyle.HorizontalStackWithOverflow; }
+        }
+
+        /// <summary>As wide as its items (side by side, or the widest in a column) and its title, as DotNetBar sizes a bar on its ribbon panel.</summary>
+        protected override void OnLayout(LayoutEventArgs e)
+        {
+            int w = 0;
+            foreach (ToolStripItem it in ((ToolStrip)this).Items)
+                if (it.Available)
+                {
+                    int iw = it.GetPreferredSize(Size.Empty).Width + it.Margin.Horizontal;
+                    w = LayoutStyle == ToolStripLayoutStyle.VerticalStackWithOverflow ? Math.Max(w, iw) : w + iw;
+                }
+            Width = Math.Max(w + Padding.Horizontal + 2, TextRenderer.MeasureText(Text, Font).Width + 8);
+            base.OnLayout(e);
         }
 
         protected override void OnPaint(PaintEventArgs e)

@@ -99,9 +99,22 @@ namespace DevComponents.DotNetBar
 
         public virtual void Refresh() { Invalidate(); }
 
+        /// <summary>The text as shown: a caption below the image breaks at the space nearest its middle, as on a large ribbon button.</summary>
+        private string Caption
+        {
+            get
+            {
+                string t = Text;
+                if (string.IsNullOrEmpty(t) || TextImageRelation != TextImageRelation.ImageAboveText) return t;
+                int m = t.Length / 2, a = t.LastIndexOf(' ', m), b = t.IndexOf(' ', m);
+                int i = a < 0 || b >= 0 && b - m < m - a ? b : a;
+                return i < 0 ? t : t.Substring(0, i) + "\n" + t.Substring(i + 1);
+            }
+        }
+
         public override Size GetPreferredSize(Size constrainingSize)
         {
-            Size t = string.IsNullOrEmpty(Text) ? Size.Empty : TextRenderer.MeasureText(Text, Font);
+            Size t = string.IsNullOrEmpty(Text) ? Size.Empty : TextRenderer.MeasureText(Caption, Font);
             Size i = Image == null ? Size.Empty : Image.Size;
             Size s = TextImageRelation == TextImageRelation.ImageAboveText
                 ? new Size(Math.Max(t.Width, i.Width), t.Height + i.Height)
@@ -133,8 +146,8 @@ namespace DevComponents.DotNetBar
                 else { r.X += ir.Width; r.Width -= ir.Width; }
             }
             if (!string.IsNullOrEmpty(Text))
-                TextRenderer.DrawText(e.Graphics, Text, Font, r, Enabled ? ForeColor : SystemColors.GrayText,
-                    TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter | TextFormatFlags.SingleLine);
+                TextRenderer.DrawText(e.Graphics, Caption, Font, r, Enabled ? ForeColor : SystemColors.GrayText,
+                    TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
         }
     }
 
