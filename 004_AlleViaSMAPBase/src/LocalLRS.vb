@@ -7,6 +7,13 @@ Imports AlleVia.Common
 Public Class LocalLRS
     Public Const NS As String = "AlleVia.SMAP.Base"
 
+    ''' <summary>
+    ''' The texts the library ships (the file dialogs' filters) join the shared LRS before the first lookup.
+    ''' </summary>
+    Shared Sub New()
+        LRS.Instance.AddProvider(New LangResImpl.ResourceProvider({NS & "-STRINGS"}, {My.Resources.AlleVia_SMAP_Base_STRINGS}))
+    End Sub
+
     Public Shared Property Lang As Language
         Get
             Return LRS.Instance.Language
