@@ -65,7 +65,7 @@ namespace SolidEdge.Part.Interop
         public void Delete() { doc.Data.CoordinateSystems.Remove(cs); }
     }
 
-    /// <summary>A family of parts: the member names are kept in the document file.</summary>
+    /// <summary>A family of parts: the members, with their values of the family's variables, are kept in the document file.</summary>
     public class FamilyMembers
     {
         private readonly Document doc;
@@ -74,31 +74,36 @@ namespace SolidEdge.Part.Interop
 
         public FamilyMember Item(object Index)
         {
-            string name = Index is string ? doc.Data.FamilyMembers.FirstOrDefault(n => n == (string)Index) : doc.Data.FamilyMembers.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
-            if (name == null) throw new ArgumentOutOfRangeException("Index");
-            return new FamilyMember(doc, name);
+            FamilyMemberData m = Index is string ? doc.Data.FamilyMembers.FirstOrDefault(n => n.Name == (string)Index) : doc.Data.FamilyMembers.ElementAtOrDefault(Convert.ToInt32(Index) - 1);
+            if (m == null) throw new ArgumentOutOfRangeException("Index");
+            return new FamilyMember(doc, m);
         }
 
         public FamilyMember Add(string Name)
         {
-            doc.Data.FamilyMembers.Add(Name);
-            return new FamilyMember(doc, Name);
+            var m = new FamilyMemberData { Name = Name };
+            doc.Data.FamilyMembers.Add(m);
+            return new FamilyMember(doc, m);
         }
     }
 
-    /// <summary>A member varies no variables in the stand-in; applying it changes nothing.</summary>
+    /// <summary>
+    /// A member gives the document's variables its own values when applied; it is up to date
+    /// (seStatusUpToDate, 2) once its document exists, else not created (seStatusNotCreated, 1).
+    /// </summary>
     public class FamilyMember
     {
         private readonly Document doc;
-        internal FamilyMember(Document doc, string name) { this.doc = doc; Name = name; }
-        public string Name { get; }
+        private readonly FamilyMemberData m;
+        internal FamilyMember(Document doc, FamilyMemberData m) { this.doc = doc; this.m = m; }
+        public string Name { get { return m.Name; } }
         public string DocumentName { get { return doc.FullName.Replace(doc.Name, System.IO.Path.GetFileNameWithoutExtension(doc.Name) + "_" + Name + System.IO.Path.GetExtension(doc.Name)); } }
-        public int Status { get { return 0; } }
-        public int VariableCount { get { return 0; } }
-        public object get_Variable(int Index) { throw new ArgumentOutOfRangeException("Index"); }
-        public object get_Value(int Index) { throw new ArgumentOutOfRangeException("Index"); }
-        public void Apply() { }
-        public void Delete() { doc.Data.FamilyMembers.Remove(Name); }
+        public int Status { get { return System.IO.File.Exists(DocumentFile.LocalPath(DocumentName)) ? 2 : 1; } }
+        public int VariableCount { get { return m.Variables.Count; } }
+        public object get_Variable(int Index) { return ((VariablesObject)doc.Variables).Item(m.Variables[Index - 1].Name); }
+        public object get_Value(int Index) { return m.Variables[Index - 1].Value; }
+        public void Apply() { foreach (VariableData v in m.Variables) ((VariableObject)((VariablesObject)doc.Variables).Item(v.Name)).Value = v.Value; }
+        public void Delete() { doc.Data.FamilyMembers.Remove(m); }
     }
 
     /// <summary>The stand-in keeps no geometry: there are no models, and none can be added.</summary>

@@ -1,7 +1,7 @@
 // Stand-in for the contents of a Solid Edge document file: the stand-in keeps a document's property sets,
-// variables, attribute sets, occurrences and coordinate systems as XML in one named stream of the file's
-// compound storage, beside the file's other streams (such as the parts data), so what one run saves a later
-// open (or the file-properties object) reads back. A file without that stream opens empty.
+// variables, attribute sets, occurrences, coordinate systems and family members as XML in one named stream of
+// the file's compound storage, beside the file's other streams (such as the parts data), so what one run saves
+// a later open (or the file-properties object) reads back. A file without that stream opens empty.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -23,7 +23,7 @@ namespace SolidEdge.StandIn
         public List<AttributeSetData> AttributeSets = new List<AttributeSetData>();
         public List<OccurrenceData> Occurrences = new List<OccurrenceData>();
         public List<CoordinateSystemData> CoordinateSystems = new List<CoordinateSystemData>();
-        public List<string> FamilyMembers = new List<string>();
+        public List<FamilyMemberData> FamilyMembers = new List<FamilyMemberData>();
         public List<SheetData> Sheets = new List<SheetData>();
         public string Material = "";
         public int Status;
@@ -151,6 +151,13 @@ namespace SolidEdge.StandIn
         [XmlAttribute] public string Owner = "";
         [XmlAttribute] public string Name;
         public List<ValueData> Attributes = new List<ValueData>();
+    }
+
+    /// <summary>A member of a family of parts and its value of each family variable.</summary>
+    public class FamilyMemberData
+    {
+        [XmlAttribute] public string Name;
+        public List<VariableData> Variables = new List<VariableData>();
     }
 
     public class OccurrenceData

@@ -81,6 +81,7 @@ namespace SolidEdge.StandIn
         internal VariableObject(Document doc, VariableData v) { Doc = doc; V = v; }
 
         public string Name { get { return V.Name; } set { V.Name = value; } }
+        public string DisplayName { get { return V.Name; } }
         public string Formula { get { return V.Formula; } set { VariablesObject.SetFormula(V, value); } }
         public double Value { get { return V.Value; } set { V.Value = value; V.Formula = ""; } }
         public string ExposeName { get { return V.ExposeName; } set { V.ExposeName = value; } }
