@@ -95,7 +95,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                 {
                     // Files that are not yet generated are read from their source path. Generated
                     // ones are read from the document key path.
-                    var source = stdDoc.StatusID == STATUS.IN_WORK ? FileServer.DownloadForRead(stdDoc.SourceFP) : FileServer.DownloadForRead(key_docFP);
+                    var source = stdDoc.StatusID == STATUS.StreamCreated ? FileServer.DownloadForRead(stdDoc.SourceFP) : FileServer.DownloadForRead(key_docFP);
                     current.Read(source, true, false, false);
                     DataGuide.dg.AssignGUIDs(current, new EmptyLogMan(false), true);
                     currentPM.ReadFile(source);

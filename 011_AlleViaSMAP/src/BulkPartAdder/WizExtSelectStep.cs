@@ -89,7 +89,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             {
                 // Parts in work are not generated yet and lack the property values needed for
                 // extending.
-                if (doc.StatusID == STATUS.IN_WORK)
+                if (doc.StatusID == STATUS.StreamCreated)
                 {
                     tmdA.Add(doc);
                     bNotGen = true;
