@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -26,12 +27,7 @@ namespace AlleVia.SMAP.Tests
         {
             using (Catalogue c = new Catalogue())
             {
-                string std = c.PartFile("pin c.par");
-                Catalogue.Info(@"Fasteners\Pins", "Length", "8").Write(std);
-                bool abort = false;
-                Category cat = new Category();
-                cat.ReadSmapInfo(std, ref abort);
-                cat.Synchronize(ref abort);
+                c.Pins();
                 string[] files = { c.PartFile("pin a.par"), c.PartFile("pin b.par") };
                 var app = new BulkPartApp(null);
                 BulkPartApp.BulkAddResult result = BulkPartApp.BulkAddResult.Cancel;
@@ -59,6 +55,94 @@ namespace AlleVia.SMAP.Tests
                     Assert.Equal(@"Fasteners\Pins", back.ss.LH(Settings.DefaultLanguage).strCatPath);
                     Assert.Equal(i == 0 ? 10.0 : 12.0, back.pm.GetItem(0, 0, Settings.DefaultLanguage).numVal(0));
                 }
+            }
+        }
+
+        /// <summary>A family master chosen through "..." gives each member its part, with the member's own value to map.</summary>
+        [Fact]
+        public void FamilyMembersBecomePartsWithTheirValues()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                c.Pins();
+                string master = c.PartFile("pin.par");
+                var doc = (SolidEdge.StandIn.Document)new SolidEdge.StandIn.SolidEdgeApplication().Documents.Open(master);
+                ((SolidEdge.StandIn.VariablesObject)doc.Variables).Add("L", "0");
+                for (int i = 0; i < 2; i++)
+                {
+                    var length = new SolidEdge.StandIn.VariableData { Name = "L", Value = 0.010 + 0.002 * i };
+                    doc.Data.FamilyMembers.Add(new SolidEdge.StandIn.FamilyMemberData { Name = "m" + i, Variables = { length } });
+                    c.PartFile("pin_m" + i + ".par");
+                }
+                doc.Save();
+                doc.Close();
+                object[] values = null;
+                Dialogs.On<AdderForm>(f =>
+                {
+                    Dialogs.Find<RadioButtonC>(f, "rdbFamily").Checked = true;
+                    Next(f);
+                    Dialogs.File(() => Dialogs.Find<ButtonC>(f, "btnMaster").PerformClick(), c.Folder, "pin.par");
+                    Next(f);
+                    Next(f);
+                    Dialogs.Find<CatTreeEditor>(f, "ctrCatEdit").SelectNode(@"Fasteners\Pins");
+                    Next(f);
+                    // The mapping row takes the family's variable L for the characteristic.
+                    var grid = Dialogs.Find<EditPartGrid>(f, "fxgPartVal");
+                    int col = grid.Cols["Length"].Index;
+                    grid.StartEditing(1, col);
+                    grid.Editor.Text = "L";
+                    grid.FinishEditing();
+                    values = new[] { grid[2, col], grid[3, col] };
+                }, () => new BulkPartApp(null).AddParts());
+                Assert.Equal(new object[] { "0.01", "0.012" }, values);
+            }
+        }
+
+        /// <summary>"Add Files..." lists a folder's part files, and its other files not.</summary>
+        [Fact]
+        public void AddFilesListsThePartFiles()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                c.PartFile("pin a.par");
+                File.WriteAllText(Path.Combine(c.Folder, "notes.txt"), "");
+                List<string> listed = null;
+                Dialogs.On<AdderForm>(f =>
+                {
+                    Dialogs.Find<RadioButtonC>(f, "rdbManual").Checked = true;
+                    Next(f);
+                    listed = Dialogs.File(() => Dialogs.Find<ButtonC>(f, "btnMultiSelect").PerformClick(), c.Folder);
+                }, () => new BulkPartApp(null).AddParts());
+                Assert.Contains("pin a.par", listed);
+                Assert.DoesNotContain("notes.txt", listed);
+            }
+        }
+
+        /// <summary>Extending parts not generated yet: "Yes" has them generated first, by the document's own generation.</summary>
+        [Fact]
+        public void ExtendingGeneratesThePartsFirst()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                Category pins = c.TwoPins();
+                var parts = pins.DocbyID.Values.Cast<StdDocument>().ToList();
+                BulkPartApp.GenerateDelegate generate = docs =>
+                {
+                    foreach (StdDocument doc in docs.DocbyID.Values)
+                        doc.Generate(new EmptyLogMan(false), false);
+                    return true;
+                };
+                List<string> said = Dialogs.On<AdderForm>(f =>
+                {
+                    Dialogs.Find<RadioButtonC>(f, "rdbExisting").Checked = true;
+                    Next(f);
+                    Dialogs.Find<AlleVia.SMAP.Controls.CatViewer>(f, "ctrCatTree").SelectedID = pins.ID;
+                    var list = Dialogs.Find<AlleVia.SMAP.Controls.DocumentListView>(f, "ctrPartList");
+                    list.Select(list.Rows.Fixed, 0, list.Rows.Count - 1, 0);
+                    Next(f);
+                }, () => new BulkPartApp(generate).AddParts());
+                Assert.Contains(said, t => t.Contains("generate"));
+                Assert.All(parts, p => Assert.True(File.Exists(p.FilePath), p.FilePath));
             }
         }
 
