@@ -434,7 +434,7 @@ namespace C1.Win.C1FlexGrid
             Row r = rows[row];
             if (r.cellStyles == null) r.cellStyles = new System.Collections.Generic.Dictionary<Column, CellStyle>();
             r.cellStyles[cols[col]] = style;
-            InvalidateGridCell(row, col);
+            Invalidate(GetCellRange(row, col, row, col));
         }
 
         /// <summary>The style set on the cell itself, or null.</summary>

@@ -58,7 +58,7 @@ namespace AlleVia.SMAP.Tests
             }
         }
 
-        /// <summary>A family master chosen through "..." gives each member its part, with the member's own value to map.</summary>
+        /// <summary>A family master chosen through "..." gives each member its part, written with the member's own value.</summary>
         [Fact]
         public void FamilyMembersBecomePartsWithTheirValues()
         {
@@ -70,13 +70,12 @@ namespace AlleVia.SMAP.Tests
                 ((SolidEdge.StandIn.VariablesObject)doc.Variables).Add("L", "0");
                 for (int i = 0; i < 2; i++)
                 {
-                    var length = new SolidEdge.StandIn.VariableData { Name = "L", Value = 0.010 + 0.002 * i };
+                    var length = new SolidEdge.StandIn.VariableData { Name = "L", Value = 10 + 2 * i };
                     doc.Data.FamilyMembers.Add(new SolidEdge.StandIn.FamilyMemberData { Name = "m" + i, Variables = { length } });
                     c.PartFile("pin_m" + i + ".par");
                 }
                 doc.Save();
                 doc.Close();
-                object[] values = null;
                 Dialogs.On<AdderForm>(f =>
                 {
                     Dialogs.Find<RadioButtonC>(f, "rdbFamily").Checked = true;
@@ -92,9 +91,15 @@ namespace AlleVia.SMAP.Tests
                     grid.StartEditing(1, col);
                     grid.Editor.Text = "L";
                     grid.FinishEditing();
-                    values = new[] { grid[2, col], grid[3, col] };
+                    Next(f);
+                    Dialogs.Find<ButtonC>(f, "btnFinish").PerformClick();
                 }, () => new BulkPartApp(null).AddParts());
-                Assert.Equal(new object[] { "0.01", "0.012" }, values);
+                for (int i = 0; i < 2; i++)
+                {
+                    SMAPInfo back = new SMAPInfo();
+                    back.Read(Path.Combine(c.Folder, "pin_m" + i + ".par"));
+                    Assert.Equal(10.0 + 2 * i, back.pm.GetItem(0, 0, Settings.DefaultLanguage).numVal(0));
+                }
             }
         }
 
