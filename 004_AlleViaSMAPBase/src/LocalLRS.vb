@@ -11,7 +11,9 @@ Public Class LocalLRS
     ''' The texts the library ships (the file dialogs' filters) join the shared LRS before the first lookup.
     ''' </summary>
     Shared Sub New()
-        LRS.Instance.AddProvider(New LangResImpl.ResourceProvider({NS & "-STRINGS"}, {My.Resources.AlleVia_SMAP_Base_STRINGS}))
+        LRS.Instance.AddProvider(New LangResImpl.ResourceProvider(
+            {NS & "-STRINGS", "AlleVia.PartsManagement.Global.SolidWorks-STRINGS", "AlleVia.PartsManagement.Global.Inventor-STRINGS"},
+            {My.Resources.AlleVia_SMAP_Base_STRINGS, My.Resources.AlleVia_PartsManagement_Global_SolidWorks_STRINGS, My.Resources.AlleVia_PartsManagement_Global_Inventor_STRINGS}))
     End Sub
 
     Public Shared Property Lang As Language
