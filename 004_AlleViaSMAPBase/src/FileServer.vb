@@ -568,8 +568,10 @@ Public Class FileServer
                     d.Title = Title : d.Filter = Filter : d.InitialDirectory = InitialDirectory : d.DefaultExt = DefaultExt
                     d.CheckFileExists = CheckFileExists : d.AddExtension = AddExtension : d.FileName = FileName
                     r = d.ShowDialog(owner)
-                    FileName = d.FileName
-                    FileNames = d.FileNames
+                    If r = DialogResult.OK Then
+                        FileName = d.FileName
+                        FileNames = d.FileNames
+                    End If
                 End Using
             End If
             Return r

@@ -390,7 +390,7 @@ namespace AlleVia.SMAP.PartFinderLib
 				sfdAsm.AddExtension = true;
 				if (Unicad.CADMaster.CADType == CAD_TYPE.UCCT_SOLIDWORKS)
 				{
-					sfdAsm.Filter = Singleton<LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSwAssembly", "#<strSwAssembly>"];
+					sfdAsm.Filter = Singleton<LRS>.Instance["AlleVia.PartsManagement.Global.SolidWorks", "strSWAssembly", "#<strSWAssembly>"];
 				}
 				else if (Unicad.CADMaster.CADType == CAD_TYPE.CAD_INVENTOR)
 				{
