@@ -1242,7 +1242,7 @@ namespace AlleVia.SMAP.PFCOM
 
                 switch (doc.StatusID)
                 {
-                    case STATUS.STD_UNGENERATED:
+                    case STATUS.StreamCreated:
                         GetCADClient().Visible = cadVisible;
                         doc.Generate(new LogMan(), true, GetCADClient(), false);
                         return FileServer.GetCADPath(doc.FilePath, FileServer.CAD_ACTION.CAD_ACTION_GENERATE);

@@ -75,6 +75,38 @@ namespace AlleVia.SMAP.Document.Tests
             }
         }
 
+        /// <summary>A family member other than the first is generated with its own value from the database.</summary>
+        [Fact]
+        public void FamilyMemberIsGeneratedWithItsOwnValue()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                Language l = Settings.DefaultLanguage;
+                string mother = c.PartFile("grooved pin.par");
+                SMAPInfo si = GuidTests.NewInfo(@"Pins\Grooved pins", "Length", STREAM_TYPE.MULTI);
+                for (int i = 0; i < 2; i++)
+                {
+                    si.ms.LD(l, i).strPartName = si.ms.LD(l, i).strPartFileName = "Grooved pin 5x" + (20 + 10 * i);
+                    si.ms.SD(i).nPriority = 1;
+                    PropItem v = si.pm.GetItem(0, i, l);
+                    v.setVal(20 + 10 * i);
+                    si.pm.SetItem(v);
+                }
+                si.Write(mother);
+                Category cat = new Category();
+                bool abort = false;
+                Assert.True(cat.ReadSmapInfo(mother, ref abort));
+                cat.Synchronize(ref abort);
+                StdDocument second = cat.DocbyID.Values.Cast<StdDocument>().Single(d => d.FileNameWE.StartsWith("Grooved pin 5x30"));
+
+                second.Generate(new EmptyLogMan(false), false);
+
+                SMAPInfo back = new SMAPInfo();
+                back.Read(second.FilePath);
+                Assert.Equal(30, back.pm.GetItem(0, 0, l).numVal(0));
+            }
+        }
+
         /// <summary>Import checks the file and the working folder; a file that is not there is refused.</summary>
         [Fact]
         public void UserFileIsImported()

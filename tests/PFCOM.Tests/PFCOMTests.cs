@@ -173,6 +173,27 @@ namespace AlleVia.SMAP.PFCOM.Tests
             }
         }
 
+        /// <summary>
+        /// A family member not generated yet is generated when a host asks for it. PFCOM's configuration names no
+        /// database, so it keeps the catalogue opened here; it shows each part it generates in a message box.
+        /// </summary>
+        [Fact]
+        public void GeneratePartMakesThePartFile()
+        {
+            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
+            using (Catalogue c = new Catalogue())
+            {
+                Category cat = c.AddCategory(@"Pins\Grooved pins", "Length", new[] { "Grooved pin 5x20", "Grooved pin 5x30" }, new[] { 20.0, 30.0 });
+                Settings.DBName = "";
+                Assert.True(Settings.SaveSettings());
+                StdDocument doc = cat.DocbyID.Values.Cast<StdDocument>().Single(d => d.PartName == "Grooved pin 5x30");
+                object cad = null;
+                PartFinderLib.Tests.Finder.Answer(f => f.Close());
+                string file = new PFCOM().GeneratePart(doc.ID, false, ref cad);
+                Assert.True(File.Exists(file), file);
+            }
+        }
+
         [Fact]
         public void StartReachesThePartFinderAndCloseQuitsIt()
         {

@@ -277,8 +277,8 @@ namespace AlleVia.SMAP.Document
 				index = -1;
 				switch (itemprop.SmapTyp)
 				{
-					case PROP_CLASS.TEXT:
-					case PROP_CLASS.PC_DOUBLE:
+					case PROP_CLASS.SMAP:
+					case PROP_CLASS.SMAPVAR:
 					case PROP_CLASS.PROP_PARM:
 
 						//search sotred index smaller chance of mestmatch
