@@ -24,15 +24,15 @@ namespace AlleVia.SMAP
 
         /// <summary>
         /// A standard part: a part file of the CAD stand-in with the given custom properties,
-        /// carrying the parts data (with its GUID) of one part of the category, with a length of
-        /// the given value (none for null).
+        /// carrying the parts data (with its GUID) of one part of the category, with a length (one
+        /// GUID for all) of the given value (none for null).
         /// </summary>
         public string StdPart(string relPath, string catPath, string partName, string length, params string[] custom)
         {
             string path = PartFile(relPath, custom);
             SMAPInfo si = Info(STREAM_TYPE.SINGLE_STREAM, catPath);
             if (length != null)
-                Characteristic(si, "Length", length);
+                Characteristic(si, "Length", length, "6c656e677468000000000000000000aa");
             si.ss.LD(Settings.DefaultLanguage).strPartName = partName;
             si.ss.SD.guidPart = Guid.NewGuid().ToString("N");
             si.ss.SD.nPriority = 1;

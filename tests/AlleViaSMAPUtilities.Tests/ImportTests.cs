@@ -29,10 +29,14 @@ namespace AlleVia.SMAP.Utilities.Tests
                 Assert.Empty(Catalogue.ImportStd(c.Folder));
                 Assert.Equal(3, c.Count("select count(*) from documents where id_cat > 0"));
                 Assert.Equal(2, c.Count("select count(*) from categories"));
+                int links = c.Count("select count(*) from cats_prop");
 
+                // The second import as a program of its own runs it.
+                Catalogue.Restart();
                 Assert.Empty(Catalogue.ImportStd(c.Folder));
                 Assert.Equal(3, c.Count("select count(*) from documents where id_cat > 0"));
                 Assert.Equal(2, c.Count("select count(*) from categories"));
+                Assert.Equal(links, c.Count("select count(*) from cats_prop"));
             }
         }
 

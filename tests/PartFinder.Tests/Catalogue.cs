@@ -75,6 +75,7 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
 
         public Finder(PFmode mode)
         {
+            Catalogue.Restart();
             typeof(PFCore).GetField("mLicMode", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, mode);
             Form = new PFForm();
             Form.ActionControl = new ActionCAD();

@@ -42,6 +42,19 @@ namespace AlleVia.SMAP
 
         partial void Setup();
 
+        /// <summary>
+        /// Leaves the connection as a program finds it when it starts in a fresh process (no command, none open until
+        /// something opens it) and turns the cache on as the program's start does.
+        /// </summary>
+        public static void Restart()
+        {
+            DBCache.UseDB = false;
+            var hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Static;
+            typeof(BaseDBInfo).GetField("Mycmd", hidden).SetValue(Administrative.DBInfo, null);
+            typeof(BaseDBInfo).Assembly.GetType("AlleVia.SMAP.Base.DB.Executive.mysql").GetField("b_isok", hidden).SetValue(null, false);
+            DBCache.UseDB = true;
+        }
+
         /// <summary>The standard folder's picture for categories without one of their own.</summary>
         static void Template(string std)
         {
@@ -72,11 +85,12 @@ namespace AlleVia.SMAP
             return si;
         }
 
-        /// <summary>Gives the parts data a length characteristic, with the value unless null.</summary>
-        static void Characteristic(SMAPInfo si, string name, string value)
+        /// <summary>Gives the parts data a length characteristic, with the value unless null (and the GUID, if given).</summary>
+        static void Characteristic(SMAPInfo si, string name, string value, string guid = null)
         {
             PropItem p = si.pm.NewItem(0, Settings.DefaultLanguage);
             p.strName = name;
+            p.guidProp = guid ?? p.guidProp;
             p.nUnitClass = UNIT_CLASS.uccDistance;
             if (value != null)
                 p.setDisplayValue(value);

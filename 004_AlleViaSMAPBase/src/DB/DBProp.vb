@@ -125,6 +125,7 @@ Namespace DB
         End Function
 
         Public Shared Sub ReadAllCatsProp(ByVal PA As I_SMAPPropArray)
+            Administrative.TestConn()
             BaseDB.getcatsprop(PA)
         End Sub
         Public Shared Sub AddLangNames(ByVal PA As I_PropArray)
