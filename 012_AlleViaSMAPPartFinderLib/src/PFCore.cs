@@ -2304,9 +2304,9 @@ namespace AlleVia.SMAP.PartFinderLib
 
             this.plannedCatID = catID;
             this.plannedDocID = docID;
-            // While the control is hidden, the request is only remembered; OnVisibleChanged
-            // replays it with the stored IDs once the control becomes visible.
-            this.isPlannedSelect = !this.Visible;
+            // While the control is hidden or not yet created, the request is only remembered;
+            // OnVisibleChanged replays it with the stored IDs once the control becomes visible.
+            this.isPlannedSelect = !this.Visible || !this.Created;
             if (this.isPlannedSelect) return;
 
             // The && binds tighter than ||, so FIRST needs at least one category and ALONE needs

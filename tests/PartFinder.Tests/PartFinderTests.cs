@@ -94,6 +94,31 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
         }
     
 
+        /// <summary>With Recall ticked, the part selected when the Part Finder closes is selected again at its next start.</summary>
+        [Fact]
+        public void LastPartIsRecalledAtTheNextStart()
+        {
+            using (var c = new Catalogue())
+            {
+                Category bolts = Bolts(c);
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    Finder.Answer(o =>
+                    {
+                        Finder.Get<AlleVia.Common.UserInterfaces.Controls.CheckBoxC>(o, "chkRecall").Checked = true;
+                        Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(o, "btnOK").PerformClick();
+                    });
+                    f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdToolOptions").Execute();
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    var parts = f.Get<DocumentListView>("dlvStdParts");
+                    parts.SelectDoc(parts.GetVisibleIDs()[1]);
+                    Assert.Equal("Hex bolt M8x30", f.Form.SelectedDocument.PartName);
+                }
+                using (var f = new Finder(new PFRTviewMode()))
+                    Assert.Equal("Hex bolt M8x30", f.Form.SelectedDocument.PartName);
+            }
+        }
+
         /// <summary>A part is bookmarked once and listed with the bookmarks until it is removed again.</summary>
         [Fact]
         public void PartBookmarksAreAddedAndRemoved()
