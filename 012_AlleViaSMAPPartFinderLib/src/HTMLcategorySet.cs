@@ -19,7 +19,7 @@ namespace AlleVia.SMAP.PartFinderLib
 		protected static String[] htmlExts = {"html", "htm", "pdf"};
 
 			// The folder containing the category htmls.
-		protected static string htmlFolder = Settings.HTMLFolder ?? FileServer.BuildPath(Settings.SMAPFolder, "Html");
+		protected static string htmlFolder = string.IsNullOrEmpty(Settings.HTMLFolder) ? FileServer.BuildPath(Settings.SMAPFolder, "Html") : Settings.HTMLFolder;
 
 /// <summary>
 /// Returns the first file that exists among html, htm and pdf for the last category of the branch.

@@ -1,6 +1,6 @@
 using System;
 using System.IO;
-using System.Reflection;
+using AlleVia.SMAP.Base;
 using Xunit;
 
 // The tests share the settings, the database connection and WinForms' message loop: one at a time.
@@ -19,10 +19,10 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
         {
             string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(dir, "Html"));
-            // The list and the folder are read from the settings once; here they point into this test's folder.
-            var statics = BindingFlags.NonPublic | BindingFlags.Static;
-            typeof(HTMLcategorySet).GetField("htmlCategorySrc", statics).SetValue(null, Path.Combine(dir, "html.txt"));
-            typeof(HTMLcategorySet).GetField("htmlFolder", statics).SetValue(null, Path.Combine(dir, "Html"));
+            // The list and the folder are read from the settings once: those of a program whose settings name no HTML folder.
+            Settings.SMAPFolder = dir;
+            Settings.HTMLFolder = "";
+            typeof(HTMLcategorySet).TypeInitializer.Invoke(null, null);
             File.WriteAllLines(Path.Combine(dir, "html.txt"), new[] { @"Bolts\sISO\\4017 ; iso4017.pdf", "Nuts;nuts.doc", "Washers" });
 
             var set = new HTMLcategorySet();
