@@ -159,6 +159,8 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                 {
                     f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
                     Assert.True(f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocExport").Enabled);
+                    // Mono's dialog opens in the folder it remembers from an earlier run, else on the desktop.
+                    Directory.CreateDirectory(System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory));
                     foreach (string ext in new[] { "html", "txt" })
                     {
                         string file = Path.Combine(c.Folder, "parts." + ext);
@@ -186,6 +188,8 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             {
                 var names = Enumerable.Range(1, 60).Select(i => "Pin 4x" + i).ToArray();
                 Category pins = c.AddCategory(@"Fasteners\Pins", "Length", names, Enumerable.Range(1, 60).Select(i => (double)i).ToArray());
+                // No query kept from an earlier close of the Part Finder.
+                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
                 using (var f = new Finder(new PFRTviewMode()))
                 {
                     Finder.Get<AlleVia.Common.UserInterfaces.Controls.ComboC>(f.Core.PFCoreOptions, "cmbDocPerPage").SelectedIndex = 0;
