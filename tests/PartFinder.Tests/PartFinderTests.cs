@@ -213,6 +213,33 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                 }
             }
         }
+
+        /// <summary>A query on a file property (the author, which generation writes) lists only the checked category's parts.</summary>
+        [Fact]
+        public void QueryByAuthorListsOnlyTheCheckedCategory()
+        {
+            using (var c = new Catalogue())
+            {
+                Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", new[] { "Dowel pin 4", "Dowel pin 5" }, new[] { 4.0, 5 });
+                Category springs = c.AddCategory(@"Springs\Compression springs", "FreeLength", new[] { "Spring 20" }, new[] { 20.0 });
+                Catalogue.Generate(pins);
+                Catalogue.Generate(springs);
+                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
+                    f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(pins.Branch).Checked = true;
+                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
+                    QueryBuilder qb = f.Get<QueryBuilder>("qbStdQueryBuilder");
+                    ReportQuerySet.ClauseRow clause = Finder.Get<QueryReport_NEW>(qb, "qrReport").DataSet.Clause.Cast<ReportQuerySet.ClauseRow>().Single(r => r.PropRow.Name == "AUTHOR");
+                    clause.Use = true;
+                    clause.Comparator = "=";
+                    clause.StrVal = SystemInformation.UserName;
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(qb, "btnSearch").PerformClick();
+                    Assert.Equal(pins.DocbyID.Keys.Cast<object>().Select(System.Convert.ToInt32).OrderBy(i => i), f.Get<DocumentListView>("dlvStdRes").GetVisibleIDs().OrderBy(i => i));
+                }
+            }
+        }
     
 
         /// <summary>

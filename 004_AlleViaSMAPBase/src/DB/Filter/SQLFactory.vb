@@ -648,7 +648,7 @@ Friend Class SQLFactory
         Select Case q.Smap_type
             Case Streams.PROP_CLASS.PROP_DESCR, Streams.PROP_CLASS.PROP_PATH, Streams.PROP_CLASS.SMAP, Streams.PROP_CLASS.SMAPVAR
                 Return Smaptosql(id, q)
-            Case Streams.PROP_CLASS.PROP_FLTVAL, Streams.PROP_CLASS.PROP_DATETIMEVAL, Streams.PROP_CLASS.PROP_ENUMVAL, Streams.PROP_CLASS.PROP_LANG
+            Case Streams.PROP_CLASS.STANDARD, Streams.PROP_CLASS.CAD, Streams.PROP_CLASS.CUSTOM, Streams.PROP_CLASS.VIRTUAL
                 Return Stdtosql(id, q)
             Case Streams.PROP_CLASS.PROP_INTEGERVAL
                 Return Inttosql(id, q)
