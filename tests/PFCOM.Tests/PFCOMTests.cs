@@ -180,7 +180,6 @@ namespace AlleVia.SMAP.PFCOM.Tests
         [Fact]
         public void GeneratePartMakesThePartFile()
         {
-            BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDEDGE;
             using (Catalogue c = new Catalogue())
             {
                 Category cat = c.AddCategory(@"Pins\Grooved pins", "Length", new[] { "Grooved pin 5x20", "Grooved pin 5x30" }, new[] { 20.0, 30.0 });
