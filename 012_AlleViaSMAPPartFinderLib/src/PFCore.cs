@@ -165,7 +165,8 @@ namespace AlleVia.SMAP.PartFinderLib
                     Init_SetExpandableControls();
                     Init_InitGroupHeader();
 
-                    ptPart.PreviewControl.evPreviewStyleChanged += delegate (Preview.StyleEnum style) { _PreviewStyle = style; };
+                    ptPart.PreviewControl.evPreviewStyleChanged += delegate (Preview.StyleEnum style) { _PreviewStyle = style; ValidateCommands(); };
+                    _PreviewStyle = ptPart.PreviewControl.Style;
                     ptPart.PreviewControl.StyleComboVisible = true;
 
                     isLoaded = true;

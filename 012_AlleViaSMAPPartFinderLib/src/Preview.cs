@@ -48,6 +48,8 @@ namespace AlleVia.SMAP.PartFinderLib
 			set { cmbStyle.Visible = value; }
 		}
 
+		public StyleEnum Style => (StyleEnum)cmbStyle.SelectedItem;
+
 		public DBDocument Document
 		{
 			get { return doc; }

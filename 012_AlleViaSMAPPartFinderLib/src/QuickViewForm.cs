@@ -35,7 +35,7 @@ namespace AlleVia.SMAP.PartFinderLib
 			{
 				var doc = (DBDocument)docs[id];
 				var pv = new Preview { Size = new Size(160, 160), Document = doc };
-				pv.Controls.Add(new Label { Dock = DockStyle.Bottom, Text = doc.RealPartName(), TextAlign = ContentAlignment.MiddleCenter });
+				pv.Controls.Add(new Label { Dock = DockStyle.Bottom, Text = doc.PartName, TextAlign = ContentAlignment.MiddleCenter });
 				flpPreviews.Controls.Add(pv);
 			}
 		}

@@ -67,6 +67,42 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
         }
     
 
+        /// <summary>Quick view is enabled for a part the query finds, opens its window on that part with its name and picture, and is disabled with the preview off.</summary>
+        [Fact]
+        public void QuickViewOpensOnAFoundPart()
+        {
+            using (var c = new Catalogue())
+            {
+                Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", new[] { "Dowel pin 8x40" }, new[] { 8.0 });
+                using (var pic = new Bitmap(8, 8))
+                    pic.Save(Path.Combine(Settings.StandardFolder, "Dowel pin 8x40.png"));
+                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
+                    f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(pins.Branch).Checked = true;
+                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(f.Get<QueryBuilder>("qbStdQueryBuilder"), "btnSearch").PerformClick();
+                    var quickView = f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocQuickView");
+                    Assert.True(quickView.Enabled);
+
+                    Control[] previews = null;
+                    Finder.Answer(q =>
+                    {
+                        previews = q.Controls[0].Controls.Cast<Control>().ToArray();
+                        q.Close();
+                    });
+                    quickView.Execute();
+                    var shown = (Preview)Assert.Single(previews);
+                    Assert.Equal("Dowel pin 8x40", shown.Controls.OfType<Label>().Single().Text);
+                    Assert.NotNull(Finder.Get<PictureBox>(shown, "pbPicture").Image);
+
+                    Finder.Get<ComboBox>(f.Get<PreviewTab>("ptPart").PreviewControl, "cmbStyle").SelectedItem = Preview.StyleEnum.NONE;
+                    Assert.False(quickView.Enabled);
+                }
+            }
+        }
+
         /// <summary>The options dialog keeps what the user chose for the next time.</summary>
         [Fact]
         public void OptionsKeepTheirValues()
