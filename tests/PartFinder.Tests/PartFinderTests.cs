@@ -42,6 +42,35 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             }
         }
 
+        /// <summary>"Properties in lists" lists the characteristics and the file properties; one ticked off leaves the part list.</summary>
+        [Fact]
+        public void PropertyTickedOffLeavesThePartList()
+        {
+            using (var c = new Catalogue())
+            {
+                Category bolts = Bolts(c);
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
+                    string[] listed = null;
+                    Finder.Answer(d =>
+                    {
+                        var props = Finder.Get<CheckedListBox>(d, "clbProps");
+                        listed = props.Items.Cast<string>().ToArray();
+                        props.SetItemChecked(props.Items.IndexOf("Length"), false);
+                        Finder.Get<Button>(d, "btnOK").PerformClick();
+                    });
+                    f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocPropsToViewCol").Execute();
+
+                    Assert.Contains("Length", listed);
+                    Assert.Contains("MATERIAL", listed);
+                    var columns = f.Get<DocGroupReport>("dgrStdCat").Table.Columns.Cast<DataColumn>().Select(x => x.Caption).ToArray();
+                    Assert.DoesNotContain("Length", columns);
+                    Assert.Contains("MATERIAL", columns);
+                }
+            }
+        }
+
         /// <summary>Find first and find next go through the parts whose names match, category by category, and start again.</summary>
         [Fact]
         public void FindGoesThroughMatchingParts()

@@ -130,7 +130,7 @@ namespace AlleVia.SMAP.Document
         {
             if (!DBCache.Properties.Contains(propID))
                 return null;
-            return Prop.FindByGUID(DBCache.Properties[propID].GUIDProp);
+            return Prop.FindByGUID(RowKey(DBCache.Properties[propID]));
         }
 
         public void Store(StringCollection ErrFileList = null)
@@ -219,7 +219,7 @@ namespace AlleVia.SMAP.Document
 
             foreach (PropDef p in ((System.Collections.ICollection)DBCache.Properties.Data))
             {
-                PropRow tmpRowProp = Prop.FindByGUID(p.GUIDProp);
+                PropRow tmpRowProp = Prop.FindByGUID(RowKey(p));
                 if (tmpRowProp == null)
                     AddPropRow(p);
                 else
@@ -267,11 +267,20 @@ namespace AlleVia.SMAP.Document
             {
                 // Order -1 places new rows before ordered ones in orderView. A failed add, such as
                 // a duplicate GUID, is ignored.
-                Prop.AddPropRow(p.ID, (int)p.SmapType, p.GUIDProp, visible, p.AliasName, -1);
+                Prop.AddPropRow(p.ID, (int)p.SmapType, RowKey(p), visible, p.AliasName, -1);
             }
             catch (Exception)
             {
             }
+        }
+
+        /// <summary>
+        /// A row is found by the property's GUID; the file properties (standard, CAD, virtual,
+        /// custom) have none, so theirs is their ID.
+        /// </summary>
+        private static string RowKey(I_Property p)
+        {
+            return GeneralBase.IsEmptyGuid(p.GUIDProp) ? p.ID.ToString() : p.GUIDProp;
         }
 
         [DefaultValue(SOURCE_RESULT)]
