@@ -178,6 +178,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.swcStdCatQuery.BeginInit();
             this.swcStdQueryCatBuilder.BeginInit();
             this.pbStdQueryBtns.BeginInit();
+            this.tppStd.SuspendLayout();
             this.SuspendLayout();
             // 
             // data: the categories and their views, the parts of the chosen categories, the query
@@ -203,6 +204,7 @@ namespace AlleVia.SMAP.PartFinderLib
             ((AlleVia.SMAP.Controls.I_ReportViewer)this.vnStdCats).DataSource = this.vnrStdCats;
             this.cvStdCats.Dock = System.Windows.Forms.DockStyle.Fill;
             this.cvStdCats.Name = "cvStdCats";
+            this.cvStdCats.HideSelection = false;
             this.cvStdCats.CatSynchro = this.csStdCatSync;
             ((AlleVia.SMAP.Controls.I_ReportViewer)this.cvStdCats).DataSource = this.cdrStdCats;
             this.clvStdCats.Dock = System.Windows.Forms.DockStyle.Fill;
@@ -264,6 +266,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.vpmStdParts.Name = "vpmStdParts";
             this.dlvStdParts.Dock = System.Windows.Forms.DockStyle.Fill;
             this.dlvStdParts.Name = "dlvStdParts";
+            this.dlvStdParts.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Row;
             ((AlleVia.SMAP.Controls.I_ReportViewer)this.dlvStdParts).DataSource = this.dgrStdCat;
             this.swcStdPartVPM.Controls.Add(this.vpmStdParts);
             this.swcStdPartVPM.Controls.Add(this.dlvStdParts);
@@ -282,6 +285,7 @@ namespace AlleVia.SMAP.PartFinderLib
             // 
             this.dlvStdRes.Dock = System.Windows.Forms.DockStyle.Fill;
             this.dlvStdRes.Name = "dlvStdRes";
+            this.dlvStdRes.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Row;
             ((AlleVia.SMAP.Controls.I_ReportViewer)this.dlvStdRes).DataSource = this.dgrStdQueryRes;
             this.pbStdQueryBtns.Dock = System.Windows.Forms.DockStyle.Top;
             this.pbStdQueryBtns.Name = "pbStdQueryBtns";
@@ -408,6 +412,7 @@ namespace AlleVia.SMAP.PartFinderLib
             this.dgrStdQueryRes.EndInit();
             this.dgrDocBmk.EndInit();
             this.qbStdQueryBuilder.qrReport.EndInit();
+            this.tppStd.ResumeLayout(false);
             this.ResumeLayout(false);
         }
     }

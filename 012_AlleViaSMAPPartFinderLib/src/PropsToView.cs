@@ -16,10 +16,6 @@ namespace AlleVia.SMAP.PartFinderLib
 
 		public PropertyStorage PropertyStorage { get; set; }
 
-		// Every property of the storage, in the order of its default view (which itself shows only
-		// the classes from ObjectCommon on, and the catalogue has none of them).
-		protected DataView props;
-
 		public PropsToView(string helpProject, string helpKeyword)
 		{
 			Controls.Add(clbProps);
@@ -36,8 +32,7 @@ namespace AlleVia.SMAP.PartFinderLib
 		{
 			base.OnLoad(e);
 			clbProps.Items.Clear();
-			props = new DataView(PropertyStorage.Prop, "", PropertyStorage.Prop.DefaultView.Sort, DataViewRowState.CurrentRows);
-			foreach (DataRowView rv in props)
+			foreach (DataRowView rv in PropertyStorage.Prop.DefaultView)
 			{
 				var row = (PropertyStorageSet.PropRow)rv.Row;
 				clbProps.Items.Add(row.DisplayName, row.Visible);
@@ -49,7 +44,7 @@ namespace AlleVia.SMAP.PartFinderLib
 			base.OnClosed(e);
 			if (DialogResult != DialogResult.OK) return;
 			for (int i = 0; i < clbProps.Items.Count; i++)
-				((PropertyStorageSet.PropRow)props[i].Row).Visible = clbProps.GetItemChecked(i);
+				((PropertyStorageSet.PropRow)PropertyStorage.Prop.DefaultView[i].Row).Visible = clbProps.GetItemChecked(i);
 			PropertyStorage.AcceptChanges();
 		}
 	}

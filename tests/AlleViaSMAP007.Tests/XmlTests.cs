@@ -39,12 +39,13 @@ namespace AlleVia.SMAP.Document.Tests
 
                 PropertyStorage ps = new PropertyStorage { SourceFileName = key + ".str" };
                 ps.Load();
-                int column = (int)ps.GetPropList()[0];
-                ps.GetPropRow(column).Visible = false;
+                // a file property, common to every category, is shown once it is ticked
+                Assert.False(ps.GetPropList().Contains(material));
+                ps.GetPropRow(material).Visible = true;
                 ps.Store();
                 PropertyStorage ps2 = new PropertyStorage { SourceFileName = key + ".str" };
                 ps2.Load();
-                Assert.False(ps2.GetPropList().Contains(column));
+                Assert.True(ps2.GetPropList().Contains(material));
             }
         }
     }

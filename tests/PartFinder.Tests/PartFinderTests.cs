@@ -42,9 +42,9 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             }
         }
 
-        /// <summary>"Properties in lists" lists the characteristics and the file properties; one ticked off leaves the part list.</summary>
+        /// <summary>"Properties in lists" lists the file properties; one ticked on joins the part list, ticked off leaves it.</summary>
         [Fact]
-        public void PropertyTickedOffLeavesThePartList()
+        public void PropertyTickedOnAndOffJoinsAndLeavesThePartList()
         {
             using (var c = new Catalogue())
             {
@@ -52,21 +52,27 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                 using (var f = new Finder(new PFRTviewMode()))
                 {
                     f.Core.SelectCategory(bolts, PFCore.SelectIDEnum.FIRST);
-                    string[] listed = null;
-                    Finder.Answer(d =>
+                    System.Func<bool, string[]> tick = on =>
                     {
-                        var props = Finder.Get<CheckedListBox>(d, "clbProps");
-                        listed = props.Items.Cast<string>().ToArray();
-                        props.SetItemChecked(props.Items.IndexOf("Length"), false);
-                        Finder.Get<Button>(d, "btnOK").PerformClick();
-                    });
-                    f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocPropsToViewCol").Execute();
+                        string[] listed = null;
+                        Finder.Answer(d =>
+                        {
+                            var props = Finder.Get<CheckedListBox>(d, "clbProps");
+                            listed = props.Items.Cast<string>().ToArray();
+                            props.SetItemChecked(props.Items.IndexOf("MATERIAL"), on);
+                            Finder.Get<Button>(d, "btnOK").PerformClick();
+                        });
+                        f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocPropsToViewCol").Execute();
+                        return listed;
+                    };
+                    System.Func<string[]> columns = () => f.Get<DocGroupReport>("dgrStdCat").Table.Columns.Cast<DataColumn>().Select(x => x.Caption).ToArray();
 
-                    Assert.Contains("Length", listed);
-                    Assert.Contains("MATERIAL", listed);
-                    var columns = f.Get<DocGroupReport>("dgrStdCat").Table.Columns.Cast<DataColumn>().Select(x => x.Caption).ToArray();
-                    Assert.DoesNotContain("Length", columns);
-                    Assert.Contains("MATERIAL", columns);
+                    Assert.DoesNotContain("MATERIAL", columns());
+                    Assert.Contains("AUTHOR", tick(true));
+                    Assert.Contains("MATERIAL", columns());
+                    Assert.Contains("Length", columns());
+                    tick(false);
+                    Assert.DoesNotContain("MATERIAL", columns());
                 }
             }
         }
@@ -132,6 +138,39 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             }
         }
 
+        /// <summary>"Show in category view" on a query result shows its category in the tree and the part in the list.</summary>
+        [Fact]
+        public void ShowInCategoryViewSelectsTheResultsCategoryAndPart()
+        {
+            using (var c = new Catalogue())
+            {
+                Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", new[] { "Dowel pin 6x32", "Dowel pin 8x40" }, new[] { 6.0, 8 });
+                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
+                // A first start: no split between categories and parts kept from an earlier run.
+                FormSet.SaveIt(Branding.AppName, "spcStd.ratio", "");
+                using (var f = new Finder(new PFRTviewMode()))
+                {
+                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
+                    f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(pins.Branch).Checked = true;
+                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
+                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(f.Get<QueryBuilder>("qbStdQueryBuilder"), "btnSearch").PerformClick();
+                    var results = f.Get<DocumentListView>("dlvStdRes");
+                    results.SelectDoc(results.GetVisibleIDs()[1]);
+                    DBDocument doc = f.Form.SelectedDocument;
+
+                    f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocShowInCatView").Execute();
+                    var tree = f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdCats");
+                    var parts = f.Get<DocumentListView>("dlvStdParts");
+                    Assert.Same(tree, f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl);
+                    Assert.Equal(pins.ID, tree.SelectedNode.ID);
+                    Assert.False(tree.HideSelection);
+                    Assert.True(parts.Visible);
+                    Assert.Equal(doc.ID, parts.SelectedID);
+                    Assert.Equal(SystemColors.Highlight.ToArgb(), CellColor(parts));
+                }
+            }
+        }
+
         /// <summary>The options dialog keeps what the user chose for the next time.</summary>
         [Fact]
         public void OptionsKeepTheirValues()
@@ -180,7 +219,35 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                     Assert.Equal("Hex bolt M8x30", f.Form.SelectedDocument.PartName);
                 }
                 using (var f = new Finder(new PFRTviewMode()))
+                {
                     Assert.Equal("Hex bolt M8x30", f.Form.SelectedDocument.PartName);
+                    var tree = f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdCats");
+                    var parts = f.Get<DocumentListView>("dlvStdParts");
+                    Assert.Equal(bolts.ID, tree.SelectedNode.ID);
+                    Assert.Equal(f.Form.SelectedDocument.ID, parts.SelectedID);
+                    Assert.Equal(SystemColors.Highlight.ToArgb(), CellColor(parts));
+
+                    // A parent branch empties the part list; the category chosen again fills it.
+                    var branch = tree.SelectedNode;
+                    tree.SelectedNode = (AlleVia.SMAP.Base.CatNode)branch.Parent;
+                    Assert.Same(branch.Parent, tree.SelectedNode);
+                    tree.SelectedNode = branch;
+                    Assert.False(f.Get<bool>("_VPMControlCollapsed"));
+                    Assert.Equal(3, parts.GetCount());
+                }
+            }
+        }
+
+        /// <summary>The colour a grid shows at the left of its current row's first shown cell.</summary>
+        private static int CellColor(C1.Win.C1FlexGrid.C1FlexGrid grid)
+        {
+            int col = grid.Columns.Cast<DataGridViewColumn>().First(x => x.Visible && x.Index >= grid.Cols.Fixed).Index;
+            Rectangle cell = grid.GetCellDisplayRectangle(col, grid.Row, false);
+            Assert.True(grid.ClientRectangle.Contains(cell), "the row is out of sight");
+            using (var shot = new Bitmap(grid.Width, grid.Height))
+            {
+                grid.DrawToBitmap(shot, new Rectangle(Point.Empty, grid.Size));
+                return shot.GetPixel(cell.X + 2, cell.Y + cell.Height / 2).ToArgb();
             }
         }
 

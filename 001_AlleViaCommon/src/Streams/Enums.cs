@@ -5,7 +5,8 @@ namespace AlleVia.Common.Streams
 	/// <summary>
 	/// Class of a property. Characteristics lie below STANDARD; file properties have their ids
 	/// offset by their class (STANDARD 300 + FILE_ID, CAD 350 + CAD_ID, CUSTOM from 400); classes
-	/// from ObjectCommon on are internal. Grids look their styles up by the member names.
+	/// from ObjectCommon on (the file properties and the internal ones) are common to every
+	/// category. Grids look their styles up by the member names.
 	/// </summary>
 	public enum PROP_CLASS
 	{
@@ -45,6 +46,7 @@ namespace AlleVia.Common.Streams
 		PROP_ENUMVAL = 292,
 		PROP_LANG = 293,
 		PROP_LINK_STRING = 294,
+		ObjectCommon = 299,
 		STANDARD = 300,
 		CAD = 350,
 		CUSTOM = 400,
@@ -63,7 +65,6 @@ namespace AlleVia.Common.Streams
 		GROUP_DECLARATION = 722,
 		PROP_NAME = 741,
 		PROP_FILE_NAME = 742,
-		ObjectCommon = 1000,
 		PC_SMAP_GENERAL = 1001,
 		PC_SMAP_TIMESTAMP = 1002,
 		PC_MANAG_SMAP = 1003,

@@ -93,6 +93,13 @@ namespace AlleVia.SMAP.Document
             DBCat.GetML(this);
         }
 
+        /// <summary>Empties the category: no documents and no ID, as before a category is loaded.</summary>
+        public new void Reset()
+        {
+            base.Reset();
+            ID = -1;
+        }
+
         public bool DB_Load_Cat(int id_cat)
         {
             return DBCat.LoadCat(id_cat, this);
