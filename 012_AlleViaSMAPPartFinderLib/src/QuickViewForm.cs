@@ -7,7 +7,7 @@ using AlleVia.SMAP.Document;
 
 namespace AlleVia.SMAP.PartFinderLib
 {
-	/// <summary>The previews of all documents the list shows, side by side.</summary>
+	/// <summary>The previews of all documents the list shows, side by side, opened on the selected one.</summary>
 	[System.Runtime.InteropServices.ComVisible(false)]
 	public class QuickViewForm : Form
 	{
@@ -38,6 +38,14 @@ namespace AlleVia.SMAP.PartFinderLib
 				pv.Controls.Add(new Label { Dock = DockStyle.Bottom, Text = doc.PartName, TextAlign = ContentAlignment.MiddleCenter });
 				flpPreviews.Controls.Add(pv);
 			}
+		}
+
+		/// <summary>Opens on the part selected in the list.</summary>
+		protected override void OnShown(EventArgs e)
+		{
+			base.OnShown(e);
+			foreach (Preview pv in flpPreviews.Controls)
+				if (pv.Document.ID == DocumentListView.SelectedID) flpPreviews.ScrollControlIntoView(pv);
 		}
 	}
 }

@@ -102,15 +102,17 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
         }
     
 
-        /// <summary>Quick view is enabled for a part the query finds, opens its window on that part with its name and picture, and is disabled with the preview off.</summary>
+        /// <summary>
+        /// Quick view is enabled for a part the query finds, opens its window on that part (the last of ten) with its
+        /// name and picture, and is disabled with the preview off.
+        /// </summary>
         [Fact]
         public void QuickViewOpensOnAFoundPart()
         {
             using (var c = new Catalogue())
             {
-                Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", new[] { "Dowel pin 8x40" }, new[] { 8.0 });
-                using (var pic = new Bitmap(8, 8))
-                    pic.Save(Path.Combine(Settings.StandardFolder, "Dowel pin 8x40.png"));
+                var names = Enumerable.Range(0, 10).Select(i => "Dowel pin 8x4" + i).ToArray();
+                Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", names, names.Select(n => 8.0).ToArray());
                 File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
                 using (var f = new Finder(new PFRTviewMode()))
                 {
@@ -118,18 +120,24 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                     f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(pins.Branch).Checked = true;
                     f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
                     Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(f.Get<QueryBuilder>("qbStdQueryBuilder"), "btnSearch").PerformClick();
+                    var results = f.Get<DocumentListView>("dlvStdRes");
+                    results.SelectDoc(results.GetVisibleIDs().Last());
+                    string name = f.Form.SelectedDocument.PartName;
+                    using (var pic = new Bitmap(8, 8))
+                        pic.Save(Path.Combine(Settings.StandardFolder, name + ".png"));
                     var quickView = f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocQuickView");
                     Assert.True(quickView.Enabled);
 
-                    Control[] previews = null;
+                    Preview shown = null;
+                    Rectangle view = Rectangle.Empty;
                     Finder.Answer(q =>
                     {
-                        previews = q.Controls[0].Controls.Cast<Control>().ToArray();
+                        shown = q.Controls[0].Controls.OfType<Preview>().Single(p => p.Controls.OfType<Label>().Single().Text == name);
+                        view = q.Controls[0].ClientRectangle;
                         q.Close();
                     });
                     quickView.Execute();
-                    var shown = (Preview)Assert.Single(previews);
-                    Assert.Equal("Dowel pin 8x40", shown.Controls.OfType<Label>().Single().Text);
+                    Assert.True(view.Contains(shown.Bounds), "the selected part is out of sight");
                     Assert.NotNull(Finder.Get<PictureBox>(shown, "pbPicture").Image);
 
                     Finder.Get<ComboBox>(f.Get<PreviewTab>("ptPart").PreviewControl, "cmbStyle").SelectedItem = Preview.StyleEnum.NONE;
