@@ -98,6 +98,7 @@ namespace AlleVia.Common.UserInterfaces.Tests
 			List<string> texts = new List<string>();
 			HashSet<Form> answered = new HashSet<Form>();
 			using (FormC form = new FormC())
+			using (System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer { Interval = 20 })
 			{
 				ctrInstallLibraries control = new ctrInstallLibraries();
 				form.Controls.Add(control);
@@ -109,6 +110,16 @@ namespace AlleVia.Common.UserInterfaces.Tests
 					((CheckBoxItem)library[other]).Checked = false;
 				((CheckBoxItem)((ItemPanel)control.Controls["ipnlStandards"]).Items["chkDIN"]).Checked = true;
 				SubItemsCollection bar = ((Bar)control.Controls["barLibrary"]).Items;
+				// The boxes run modally on this thread, so a timer, which ticks inside their loop, answers them.
+				answer.Tick += delegate
+				{
+					Form box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm" && answered.Add(f));
+					if (box == null)
+						return;
+					texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(box));
+					box.Close();
+				};
+				answer.Start();
 				bar["btnInstall"].RaiseClick();
 
 				DateTime end = DateTime.Now.AddSeconds(60);
@@ -116,14 +127,7 @@ namespace AlleVia.Common.UserInterfaces.Tests
 				{
 					Assert.True(DateTime.Now < end, string.Join(" | ", texts));
 					Application.DoEvents();
-					Form box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm" && answered.Add(f));
-					if (box == null)
-					{
-						Thread.Sleep(20);
-						continue;
-					}
-					texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(box));
-					box.Invoke(new Action(box.Close));
+					Thread.Sleep(20);
 				}
 			}
 			return texts;

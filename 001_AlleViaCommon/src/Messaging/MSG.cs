@@ -33,8 +33,15 @@ namespace AlleVia.Common.Messaging
 
 		public static DialogResult ShowText(Type type, string text) => Show(type, Buttons.OK, text, null);
 
-		private static DialogResult Show(Type type, Buttons buttons, string text, IWin32Window owner) =>
-			MessageBox.Show(owner, text, Application.ProductName, (MessageBoxButtons)buttons,
+		private static DialogResult Show(Type type, Buttons buttons, string text, IWin32Window owner)
+		{
+			// Asked from a worker thread, the box runs on the open forms' thread: Mono's modal loop disables (and
+			// repaints) every open form from its own thread, racing that thread's painting.
+			Form ui = Application.OpenForms.Count > 0 ? Application.OpenForms[0] : null;
+			if (ui != null && ui.InvokeRequired)
+				return (DialogResult)ui.Invoke(new System.Func<DialogResult>(() => Show(type, buttons, text, owner)));
+			return MessageBox.Show(owner, text, Application.ProductName, (MessageBoxButtons)buttons,
 				type == Type.Information ? MessageBoxIcon.Information : type == Type.Warning ? MessageBoxIcon.Warning : MessageBoxIcon.Error);
+		}
 	}
 }

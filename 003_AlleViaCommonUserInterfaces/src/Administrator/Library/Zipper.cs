@@ -55,7 +55,9 @@ namespace AlleVia.Common.UserInterfaces.Administrator.Library
 								entry.ExtractWithPassword(output, EncryptionPassword);
 							}
 						}
-						catch (BadPasswordException)
+						// ZipCrypto tests a password by one byte, so a wrong one gets past that 1 time in 256 and
+						// then fails on the data.
+						catch (Exception e) when (e is BadPasswordException || (e is Ionic.Zlib.ZlibException || e is BadCrcException) && entry.UsesEncryption)
 						{
 							File.Delete(target);
 							return BadPassword;
