@@ -75,6 +75,8 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
 
         public Finder(PFmode mode)
         {
+            // No query kept from an earlier close of the Part Finder.
+            File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
             Catalogue.Restart();
             typeof(PFCore).GetField("mLicMode", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, mode);
             Form = new PFForm();
@@ -96,6 +98,27 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
         }
 
         public T Get<T>(string field) => Get<T>(Core, field);
+
+        /// <summary>
+        /// Queries the category as a user does: ticks it, submits it, uses the clause on the property (if one is given)
+        /// and searches. Returns the list of the results.
+        /// </summary>
+        public AlleVia.SMAP.Controls.DocumentListView Query(Category cat, string prop = null, string comparator = null, string value = null)
+        {
+            Get<AlleVia.SMAP.Controls.SwitchContainer>("swcStdCatQuery").SelectedControl = Get<AlleVia.SMAP.Controls.SwitchContainer>("swcStdQueryCatBuilder");
+            Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(cat.Branch).Checked = true;
+            Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
+            QueryBuilder qb = Get<QueryBuilder>("qbStdQueryBuilder");
+            if (prop != null)
+            {
+                var clause = Get<QueryReport_NEW>(qb, "qrReport").DataSet.Clause.Cast<ReportQuerySet.ClauseRow>().Single(r => r.PropRow.Name == prop);
+                clause.Use = true;
+                clause.Comparator = comparator;
+                clause.StrVal = value;
+            }
+            Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(qb, "btnSearch").PerformClick();
+            return Get<AlleVia.SMAP.Controls.DocumentListView>("dlvStdRes");
+        }
 
         /// <summary>Answers the next modal window the way a user would.</summary>
         public static void Answer(Action<System.Windows.Forms.Form> user) => Answer(f => { user(f); return true; });

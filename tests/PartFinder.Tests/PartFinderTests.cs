@@ -113,14 +113,9 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             {
                 var names = Enumerable.Range(0, 10).Select(i => "Dowel pin 8x4" + i).ToArray();
                 Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", names, names.Select(n => 8.0).ToArray());
-                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
                 using (var f = new Finder(new PFRTviewMode()))
                 {
-                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
-                    f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(pins.Branch).Checked = true;
-                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
-                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(f.Get<QueryBuilder>("qbStdQueryBuilder"), "btnSearch").PerformClick();
-                    var results = f.Get<DocumentListView>("dlvStdRes");
+                    var results = f.Query(pins);
                     results.SelectDoc(results.GetVisibleIDs().Last());
                     string name = f.Form.SelectedDocument.PartName;
                     using (var pic = new Bitmap(8, 8))
@@ -153,16 +148,11 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             using (var c = new Catalogue())
             {
                 Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", new[] { "Dowel pin 6x32", "Dowel pin 8x40" }, new[] { 6.0, 8 });
-                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
                 // A first start: no split between categories and parts kept from an earlier run.
                 FormSet.SaveIt(Branding.AppName, "spcStd.ratio", "");
                 using (var f = new Finder(new PFRTviewMode()))
                 {
-                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
-                    f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(pins.Branch).Checked = true;
-                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
-                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(f.Get<QueryBuilder>("qbStdQueryBuilder"), "btnSearch").PerformClick();
-                    var results = f.Get<DocumentListView>("dlvStdRes");
+                    var results = f.Query(pins);
                     results.SelectDoc(results.GetVisibleIDs()[1]);
                     DBDocument doc = f.Form.SelectedDocument;
 
@@ -328,23 +318,10 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             {
                 var names = Enumerable.Range(1, 60).Select(i => "Pin 4x" + i).ToArray();
                 Category pins = c.AddCategory(@"Fasteners\Pins", "Length", names, Enumerable.Range(1, 60).Select(i => (double)i).ToArray());
-                // No query kept from an earlier close of the Part Finder.
-                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
                 using (var f = new Finder(new PFRTviewMode()))
                 {
                     Finder.Get<AlleVia.Common.UserInterfaces.Controls.ComboC>(f.Core.PFCoreOptions, "cmbDocPerPage").SelectedIndex = 0;
-                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
-                    var cats = f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat");
-                    cats.SelectNode(pins.Branch).Checked = true;
-                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
-                    QueryBuilder qb = f.Get<QueryBuilder>("qbStdQueryBuilder");
-                    ReportQuerySet.ClauseRow clause = Finder.Get<QueryReport_NEW>(qb, "qrReport").DataSet.Clause.Cast<ReportQuerySet.ClauseRow>().Single(r => r.PropRow.Name == "Length");
-                    clause.Use = true;
-                    clause.Comparator = "<=";
-                    clause.StrVal = "55";
-                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(qb, "btnSearch").PerformClick();
-
-                    var results = f.Get<DocumentListView>("dlvStdRes");
+                    var results = f.Query(pins, "Length", "<=", "55");
                     Pager pages = f.Get<Pager>("pgStdQueryRes");
                     Assert.Equal(2, pages.PageCount);
                     Assert.Equal(50, results.GetCount());
@@ -364,19 +341,10 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
                 Category springs = c.AddCategory(@"Springs\Compression springs", "FreeLength", new[] { "Spring 20" }, new[] { 20.0 });
                 Catalogue.Generate(pins);
                 Catalogue.Generate(springs);
-                File.Delete(Path.Combine(Path.GetTempPath(), "StdQuery.qry"));
                 using (var f = new Finder(new PFRTviewMode()))
                 {
-                    f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl = f.Get<SwitchContainer>("swcStdQueryCatBuilder");
-                    f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdQueryCat").SelectNode(pins.Branch).Checked = true;
-                    f.Get<AlleVia.SMAP.Base.Controls.ToolTip.Button>("btnStdQeuryCatSubmit").PerformClick();
-                    QueryBuilder qb = f.Get<QueryBuilder>("qbStdQueryBuilder");
-                    ReportQuerySet.ClauseRow clause = Finder.Get<QueryReport_NEW>(qb, "qrReport").DataSet.Clause.Cast<ReportQuerySet.ClauseRow>().Single(r => r.PropRow.Name == "AUTHOR");
-                    clause.Use = true;
-                    clause.Comparator = "=";
-                    clause.StrVal = SystemInformation.UserName;
-                    Finder.Get<AlleVia.Common.UserInterfaces.Controls.ButtonC>(qb, "btnSearch").PerformClick();
-                    Assert.Equal(pins.DocbyID.Keys.Cast<object>().Select(System.Convert.ToInt32).OrderBy(i => i), f.Get<DocumentListView>("dlvStdRes").GetVisibleIDs().OrderBy(i => i));
+                    var results = f.Query(pins, "AUTHOR", "=", SystemInformation.UserName);
+                    Assert.Equal(pins.DocbyID.Keys.Cast<object>().Select(System.Convert.ToInt32).OrderBy(i => i), results.GetVisibleIDs().OrderBy(i => i));
                 }
             }
         }
