@@ -868,8 +868,10 @@ namespace AlleVia.SMAP.PartFinderLib
 
         protected void SetStdCat()
         {
-            this.swcStdPartRes.SelectedControl = this.ccStdPartVPM;
+            // The split is set before the part pane is switched in: a pane switched in and then collapsed at once
+            // stayed blank (under Mono) when a category was expanded into it on the same call.
             SetVPMContainerExpanded(this.cStdCat.ID > 0);
+            this.swcStdPartRes.SelectedControl = this.ccStdPartVPM;
 
             if (this.ccStdPartVPM.Visible)
             {

@@ -141,32 +141,60 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             }
         }
 
-        /// <summary>"Show in category view" on a query result shows its category in the tree and the part in the list.</summary>
+        /// <summary>
+        /// "Show in category view" on a query result, right after the start with no category shown, shows its category
+        /// in the tree and the part selected in the part pane (the value matrix, a new user's default).
+        /// </summary>
         [Fact]
         public void ShowInCategoryViewSelectsTheResultsCategoryAndPart()
         {
             using (var c = new Catalogue())
             {
                 Category pins = c.AddCategory(@"Fasteners\Dowel pins", "Diameter", new[] { "Dowel pin 6x32", "Dowel pin 8x40" }, new[] { 6.0, 8 });
-                // A first start: no split between categories and parts kept from an earlier run.
+                // Its part files made, as in a catalogue in use: the pane stayed blank only for a part whose file exists.
+                Catalogue.Generate(pins);
+                Bolts(c);
+                // A first start: no split between categories and parts kept from an earlier run, no part recalled.
                 FormSet.SaveIt(Branding.AppName, "spcStd.ratio", "");
+                FormSet.SaveIt(Branding.AppName, "sbStdPartVPMBtns.chkShowParts", "False");
+                RegServer.SaveUserSetting(PFCore.AppName, "LastStdDoc", "");
                 using (var f = new Finder(new PFRTviewMode()))
                 {
+                    Assert.True(f.Get<Category>("cStdCat").ID <= 0);
                     var results = f.Query(pins);
                     results.SelectDoc(results.GetVisibleIDs()[1]);
                     DBDocument doc = f.Form.SelectedDocument;
 
                     f.Get<AlleVia.Common.UserInterfaces.Controls.CommandC>("cmdDocShowInCatView").Execute();
                     var tree = f.Get<AlleVia.SMAP.Controls.Visibility.CatViewer>("cvStdCats");
-                    var parts = f.Get<DocumentListView>("dlvStdParts");
+                    var matrix = f.Get<NewVPM>("vpmStdParts");
                     Assert.Same(tree, f.Get<SwitchContainer>("swcStdCatQuery").SelectedControl);
                     Assert.Equal(pins.ID, tree.SelectedNode.ID);
                     Assert.False(tree.HideSelection);
-                    Assert.True(parts.Visible);
-                    Assert.Equal(doc.ID, parts.SelectedID);
-                    Assert.Equal(SystemColors.Highlight.ToArgb(), CellColor(parts));
+                    Assert.Equal(doc.ID, matrix.SelectedID);
+                    Assert.True(OnScreen(matrix), "the part pane is blank");
                 }
             }
+        }
+
+        /// <summary>Whether the control shows anything on the screen: more than one colour where it lies.</summary>
+        private static bool OnScreen(Control control)
+        {
+            for (int i = 0; i < 10; i++)
+            {
+                Application.DoEvents();
+                System.Threading.Thread.Sleep(20);
+            }
+            Rectangle r = control.RectangleToScreen(control.ClientRectangle);
+            using (var shot = new Bitmap(r.Width, r.Height))
+            {
+                using (var g = Graphics.FromImage(shot))
+                    g.CopyFromScreen(r.Location, Point.Empty, r.Size);
+                for (int x = 0; x < r.Width; x++)
+                    for (int y = 0; y < r.Height; y++)
+                        if (shot.GetPixel(x, y) != shot.GetPixel(0, 0)) return true;
+            }
+            return false;
         }
 
         /// <summary>The options dialog keeps what the user chose for the next time.</summary>
@@ -203,6 +231,8 @@ namespace AlleVia.SMAP.PartFinderLib.Tests
             using (var c = new Catalogue())
             {
                 Category bolts = Bolts(c);
+                // The part list shown, not the value matrix.
+                FormSet.SaveIt(Branding.AppName, "sbStdPartVPMBtns.chkShowParts", "True");
                 using (var f = new Finder(new PFRTviewMode()))
                 {
                     Finder.Answer(o =>
