@@ -717,15 +717,14 @@ namespace AlleVia.Common.Controls
 			// with no digits gives an empty match and falls through to Invalid.
 			string m = r.Match(argb).Value;
 
-			// Each single hex digit is used as the byte value itself, not doubled. "F80" gives
-			// bytes 15, 8, 0, so red is 15/255, not 255/255.
+			// Each single hex digit is doubled, so "F80" gives bytes 255, 136, 0.
 			if (m.Length == 3)
 			{
 				// RGB integer sequence
 				return new CommonColor(
-					Convert.ToByte(m.Substring(0, 1), 16),
-					Convert.ToByte(m.Substring(1, 1), 16),
-					Convert.ToByte(m.Substring(2, 1), 16));
+					Convert.ToByte(new string(m[0], 2), 16),
+					Convert.ToByte(new string(m[1], 2), 16),
+					Convert.ToByte(new string(m[2], 2), 16));
 			}
 			if (m.Length == 6)
 			{
@@ -735,16 +734,16 @@ namespace AlleVia.Common.Controls
 					Convert.ToByte(m.Substring(2, 2), 16),
 					Convert.ToByte(m.Substring(4, 2), 16));
 			}
-			// The first digit is alpha, and each digit again becomes the byte value directly.
-			// "8F00" gives alpha 8/255 and red 15/255.
+			// The first digit is alpha, and each digit is again doubled.
+			// "8F00" gives alpha 136 and red 255.
 			if (m.Length == 4)
 			{
 				// ARGB
 				return new CommonColor(
-					Convert.ToByte(m.Substring(1, 1), 16),
-					Convert.ToByte(m.Substring(2, 1), 16),
-					Convert.ToByte(m.Substring(3, 1), 16),
-					Convert.ToByte(m.Substring(0, 1), 16));
+					Convert.ToByte(new string(m[1], 2), 16),
+					Convert.ToByte(new string(m[2], 2), 16),
+					Convert.ToByte(new string(m[3], 2), 16),
+					Convert.ToByte(new string(m[0], 2), 16));
 			}
 			// Alpha comes first in the string but is passed last to the constructor. "80FF0000"
 			// gives alpha 128 and red 255.
