@@ -171,7 +171,7 @@ namespace AlleVia.Common.Controls
             foreach (var pair in _names) // try the named colors first 
             {
                 // Name matching ignores case.
-                if (pair.Value.ToUpperInvariant() == s.ToUpperInvariant())
+                if (pair.Value.ToUpperInvariant() == s.ToUpperInvariant() && CommonColor.Colors.ContainsKey(pair.Key))
                 {
                     var n = CommonColor.Colors[pair.Key];
                     if (alpha > -1)
