@@ -33,6 +33,7 @@ namespace AlleVia.Common.UserInterfaces.Controls
       }
       protected override void OnParentChanged(EventArgs e)
       {
+         base.OnParentChanged(e);
          if (this.Parent != null)
          {
             Form form = this.FindForm();
