@@ -39,7 +39,7 @@ namespace AlleVia.Common.UserInterfaces.Controls
                     {
                         for (int i = 0; i < PrimaryGrid.Rows.Count; i++)
                         {
-                            OnBoundRowUpdated((GridRow) PrimaryGrid.Rows[i]);
+                            OnBoundRowUpdated(PrimaryGrid.Rows[i] as GridRow);
                         }
                     };
                 // The filter popup is never shown. Clicking the header filter image clears that
