@@ -298,7 +298,7 @@ namespace AlleVia.Common.UserInterfaces.Controls {
         if (HelpSettings.ProjectNamespace != null) HelpNamespace = HelpSettings.ProjectNamespace;
       }
       this.helpSettings = HelpSettings;
-      projectNamespace = HelpSettings.ProjectNamespace;
+      projectNamespace = HelpSettings?.ProjectNamespace;
 
       // Tooltips provided via command management
       _trv = new TrackTooltipVisitor(this);
@@ -427,6 +427,7 @@ namespace AlleVia.Common.UserInterfaces.Controls {
     // when no UserSettings value is present always use DefaultHelpSettings.UseLocalHelp
     // this value should be public and accessible, so that local config files could modify it
     private void SetHelpNamespace() {
+      if (helpSettings == null) return;
       try {
         bool UseLocalHelp = true;
         string UserSetting = userSettings?["UseLocalHelp"];
