@@ -105,6 +105,7 @@ namespace AlleVia.Common.UserInterfaces.Controls
             // The enabled color is remembered so it can be put back after the control has shown
             // the disabled gray.
             _color = ForeColor;
+            if (!Enabled) ForeColor = SystemColors.GrayText;
             CS = null;
         }
         /// <summary>
