@@ -305,7 +305,6 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
                 CheckSignSize = new System.Drawing.Size(13, 13)
             };
             this.checkboxTxt.Click += chkTxt_Click;
-            this.Items.Add(this.checkboxTxt);
             twHost.SubItems.Add(this.checkboxTxt);
             hostContainer.SubItems.Add(twHost);
             var helpButton = new ButtonItem {
