@@ -76,10 +76,9 @@ namespace AlleVia.Common.UserInterfaces.DotNetBar {
         /// <param name="specified">A BoundsSpecified value that specifies the bounds of the control to use when defining its scaled size.</param>
         protected override void ScaleControl(SizeF factor, BoundsSpecified specified) {
             base.ScaleControl(factor, specified);
-            // Only a factor wider than the stored width is recorded, and it is multiplied in. From
-            // 1, a factor of 1.5 gives 1.5. A later 1.25 is then ignored, and a scale-down is
-            // never recorded.
-            if(CurrentScaleFactor.Width < factor.Width)
+            // Each relative factor other than 1 is multiplied in. From 1, a factor of 1.5 gives 1.5,
+            // and a later 1.25 gives 1.875. A scale-down is recorded the same way.
+            if(factor.Width != 1 || factor.Height != 1)
                 CurrentScaleFactor = new SizeF(CurrentScaleFactor.Width * factor.Width, CurrentScaleFactor.Height * factor.Height);
         }
     }
