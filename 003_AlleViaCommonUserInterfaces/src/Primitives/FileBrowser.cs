@@ -105,10 +105,12 @@ namespace AlleVia.Common.UserInterfaces.Primitives {
 				}
 			}
 			set {
-				txtFilename.Text = value;
-				// Setting the text raises FilenameChanged, and the stored list becomes this single
-				// name.
+				// The stored list becomes this single name before the text is set, since setting
+				// the text raises FilenameChanged.
 				_filenames = new string[] { value };
+				txtFilename.Text = value;
+				txtFilename.ReadOnly = false;
+				SetTooltip();
 			}
 		}
 		/// <summary>
