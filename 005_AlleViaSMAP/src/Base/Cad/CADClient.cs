@@ -280,6 +280,7 @@ namespace AlleVia.SMAP.Base.Cad
             if (suppressOpenCloseEvents)
                 return;
 			EventLog.Log("Start " + sPath, EventLog.EventSource.CAD, System.Diagnostics.EventLogEntryType.Information, 1, 0);
+			if (AfterDocOpen != null) { AfterDocOpen(FileServer.GetManagedPath(sPath)); }
 			EventLog.Log("End", EventLog.EventSource.CAD, System.Diagnostics.EventLogEntryType.Information, 1, 0);
 		}
 
