@@ -111,9 +111,9 @@ namespace AlleVia.SMAP.Base.Streams
 			XmlNode xmlRootNode = null;
 			try
 			{
-				// Only the first child is taken as the root. An empty document returns null, and a
-				// declaration in the first position would be taken as the root.
-				xmlRootNode = SourceXMLDOM.ChildNodes[0];	
+				// The document element is taken as the root. An empty document returns null.
+				xmlRootNode = SourceXMLDOM.DocumentElement;
+				if( xmlRootNode == null ) return null;
 			}
 			catch
 			{
