@@ -324,7 +324,20 @@ namespace AlleVia.SMAP.Base.Unicad
 				// A positive index means the host made the CS; the indexer then builds or returns
 				// the wrapper.
 				if (iIndex > 0)
-					return (CADCoordinateSystem)xParent.CoordinateSystems[iIndex];
+				{
+					CS = (CADCoordinateSystem)xParent.CoordinateSystems[iIndex];
+					if (CS != null)
+					{
+						Position pos = CS.Position;
+						pos.X = X;
+						pos.Y = Y;
+						pos.Z = Z;
+						pos.Rx = RX;
+						pos.Ry = RY;
+						pos.Rz = RZ;
+						xParent.SaveCSStream(false);
+					}
+				}
 			}
 			catch (Exception ex)
 			{
