@@ -379,6 +379,7 @@ namespace AlleVia.SMAP.Base.Unicad
                             if (lIndex == 0)
                                 break;
                             cS.Index = lIndex;
+                            bResult = true;
                         }
                     }
                 }
