@@ -589,6 +589,7 @@ namespace AlleVia.SMAP.Base.Unicad
 		//------------------------------------------------------------------
 		public bool Transfer(CADAsmDocumentBase oParentAssembly = null)
 		{
+			CADSubOccurrences oOldOccs = null;
 			try
 			{
 				bool bTransfered = false;
@@ -597,6 +598,11 @@ namespace AlleVia.SMAP.Base.Unicad
 				// Already directly under the top-level document, so there is nothing to move.
 				if ((object)this.Parent == (object)TopLevelDoc)
 					return true;
+
+				// Removed under its current key before the host moves it, since the host may hand
+				// back a new object.
+				((CADAsmDocumentBase)this.Parent).Occurrences.Remove(this.CADObject);
+				oOldOccs = ((CADAsmDocumentBase)this.Parent).Occurrences;
 
 				if (oParentAssembly == null)
 				{
@@ -617,7 +623,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
 				if (bTransfered)
 				{
-					((CADAsmDocumentBase)this.Parent).Occurrences.Remove(this.CADObject);
+					oOldOccs = null;
 					// Clears cached key, names, children and the host object so they are rebuilt
 					// for the new location.
 					this.BaseInitialization();
@@ -636,6 +642,8 @@ namespace AlleVia.SMAP.Base.Unicad
 			{
 			}
 
+			if (oOldOccs != null)
+				oOldOccs.Add(this);
 			return false;
 		}
 
@@ -652,6 +660,7 @@ namespace AlleVia.SMAP.Base.Unicad
 			object oNewOccObj = null;
 			string sFullName = null;
 			int i = 0;
+			bool bAnyReplaced = false;
 
 			CADSubOccurrences oParentOccs = null;
 
@@ -678,8 +687,14 @@ namespace AlleVia.SMAP.Base.Unicad
 							oNewOccObj = CADSlave.ASM_ReplaceOccurrence(oCurrOcc.xCADObject, NewFileName, bAll, bPreferAlreadyOpenedDoc, err);
 							if (oNewOccObj == null)
 							{
-								// Returns at once, so occurrences already replaced stay replaced
-								// and this one stays out of the dictionary.
+								// Returns at once; occurrences already replaced stay replaced,
+								// so the change is still reported.
+								oParentOccs.Add(oCurrOcc);
+								if (bAnyReplaced)
+								{
+									this.TopLevelDoc.Dirty = true;
+									this.xCADMaster.OnReplace(this);
+								}
 								return false;
 							}
 
@@ -689,6 +704,7 @@ namespace AlleVia.SMAP.Base.Unicad
 							oCurrOcc.xCADObject = oNewOccObj;
 
 							oParentOccs.Add(oCurrOcc);
+							bAnyReplaced = true;
 						}
 						i -= 1;
 					}
@@ -700,6 +716,7 @@ namespace AlleVia.SMAP.Base.Unicad
 					oNewOccObj = CADSlave.ASM_ReplaceOccurrence(xCADObject, NewFileName, bAll, bPreferAlreadyOpenedDoc, err);
 					if (oNewOccObj == null)
 					{
+						oParentOccs.Add(this);
 						return false;
 					}
 
