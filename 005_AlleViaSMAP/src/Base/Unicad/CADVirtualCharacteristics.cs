@@ -154,6 +154,8 @@ namespace AlleVia.SMAP.Base.Unicad
 
         public void DeleteCharacteristic(int index, Language lang)
         {
+            if (lang == Language.Default)
+                lang = LocalLRS.Lang;
             List<VirtualCharacteristic> vChars = GetCharacteristics(lang);
             // A negative index is not guarded and throws from the list indexer. An index past the
             // end is ignored.
