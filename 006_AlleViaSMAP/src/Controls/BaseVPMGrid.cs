@@ -72,7 +72,8 @@ namespace AlleVia.SMAP.Controls
             this.stHighLightCaption.Font = new System.Drawing.Font(stCaption.Font, FontStyle.Bold);
             #endregion
 
-            this.lastWidth = Width;
+            this.lastWidth0 = this.Cols[0].WidthDisplay;
+            this.lastWidth = Width - this.lastWidth0;
             this.lastWidth1 = this.Cols[1].WidthDisplay;
             this.lastWidth2 = this.Cols[2].WidthDisplay;
             this.isSizingCol = false;
