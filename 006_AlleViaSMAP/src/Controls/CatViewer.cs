@@ -141,7 +141,7 @@ namespace AlleVia.SMAP.Controls
                     OnSelectedNodeChanged(new EventArgs());
                 }
 
-                selNode = value;
+                selNode = value ?? selNode;
             }
         }
 
@@ -231,8 +231,8 @@ namespace AlleVia.SMAP.Controls
             base.OnVisibleChanged(e);
             if (this.Visible && isPendingNode)
             {
-                SelectedNode = pendingNode;
                 isPendingNode = false;
+                SelectedNode = pendingNode;
             }
         }
 
