@@ -70,6 +70,7 @@ namespace AlleVia.SMAP.Controls
             // "Show per versions" only means something for merged branches, so it is enabled only
             // while merged is chosen. Its checked state is kept while it is disabled.
             chkShowPerVersions.Enabled = rdbMergedBranches.Checked;
+            _oldValue = VersionBranchesSetting;
             // Handlers are attached only after the restore and the default are set, so that setup
             // raises no change event and saves nothing.
             rdbOriginalBranches.CheckedChanged += new CheckBoxChangeEventHandler(RdbBranches_CheckedChanged);
@@ -145,9 +146,8 @@ namespace AlleVia.SMAP.Controls
         }
 
         /// <summary>
-        /// Listeners hear only real changes of the combined mode. _oldValue starts at the enum's
-        /// zero value, so the first real change is compared against that value, not against the
-        /// value restored at construction.
+        /// Listeners hear only real changes of the combined mode. _oldValue starts at the value
+        /// restored at construction, so the first real change is compared against that value.
         /// </summary>
         private void NotifyVersionBranchesChange()
         {
