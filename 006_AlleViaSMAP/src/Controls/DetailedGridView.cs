@@ -89,6 +89,7 @@ namespace AlleVia.SMAP.Controls
                     column.Visible = column.Name.IndexOf('_') < 0;
                 }
             }
+            base.OnResize(e ?? EventArgs.Empty);
         }
 
         protected virtual void SetGrid()
@@ -157,6 +158,8 @@ namespace AlleVia.SMAP.Controls
 			    }
 			    else
 			    {
+				    if (this.dt != null)
+				        this.dt.Rows.Clear();
 				    this.FillVariantData(-1);
 				    // Accepting here sets the state that FillVariantData(-1) restores through
 				    // RejectChanges.
@@ -187,7 +190,7 @@ namespace AlleVia.SMAP.Controls
             if (this.dt == null)
                 this.OnCreateDataTable();
             if (this.m_ds == null) return;
-            if (var < 0)
+            if (var < 0 && this.dt.Rows.Count > 0)
             {
                 this.dt.RejectChanges();
             }
