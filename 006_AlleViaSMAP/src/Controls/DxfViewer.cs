@@ -76,9 +76,9 @@ namespace AlleVia.SMAP.Controls
 
 			wwGraph.CreateDrawables(DxfReader.Read (FileServer.DownloadForRead(strFileName)));
 
-			// The fit transform is not recomputed here. It changes only in Fit, which runs on each
+			// The fit transform is recomputed here for the new drawing. Fit also runs on each
 			// resize.
-			Invalidate();
+			Fit();
 		}
 
 		public void Fit ()
