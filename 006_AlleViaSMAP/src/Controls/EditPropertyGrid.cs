@@ -259,8 +259,8 @@ namespace AlleVia.SMAP.Controls {
                 base.OnAfterEdit(e);
                 return;
             }
-            string x = this[e.Row, e.Col].ToString();
-            if (UnitMan.UnitClassVarType(pk.UnitClass) == VAR_TYPE.VT_DATE) {
+            string x = Convert.ToString(this[e.Row, e.Col]);
+            if (!string.IsNullOrEmpty(x) && UnitMan.UnitClassVarType(pk.UnitClass) == VAR_TYPE.VT_DATE) {
                 // Date text is rewritten as the culture's long date.
                 x = Convert.ToDateTime(dtc.ConvertFromString(x)).ToLongDateString();
                 this[e.Row, e.Col] = x;
