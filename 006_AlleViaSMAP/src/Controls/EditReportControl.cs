@@ -291,8 +291,16 @@ namespace AlleVia.SMAP.Controls
 		/// </summary>
 		private void btnSync_Click(object sender, EventArgs e)
 		{
+			IOpClass prevOp = currOp;
 			currOp = mOpSync;
-			RunCommand();
+			try
+			{
+				RunCommand();
+			}
+			finally
+			{
+				currOp = prevOp;
+			}
 		}
 
 		/// <summary>
@@ -363,6 +371,22 @@ namespace AlleVia.SMAP.Controls
 
 			currOp.Init();
 			CellRange area = currOp.GetOperationArea();
+
+			// A modifying operation over the sorted column drops the sort before any row is read,
+			// so row indexes stay stable during the loop.
+			if (currOp.IsModifying)
+			{
+				for (int col = area.c1; col <= area.c2; col++)
+				{
+					if (TargetGrid.SortedColName == TargetGrid.Cols[col].Name)
+					{
+						var sel = TargetGrid.Selection;
+						TargetGrid.Unsort();
+						TargetGrid.Select(sel);
+						break;
+					}
+				}
+			}
 
 			// Hidden columns and rows are always skipped. Read-only ones are skipped only by
 			// operations that modify cells, so Find still searches them. Every visited value is
@@ -706,7 +730,7 @@ namespace AlleVia.SMAP.Controls
                 if (index + length > val.Length)
                   length = Math.Max(val.Length - index, 0);
                 if (index + length < 0)
-                  length = Math.Min(val.Length - index, 0);
+                  length = -index;
                 if (length < 0)
                   index += length;
 				
@@ -793,8 +817,8 @@ namespace AlleVia.SMAP.Controls
 			int docId = Convert.ToInt32( erc.TargetGrid[gridRow, erc.TargetGrid.IDColumnName] );
 			if (!mDocChars.ContainsKey(docId) || !mDocChars[docId].ContainsKey(prop.Name)) return;
 			
-			// The base call sits after every early return, so the sort is only dropped when a
-			// value is actually replaced.
+			// The base call sits after every early return. RunCommand has already dropped the
+			// sort before the loop.
 			base.ProcessOperation(ref value, gridRow, gridCol);
 			value = mDocChars[docId][prop.Name];
 		}
