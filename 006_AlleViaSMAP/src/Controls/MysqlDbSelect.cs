@@ -246,8 +246,13 @@ namespace AlleVia.SMAP.Controls
 				}
 				DataTable dbs = null;
 				mysqlCreator.CreateDB(Server, dlg.txtDBName.Text, ref err);
+				if (!string.IsNullOrEmpty(err))
+				{
+					this.SetErrGrid( Defaultdbcreatorerr.cannotcreatesmapdb);
+					return false;
+				}
 				 
-				// The create result is not checked here. Success is judged by whether the list can
+				// A reported create error stops here. Otherwise success is judged by whether the list can
 				// be reread afterwards.
 				if ( mysqlCreator.GetDBList(Server, ref dbs) == Defaultdbcreatorerr.noerror )
 				{
