@@ -26,7 +26,7 @@ namespace AlleVia.SMAP.Controls
         }
 
 
-        [DefaultValue(true)]
+        [DefaultValue(false)]
         public bool InactivateDrawingViews
         {
             get
