@@ -236,8 +236,15 @@ namespace AlleVia.SMAP.Controls
 				// A property cannot be passed by ref, so the tablespace goes through a local and
 				// is written back, since CreateDB may change it.
 				var default_ts_local = OraSmapTableSpace;
+				ORA_error = null;
 				creator.CreateDB(Server, Port, SID, frm.txtDBName.Text, ref default_ts_local, ref ORA_error, domodel, lang, dept, des, sys);
 				OraSmapTableSpace = default_ts_local;
+				if (!string.IsNullOrEmpty(ORA_error))
+				{
+					var msg = MsgBox.Create();
+					msg.Show(ORA_error, MessageBoxIcon.Error, this.FindForm().Text);
+					return false;
+				}
 				if (creator.GetDBList(Server, Port, SID, ref table) == Defaultdbcreatorerr.noerror)
 				{
 					// The stored schema name carries the "xsmp95_" prefix while the text box shows
