@@ -23,8 +23,8 @@ namespace AlleVia.SMAP.Controls
         protected const string EXT_RATIO = ".ratio";
         protected const string EXT_VISIBLE = ".visible";
         protected bool refreshing = false;
-        protected bool lastDockVis;
-        protected bool lastFillVis;
+        protected bool lastDockVis = true;
+        protected bool lastFillVis = true;
         private bool isInit = false;
         protected int oldSize;
         protected int spDockSize;
@@ -514,7 +514,7 @@ namespace AlleVia.SMAP.Controls
                             visMan.VisibleChanged -= new EventHandler(ctr_VisibleChanged);
                             visMan.DockChanged -= new EventHandler(ControlFilled_DockChanged);
                             break;
-                        case 3: // docked, filled and splitter: 3 children
+                        case 2: // docked removed: filled and splitter remain, 2 children
                             visMan.VisibleChanging -= new EventHandler(ctr_VisibleChanging);
                             visMan.VisibleChanged -= new EventHandler(ctr_VisibleChanged);
                             visMan.DockChanging -= new DockChangingEventHandler(ControlDocked_DockChanging);
