@@ -77,6 +77,11 @@ namespace AlleVia.SMAP.Controls
 					idx--;
 				if ( idx >= 0 )
 					OnControlChanged ( Controls[idx] );
+				else
+				{
+					selCtr = null;
+					selCtrIdx = -1;
+				}
 			}
 			else
 				selCtrIdx = Controls.IndexOf ( selCtr );
