@@ -76,7 +76,9 @@ namespace AlleVia.SMAP.Controls.WinWrap {
             // Every WM_PAINT is routed through OnPaint with the whole client area as the clip, so
             // the frames are redrawn on each paint.
             if (m.Msg == WM_PAINT) {
-                OnPaint(new PaintEventArgs(this.CreateGraphics(), this.ClientRectangle));
+                using (Graphics g = this.CreateGraphics()) {
+                    OnPaint(new PaintEventArgs(g, this.ClientRectangle));
+                }
                 return;
             }
             base.WndProc(ref m);
@@ -203,11 +205,11 @@ namespace AlleVia.SMAP.Controls.WinWrap {
             else
                 base.WndProc(ref m);
         }
-        protected override void OnTabIndexChanged(EventArgs e) {
+        protected override void OnSelectedIndexChanged(EventArgs e) {
             // Help settings are copied before the base raises the event, so handlers see the
             // selected page's help.
             AlleVia.SMAP.Base.Controls.Utils.CopyHelp(SelectedTab, this, mTabHelpPropvider);
-            base.OnTabIndexChanged(e);
+            base.OnSelectedIndexChanged(e);
         }
         public void RaiseSelectedIndexChanged() {
         }
