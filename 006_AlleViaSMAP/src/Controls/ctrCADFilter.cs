@@ -621,6 +621,7 @@ namespace AlleVia.SMAP.Controls
         protected override void OnValidating(System.ComponentModel.CancelEventArgs e)
         {
             FilterSizeChanged();
+            base.OnValidating(e);
         }
 
         private void chkType1_CheckedChanged(object sender, EventArgs e)
