@@ -100,8 +100,9 @@ namespace AlleVia.SMAP.Controls
         public C1.Win.C1FlexGrid.C1FlexGrid fxg;
         public ctrFlexDataGrid()
         {
-            KeyPress += ctrFlexDataGrid_KeyPress;
+            KeyDown += ctrFlexDataGrid_KeyDown;
             InitializeComponent();
+            fxg.KeyDown += ctrFlexDataGrid_KeyDown;
         }
 
 
@@ -212,9 +213,9 @@ namespace AlleVia.SMAP.Controls
             }
         }
 
-        private void ctrFlexDataGrid_KeyPress(object sender, KeyPressEventArgs e)
+        private void ctrFlexDataGrid_KeyDown(object sender, KeyEventArgs e)
         {
-            if (ModifierKeys == Keys.F5)
+            if (e.KeyCode == Keys.F5 && ds != null)
             {
                 Rebind();
                 e.Handled = true;
