@@ -151,7 +151,7 @@ namespace AlleVia.SMAP.Controls
                 // bounds.
                 prbProcess.Minimum = iMin;
                 prbProcess.Maximum = iMax;
-                prbProcess.Value = CNatural(value);
+                prbProcess.Value = iValue;
                 lblCounter.Text = " " + Convert.ToString(iValue) + " / " + Convert.ToString(iMax);
             }
         }
