@@ -54,9 +54,10 @@ namespace AlleVia.SMAP.Controls
             catch (Exception err)
             {
                 MsgBox.Create().Show(err.ToString(), MessageBoxIcon.Error, "DB Migration");
+                return;
             }
 
-            // Reached after a successful copy and after a reported exception alike.
+            // Reached only after a successful copy.
             this.DialogResult = DialogResult.OK;        
             this.Close();
         }
