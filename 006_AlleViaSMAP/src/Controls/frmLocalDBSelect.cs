@@ -37,6 +37,8 @@ namespace AlleVia.SMAP.Controls
 
         private void btnOK_Click(object sender, EventArgs e)
         {
+            if (cmbInstances.SelectedItem == null)
+                return;
             // Item1 of the bound tuple is what callers receive as the instance name.
             SelectedInstanceName = ((Tuple<string, string, string>)cmbInstances.SelectedItem).Item1;
             DialogResult = System.Windows.Forms.DialogResult.OK;
