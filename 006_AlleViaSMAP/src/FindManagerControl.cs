@@ -128,13 +128,13 @@ namespace AlleVia.SMAP
 
 				if (whole)
 				{
-					// The query is inserted as regex source. The match must start the name or
+					// The query is inserted as literal text. The match must start the name or
 					// follow whitespace, and must end it or precede whitespace.
-					return new Regex("(^|.*\\s)" + query + "($|\\s.*)", opt);
+					return new Regex("(^|.*\\s)" + Regex.Escape(query) + "($|\\s.*)", opt);
 				}
 				else
 				{
-					return new Regex(".*" + query + ".*", opt);
+					return new Regex(".*" + Regex.Escape(query) + ".*", opt);
 				}
 			}
 
