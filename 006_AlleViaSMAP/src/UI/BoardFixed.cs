@@ -39,7 +39,7 @@ namespace AlleVia.SMAP.UI
         /// <summary>
         /// Appends the text at the caret, then reselects it to apply style and color. For example,
         /// with 10 characters already present and a 4-character message, the text is 14 long and
-        /// the selection starts at 11 with length 4. The caret is finally put back at the end.
+        /// the selection starts at index 10 with length 4. The caret is finally put back at the end.
         /// </summary>
         internal override void ShowMessage(ReportingMessage Message)
         {
@@ -48,8 +48,9 @@ namespace AlleVia.SMAP.UI
             Color TextColor = new Color();
             GetTextFromMessage(Message, ref MessageText, ref Style, ref TextColor);
 
+            int TextStart = Strings.Len(((frmMsgFixed)Form).rtbMessageMainText.Text);
             ((frmMsgFixed)Form).rtbMessageMainText.SelectedText = MessageText;
-            ((frmMsgFixed)Form).rtbMessageMainText.Select(Strings.Len(((frmMsgFixed)Form).rtbMessageMainText.Text) - Strings.Len(MessageText) + 1, Strings.Len(MessageText));
+            ((frmMsgFixed)Form).rtbMessageMainText.Select(TextStart, Strings.Len(((frmMsgFixed)Form).rtbMessageMainText.Text) - TextStart);
             ((frmMsgFixed)Form).rtbMessageMainText.SelectionFont = new Font(((frmMsgFixed)Form).rtbMessageMainText.Font, Style);
             ((frmMsgFixed)Form).rtbMessageMainText.SelectionColor = TextColor;
             ((frmMsgFixed)Form).rtbMessageMainText.Select(((frmMsgFixed)Form).rtbMessageMainText.Text.Length, 0);
