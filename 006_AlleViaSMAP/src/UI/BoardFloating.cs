@@ -50,8 +50,9 @@ namespace AlleVia.SMAP.UI
             Color TextColor = new Color();
             GetTextFromMessage(Message, ref MessageText, ref Style, ref TextColor);
 
+            int TextStart = Strings.Len(((frmMsgFloating)Form).rtbMessageMainText.Text);
             ((frmMsgFloating)Form).rtbMessageMainText.SelectedText = MessageText;
-            ((frmMsgFloating)Form).rtbMessageMainText.Select(Strings.Len(((frmMsgFloating)Form).rtbMessageMainText.Text) - Strings.Len(MessageText) + 1, Strings.Len(MessageText));
+            ((frmMsgFloating)Form).rtbMessageMainText.Select(TextStart, Strings.Len(((frmMsgFloating)Form).rtbMessageMainText.Text) - TextStart);
             ((frmMsgFloating)Form).rtbMessageMainText.SelectionFont = new Font(((frmMsgFloating)Form).rtbMessageMainText.Font, Style);
             ((frmMsgFloating)Form).rtbMessageMainText.SelectionColor = TextColor;
             ((frmMsgFloating)Form).rtbMessageMainText.Select(((frmMsgFloating)Form).rtbMessageMainText.Text.Length, 0);
