@@ -55,6 +55,7 @@ namespace AlleVia.SMAP.UI
 
             if ((MsgBoardType | MSGBOARD_CLASSTYPE.FILE_MSGBOARD) == MsgBoardType)
             {
+                xFileName = FileName;
                 xBoards.Add(MSGBOARD_CLASSTYPE.FILE_MSGBOARD, new BoardFile(FileName, UseDateInLogFile));
             }
         }
