@@ -5,12 +5,13 @@ namespace AlleVia.dDebug
 {
     public class DebugDisplay
     {
-        private readonly static bool bInit = false;
+        private static bool bInit = false;
         private static ddDebugForm F = new ddDebugForm();
 
         public static void InitForm()
         {
             F.Show();
+            bInit = true;
         }
 
         public static void dd_NEW(ClassType typ)
