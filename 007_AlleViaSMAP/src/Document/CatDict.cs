@@ -331,8 +331,8 @@ namespace AlleVia.SMAP.Document
 
         public void onFilterChanged()
         {
-            // Database events are bound only before the first load; Refresh clears the flag, so
-            // each Refresh binds the handlers again.
+            // Database events are bound only before the first load; Refresh clears the flag, and
+            // BindEvents removes the handlers first, so they stay bound once.
             if (!m_FLoaded)
             {
                 this.BindEvents();
@@ -392,6 +392,9 @@ namespace AlleVia.SMAP.Document
 
         private void BindEvents()
         {
+            DB.DBCat.CategoryAdded -= new DB.DBCat.CategoryAddedEventHandler(onDataChangeAdd);
+            DB.DBCat.CategoryDeleted -= new DB.DBCat.CategoryDeletedEventHandler(onDataChangeDel);
+            DB.DBCat.CategoriesDeleted -= new DB.DBCat.CategoriesDeletedEventHandler(onDataChangeDelM);
             DB.DBCat.CategoryAdded += new DB.DBCat.CategoryAddedEventHandler(onDataChangeAdd);
             DB.DBCat.CategoryDeleted += new DB.DBCat.CategoryDeletedEventHandler(onDataChangeDel);
             DB.DBCat.CategoriesDeleted += new DB.DBCat.CategoriesDeletedEventHandler(onDataChangeDelM);
