@@ -453,7 +453,7 @@ namespace AlleVia.SMAP.Document
                 Log.LogWarning(FilePath, LocalLRS.GetStr("dbaPriority0"));
                 throw new Exception("Priority 0, file not added to DB");
             }
-            // Failures while writing the record are only logged. The code after this checks ID > 0
+            // Failures while writing the record are logged and rethrown. The code after this checks ID > 0
             // to decide whether the property values and events still run.
             try
             {
@@ -461,7 +461,8 @@ namespace AlleVia.SMAP.Document
             }
             catch (Exception e)
             {
-                AlleVia.SMAP.Base.Log.LogWarning(FilePath, LocalLRS.GetStr("dbaPriority0") + "   [" + e.ToString() + "] ");
+                AlleVia.SMAP.Base.Log.LogWarning(FilePath, "Document record write failed   [" + e.ToString() + "] ");
+                throw;
             }
 
 
@@ -1246,7 +1247,7 @@ namespace AlleVia.SMAP.Document
             { return; }
             LoadVirtualProps(false);
             // Non-SMAP property rows are removed before the full write, so properties that no
-            // longer exist do not stay behind. Write errors are only logged.
+            // longer exist do not stay behind. Write errors are logged and rethrown.
             DBDoc.RemoveDocPropertiesNONSMAP(ID, ID_Cat);
             try
             {
@@ -1255,6 +1256,7 @@ namespace AlleVia.SMAP.Document
             catch (Exception e)
             {
                 SMAP.Base.Log.LogDebug("DBDocument.DB_Update_All_Props", e.ToString());
+                throw;
             }
         }
         public override bool IsInvisibleChar(int id_prop)
