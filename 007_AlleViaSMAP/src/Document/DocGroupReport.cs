@@ -275,10 +275,10 @@ namespace AlleVia.SMAP.Document
             R[COLUMN_VISIBLE_NAME] = true;
             R[COLUMN_ID_NAME] = D.ID;
             if (mUseViewIndex)
-                R[COLUMN_VIEW_INDEX_NAME] = mDT.Rows.IndexOf(R);
+                R[COLUMN_VIEW_INDEX_NAME] = mDT.Rows.Count;
 
             if (mCheckOldLinks && typeof(UserDocument).IsInstanceOfType(D))
-                R[COLUMN_OLD_LINK_NAME] = ((UserDocument)D).AreAllLinksActual(Convert.ToInt32(int.MaxValue), false);
+                R[COLUMN_OLD_LINK_NAME] = !((UserDocument)D).AreAllLinksActual(Convert.ToInt32(int.MaxValue), false);
             else
                 R[COLUMN_OLD_LINK_NAME] = false;
             if (innerDAfilter.Count > 0)
