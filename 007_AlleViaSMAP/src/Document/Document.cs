@@ -65,6 +65,7 @@ namespace AlleVia.SMAP.Document
             // manager was built with.
             PropsDict PropDictRef = (PropsDict)PropDef;
             m_Props = new ProjectPropMan(ref PropDictRef);
+            m_Props.PropValChange += new PropMan.PropValChangeEventHandler(onPropManValChange);
             PropDef = (AlleVia.SMAP.Base.I_PropArray)PropDictRef;
         }
 
