@@ -45,7 +45,7 @@ namespace AlleVia.SMAP.Document
 
         /// <summary>
         /// Probes vncRoot.1, vncRoot.2, ... and returns the first code unused both in the data set
-        /// (version 0) and in the helper's store; an empty root yields plain "1", "2". With
+        /// (versions 0 and -1) and in the helper's store; an empty root yields plain "1", "2". With
         /// bEndCodeOnly only the trailing number is returned, e.g. "3" instead of "A.B.3".
         /// </summary>
         public string NewUserNode(string vncRoot, bool bEndCodeOnly = false)
@@ -62,7 +62,7 @@ namespace AlleVia.SMAP.Document
                 vnc += i.ToString();
                 // Both stores are checked because a code may be saved to disk without a loaded
                 // row, or loaded without being saved.
-                if (DataSet.VisualNode.FindByVNCVersion(vnc, 0) == null && !VisNavHelper.NodeExists(vnc))
+                if (DataSet.VisualNode.FindByVNCVersion(vnc, 0) == null && !HasUserNode(vnc) && !VisNavHelper.NodeExists(vnc))
                 {
                     break;
                 }
@@ -93,8 +93,7 @@ namespace AlleVia.SMAP.Document
 
         public bool HasUserNode(string vnc)
         {
-            // Version -1 is the lookup used for user rows, unlike the version 0 probe in
-            // NewUserNode.
+            // Version -1 is the lookup used for user rows; NewUserNode also probes version 0.
             return DataSet.VisualNode.FindByVNCVersion(vnc, -1) != null;
         }
 
