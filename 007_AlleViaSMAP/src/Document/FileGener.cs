@@ -130,6 +130,7 @@ namespace AlleVia.SMAP.Document
             // GeneratorOverflowException.
             while (AlleVia.SMAP.Base.FileServer.GetFiles(Folder, Val + ".*", bUseFolderOn1level).Length != 0)
             {
+                if (Template.IndexOf(WildC) < 0) throw new GeneratorNoFilenameException();
                 Val = Resolve(Template, Val);
             }
             return Val;
