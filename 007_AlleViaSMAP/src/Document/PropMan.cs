@@ -854,6 +854,9 @@ namespace AlleVia.SMAP.Document
                           try
                           {
                               pd.Synchronize();
+                              // The old-ID to new-ID pair is recorded only when saving succeeded,
+                              // so only then is the old local entry deleted below.
+                              aliases.Add(ID_back.ToString(), pd.ID.ToString());
                           }
                           catch (Exception)
                           {
@@ -861,12 +864,6 @@ namespace AlleVia.SMAP.Document
                                   strname += ", ";
                               strname += pd.Name;
                               bdup = true;
-                          }
-                          finally
-                          {
-                              // The old-ID to new-ID pair is recorded even when saving failed, so
-                              // the old local entry is still deleted below.
-                              aliases.Add(ID_back.ToString(), pd.ID.ToString());
                           }
                         }
                     }
