@@ -145,8 +145,8 @@ namespace AlleVia.SMAP.Document
 						break;
 					case PROP_CLASS.PROP_PARM:
 						var o = new SmapInterval(value);
-						// Comparing with NaN using == is always false, so this check never throws.
-						if (o.LBound == double.NaN | o.UBound == double.NaN)
+						// A NaN bound means the text could not be parsed, so this check throws.
+						if (double.IsNaN(o.LBound) | double.IsNaN(o.UBound))
 							throw new InvalidCastException("cannot parse interval='" + value + "'");
 
 						SetNumVal(0, o.LBound);
