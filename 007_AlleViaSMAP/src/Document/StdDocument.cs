@@ -184,7 +184,7 @@ namespace AlleVia.SMAP.Document
 				{
 					if (FolderPath.StartsWith(item, StringComparison.OrdinalIgnoreCase))
 					{
-						newFolderPath = FolderPath.Replace(item, Settings.GeneratingFolder);
+						newFolderPath = Settings.GeneratingFolder + FolderPath.Substring(item.Length);
 						break;
 					}
 				}
