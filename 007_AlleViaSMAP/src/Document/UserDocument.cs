@@ -725,6 +725,10 @@ namespace AlleVia.SMAP.Document
                             // written as 0.
                             sValue = "-1";
                         }
+                        if (string.IsNullOrEmpty(sValue))
+                        {
+                            sValue = "-1";
+                        }
                         if (Information.IsNumeric(sValue))
                         {
                             // Numeric values go up by one, for example "3" becomes "4".
@@ -975,10 +979,10 @@ namespace AlleVia.SMAP.Document
                 foreach (System.Collections.DictionaryEntry ltA in LoL)
                 {
                     CurUD = (UserDocument)ltA.Value;
-                    // Both revision and version must be at least the current maximum, so rev 2 ver
-                    // 0 does not replace rev 1 ver 5 when it comes later.
-                    if (CurUD.Revision.ToInteger() >= MaxRev &
-                    CurUD.Version.ToInteger() >= MaxVer)
+                    // A higher revision wins; within the same revision the version must be at
+                    // least the current maximum.
+                    if (CurUD.Revision.ToInteger() > MaxRev |
+                    (CurUD.Revision.ToInteger() == MaxRev & CurUD.Version.ToInteger() >= MaxVer))
                     {
                         iL = CurUD.ID;
                         MaxRev = CurUD.Revision.ToInteger();
@@ -1167,8 +1171,8 @@ namespace AlleVia.SMAP.Document
                 foreach (System.Collections.DictionaryEntry ltA in LoL)
                 {
                     CurUD = (UserDocument)ltA.Value;
-                    if (CurUD.Revision.ToInteger() >= MaxRev &
-                        CurUD.Version.ToInteger() >= MaxVer)
+                    if (CurUD.Revision.ToInteger() > MaxRev |
+                        (CurUD.Revision.ToInteger() == MaxRev & CurUD.Version.ToInteger() >= MaxVer))
                     {
                         iL = CurUD.ID;
                         MaxRev = CurUD.Revision.ToInteger();
@@ -1237,6 +1241,11 @@ namespace AlleVia.SMAP.Document
                     v64_3_Allow = false;
                 }
                 else { v64_3_Allow = true; };
+                if (v64_3_Allow)
+                {
+                    string sParentPath = DBDoc.GetDocByFilename(FileServer.GetFileNameWithoutExtension(udThis.m_Row[12].ToString()));
+                    if (sParentPath != "#") DBDoc.GetDoc(sParentPath, udTmp);
+                }
                 if (udTmp.ID <= 0)
                 {
                     return udThis;
