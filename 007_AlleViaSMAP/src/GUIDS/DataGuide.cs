@@ -433,7 +433,7 @@ namespace AlleVia.SMAP.GUIDS
 			{
 				// The first logger given becomes the shared logger used by the event handlers and
 				// CheckAndAssign.
-				if(DataGuide.lm == null)
+				if(DataGuide.lm == null || DataGuide.lm is EmptyLogMan)
 					DataGuide.lm = lm;
 			}
 
