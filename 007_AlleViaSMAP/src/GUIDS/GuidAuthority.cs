@@ -206,9 +206,8 @@ namespace AlleVia.SMAP.GUIDS
 				{
 					tempGUID=si.pm.guidProp(i);
 					GeneralBase.CheckGuid(ref tempGUID);
-					// The array is filled from the stored value, not from the checked copy in
-					// tempGUID.
-					strCharGUID[i] = si.pm.guidProp(i);
+					// The array is filled from the checked copy in tempGUID.
+					strCharGUID[i] = tempGUID;
 					if(!AssignCharGUID(si.pm.pds.Lang, i, si.pm.nPropClass(i), si.pm.nUnitClass(i), ref strCharGUID[i]))
 						retvalue = false;
 					si.pm.setGuidProp(i, strCharGUID[i]);
