@@ -29,6 +29,7 @@ namespace AlleVia.Base
 					{
 						Hashtable map = GetFieldMap(strFile);
 						dynamic fileProps = Interaction.CreateObject("SolidEdge.FileProperties");
+						FileServer.ClearReadOnly(strFile);
 						fileProps.Open(strFile, false);
 						foreach (ManagedFileMan.UID_FIELD key in map.Keys)
 						{
@@ -118,6 +119,7 @@ namespace AlleVia.Base
 					{
 						Hashtable fieldMap = GetFieldMap(strFile);
 						dynamic fileProps = Interaction.CreateObject("SolidEdge.FileProperties");
+						FileServer.ClearReadOnly(strFile);
 						fileProps.Open(strFile, false);
 						foreach (ManagedFileMan.UID_FIELD key2 in fieldMap.Keys)
 						{
