@@ -539,7 +539,7 @@ namespace AlleVia.Base
 
                     // Fails when there are fewer attribute rows than key names. Each row's value
                     // in column 1 must also be non-empty.
-                    bool flag9 = ui.MFKAttributes.Length < array.Length;
+                    bool flag9 = ui.MFKAttributes.GetLength(0) < array.Length;
                     if (flag9)
                     {
                         result = UID_VALID.UID_MFK_INVALID;
