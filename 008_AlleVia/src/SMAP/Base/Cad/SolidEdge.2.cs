@@ -705,6 +705,7 @@ namespace AlleVia.SMAP.Base.Cad
                 }
 
                 object str = SEObjectFunctions.GetObjectName(oFeat);
+                FeatureName = Convert.ToString(str);
                 return SEObjectFunctions.GetObjectStatus(oFeat) == featureStatusOK;
                                 
             }
