@@ -260,11 +260,11 @@ namespace AlleVia.SMAP.Base.Cad
                     // rng must already hold at least 3 elements. If there is no part or
                     // sheet-metal body, or the range call fails, rng is left unchanged.
                     oBody.GetRange(ref minPoints, ref maxPoints);
-                    // Each extent is truncated to an integer before subtracting. For example, max
-                    // 0.0495 and min -0.0495 give 0 - 0 = 0. This loses all sub-unit size.
-                    rng[0] = Convert.ToInt32(maxPoints.GetValue(0)) - Convert.ToInt32(minPoints.GetValue(0));
-                    rng[1] = Convert.ToInt32(maxPoints.GetValue(1)) - Convert.ToInt32(minPoints.GetValue(1));
-                    rng[2] = Convert.ToInt32(maxPoints.GetValue(2)) - Convert.ToInt32(minPoints.GetValue(2));
+                    // Each range is the max extent minus the min extent, kept as a double so
+                    // sub-unit sizes are preserved.
+                    rng[0] = Convert.ToDouble(maxPoints.GetValue(0)) - Convert.ToDouble(minPoints.GetValue(0));
+                    rng[1] = Convert.ToDouble(maxPoints.GetValue(1)) - Convert.ToDouble(minPoints.GetValue(1));
+                    rng[2] = Convert.ToDouble(maxPoints.GetValue(2)) - Convert.ToDouble(minPoints.GetValue(2));
                 }
                 catch (System.Exception e1)
                 {
@@ -286,15 +286,14 @@ namespace AlleVia.SMAP.Base.Cad
             catch (System.Exception e1)
             {
             }
-            // The selected item's document only gates the call. The range is still read from the
-            // active document's model indexModel.
+            // The range is read from the selected item's document model indexModel.
             if (oDocument == null)
                 return;
             Body oBody = null;
-            if (oUnicad.ActiveDocument is PartDocument)
-                oBody = (Body)((PartDocument)(oUnicad.ActiveDocument)).Models.Item(indexModel).Body;
-            else if (oUnicad.ActiveDocument is SheetMetalDocument)
-                oBody = (Body)((SheetMetalDocument)oUnicad.ActiveDocument).Models.Item(indexModel).Body;
+            if (oDocument is PartDocument)
+                oBody = (Body)((PartDocument)oDocument).Models.Item(indexModel).Body;
+            else if (oDocument is SheetMetalDocument)
+                oBody = (Body)((SheetMetalDocument)oDocument).Models.Item(indexModel).Body;
             Array minPoints = Array.CreateInstance(typeof(double), 3);
             Array maxPoints = Array.CreateInstance(typeof(double), 3);
             if (oBody != null)
@@ -302,9 +301,9 @@ namespace AlleVia.SMAP.Base.Cad
                 try
                 {
                     oBody.GetRange(ref minPoints, ref maxPoints);
-                    rng[0] = Convert.ToInt32(maxPoints.GetValue(0)) - Convert.ToInt32(minPoints.GetValue(0));
-                    rng[1] = Convert.ToInt32(maxPoints.GetValue(1)) - Convert.ToInt32(minPoints.GetValue(1));
-                    rng[2] = Convert.ToInt32(maxPoints.GetValue(2)) - Convert.ToInt32(minPoints.GetValue(2));
+                    rng[0] = Convert.ToDouble(maxPoints.GetValue(0)) - Convert.ToDouble(minPoints.GetValue(0));
+                    rng[1] = Convert.ToDouble(maxPoints.GetValue(1)) - Convert.ToDouble(minPoints.GetValue(1));
+                    rng[2] = Convert.ToDouble(maxPoints.GetValue(2)) - Convert.ToDouble(minPoints.GetValue(2));
                 }
                 catch (System.Exception e1)
                 {
