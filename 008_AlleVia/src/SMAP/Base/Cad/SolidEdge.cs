@@ -786,12 +786,12 @@ namespace AlleVia.SMAP.Base.Cad
 		{
 			try
 			{
-				// An open document is read through the active document, which assumes the open
-				// path is the active one; a closed file is read from disk with download allowed.
+				// An open document is read through its own document object looked up by full
+				// name; a closed file is read from disk with download allowed.
 				// Any failure returns -1.
 				if (this.Is_Path_Open(file))
 				{
-					return Convert.ToInt16((this.oUnicad.GetProperty(this.oUnicad.ActiveDocument, Unicad.UNICAD_SPECIAL_PROPS.UNICAD_SPECIAL_PROPS_STATUS)));
+					return Convert.ToInt16((this.oUnicad.GetProperty(this.oUnicad.GetDocumentCOMObjectByFullName(file), Unicad.UNICAD_SPECIAL_PROPS.UNICAD_SPECIAL_PROPS_STATUS)));
 				}
 				return Convert.ToInt16((this.oUnicad.GetProperty(file, Unicad.UNICAD_SPECIAL_PROPS.UNICAD_SPECIAL_PROPS_STATUS, true)));
 			}
@@ -816,7 +816,7 @@ namespace AlleVia.SMAP.Base.Cad
 				// tell whether the status was written.
 				if (this.Is_Path_Open(file))
 				{
-					this.oUnicad.SetProperty(this.oUnicad.ActiveDocument, Unicad.UNICAD_SPECIAL_PROPS.UNICAD_SPECIAL_PROPS_STATUS, Convert.ToString(Value));
+					this.oUnicad.SetProperty(this.oUnicad.GetDocumentCOMObjectByFullName(file), Unicad.UNICAD_SPECIAL_PROPS.UNICAD_SPECIAL_PROPS_STATUS, Convert.ToString(Value));
 				}
 				else
 				{
