@@ -232,8 +232,8 @@ namespace AlleVia.SMAP.Base.Unicad
             }
         }
         /// <summary>
-        /// Unlike the application variant, errors here propagate, and the table stays uncleared
-        /// when an Unadvise fails.
+        /// A failed Unadvise, such as on a closed document, is skipped and the table is still
+        /// cleared.
         /// </summary>
         private void locUnhookDocumentEvents()
         {
@@ -243,7 +243,11 @@ namespace AlleVia.SMAP.Base.Unicad
 
                 while (enumerator.MoveNext())
                 {
-                    ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)enumerator.Key).Unadvise(Convert.ToInt32(enumerator.Value));
+                    try
+                    {
+                        ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)enumerator.Key).Unadvise(Convert.ToInt32(enumerator.Value));
+                    }
+                    catch (Exception) { }
                 }
                 hDocConnectionPoints.Clear();
             }
