@@ -44,7 +44,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
             try
             {
-                return ((dynamic)oRef).dynamic;
+                return ((dynamic)oRef).Object;
             }
             catch (Exception)
             {
@@ -66,11 +66,17 @@ namespace AlleVia.SMAP.Base.Unicad
             var Matrix = Array.CreateInstance(typeof(double), 16);
             try
             {
-                // The loop exits only through an exception, which is swallowed, and the current
-                // document is returned.
+                // The loop exits when no container is returned or through an exception, which is
+                // swallowed, and the current document is returned.
                 while (true)
                 {
-                    ((dynamic)oTopMostDoc).GetContainerDocumentAndMatrixOfIPADoc(oTopMostDoc, Matrix);
+                    object oContainer = oTopMostDoc;
+                    ((dynamic)oTopMostDoc).GetContainerDocumentAndMatrixOfIPADoc(ref oContainer, ref Matrix);
+                    if (oContainer == null)
+                    {
+                        break;
+                    }
+                    oTopMostDoc = oContainer;
                 }
             }
             catch (Exception)
