@@ -39,7 +39,7 @@ namespace AlleVia.SMAP.Base.Unicad
                             // non-short-circuit operators evaluate both sides.
                             if (((bOnlyVisible == o.Object.Visible) | !bOnlyVisible) & !(bIgnoreParts & (o.Object.Type == iPartObjectType)))
                             {
-                                oSEObjects.Add(o.dynamic);
+                                oSEObjects.Add(o.Object);
                             }
 
                             // Each hop counts toward the limit, so a circular chain of references
@@ -62,7 +62,7 @@ namespace AlleVia.SMAP.Base.Unicad
                         // object before checking whether it is an occurrence.
                         if (o is global::SolidEdge.Framework.Interop.Reference)
                         {
-                            o = o.dynamic;
+                            o = o.Object;
                         }
 
                         if (o is global::SolidEdge.Assembly.Interop.Occurrence)
@@ -70,11 +70,11 @@ namespace AlleVia.SMAP.Base.Unicad
                             if (((bOnlyVisible == o.Visible) | !bOnlyVisible) & !(bIgnoreParts & (o.Type == iPartObjectType)))
                             {
                                 oSEObjects.Add(o);
-                                // Only included occurrences move up to their owning document; a
-                                // skipped occurrence leaves o unchanged for the document cast
-                                // below.
-                                o = o.Parent.Parent;
                             }
+
+                            // Every occurrence moves up to its owning document, whether or
+                            // not it was included.
+                            o = o.Parent.Parent;
                         }
                     }
                     else
