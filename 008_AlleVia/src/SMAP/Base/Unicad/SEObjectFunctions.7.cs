@@ -176,7 +176,7 @@ namespace AlleVia.SMAP.Base.Unicad
             {
                 double GrossLength = 0;
 
-                oTube.BendTable(GrossLength);
+                oTube.BendTable(ref GrossLength);
 
                 return GrossLength;
             }
