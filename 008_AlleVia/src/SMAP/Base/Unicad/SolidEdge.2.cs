@@ -1025,6 +1025,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     }
                     catch
                     {
+                        return false;
                     }
                 }
 
