@@ -253,8 +253,9 @@ namespace AlleVia.SMAP.Base.Unicad
             try
             {
                 // Tries name:1, name:2 and so on until the setter accepts one; a rejected name
-                // throws and is swallowed, so the first free suffix wins. Returns the name
-                // actually set, or "" when the object is not an Occurrence.
+                // that is already in use throws and is swallowed, so the first free suffix wins.
+                // Returns the name actually set, or "" when the object is not an Occurrence or
+                // the name is rejected for another reason.
                 for (int i = 1; i <= 1000000000; i++)
                 {
                     try
@@ -269,6 +270,8 @@ namespace AlleVia.SMAP.Base.Unicad
                     }
                     catch (Exception ex)
                     {
+                        if (!locOccurrenceNameTaken(oOccObj, sNewNameWithoutSuffix + ":" + i))
+                            return "";
                     }
                 }
                 return "";
@@ -277,6 +280,16 @@ namespace AlleVia.SMAP.Base.Unicad
             {
                 return "";
             }
+        }
+        private bool locOccurrenceNameTaken(object oOccObj, string sName)
+        {
+            var oOccs = (Occurrences)((Occurrence)oOccObj).Parent;
+            for (int ii = 1, loopTo = oOccs.Count; ii <= loopTo; ii++)
+            {
+                if (string.Compare(oOccs.Item(ii).Name, sName, true) == 0)
+                    return true;
+            }
+            return false;
         }
         public int ASM_GetOccurrenceIndex(object oDoc, object oOcc)
         {
