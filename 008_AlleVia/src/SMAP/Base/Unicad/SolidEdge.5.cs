@@ -723,7 +723,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 // that path, so a new ground is always added afterwards.
                 if (bDeleteOthers)
                 {
-                    ASM_DeleteAllRelations(oOcc, true);
+                    ASM_DeleteAllRelations(oOcc, false);
                 }
                 else if (oR3DS is Relations3d oR3DS3)
                 {
@@ -734,8 +734,10 @@ namespace AlleVia.SMAP.Base.Unicad
                             SEObjectFunctions.SetRelationSupressStatus(oR3DS3.Item(i), false);
                             bHasGround = true;
                         }
-
-                        SEObjectFunctions.SetRelationSupressStatus(oR3DS3.Item(i), true);
+                        else
+                        {
+                            SEObjectFunctions.SetRelationSupressStatus(oR3DS3.Item(i), true);
+                        }
                     }
                 }
 
@@ -819,7 +821,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 {
                     if (oR3DS is Relations3d oR3DS1)
                     {
-                        if (!bLetGroundAlive || SEObjectFunctions.GetObjectType(oR3DS1.Item(i)) == 1959028688)
+                        if (!bLetGroundAlive || SEObjectFunctions.GetObjectType(oR3DS1.Item(i)) != 1959028688)
                         {
                             object oRel = oR3DS1.Item(i);
                             SEObjectFunctions.ObjectDelete(ref oRel);
