@@ -122,7 +122,14 @@ public partial class SolidEdge : IDisposable, ICAD
                                 GetFileNameWithoutFamily(((Document)oMainLinks[j]).FullName))
                             {
                                 //Add copy to list
-                                cSavePath.Add(cSavePath[n], null, j);
+                                if (j > cSavePath.Count)
+                                {
+                                    cSavePath.Add(cSavePath[n]);
+                                }
+                                else
+                                {
+                                    cSavePath.Add(cSavePath[n], null, j);
+                                }
                             }
                         }
                         catch (Exception e)
@@ -154,7 +161,7 @@ public partial class SolidEdge : IDisposable, ICAD
             oMainLinks = (LinkedDocuments)oRevDoc.get_LinkedDocuments(LinkTypeConstants.igLinkDrawings);
 
             // Drawing links are changed only when there are enough draft destinations; otherwise
-            // they keep their paths. They are not saved with SaveAllLinks here.
+            // they keep their paths. They are then saved with SaveAllLinks.
             if (oMainLinks.Count <= cSavePathDraft.Count)
             {
                 for (n = 1; n <= oMainLinks.Count; n++)
@@ -169,6 +176,8 @@ public partial class SolidEdge : IDisposable, ICAD
                     }
                 }
             }
+
+            oRevDoc.SaveAllLinks();
         }
         catch (Exception e)
         {
