@@ -51,7 +51,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 if (xSlave.GetDocumentType(xSlave.ActiveDocument) == UNICAD_OBJECT_TYPE.UOT_ASSEMBLY)
                     ASMDropAdjust = xSlave.ASM_GetDocumentOccurrencesCount(xSlave.ActiveDocument);
                 xSlave.StartCommand(CommandID);
-                while (xbSEConnected & (bCmdEvRaised == false) & (bCheckChange | (i < nWaitStep)))
+                while (xbSEConnected & (bCmdEvRaised == false) & (bCheckChange | (i < Math.Abs(nWaitStep))))
                 {
                     i++;
                     Thread.Sleep(msWaitStep);
@@ -59,8 +59,14 @@ namespace AlleVia.SMAP.Base.Unicad
                     // event and the quit flag would never be set during the wait.
                     Application.DoEvents();
                     if (bCheckChange & PLACEtoASM && xSlave.GetDocumentType(xSlave.ActiveDocument) == UNICAD_OBJECT_TYPE.UOT_ASSEMBLY)
+                    {
                         if (ASMDropAdjust == xSlave.ASM_GetDocumentOccurrencesCount(xSlave.ActiveDocument))
                             Application.DoEvents();
+                        else
+                            bCheckChange = false;
+                    }
+                    else
+                        bCheckChange = false;
                 }
                 bCatchCmdEvent = false;
             }
