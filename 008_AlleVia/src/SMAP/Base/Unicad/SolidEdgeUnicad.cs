@@ -297,8 +297,8 @@ namespace AlleVia.SMAP.Base.Unicad
               break;
             iIndex++;
           }
-          // If no style matches, iIndex ends at Count + 1 and that value is returned, not 0.
-          if (oFaceStyle != null)
+          // If no style matches, iIndex ends at Count + 1 and 0 is returned.
+          if (oFaceStyle != null && iIndex <= oFaceStyles.Count)
             iRet = iIndex;
         }
       }
