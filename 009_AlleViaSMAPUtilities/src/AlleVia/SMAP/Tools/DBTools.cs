@@ -309,8 +309,9 @@ namespace AlleVia.SMAP.Tools {
                 // reloads it. Categories added to the database afterwards are not seen by the
                 // branch and GUID lookups that use it.
                 if (((xoCatDict == null))) {
-                    xoCatDict = new Document.CatDict();
-                    xoCatDict.DB_Load();
+                    Document.CatDict oDict = new Document.CatDict();
+                    oDict.DB_Load();
+                    xoCatDict = oDict;
                 }
 
                 foreach (Document.Category oItem in xoCatDict) {
@@ -344,8 +345,9 @@ namespace AlleVia.SMAP.Tools {
 
             try {
                 if (((xoCatDict == null))) {
-                    xoCatDict = new Document.CatDict();
-                    xoCatDict.DB_Load();
+                    Document.CatDict oDict = new Document.CatDict();
+                    oDict.DB_Load();
+                    xoCatDict = oDict;
                 }
 
                 foreach (Document.Category oItem in xoCatDict) {
@@ -378,8 +380,9 @@ namespace AlleVia.SMAP.Tools {
 
             try {
                 if (((xoCatDict == null))) {
-                    xoCatDict = new Document.CatDict();
-                    xoCatDict.DB_Load();
+                    Document.CatDict oDict = new Document.CatDict();
+                    oDict.DB_Load();
+                    xoCatDict = oDict;
                 }
 
                 foreach (Document.Category oItem in xoCatDict) {
