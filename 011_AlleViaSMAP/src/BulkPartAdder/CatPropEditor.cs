@@ -759,6 +759,8 @@ namespace AlleVia.SMAP.BulkPartAdder
 				cmdNewFromInvContentCenterCat.Text = SingleLangEditReport.m_InvContentCenterSelCatStr;
 				SingleLangEditReport.m_InvContentCenterSelCatStr = "";
 			}
+			if (this.er == null)
+				return;
 			if(er.Mapping == InputMappingType.ExtendExisting)
 			{
 				if(er?.SourceFiles?.Count > 0)
@@ -901,7 +903,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			// Marks the report as a user category only when the selected user node lies on the
 			// current category's branch. NewCat is true the first time MyCat turns on, and after
 			// that it follows the node.
-			if (this.ctrCatEdit.IsUserNode(cnode) == true && this.lastCatNode.CatBranch.StartsWith(cnode.CatBranch))
+			if (this.ctrCatEdit.IsUserNode(cnode) == true && this.lastCatNode != null && this.lastCatNode.CatBranch.StartsWith(cnode.CatBranch))
 			{
 				if (this.er.MyCat == false)
 					this.er.NewCat = true;
