@@ -108,10 +108,10 @@ public class EditPartGrid : C1FlexGrid, I_SingleLangConsumer
 	{
 		//set filename from sourcepath if empty
 		// and remove invalid chars
-		for (int r = (Report.Mapping == InputMappingType.WorkSheet) ? 2 : 1;
+		for (int r = (Report.Mapping > InputMappingType.None) ? 2 : 1;
 			r <= Rows.Count - 1; r++)
 		{
-            // Rows start at 2 under WorkSheet mapping, so row 1 keeps its contents there.
+            // Rows start at 2 under every mapping, where row 1 is the mapping row, so row 1 keeps its contents there.
             String strTmp = this[r, "strFileName"].ToString();
 			if (String.IsNullOrEmpty(strTmp))
 				if (FileServer.IsValidPath(this[r, "strSourceFilePath"].ToString()))
