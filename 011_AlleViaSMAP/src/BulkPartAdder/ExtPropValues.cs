@@ -376,9 +376,9 @@ namespace AlleVia.SMAP.BulkPartAdder
 
         private void LoadVals(int idProp)
         {
-            // The view is created once and reused, so column visibility and the column 3 caption
-            // are set only on the first load.
-            if (vals is null)
+            // The view is created once per value table and reused, so column visibility and the
+            // column 3 caption are set only on the first load for that table.
+            if (vals is null || vals.Table != Report.ext.ExtPropVal)
             {
                 vals = new DataView(Report.ext.ExtPropVal);
                 fxgValues.DataSource = vals;
