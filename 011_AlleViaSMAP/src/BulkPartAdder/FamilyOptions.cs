@@ -285,13 +285,25 @@ namespace AlleVia.SMAP.BulkPartAdder
 					}
 					CADMan.DisplayAlerts = false;
 					// now open the family of parts file,get its family info and close it...
-					CADMan.g_DocOpen(txtMaster.Text, false);
-					fi = CADMan.DocFamilyInfo(txtMaster.Text);
-					CADMan.DocumentClose(txtMaster.Text, false);
-					CADMan.DisplayAlerts = true;
-					if (bCADStarted)
+					try
 					{
-						CADMan.Quit();
+						CADMan.g_DocOpen(txtMaster.Text, false);
+						try
+						{
+							fi = CADMan.DocFamilyInfo(txtMaster.Text);
+						}
+						finally
+						{
+							CADMan.DocumentClose(txtMaster.Text, false);
+						}
+					}
+					finally
+					{
+						CADMan.DisplayAlerts = true;
+						if (bCADStarted)
+						{
+							CADMan.Quit();
+						}
 					}
 
 					// now we have all the families of parts info...
