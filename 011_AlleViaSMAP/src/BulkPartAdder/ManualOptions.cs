@@ -79,6 +79,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                     colFiles.Add(aDataRow.strSourceFilePath);
                 }
             }
+            RefreshList();
         }
 
         public bool UpdateReport(bool onPrev)
