@@ -1785,16 +1785,24 @@ namespace AlleVia.SMAP.BulkPartAdder
 
 					// allowDelete follows makeCopy, so a failed write deletes only a copy this
 					// method made and never the source file when editing in place.
-					if (WriteVar(vd.idVar, lfp, lm, allowDelete:makeCopy))
+					try
 					{
-						FileServer.UploadAfterEdit(dfp, true, true);
-						lm.Log("  >> " + FileServer.GetDisplayPath(dfp));
-						if (!TargetFiles.Contains(dfp))
+						if (WriteVar(vd.idVar, lfp, lm, allowDelete:makeCopy))
 						{
-							TargetFiles.Add(dfp, dfp);
+							FileServer.UploadAfterEdit(dfp, true, true);
+							lm.Log("  >> " + FileServer.GetDisplayPath(dfp));
+							if (!TargetFiles.Contains(dfp))
+							{
+								TargetFiles.Add(dfp, dfp);
+							}
+						} else
+						{
+							r = false;
 						}
-					} else
+					}
+					catch (Exception ex)
 					{
+						lm.Log(ex, LogMan.LOG_MODE.MSG);
 						r = false;
 					}
 
