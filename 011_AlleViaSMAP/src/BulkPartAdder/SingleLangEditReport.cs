@@ -104,9 +104,9 @@ namespace AlleVia.SMAP.BulkPartAdder
 					mi.VarsChanged += new MultiInfo.VarsChangedEventHandler(OnVarsChanged);
 				}
 
-				// Rebind runs even when the new value is null, and Rebind dereferences mi in
-				// OnHeaderChanged, so assigning null needs mi set first or Rebind skipped.
-				Rebind();
+				// Rebind dereferences mi in OnHeaderChanged, so it is skipped when the new value
+				// is null.
+				if (mi != null) Rebind();
 			}
             
 		}
@@ -629,6 +629,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 		//to SingleLangEdit
 		public void Rebind()
 		{
+			if (Categories == null) Categories = new CatDict();
 			//load categories?
 			if (Categories.LoadedLang != Lang)
 			{
@@ -686,7 +687,7 @@ namespace AlleVia.SMAP.BulkPartAdder
 			if (Extending)
 			{
 				ext.Header.Clear();
-				ext.Header.AddHeaderRow(mi.rowHeader.guidCat, mi.rowHeader.partVersion, mi.LangDef.FindByidLang((int) Lang).extCommonPattern, mi.rowHeader.extGenFilenames);
+				ext.Header.AddHeaderRow(mi.rowHeader.guidCat, mi.rowHeader.partVersion, LangRow != null ? LangRow.extCommonPattern : "", mi.rowHeader.extGenFilenames);
 			}
 
 			if (bRaise) if (HeaderChanged != null) HeaderChanged(); //custom
