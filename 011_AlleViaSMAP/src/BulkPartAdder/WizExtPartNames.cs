@@ -102,7 +102,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                 }
                 catch (Exception e)
                 {
-
+                    throw;
                 }
                 SingleStream Source = null;
                 switch (current.nStreamType)
