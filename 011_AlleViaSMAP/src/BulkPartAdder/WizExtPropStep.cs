@@ -217,8 +217,9 @@ namespace AlleVia.SMAP.BulkPartAdder
             {
                 // deleting old properties
                 MultiInfoSet.PropDefRow propDefRow = Report.DataSource.PropDef.FindByidProp(row._idProp);
+                MultiInfoSet.PropNamesRow namesRow = propDefRow == null ? null : Report.DataSource.PropNames.FindByidPropidLang(propDefRow.idProp, (int)Report.Lang);
                 if (propDefRow == null ||
-                    Report.DataSource.PropNames.FindByidPropidLang(propDefRow.idProp, (int)Report.Lang).strName != row.strName)
+                    (namesRow == null ? String.Empty : namesRow.strName) != row.strName)
                     row.Delete();
             }
 
