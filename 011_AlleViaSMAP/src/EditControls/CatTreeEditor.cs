@@ -120,6 +120,7 @@ namespace AlleVia.SMAP.EditControls
                 base.Refresh();
                 // When a child was created the deepest new node is selected, so the rename starts
                 // on it.
+                this.bNodeSelected = true;
                 if (node3 != null)
                 {
                     base.SelectedNode = node3;
@@ -264,10 +265,10 @@ namespace AlleVia.SMAP.EditControls
             catch
             {
             }
-            base.SelectedNode = nodeAt;
             // Remembers whether the click hit a node so a later selection change can clear the
             // selection after a click on empty space.
             this.bNodeSelected = nodeAt != null;
+            base.SelectedNode = nodeAt;
         }
 
         protected override void OnSelectedNodeChanged(EventArgs e)
@@ -360,6 +361,7 @@ namespace AlleVia.SMAP.EditControls
         /// </summary>
         public override CatNode SelectNode(string strCatPath, bool bAddIfMissing = false)
         {
+            this.bNodeSelected = true;
             CatNode node1 = (CatNode)base.SelectNode(strCatPath, bAddIfMissing);
             if (node1 != null)
             {
