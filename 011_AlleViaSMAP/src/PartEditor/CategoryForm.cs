@@ -42,6 +42,7 @@ namespace AlleVia.SMAP.PartEditor
 			  this.tvwCat.MouseUp += this.tvwCat_MouseUp;
 			  this.tvwCat.SelectedBranchVerChanged += this.tvwCat_SelectedNodeChanged;
 			  this.cmbNorm.SelectedIndexChanged += this.cmbNorm_SelectedIndexChanged;
+			  this.txtSpecification.TextChanged += this.txtSpecification_TextChanged;
 
 			  if(!this.DesignMode)
 			  {
