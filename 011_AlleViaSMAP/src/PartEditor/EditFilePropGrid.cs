@@ -87,6 +87,7 @@ namespace AlleVia.SMAP.PartEditor
             }
 
             er.data.FileProps.DefaultView.Sort = "_nSort";
+            nMaxSort = -1;
 
             SetGrid();
         }
