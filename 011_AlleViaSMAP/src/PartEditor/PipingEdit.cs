@@ -525,9 +525,21 @@ namespace AlleVia.SMAP.PartEditor
 						strNodeText = Mesa.Base.StdCodeHelper.GetNodeText(parts[0] + '.' + parts[1] , true);
 					if(parts.Length == 5)
 					{
-						this.cmbPT1.SelectedItem = Mesa.Base.StdCodeHelper.GetNodeText("T" + '.' + parts[2], false);
-						this.cmbPT2.SelectedItem = Mesa.Base.StdCodeHelper.GetNodeText("U" + '.' + parts[3], false);
-						this.cmbPT3.SelectedItem = Mesa.Base.StdCodeHelper.GetNodeText("V" + '.' + parts[4], false);
+						bool bPrevCodeChange = this.bCodeChange;
+						this.bCodeChange = true;
+						try
+						{
+							this.cmbPT1.SelectedIndex = -1;
+							this.cmbPT2.SelectedIndex = -1;
+							this.cmbPT3.SelectedIndex = -1;
+							this.cmbPT1.SelectedItem = Mesa.Base.StdCodeHelper.GetNodeText("T" + '.' + parts[2], false);
+							this.cmbPT2.SelectedItem = Mesa.Base.StdCodeHelper.GetNodeText("U" + '.' + parts[3], false);
+							this.cmbPT3.SelectedItem = Mesa.Base.StdCodeHelper.GetNodeText("V" + '.' + parts[4], false);
+						}
+						finally
+						{
+							this.bCodeChange = bPrevCodeChange;
+						}
 					}
 					this.ValvesVisible = true;
 				}
@@ -798,6 +810,8 @@ namespace AlleVia.SMAP.PartEditor
 
     private void cmbPTX_SelectedIndexChanged(object sender, System.EventArgs e)
     {
+      if (bCodeChange)
+				return;
       UpdatePTs();
     }
 
