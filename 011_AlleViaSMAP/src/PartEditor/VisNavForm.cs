@@ -644,22 +644,27 @@ namespace AlleVia.SMAP.PartEditor
 		private void btnOK_Click(System.Object sender, System.EventArgs e)
 		{
 			SingleStream ss = (SingleStream)er.ss;
-			// The end code is only checked when the full code differs from the stored one, so
-			// confirming an unchanged category never prompts.
-			if (ss.SH.strVisNavCat != VNC)
+			if (ss != null)
 			{
-				if (!CheckEnd(txtVisNavCatEnd.Text))
+				string strNewVNC = ss.SH.strVisNavCat;
+				// The end code is only checked when the full code differs from the stored one, so
+				// confirming an unchanged category never prompts.
+				if (strNewVNC != VNC)
 				{
+					if (!CheckEnd(txtVisNavCatEnd.Text))
+					{
+						return;
+					}
+					strNewVNC = VNC;
+				}
+
+				// Change bitmap in catalog
+				if (!VisNavHelper.ChangeImage(this.txtEndImage.Text, strNewVNC, false))
+				{
+					// If the image change fails, the dialog stays open and no user nodes are saved.
 					return;
 				}
-				ss.SH.strVisNavCat = VNC;
-			}
-
-			// Change bitmap in catalog
-			if (!VisNavHelper.ChangeImage(this.txtEndImage.Text, ss.SH.strVisNavCat, false))
-			{
-				// If the image change fails, the dialog stays open and no user nodes are saved.
-				return;
+				ss.SH.strVisNavCat = strNewVNC;
 			}
 
 			// Save user nodes
@@ -701,7 +706,7 @@ namespace AlleVia.SMAP.PartEditor
 		{
 			// Returning to the part's own parent restores its stored end code; any other parent
 			// gets a freshly generated user end code.
-			if (VisNavHelper.GetNodeParent(((SingleStream)(er.ss)).SH.strVisNavCat) == txtVisNavCatParent.Text)
+			if (er.ss != null && VisNavHelper.GetNodeParent(((SingleStream)(er.ss)).SH.strVisNavCat) == txtVisNavCatParent.Text)
 			{
 				txtVisNavCatEnd.Text = VisNavHelper.GetNodeEnd(((SingleStream)(er.ss)).SH.strVisNavCat);
 			}
