@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using System.Collections;
 using System.Collections.Generic;
 using System.Data;
+using System.Text.RegularExpressions;
 
 using AlleVia.Base;
 using AlleVia.Common;
@@ -1910,7 +1911,8 @@ namespace AlleVia.SMAP.PFCOM
         public object[,] SelectFromAppDB(string SQL)
         {
             string t = SQL.ToLower();
-            if (!t.StartsWith("select") || t.Contains(" update ") || t.Contains(" insert ") || t.Contains(" create ") || t.Contains(" delete "))
+            if (!t.StartsWith("select") ||
+                Regex.IsMatch(t, @"\b(update|insert|create|delete|drop|alter|exec|execute|truncate|merge|grant|revoke|deny|shutdown)\b"))
                 return null;
 
             if (t.Contains("alanguage") || t.Contains("catdefault") || t.Contains("categories") || t.Contains("cats_prop") || t.Contains("documents") || t.Contains("int_vals") ||
