@@ -162,10 +162,9 @@ namespace SEholeTxt
                     {
                         dbfile = args[i];
                     }
-                    // Any argument containing a backslash is taken as the folder. The .sldedb/.mdb
-                    // exclusions are joined with OR, so only an argument containing both
-                    // extensions is kept out.
-                    if (((args[i].EndsWith("\\")) || (args[i].Contains("\\"))) && (!args[i].Contains(".sldedb")) || ((args[i].EndsWith("\\")) || (args[i].Contains("\\"))) && (!args[i].Contains(".mdb")))
+                    // Any argument containing a backslash is taken as the folder. An argument
+                    // naming a .sldedb or .mdb file is kept out.
+                    if (((args[i].EndsWith("\\")) || (args[i].Contains("\\"))) && (!args[i].Contains(".sldedb")) && ((args[i].EndsWith("\\")) || (args[i].Contains("\\"))) && (!args[i].Contains(".mdb")))
                     {
                         xlox_copy_path = args[i];
                     }
@@ -350,7 +349,7 @@ namespace SEholeTxt
                             pipes.m_ext_thd = Convert.ToDouble(dataReader["THD_LENGTH"].ToString(), CultureInfo.InvariantCulture);
                             pipes.m_inside_dia = Convert.ToDouble(dataReader["TAP_DRILL"].ToString(), CultureInfo.InvariantCulture);
                             pipes.m_int_thrds = Convert.ToDouble(dataReader["THD_DEPTH"].ToString(), CultureInfo.InvariantCulture);
-                            pipes.m_thd_hgt = Convert.ToDouble(Math.Round(thrd_height, 5).ToString(), CultureInfo.InvariantCulture);
+                            pipes.m_thd_hgt = Convert.ToDouble(Math.Round(thrd_height, 5).ToString(CultureInfo.InvariantCulture), CultureInfo.InvariantCulture);
                             // The label is the size followed by the family, for example "1/8 NPT".
                             // The internal and external labels are the same.
                             pipes.m_thrd_external = dataReader["SIZE"].ToString() + " " + thrd_family;
@@ -437,7 +436,7 @@ namespace SEholeTxt
                             pipes.m_ext_thd = Convert.ToDouble(dataReader["THD_LENGTH"].ToString(), CultureInfo.InvariantCulture);
                             pipes.m_inside_dia = Convert.ToDouble(dataReader["TAP_DRILL"].ToString(), CultureInfo.InvariantCulture);
                             pipes.m_int_thrds = Convert.ToDouble(dataReader["THD_DEPTH"].ToString(), CultureInfo.InvariantCulture);
-                            pipes.m_thd_hgt = Convert.ToDouble(Math.Round(thrd_height, 5).ToString(), CultureInfo.InvariantCulture);
+                            pipes.m_thd_hgt = Convert.ToDouble(Math.Round(thrd_height, 5).ToString(CultureInfo.InvariantCulture), CultureInfo.InvariantCulture);
                             pipes.m_thrd_external = dataReader["SIZE"].ToString() + " " + thrd_family;
                             pipes.m_thrd_internal = pipes.m_thrd_external;
 
@@ -905,12 +904,12 @@ namespace SEholeTxt
             {
                 GridRow gridData = new GridRow();
                 gridData.m_size = dataReader["SIZE"].ToString();
-                gridData.m_nominal_dia = Convert.ToDouble(dataReader["THD_DIA"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_advance = Convert.ToDouble(dataReader["ADVANCE"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_internal_minori_diam = Convert.ToDouble(dataReader["THD_MINORI"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_external_minor_diameter = Convert.ToDouble(dataReader["THD_MINOR"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_tapDrill = Convert.ToDouble(dataReader["TAP_DRILL"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_tpu = Convert.ToDouble(dataReader["TPU"].ToString(), CultureInfo.InvariantCulture);
+                gridData.m_nominal_dia = Convert.ToDouble(dataReader["THD_DIA"], CultureInfo.InvariantCulture);
+                gridData.m_advance = Convert.ToDouble(dataReader["ADVANCE"], CultureInfo.InvariantCulture);
+                gridData.m_internal_minori_diam = Convert.ToDouble(dataReader["THD_MINORI"], CultureInfo.InvariantCulture);
+                gridData.m_external_minor_diameter = Convert.ToDouble(dataReader["THD_MINOR"], CultureInfo.InvariantCulture);
+                gridData.m_tapDrill = Convert.ToDouble(dataReader["TAP_DRILL"], CultureInfo.InvariantCulture);
+                gridData.m_tpu = Convert.ToDouble(dataReader["TPU"], CultureInfo.InvariantCulture);
                 gridData.m_key = Convert.ToInt16(dataReader["KEY"].ToString(), CultureInfo.InvariantCulture);
                 gridData.m_thd_desc = dataReader["THD_DESC"].ToString();
                 gridData.m_threadtypes = dataReader["FULL_SIZE"].ToString();
