@@ -128,7 +128,7 @@ namespace AlleVia.StdParts.QuickDBLoader
         /// Reverses the stripping above for one id_norm at a time, prefixing the root from paths.
         /// Running it on rows that already hold the full path would add the root a second time.
         /// </summary>
-        public const string STD_PARTS_DB_UPDATE_DOC_SRCFILEPATH = "\r\nUPDATE documents \r\nSET sourcefilepath = (select path from paths) + d.sourcefilepath \r\nfrom documents d join categories c on(d.id_cat = c.id_cat) \r\nwhere c.id_norm = {0}\r\n";
+        public const string STD_PARTS_DB_UPDATE_DOC_SRCFILEPATH = "\r\nUPDATE documents \r\nSET sourcefilepath = (select path from paths) + d.sourcefilepath \r\nfrom documents d join categories c on(d.id_cat = c.id_cat) \r\nwhere c.id_norm = {0} and d.sourcefilepath not in ('#')\r\n";
 
         // END BZ# 6429009
 
