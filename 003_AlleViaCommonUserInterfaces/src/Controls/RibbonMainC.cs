@@ -116,9 +116,8 @@ namespace AlleVia.Common.UserInterfaces.Controls
         protected override void ScaleControl(SizeF factor, BoundsSpecified specified)
         {
             base.ScaleControl(factor, specified);
-            // Only a scale-up wider than the current factor is multiplied in. Smaller or repeated
-            // factors are ignored, so scaling 1.25 and then 1.0 leaves the factor at 1.25.
-            if (CurrentScaleFactor.Width < factor.Width)
+            // Each relative factor other than 1 is multiplied in, a scale-down as well.
+            if (factor.Width != 1f || factor.Height != 1f)
             {
                 CurrentScaleFactor = new SizeF(CurrentScaleFactor.Width * factor.Width, CurrentScaleFactor.Height * factor.Height);
             }
