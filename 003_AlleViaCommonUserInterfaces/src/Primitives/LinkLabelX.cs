@@ -72,6 +72,7 @@ namespace AlleVia.Common.UserInterfaces.Primitives
             // This runs after the gap is measured, so the label starts in the window text colour
             // whatever the designer set.
             base.ForeColor = SystemColors.WindowText;
+            if (!base.Enabled) base.ForeColor = SystemColors.GrayText;
         }
 
         protected override void OnEnabledChanged(EventArgs e)
