@@ -133,6 +133,49 @@ public class CadJobsTests : IDisposable
     }
 
     [Fact]
+    public void StreamTextWithXmlDeclarationKeepsItsCoordinateSystems()
+    {
+        var stream = new CSStream();
+        var cs = new CS("Pipe_1") { Type = "PIPE" };
+        cs.Position.X = 10;
+        stream.CSystems.Add(cs, cs.FullName);
+        string text = "<?xml version=\"1.0\" encoding=\"utf-8\"?>" + stream.XMLSerialization().OuterXml;
+
+        CSStream back = new CSStream().XMLDeserialization(ref text);
+        Assert.Equal(10, ((CS)back.CSystems["Pipe_1"]).Position.X);
+    }
+
+    [Fact]
+    public void NewCoordinateSystemReportsTheGivenCoordinates()
+    {
+        CADMaster master = PDMCad.CADMaster;
+        Assert.True(master.CreateCADApplication());
+        CADDocumentBase doc = master.OpenTopLevelDocument(NewFile("plate.par"));
+        CADCoordinateSystem cs = doc.CoordinateSystems.CreateNew("Pipe", 10, 20, 30, 0, 0, 90);
+
+        double x = 0, y = 0, z = 0, rx = 0, ry = 0, rz = 0;
+        Assert.True(cs.GetCoordinates(ref x, ref y, ref z, ref rx, ref ry, ref rz));
+        Assert.Equal(new[] { 10d, 20, 30, 0, 0, 90 }, new[] { x, y, z, rx, ry, rz });
+        Assert.True(doc.LoadCSStream());
+        Assert.Equal(30, doc.CSStream.CSystems.Cast<CS>().Single().Position.Z);
+    }
+
+    [Fact]
+    public void CharacteristicDeletedByIndexInTheLocalLanguage()
+    {
+        CADMaster master = PDMCad.CADMaster;
+        Assert.True(master.CreateCADApplication());
+        CADDocumentBase doc = master.OpenTopLevelDocument(NewFile("nut.par"));
+        Language other = LocalLRS.Lang == Language.German ? Language.English : Language.German;
+        Assert.True(doc.VirtualCharacteristics.PutCharacteristic("d", "8", Language.Default));
+        Assert.True(doc.VirtualCharacteristics.PutCharacteristic("d", "8", other));
+
+        doc.VirtualCharacteristics.DeleteCharacteristic(0, Language.Default);
+        Assert.Empty(doc.VirtualCharacteristics.GetCharacteristics(Language.Default));
+        Assert.Single(doc.VirtualCharacteristics.GetCharacteristics(other));
+    }
+
+    [Fact]
     public void BackEndNotInTheBuildFailsTheWayTheCodeReports()
     {
         BaseSettings.CADType = (int)CAD_TYPE.UCCT_SOLIDWORKS;
