@@ -391,7 +391,11 @@ namespace AlleVia.SMAP.Controls
 				}
 
 				DataTable tt = null;
-				m_db.CreateDB(Server, dlg.txtDBName.Text, ref errs, cbLocal.Checked);
+				if (!m_db.CreateDB(Server, dlg.txtDBName.Text, ref errs, cbLocal.Checked))
+				{
+					SetErrGrid(Defaultdbcreatorerr.cannotcreatesmapdb);
+					return false;
+				}
 				if (m_db.GetDBList(Server, ref tt, true, "", "", cbLocal.Checked) == Defaultdbcreatorerr.noerror)
 				{
 					// The stored name carries the prefix while txtDB shows the bare one, e.g.
