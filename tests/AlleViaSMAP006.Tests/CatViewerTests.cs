@@ -67,5 +67,33 @@ namespace AlleVia.SMAP.Controls.Tests
 			}
 			File.Delete(FileServer.BuildPath(FileServer.GetTempDirectory(), file));
 		}
+
+		/// <summary>A selection made while the viewer is hidden is applied, and announced, when it is shown.</summary>
+		[Fact]
+		public void AppliesASelectionMadeWhileHiddenWhenShown()
+		{
+			using (var c = new Catalogue())
+			using (var form = new Form())
+			{
+				Category screws = c.Part(@"Fasteners\Screws", "Screw M8");
+				var cats = new CatDict();
+				cats.DB_Load();
+				var report = new CatDictReport();
+				var viewer = new CatViewer { Dock = DockStyle.Fill };
+				form.Controls.Add(viewer);
+				form.Show();
+				viewer.Datasource_NEW = report;
+				report.DataSource = cats;
+				int changes = 0;
+				viewer.SelectedIDChanged += (s, e) => changes++;
+
+				viewer.Visible = false;
+				viewer.SelectedID = screws.ID;
+				Assert.Equal(0, changes);
+				viewer.Visible = true;
+				Assert.Equal(screws.ID, viewer.SelectedID);
+				Assert.Equal(1, changes);
+			}
+		}
 	}
 }

@@ -41,5 +41,29 @@ namespace AlleVia.SMAP.Controls.Tests
 				Assert.Equal(new[] { 1, 1 }, new[] { editedRow, editedCol });
 			}
 		}
+
+		/// <summary>Clearing a value leaves the cell empty and raises AfterEdit.</summary>
+		[Fact]
+		public void ClearsAValue()
+		{
+			using (var form = new Form())
+			{
+				var grid = new EditPropertyGrid { Dock = DockStyle.Fill, ValueColumn = "Value" };
+				grid.Cols.Count = 2;
+				grid.Cols[1].Name = "Value";
+				grid.Rows.Count = 2;
+				grid[1, 1] = 12.5;
+				grid.NeedPropInfo += (s, e) => { e.PropertyKey.UnitClass = UNIT_CLASS.uccDistance; e.PropertyKey.Unit = UNIT.MM; };
+				form.Controls.Add(grid);
+				form.Show();
+				grid.Select(1, 1);
+				bool edited = false;
+				grid.AfterEdit += (s, e) => edited = true;
+				grid.Editor.Text = "";
+				grid.FinishEditing();
+				Assert.True(edited);
+				Assert.Equal("", System.Convert.ToString(grid[1, 1]));
+			}
+		}
 	}
 }
