@@ -46,11 +46,12 @@ namespace AlleVia.SMAP.UI
             Color TextColor = new Color();
             GetTextFromMessage(Message, ref MessageText, ref Style, ref TextColor);
 
+            int TextStart = Strings.Len(((ctrlMsgControl)Form).rtbMessageMainText.Text);
             ((ctrlMsgControl)Form).rtbMessageMainText.SelectedText = MessageText;
             // Failures while styling the appended text are swallowed. The text stays appended,
             // just without its style and color.
             try {
-                ((ctrlMsgControl)Form).rtbMessageMainText.Select(Strings.Len(((ctrlMsgControl)Form).rtbMessageMainText.Text) - Strings.Len(MessageText) + 1, Strings.Len(MessageText));
+                ((ctrlMsgControl)Form).rtbMessageMainText.Select(TextStart, Strings.Len(((ctrlMsgControl)Form).rtbMessageMainText.Text) - TextStart);
                 ((ctrlMsgControl)Form).rtbMessageMainText.SelectionFont = new Font(((ctrlMsgControl)Form).rtbMessageMainText.Font, Style);
                 ((ctrlMsgControl)Form).rtbMessageMainText.SelectionColor = TextColor;
                 ((ctrlMsgControl)Form).rtbMessageMainText.Select(((ctrlMsgControl)Form).rtbMessageMainText.Text.Length, 0);
