@@ -1,4 +1,7 @@
+using System.Drawing;
 using System.IO;
+using System.Linq;
+using System.Windows.Forms;
 using AlleVia.SMAP.UI;
 using Xunit;
 
@@ -18,6 +21,22 @@ namespace AlleVia.SMAP.Controls.Tests
 				msg.CloseAllLogFiles();
 			}
 			Assert.Contains("Part saved  [Editor]", File.ReadAllText(log + ".log"));
+		}
+
+		/// <summary>A message on the fixed board takes its colour from its first character on, not the previous message's.</summary>
+		[Fact]
+		public void FixedBoardColoursTheWholeMessage()
+		{
+			using (var msg = new MsgClass(MSGBOARD_CLASSTYPE.FIXED_MSGBOARD))
+			{
+				msg.ShowMessage("Part saved", MSGBOARD_TEXTFORMAT.MSGBRD_TEXT_MAIN, "Editor");
+				msg.ShowMessage("File missing", MSGBOARD_TEXTFORMAT.MSGBRD_TEXT_ERROR, "Editor");
+				var rtb = (RichTextBox)Application.OpenForms.OfType<frmMsgFixed>().Last().Controls[0];
+				Color ColourAt(int i) { rtb.Select(i, 1); return rtb.SelectionColor; }
+				int start = rtb.Text.IndexOf('\n') + 1;
+				Assert.NotEqual(ColourAt(0).ToArgb(), ColourAt(start + 5).ToArgb());
+				Assert.Equal(ColourAt(start + 5).ToArgb(), ColourAt(start).ToArgb());
+			}
 		}
 	}
 }
