@@ -431,23 +431,23 @@ namespace SEholeTxt
                         // decimal mark.
                         if (tapered_pipe.m_straight_pipe == 1)
                         {
-                            tapered_pipe.m_nominal_dia = Convert.ToDouble(dataReader["THD_DIA"].ToString(), CultureInfo.InvariantCulture);
-                            tapered_pipe.m_internal_minori_diam = Convert.ToDouble(dataReader["THD_MINORI"].ToString(), CultureInfo.InvariantCulture);
-                            tapered_pipe.m_external_minor_diameter = Convert.ToDouble(dataReader["THD_MINOR"].ToString(), CultureInfo.InvariantCulture);
+                            tapered_pipe.m_nominal_dia = Convert.ToDouble(dataReader["THD_DIA"], CultureInfo.InvariantCulture);
+                            tapered_pipe.m_internal_minori_diam = Convert.ToDouble(dataReader["THD_MINORI"], CultureInfo.InvariantCulture);
+                            tapered_pipe.m_external_minor_diameter = Convert.ToDouble(dataReader["THD_MINOR"], CultureInfo.InvariantCulture);
                             tapered_pipe.m_thread_types = dataReader["THD_DESC"].ToString();
                             arrayList.Add(tapered_pipe);
                         }
                         else if (tapered_pipe.m_tapered_pipe == 1)
                         {
-                            tapered_pipe.m_out_pipe_dia = Convert.ToDouble(dataReader["DIAMETER"].ToString(), CultureInfo.InvariantCulture);
+                            tapered_pipe.m_out_pipe_dia = Convert.ToDouble(dataReader["DIAMETER"], CultureInfo.InvariantCulture);
                             tapered_pipe.m_nominal_dia = tapered_pipe.m_out_pipe_dia;
                             double thd_pitch_dia = Convert.ToDouble(dataReader["PITCH_DIA"], CultureInfo.InvariantCulture);
                             // Thread height is outside diameter minus pitch diameter, e.g. 0.405 -
                             // 0.3736 = 0.0314, rounded to 5 places.
                             ex_thd_hgt = tapered_pipe.m_nominal_dia - thd_pitch_dia;
-                            tapered_pipe.m_ext_thd = Convert.ToDouble(dataReader["THD_LENGTH"].ToString(), CultureInfo.InvariantCulture);
-                            tapered_pipe.m_inside_dia = Convert.ToDouble(dataReader["TAP_DRILL"].ToString(), CultureInfo.InvariantCulture);
-                            tapered_pipe.m_int_thrds = Convert.ToDouble(dataReader["THD_DEPTH"].ToString(), CultureInfo.InvariantCulture);
+                            tapered_pipe.m_ext_thd = Convert.ToDouble(dataReader["THD_LENGTH"], CultureInfo.InvariantCulture);
+                            tapered_pipe.m_inside_dia = Convert.ToDouble(dataReader["TAP_DRILL"], CultureInfo.InvariantCulture);
+                            tapered_pipe.m_int_thrds = Convert.ToDouble(dataReader["THD_DEPTH"], CultureInfo.InvariantCulture);
                             tapered_pipe.m_thd_hgt = Math.Round(ex_thd_hgt, 5);
                             // The label is the size followed by the series, e.g. "1/8 NPT"; the
                             // same text is used for the internal thread.
@@ -966,12 +966,12 @@ namespace SEholeTxt
             {
                 GridRow gridData = new GridRow();
                 gridData.m_size = dataReader["SIZE"].ToString();
-                gridData.m_nominal_dia = Convert.ToDouble(dataReader["THD_DIA"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_advance = Convert.ToDouble(dataReader["ADVANCE"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_internal_minori_diam = Convert.ToDouble(dataReader["THD_MINORI"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_external_minor_diameter = Convert.ToDouble(dataReader["THD_MINOR"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_tapDrill = Convert.ToDouble(dataReader["TAP_DRILL"].ToString(), CultureInfo.InvariantCulture);
-                gridData.m_tpu = Convert.ToDouble(dataReader["TPU"].ToString(), CultureInfo.InvariantCulture);
+                gridData.m_nominal_dia = Convert.ToDouble(dataReader["THD_DIA"], CultureInfo.InvariantCulture);
+                gridData.m_advance = Convert.ToDouble(dataReader["ADVANCE"], CultureInfo.InvariantCulture);
+                gridData.m_internal_minori_diam = Convert.ToDouble(dataReader["THD_MINORI"], CultureInfo.InvariantCulture);
+                gridData.m_external_minor_diameter = Convert.ToDouble(dataReader["THD_MINOR"], CultureInfo.InvariantCulture);
+                gridData.m_tapDrill = Convert.ToDouble(dataReader["TAP_DRILL"], CultureInfo.InvariantCulture);
+                gridData.m_tpu = Convert.ToDouble(dataReader["TPU"], CultureInfo.InvariantCulture);
                 gridData.m_key = Convert.ToInt16(dataReader["KEY"].ToString(), CultureInfo.InvariantCulture);
                 gridData.m_thd_desc = dataReader["THD_DESC"].ToString();
 
