@@ -115,6 +115,28 @@ public class SEholeTxtTests
             Rows(Path.Combine(dir, "out", "holes_ANSI_Metric.xlsx"), "Threaded"));
     }
 
+    [Fact]
+    public void MeasuresStoredAsNumbersComeOutRightUnderACommaCulture()
+    {
+        string dir = NewDir(), db = MakeDb(dir), outDir = dir.Replace('/', '\\') + "\\out\\";
+        // The same DIN measures stored as numbers instead of texts.
+        using (var c = new SqliteConnection("Data Source=" + db))
+        {
+            c.Open();
+            string sql = "UPDATE DIN_DATA_THRD SET THD_DIA = CAST(THD_DIA AS REAL), ADVANCE = CAST(ADVANCE AS REAL), THD_MINORI = CAST(THD_MINORI AS REAL)," +
+                " THD_MINOR = CAST(THD_MINOR AS REAL), TAP_DRILL = CAST(TAP_DRILL AS REAL), TPU = CAST(TPU AS REAL);" +
+                "UPDATE DIN_DATA_HW_PIPETAPDRILLS SET DIAMETER = CAST(DIAMETER AS REAL), PITCH_DIA = CAST(PITCH_DIA AS REAL)," +
+                " THD_LENGTH = CAST(THD_LENGTH AS REAL), TAP_DRILL = CAST(TAP_DRILL AS REAL), THD_DEPTH = CAST(THD_DEPTH AS REAL);";
+            using (var cmd = new SqliteCommand(sql, c))
+                cmd.ExecuteNonQuery();
+        }
+        Assert.Contains("successfully created", Run("de_DE.UTF-8", db, outDir, "DIN"));
+        Assert.Equal(new[] {
+            "A:1 B:Standard Thread C:M D:M10x1.5 E:10 G:8.376 H:8.16",
+            "A:1 B:Standard Thread C:Mx1.75 D:M12x1.75 E:12 G:10.106 H:9.853",
+            "A:3 B:Tapered Pipe Thread C:Rc I:9.728 J:6.5 K:8.4 L:6.5 M:0.581 N:R1/8 Rc O:R1/8 Rc" }, Rows(Path.Combine(dir, "out", "holes_DIN.xlsx"), "Threaded"));
+    }
+
     [Theory]
     [InlineData("/?", "out", "Usage: SEholeTxt")]
     [InlineData("GB", "out", "GB standard is not supported")]
