@@ -58,6 +58,41 @@ namespace AlleVia.SMAP.Tests
             }
         }
 
+        /// <summary>Parts written one by one: a part without its value fails, and the part after it is still written.</summary>
+        [Fact]
+        public void PartWithoutValueLeavesTheNextPartWritten()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                c.Pins();
+                string[] files = { c.PartFile("pin a.par"), c.PartFile("pin b.par") };
+                var app = new BulkPartApp(null);
+                bool written = true;
+                int stops = 0;
+                Dialogs.On<AdderForm>(f =>
+                {
+                    Dialogs.Find<RadioButtonC>(f, "rdbManual").Checked = true;
+                    Next(f);
+                    var manual = (ManualOptions)Step(f);
+                    manual.Report.DataSource.LoadVars(files);
+                    manual.RebindReport();
+                    Next(f);
+                    SingleLangEditReport er = ((CatPropEditor)Step(f)).Report;
+                    Dialogs.Find<CatTreeEditor>(f, "ctrCatEdit").SelectNode(@"Fasteners\Pins");
+                    Next(f);
+                    er.PartVal.FindBy_idPart(1)["Length"] = "12";
+                    Next(f);
+                    er.DataSource.VarStop += () => stops++;
+                    written = er.DataSource.WriteSingle(new System.Collections.SortedList(), new System.Collections.SortedList(), new EmptyLogMan(false), false, AlleVia.Common.Language.English);
+                }, () => app.AddParts());
+                Assert.False(written);
+                Assert.Equal(1, stops);
+                SMAPInfo back = new SMAPInfo();
+                back.Read(files[1]);
+                Assert.Equal(12.0, back.pm.GetItem(0, 0, Settings.DefaultLanguage).numVal(0));
+            }
+        }
+
         /// <summary>A family master chosen through "..." gives each member its part, written with the member's own value.</summary>
         [Fact]
         public void FamilyMembersBecomePartsWithTheirValues()
