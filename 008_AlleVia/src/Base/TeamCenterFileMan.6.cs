@@ -30,6 +30,7 @@ namespace AlleVia.Base
                     Hashtable map = GetFieldMap(tcp.strLocalPath);
 
                     dynamic Props = Interaction.CreateObject("SolidEdge.FileProperties");
+                    FileServer.ClearReadOnly(tcp.strLocalPath);
                     Props.Open(tcp.strLocalPath, false);
 
                     foreach (UID_FIELD key in map.Keys)
