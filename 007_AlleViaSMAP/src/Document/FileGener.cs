@@ -215,6 +215,7 @@ namespace AlleVia.SMAP.Document
 
             while (AlleVia.SMAP.Base.FileServer.GetFiles(Folder, Val + ".*", bUseFolderOn1level).Length != 0)
             {
+                if (Template.IndexOf(WildC) < 0) throw new GeneratorNoFilenameException();
                 Val = Resolve(Template, Val);
             }
             return Val;
@@ -266,6 +267,7 @@ namespace AlleVia.SMAP.Document
                 {
                     return Val;
                 }
+                if (Template.IndexOf(WildC) < 0) throw new GeneratorNoFilenameException();
                 // The loop ends by returning a free name or by GeneratorOverflowException from
                 // Resolve once all values are used.
                 Val = Resolve(Template, Val);
