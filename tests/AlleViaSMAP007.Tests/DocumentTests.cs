@@ -125,6 +125,34 @@ namespace AlleVia.SMAP.Document.Tests
             }
         }
 
+        /// <summary>Of two revisions made from one document, the higher revision is the last one, whatever its version.</summary>
+        [Fact]
+        public void HigherRevisionOfADocumentIsTheLastOne()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                string status = StatusResolver.GetStatus(STATUS.NEW);
+                System.Func<string, string, string, string, UserDocument> register = (name, rev, ver, parent) =>
+                {
+                    UserDocument d = new UserDocument(c.PartFile(name, UserDocument.strStatus, status, UserDocument.strRevision, rev,
+                        UserDocument.strVersion, ver, UserDocument.strParentDoc, parent, UserDocument.strOriginDoc, ""));
+                    d.Synchronize();
+                    Assert.True(d.ID > 0);
+                    return d;
+                };
+                register("lever.par", "0", "0", "template.par_cr");
+                UserDocument rev1 = register("lever r1.par", "1", "5", "lever.par");
+                UserDocument rev2 = register("lever r2.par", "2", "0", "lever.par");
+
+                UserDocument back = new UserDocument();
+                back.DB_Read(rev2.ID);
+                Assert.True(back.AmIActualWithLinks(0));
+                back = new UserDocument();
+                back.DB_Read(rev1.ID);
+                Assert.False(back.AmIActualWithLinks(0));
+            }
+        }
+
         /// <summary>Changing the status writes the managed properties into the file and makes it read-only.</summary>
         [Fact]
         public void UserFileStatusIsChanged()
