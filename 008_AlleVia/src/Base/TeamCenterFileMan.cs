@@ -35,8 +35,7 @@ namespace AlleVia.Base
             // BeforeCall saves DisplayAlerts and turns it off.
             try
             {
-                bool flag = se_app != null & nDACount <= 0;
-                if (flag)
+                if (se_app != null & nDACount <= 0)
                 {
                     bDA = se_app.DisplayAlerts;
                     se_app.DisplayAlerts = false;
@@ -57,8 +56,7 @@ namespace AlleVia.Base
                 nDACount--;
                 // Restores only when the nesting count drops back to zero, pairing with the
                 // outermost BeforeCall.
-                bool flag = nDACount <= 0;
-                if (flag)
+                if (nDACount <= 0)
                 {
                     se_app.DisplayAlerts = bDA;
                 }
@@ -79,42 +77,36 @@ namespace AlleVia.Base
 
         protected SolidEdgeTCE get_tce(COM_CHECK nCheckMode)
         {
-            bool flag = false;
+            bool tcMode = false;
             do
             {
-                bool flag2 = m_tce == null;
                 // Lazily connects on first use. If a readiness check below throws, the cached
                 // interface is dropped and the loop connects again, so a lost COM connection is
                 // retried instead of returned.
-                if (flag2)
+                if (m_tce == null)
                 {
                     Init();
                 }
 
-                bool flag3 = m_tce != null;
-                if (flag3)
+                if (m_tce != null)
                 {
                     // Waits up to 2500 ms on "edge" before the interface is used, so calls made
                     // right after a connect do not run ahead of the CAD program.
                     Utils.WaitFor("edge", 2500);
-                    bool flag4 = nCheckMode >= COM_CHECK.CHECK_CREATE;
-                    if (flag4)
+                    if (nCheckMode >= COM_CHECK.CHECK_CREATE)
                     {
                         try
                         {
-                            flag = false;
-                            m_tce.GetTeamCenterMode(out flag);
+                            m_tce.GetTeamCenterMode(out tcMode);
                             // The switch into managed mode happens only for Ready_Set and only
                             // while the mode is off; Ready alone just checks that the mode can be
                             // read.
-                            bool flag5 = nCheckMode >= COM_CHECK.CHECK_SET & (!flag);
-                            if (flag5)
+                            if (nCheckMode >= COM_CHECK.CHECK_SET & (!tcMode))
                             {
                                 // A false result from BeforeSetManagedMode leaves the mode off and
                                 // still returns the interface, so callers must not assume managed
                                 // mode is active.
-                                bool flag6 = BeforeSetManagedMode();
-                                if (flag6)
+                                if (BeforeSetManagedMode())
                                 {
                                     m_tce.SetTeamCenterMode(true);
                                     FixCadCaption(true);
@@ -153,12 +145,10 @@ namespace AlleVia.Base
                 se_app = null;
             }
 
-            bool flag = se_app == null;
-            if (flag)
+            if (se_app == null)
             {
                 AlleVia.SMAP.Base.Cad.SolidEdge se = new AlleVia.SMAP.Base.Cad.SolidEdge();
-                bool flag2 = !se.IsConnected();
-                if (flag2)
+                if (!se.IsConnected())
                 {
                     // bCreated records whether this process started the CAD instance. The
                     // finalizer uses it to quit only an instance it started, never one the user
@@ -185,32 +175,28 @@ namespace AlleVia.Base
                 }
             }
 
-            bool flag3 = m_tce == null;
-            if (flag3)
+            if (m_tce == null)
             {
                 // The original DisplayAlerts value is restored in the finally block whether the
                 // setup below succeeds or fails.
                 bool displayAlerts = se_app.DisplayAlerts;
                 try
                 {
-                    bool flag4 = false;
-                    bool flag5 = bCreated;
-                    if (flag5)
+                    bool tcMode = false;
+                    if (bCreated)
                     {
                         se_app.DisplayAlerts = true;
                         m_tce = se_app.SolidEdgeTCE;
-                        m_tce.GetTeamCenterMode(out flag4);
-                        bool flag6 = !flag4;
-                        if (flag6)
+                        m_tce.GetTeamCenterMode(out tcMode);
+                        if (!tcMode)
                         {
                             m_tce.SetTeamCenterMode(true);
                         }
 
                         m_tce.ValidateLogin("", "", "", "", "");
-                        bool flag7 = !flag4;
-                        if (flag7)
+                        if (!tcMode)
                         {
-                            m_tce.SetTeamCenterMode(flag4);
+                            m_tce.SetTeamCenterMode(tcMode);
                         }
                     }
                     else
@@ -259,13 +245,11 @@ namespace AlleVia.Base
         {
             // Runs on the finalizer thread. Only an instance this process started is quit, and
             // only when it is not visible, so a window the user brought up stays open.
-            bool flag = bCreated & se_app != null;
-            if (flag)
+            if (bCreated & se_app != null)
             {
                 try
                 {
-                    bool visible = se_app.Visible;
-                    if (!visible)
+                    if (!se_app.Visible)
                     {
                         se_app.Quit();
                     }
@@ -297,25 +281,21 @@ namespace AlleVia.Base
         {
             try
             {
-                bool flag = se_app == null;
-                if (!flag)
+                if (se_app != null)
                 {
-                    bool flag2 = tc;
-                    if (flag2)
+                    if (tc)
                     {
                         // The suffix is appended only when it is absent, so turning the mode on
                         // repeatedly does not stack the text. Turning it off removes exactly the
                         // suffix length, 13 characters for " - Teamcenter".
-                        bool flag3 = !se_app.Caption.EndsWith(CadCaption);
-                        if (flag3)
+                        if (!se_app.Caption.EndsWith(CadCaption))
                         {
                             se_app.Caption += CadCaption;
                         }
                     }
                     else
                     {
-                        bool flag4 = se_app.Caption.EndsWith(CadCaption);
-                        if (flag4)
+                        if (se_app.Caption.EndsWith(CadCaption))
                         {
                             se_app.Caption = se_app.Caption.Substring(0, se_app.Caption.Length - CadCaption.Length);
                         }
@@ -337,24 +317,23 @@ namespace AlleVia.Base
 
         public override string GetDisplayPath(UriPath up)
         {
-            string text = "";
+            string prefix = "";
             try
             {
                 // Any failure to read the UID leaves the prefix empty, so the result is just
                 // "Teamcenter [name]" with no leading separator.
-                text = GetUID(up).ToString("/", false);
+                prefix = GetUID(up).ToString("/", false);
             }
             catch (Exception ex)
             {
             }
 
-            bool flag = Microsoft.VisualBasic.Strings.Len(text) > 0;
-            if (flag)
+            if (Microsoft.VisualBasic.Strings.Len(prefix) > 0)
             {
-                text += " - ";
+                prefix += " - ";
             }
 
-            return text + "Teamcenter [" + GetFileName(up.ToString()) + "]";
+            return prefix + "Teamcenter [" + GetFileName(up.ToString()) + "]";
         }
 
         public override bool ActiveMode
@@ -364,9 +343,9 @@ namespace AlleVia.Base
                 bool result;
                 try
                 {
-                    bool flag = false;
-                    get_tce(COM_CHECK.NO_CHECK).GetTeamCenterMode(out flag);
-                    result = flag;
+                    bool tcMode = false;
+                    get_tce(COM_CHECK.NO_CHECK).GetTeamCenterMode(out tcMode);
+                    result = tcMode;
                 }
                 catch (Exception ex)
                 {
@@ -381,8 +360,7 @@ namespace AlleVia.Base
                 get_tce(COM_CHECK.CHECK_CREATE).SetTeamCenterMode(value);
                 // Reads the mode back instead of trusting the setter, so the caption changes only
                 // when the switch actually took effect.
-                bool flag = ActiveMode == value;
-                if (flag)
+                if (ActiveMode == value)
                 {
                     FixCadCaption(value);
                 }
@@ -393,19 +371,18 @@ namespace AlleVia.Base
         {
             // Column 0 holds the preference names and column 1 receives the values. Only the first
             // row's value is read, even though two names are requested.
-            dynamic obj = new object[2, 2];
-            obj[0, 0] = "TC_Allow_Longer_ID_Name";
-            obj[1, 0] = "SEEC_BOM_Synchronize";
-            tce.GetSEECOrTCPreferenceValues(ref obj);
-            return Convert.ToBoolean(obj[0, 1]);
+            dynamic prefs = new object[2, 2];
+            prefs[0, 0] = "TC_Allow_Longer_ID_Name";
+            prefs[1, 0] = "SEEC_BOM_Synchronize";
+            tce.GetSEECOrTCPreferenceValues(ref prefs);
+            return Convert.ToBoolean(prefs[0, 1]);
         }
 
         protected override DialogResult ErrMsg(UID ui, string lrsMsg, MessageBoxButtons btns)
         {
-            string text = LocalLRS.GetStr(lrsMsg, "#<" + lrsMsg + ">", Language.Default);
-            text = string.Format(text, "Teamcenter") + "\r\n\r\n" + ui.ToString("/", true) + "\r\n";
-            bool multiGenMode = MultiGenMode;
-            if (multiGenMode)
+            string msg = LocalLRS.GetStr(lrsMsg, "#<" + lrsMsg + ">", Language.Default);
+            msg = string.Format(msg, "Teamcenter") + "\r\n\r\n" + ui.ToString("/", true) + "\r\n";
+            if (MultiGenMode)
             {
                 switch (btns)
                 {
@@ -419,10 +396,10 @@ namespace AlleVia.Base
                         break;
                 }
 
-                text = text + "\r\n" + Singleton<LRS>.Instance["tcMultiGenAbort", "#<tcMultiGenAbort>"];
+                msg = msg + "\r\n" + Singleton<LRS>.Instance["tcMultiGenAbort", "#<tcMultiGenAbort>"];
             }
 
-            return ((IMsgBox)MsgBox.Create()).Show(text, LogMan.strApp, btns, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly, null, HelpNavigator.Index, true, null);
+            return ((IMsgBox)MsgBox.Create()).Show(msg, LogMan.strApp, btns, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly, null, HelpNavigator.Index, true, null);
         }
 
         public override int GetMaxLength(UID_FIELD f)
@@ -458,11 +435,9 @@ namespace AlleVia.Base
         public override UID_VALID Validate(UID ui)
         {
             UID_VALID result;
-            bool flag = mfk;
-            if (flag)
+            if (mfk)
             {
-                bool flag2 = string.IsNullOrEmpty(ui.ItemType);
-                if (flag2)
+                if (string.IsNullOrEmpty(ui.ItemType))
                 {
                     result = UID_VALID.UID_ITEM_TYPE_EMPTY;
                     return result;
@@ -470,20 +445,18 @@ namespace AlleVia.Base
 
                 try
                 {
-                    string text = "";
-                    string text2 = "";
-                    tce.GetItemTypesInfo(ref text, ref text2);
+                    string itemTypesXml = "";
+                    string defaultItemType = "";
+                    tce.GetItemTypesInfo(ref itemTypesXml, ref defaultItemType);
                     // The server's default item type is accepted without a lookup. Any other type
                     // must appear as a Value_text row in the XML list.
-                    bool flag3 = ui.ItemType != null && ui.ItemType != text2;
-                    if (flag3)
+                    if (ui.ItemType != null && ui.ItemType != defaultItemType)
                     {
                         DataSet dataSet = new DataSet();
-                        dataSet.ReadXml(new MemoryStream(Encoding.Default.GetBytes(text)));
+                        dataSet.ReadXml(new MemoryStream(Encoding.Default.GetBytes(itemTypesXml)));
                         // Single quotes are doubled so an item type containing an apostrophe
                         // cannot break the DataSet filter expression.
-                        bool flag4 = dataSet.Tables["Value"].Select("Value_text='" + ui.ItemType.Replace("'", "''") + "'").Length == 0;
-                        if (flag4)
+                        if (dataSet.Tables["Value"].Select("Value_text='" + ui.ItemType.Replace("'", "''") + "'").Length == 0)
                         {
                             result = UID_VALID.UID_ITEM_TYPE_INVALID;
                             return result;
@@ -497,20 +470,18 @@ namespace AlleVia.Base
 
                 try
                 {
-                    object obj = null;
-                    object obj2 = null;
-                    tce.GetItemIDAndRevisionPatterns(ui.ItemType, ref obj, ref obj2);
+                    object itemIdPatterns = null;
+                    object revIdPatterns = null;
+                    tce.GetItemIDAndRevisionPatterns(ui.ItemType, ref itemIdPatterns, ref revIdPatterns);
                     // A pattern is rejected only when one is set and the server returned a list
                     // that does not contain it. An empty pattern or a missing list passes.
-                    bool flag5 = !string.IsNullOrEmpty(ui.ItemIDPattern) && obj != null && Array.IndexOf((Array)obj, ui.ItemIDPattern) < 0;
-                    if (flag5)
+                    if (!string.IsNullOrEmpty(ui.ItemIDPattern) && itemIdPatterns != null && Array.IndexOf((Array)itemIdPatterns, ui.ItemIDPattern) < 0)
                     {
                         result = UID_VALID.UID_ITEMID_PATTERN_INVALID;
                         return result;
                     }
 
-                    bool flag6 = !string.IsNullOrEmpty(ui.RevIDPattern) && obj2 != null && Array.IndexOf((Array)obj2, ui.RevIDPattern) < 0;
-                    if (flag6)
+                    if (!string.IsNullOrEmpty(ui.RevIDPattern) && revIdPatterns != null && Array.IndexOf((Array)revIdPatterns, ui.RevIDPattern) < 0)
                     {
                         result = UID_VALID.UID_REV_PATTERN_INVALID;
                         return result;
@@ -526,12 +497,10 @@ namespace AlleVia.Base
 
             if (result == UID_VALID.UID_COMPLETE & mfk)
             {
-                string[] array = MFKNames(ui.ItemType);
-                bool flag7 = array != null;
-                if (flag7)
+                string[] mfkNames = MFKNames(ui.ItemType);
+                if (mfkNames != null)
                 {
-                    bool flag8 = ui.MFKAttributes == null;
-                    if (flag8)
+                    if (ui.MFKAttributes == null)
                     {
                         result = UID_VALID.UID_MFK_INVALID;
                         return result;
@@ -539,17 +508,15 @@ namespace AlleVia.Base
 
                     // Fails when there are fewer attribute rows than key names. Each row's value
                     // in column 1 must also be non-empty.
-                    bool flag9 = ui.MFKAttributes.GetLength(0) < array.Length;
-                    if (flag9)
+                    if (ui.MFKAttributes.GetLength(0) < mfkNames.Length)
                     {
                         result = UID_VALID.UID_MFK_INVALID;
                         return result;
                     }
 
-                    for (int i = 0; i <= array.Length - 1; i++)
+                    for (int i = 0; i <= mfkNames.Length - 1; i++)
                     {
-                        bool flag10 = string.IsNullOrEmpty(ui.MFKAttributes[i, 1]);
-                        if (flag10)
+                        if (string.IsNullOrEmpty(ui.MFKAttributes[i, 1]))
                         {
                             result = UID_VALID.UID_MFK_INVALID;
                             return result;
@@ -557,24 +524,22 @@ namespace AlleVia.Base
                     }
 
                     object[,] pdmPropSet = ui.GetMFKAttributes();
-                    object obj3 = null;
+                    object keyStatus = null;
                     object propSet = pdmPropSet;
                     // The server reports a status per key property in column 1 of the output: 0
                     // means fine, 1 means missing and 2 means mismatch. The first non-zero status
                     // decides the result.
-                    tce.ValidateKeyProperties(ref propSet, ui.RevID, ui.ItemType, ref obj3);
+                    tce.ValidateKeyProperties(ref propSet, ui.RevID, ui.ItemType, ref keyStatus);
                     int upperBound = pdmPropSet.GetLength(0) - 1;
-                    int num = 0;
+                    int row = 0;
                     while (true)
                     {
-                        int num2 = num;
-                        int num3 = upperBound;
-                        if (num2 > num3)
+                        if (row > upperBound)
                         {
                             break;
                         }
                         
-                        switch (Convert.ToInt32(((object[,])obj3)[num, 1]))
+                        switch (Convert.ToInt32(((object[,])keyStatus)[row, 1]))
                         {
                             case 0:
                                 break;
@@ -585,7 +550,7 @@ namespace AlleVia.Base
                                 result = UID_VALID.UID_MFK_OVERRIDE;
                                 return result;
                         }
-                        num += 1;
+                        row += 1;
                     }
                 }
             }
@@ -595,31 +560,26 @@ namespace AlleVia.Base
 
         public override void FillDefaults(ref UID ui, string syncPath = null)
         {
-            bool flag = mfk;
-            if (flag)
+            if (mfk)
             {
-                bool flag2 = string.IsNullOrEmpty(ui.ItemType);
-                if (flag2)
+                if (string.IsNullOrEmpty(ui.ItemType))
                 {
-                    bool flag3 = !string.IsNullOrEmpty(Settings.ManagedItemType);
-                    if (flag3)
+                    if (!string.IsNullOrEmpty(Settings.ManagedItemType))
                     {
                         ui.ItemType = Settings.ManagedItemType;
                     }
                     else
                     {
-                        string text = "";
+                        string itemTypesXml = "";
                         // With no configured type, the server's default item type is written
                         // straight into ui.ItemType.
-                        tce.GetItemTypesInfo(ref text, ref ui.ItemType);
+                        tce.GetItemTypesInfo(ref itemTypesXml, ref ui.ItemType);
                     }
                 }
 
-                bool flag4 = string.IsNullOrEmpty(ui.ItemIDPattern);
-                if (flag4)
+                if (string.IsNullOrEmpty(ui.ItemIDPattern))
                 {
-                    bool flag5 = !string.IsNullOrEmpty(Settings.ManagedItemIDPattern);
-                    if (flag5)
+                    if (!string.IsNullOrEmpty(Settings.ManagedItemIDPattern))
                     {
                         ui.ItemIDPattern = Settings.ManagedItemIDPattern;
                     }
@@ -627,13 +587,12 @@ namespace AlleVia.Base
                     {
                         try
                         {
-                            object obj = null;
-                            object obj2 = null;
-                            tce.GetItemIDAndRevisionPatterns(ui.ItemType, ref obj, ref obj2);
-                            bool flag6 = obj != null;
-                            if (flag6)
+                            object itemIdPatterns = null;
+                            object revIdPatterns = null;
+                            tce.GetItemIDAndRevisionPatterns(ui.ItemType, ref itemIdPatterns, ref revIdPatterns);
+                            if (itemIdPatterns != null)
                             {
-                                ui.ItemIDPattern = (string)((object[])obj)[0];
+                                ui.ItemIDPattern = (string)((object[])itemIdPatterns)[0];
                             }
                         }
                         catch (Exception ex)
@@ -642,11 +601,9 @@ namespace AlleVia.Base
                     }
                 }
 
-                bool flag7 = string.IsNullOrEmpty(ui.RevIDPattern);
-                if (flag7)
+                if (string.IsNullOrEmpty(ui.RevIDPattern))
                 {
-                    bool flag8 = !string.IsNullOrEmpty(Settings.ManagedRevisionPattern);
-                    if (flag8)
+                    if (!string.IsNullOrEmpty(Settings.ManagedRevisionPattern))
                     {
                         ui.RevIDPattern = Settings.ManagedRevisionPattern;
                     }
@@ -654,13 +611,12 @@ namespace AlleVia.Base
                     {
                         try
                         {
-                            object obj3 = null;
-                            object obj4 = null;
-                            tce.GetItemIDAndRevisionPatterns(ui.ItemType, ref obj3, ref obj4);
-                            bool flag9 = obj4 != null;
-                            if (flag9)
+                            object itemIdPatterns = null;
+                            object revIdPatterns = null;
+                            tce.GetItemIDAndRevisionPatterns(ui.ItemType, ref itemIdPatterns, ref revIdPatterns);
+                            if (revIdPatterns != null)
                             {
-                                ui.RevIDPattern = (string)((object[])obj4)[0];
+                                ui.RevIDPattern = (string)((object[])revIdPatterns)[0];
                             }
                         }
                         catch (Exception ex)
@@ -671,8 +627,7 @@ namespace AlleVia.Base
 
                 // Existing values are synchronised from the file only when syncPath names a file
                 // that exists.
-                bool flag10 = syncPath != null && FileServer.lfm.FileExists(new UriPath(syncPath));
-                if (flag10)
+                if (syncPath != null && FileServer.lfm.FileExists(new UriPath(syncPath)))
                 {
                     SyncUID(syncPath, ref ui);
                 }
@@ -697,8 +652,7 @@ namespace AlleVia.Base
 
         protected override bool ResolveUID(ref UID ui, UID_VALID valid, UriPath tcp)
         {
-            bool flag = mfk;
-            if (flag)
+            if (mfk)
             {
                 switch (valid)
                 {
@@ -711,19 +665,19 @@ namespace AlleVia.Base
                     case UID_VALID.UID_MFK_OVERRIDE:
                         {
                             object[,] pdmPropSet = ui.GetMFKAttributes();
-                            object obj = null;
+                            object keyStatus = null;
                             object propSet = pdmPropSet;
-                            tce.ValidateKeyProperties(ref propSet, ui.RevID, ui.ItemType, ref obj);
-                            string[,] array = (string[,])obj;
+                            tce.ValidateKeyProperties(ref propSet, ui.RevID, ui.ItemType, ref keyStatus);
+                            string[,] keyStatusRows = (string[,])keyStatus;
                             int upperBound = pdmPropSet.GetLength(0) - 1;
                             for (int i = 0; i <= upperBound; i++)
                             {
                                 // Only mismatched properties (status 2) are corrected: they are
                                 // overwritten with the server's value from column 2.
-                                switch (Convert.ToInt32(array[i, 1]))
+                                switch (Convert.ToInt32(keyStatusRows[i, 1]))
                                 {
                                     case 2:
-                                        ui.MFKAttributes[i, 1] = array[i, 2];
+                                        ui.MFKAttributes[i, 1] = keyStatusRows[i, 2];
                                         break;
                                 }
                             }
@@ -749,8 +703,7 @@ namespace AlleVia.Base
             // patterns. The result is then re-synced with the local file.
             FillDefaults(ref ui, null);
             bool result = base.ResolveUID(ref ui, valid, tcp);
-            bool flag2 = mfk;
-            if (flag2)
+            if (mfk)
             {
                 SyncUID(tcp.strLocalPath, ref ui);
             }
@@ -770,8 +723,7 @@ namespace AlleVia.Base
 
         protected override void AssignItemID(ref UID ui)
         {
-            bool flag = mfk;
-            if (flag)
+            if (mfk)
             {
                 // From version 10 on, IDs are generated from the chosen item and revision
                 // patterns; older servers use the type alone.
