@@ -933,7 +933,7 @@ namespace AlleVia.SMAP.Controls
 
                 if (cnode is null)
                 {
-                    cnode = new CatNode(nodesCat[i], "", -1, Guids.EMPTY_GUID, (NORM_ID)0, (AlleVia.Common.Streams.CATALOG_ID)0, 0);
+                    cnode = new CatNode(nodesCat[i], "", -1, Guids.EMPTY_GUID, NORM_ID.EMPTY, AlleVia.Common.Streams.CATALOG_ID.Main, 0);
                     cnode.Tag = "my";
                     cnode.ForeColor = colUser;
 
@@ -1270,7 +1270,7 @@ namespace AlleVia.SMAP.Controls
                         }
                         else
                         {
-                            cnode = new CatNode(arTmp[index], "", -1, "", (NORM_ID)0, (AlleVia.Common.Streams.CATALOG_ID)0, 0);
+                            cnode = new CatNode(arTmp[index], "", -1, "", NORM_ID.EMPTY, AlleVia.Common.Streams.CATALOG_ID.Main, 0);
                             NodesHT.Add(catpath, cnode);
 
                             if (index == 0)
@@ -1319,7 +1319,7 @@ namespace AlleVia.SMAP.Controls
                     }
 
                     // add my version node
-                    cnode = new CatNode(CatVerAlias.GetVersionNodeText(row.aGUID, row.SortVersion), "", -1, "", (NORM_ID)0, (AlleVia.Common.Streams.CATALOG_ID)0, 0) { IsVersionNode = true };
+                    cnode = new CatNode(CatVerAlias.GetVersionNodeText(row.aGUID, row.SortVersion), "", -1, "", NORM_ID.EMPTY, AlleVia.Common.Streams.CATALOG_ID.Main, 0) { IsVersionNode = true };
 
                     baseNode.Nodes.Add(cnode);
 

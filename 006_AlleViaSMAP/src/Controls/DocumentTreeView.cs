@@ -187,7 +187,7 @@ namespace AlleVia.SMAP.Controls
 			{
 				// Since Status has been converted to images, load text value too for sorting
 				STATUS stat = (STATUS) base[iRow, iSortStatusCol];
-				ADVANCED_STATUS advstat = (ADVANCED_STATUS)0;
+				ADVANCED_STATUS advstat = ADVANCED_STATUS.Other;
 				DBDocument doc = null;
 				// lazy init... otherwise the db gets hit on every row from the LoadFile
 				if (stat == STATUS.UNKNOWN)

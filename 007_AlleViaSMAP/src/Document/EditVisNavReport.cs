@@ -99,7 +99,7 @@ namespace AlleVia.SMAP.Document
 
         public VisNavSet.VisualNodeRow AddUserNode(string vnc)
         {
-            return AddNodeRow(-1, vnc, -1, AddNormRow((NORM_ID)0), (string)null);
+            return AddNodeRow(-1, vnc, -1, AddNormRow(NORM_ID.EMPTY), (string)null);
         }
 
         public void DeleteUserNode(string vnc)
