@@ -261,12 +261,12 @@ namespace AlleVia.SMAP.Base.Cad
             return rvmGetMainLinks(Doc, false, false, null, bDamagedLinksFound, bRelativeLinkCheck);
         }
 
-        private int static_rvmGetMainLinks_iCount;
+        private int rvmGetMainLinksCount;
 
         public override bool rvmGetMainLinks(I_LinkHolder Doc, bool bRestartRM, bool bAbsolutePath, I_DocArray GlogLnkCOll, bool bDamagedLinksFound = false, bool bRelativeLinkCheck = false)
         {
             bool tempRvmGetMainLinks = false;
-            static_rvmGetMainLinks_iCount++;
+            rvmGetMainLinksCount++;
             if (!FileServer.FileExists(Doc.FilePath))
             {
                 return false;
@@ -278,7 +278,7 @@ namespace AlleVia.SMAP.Base.Cad
             {
                 // On every 100th call the link reader is forced to restart, whatever bRestartRM
                 // says. The other calls use the caller's choice.
-                if (static_rvmGetMainLinks_iCount % 100 == 0)
+                if (rvmGetMainLinksCount % 100 == 0)
                 {
                     Col = oUnicad.REV_GetMainLinks(FileServer.GetCADPath(Doc.FilePath, FileServer.CAD_ACTION.CAD_Open), true, bAbsolutePath, false, ref bDamagedLinksFound, ref bRelativeLinkCheck);
                 }

@@ -18,43 +18,43 @@ namespace AlleVia.SMAP.Base.Cad
 {
 	public partial class SolidEdge : BaseCad
 	{
-		private Unicad.SolidEdge WithEventsField_oUnicad;
+		private Unicad.SolidEdge _oUnicad;
 		internal Unicad.SolidEdge oUnicad
 		{
-			get { return WithEventsField_oUnicad; }
+			get { return _oUnicad; }
 			// Unsubscribes every handler from the previous instance before taking the new value,
 			// so reassigning never leaves duplicate subscriptions and setting null detaches all
 			// events.
 			set
 			{
-				if (WithEventsField_oUnicad != null)
+				if (_oUnicad != null)
 				{
-					WithEventsField_oUnicad.AfterDocumentSave -= oUnicad_AfterDocumentSave;
-					WithEventsField_oUnicad.AfterDocumentOpen -= oUnicad_AfterDocumentOpen;
-					WithEventsField_oUnicad.AfterNewDocumentOpen -= oUnicad_AfterNewDocumentOpen;
-					WithEventsField_oUnicad.AfterActiveDocumentChange -= oUnicad_AfterActiveDocumentChange;
-					WithEventsField_oUnicad.BeforeCommandRun -= oUnicad_BeforeCommandRun;
-					WithEventsField_oUnicad.AfterCommandRun -= oUnicad_AfterCommandRun;
-					WithEventsField_oUnicad.BeforeDocumentSave -= oUnicad_BeforeDocumentSave;
-					WithEventsField_oUnicad.BeforeEnvironmentDeactivate -= oUnicad_BeforeEnvironmentDeactivate;
-					WithEventsField_oUnicad.OnPlacePartUI -= oUnicad_OnPlacePartUI;
-					WithEventsField_oUnicad.BeforeDocumentClose -= oUnicad_BeforeDocumentClose;
-					WithEventsField_oUnicad.BeforeApplicationQuit -= oUnicad_BeforeApplicationQuit;
+					_oUnicad.AfterDocumentSave -= oUnicad_AfterDocumentSave;
+					_oUnicad.AfterDocumentOpen -= oUnicad_AfterDocumentOpen;
+					_oUnicad.AfterNewDocumentOpen -= oUnicad_AfterNewDocumentOpen;
+					_oUnicad.AfterActiveDocumentChange -= oUnicad_AfterActiveDocumentChange;
+					_oUnicad.BeforeCommandRun -= oUnicad_BeforeCommandRun;
+					_oUnicad.AfterCommandRun -= oUnicad_AfterCommandRun;
+					_oUnicad.BeforeDocumentSave -= oUnicad_BeforeDocumentSave;
+					_oUnicad.BeforeEnvironmentDeactivate -= oUnicad_BeforeEnvironmentDeactivate;
+					_oUnicad.OnPlacePartUI -= oUnicad_OnPlacePartUI;
+					_oUnicad.BeforeDocumentClose -= oUnicad_BeforeDocumentClose;
+					_oUnicad.BeforeApplicationQuit -= oUnicad_BeforeApplicationQuit;
 				}
-				WithEventsField_oUnicad = value;
-				if (WithEventsField_oUnicad != null)
+				_oUnicad = value;
+				if (_oUnicad != null)
 				{
-					WithEventsField_oUnicad.AfterDocumentSave += oUnicad_AfterDocumentSave;
-					WithEventsField_oUnicad.AfterDocumentOpen += oUnicad_AfterDocumentOpen;
-					WithEventsField_oUnicad.AfterNewDocumentOpen += oUnicad_AfterNewDocumentOpen;
-					WithEventsField_oUnicad.AfterActiveDocumentChange += oUnicad_AfterActiveDocumentChange;
-					WithEventsField_oUnicad.BeforeCommandRun += oUnicad_BeforeCommandRun;
-					WithEventsField_oUnicad.AfterCommandRun += oUnicad_AfterCommandRun;
-					WithEventsField_oUnicad.BeforeDocumentSave += oUnicad_BeforeDocumentSave;
-					WithEventsField_oUnicad.BeforeEnvironmentDeactivate += oUnicad_BeforeEnvironmentDeactivate;
-					WithEventsField_oUnicad.OnPlacePartUI += oUnicad_OnPlacePartUI;
-					WithEventsField_oUnicad.BeforeDocumentClose += oUnicad_BeforeDocumentClose;
-					WithEventsField_oUnicad.BeforeApplicationQuit += oUnicad_BeforeApplicationQuit;
+					_oUnicad.AfterDocumentSave += oUnicad_AfterDocumentSave;
+					_oUnicad.AfterDocumentOpen += oUnicad_AfterDocumentOpen;
+					_oUnicad.AfterNewDocumentOpen += oUnicad_AfterNewDocumentOpen;
+					_oUnicad.AfterActiveDocumentChange += oUnicad_AfterActiveDocumentChange;
+					_oUnicad.BeforeCommandRun += oUnicad_BeforeCommandRun;
+					_oUnicad.AfterCommandRun += oUnicad_AfterCommandRun;
+					_oUnicad.BeforeDocumentSave += oUnicad_BeforeDocumentSave;
+					_oUnicad.BeforeEnvironmentDeactivate += oUnicad_BeforeEnvironmentDeactivate;
+					_oUnicad.OnPlacePartUI += oUnicad_OnPlacePartUI;
+					_oUnicad.BeforeDocumentClose += oUnicad_BeforeDocumentClose;
+					_oUnicad.BeforeApplicationQuit += oUnicad_BeforeApplicationQuit;
 				}
 			}
 		}
