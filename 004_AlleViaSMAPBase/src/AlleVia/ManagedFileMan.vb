@@ -623,7 +623,9 @@ Namespace Global.AlleVia
                             Exit Do
                         End If
                         Dim st As String = FormatPlatform(AlleVia.Common.Singleton(Of LRS).Instance("tcManagedFileAlreadyExists", "<tcManagedFileAlreadyExists>"))
-                        Throw New WebUploadException(GetFileName(uriTarget.ToString), st.Substring(0, st.IndexOf("."c)), False)
+                        Dim nDot As Integer = st.IndexOf("."c)
+                        If nDot >= 0 Then st = st.Substring(0, nDot)
+                        Throw New WebUploadException(GetFileName(uriTarget.ToString), st, False)
                     Else
                         FileServer.ClearManagedID(uriTarget.ToString, True)
                     End If
@@ -848,8 +850,8 @@ Namespace Global.AlleVia
 
         Public Overrides Function GetDirs(ByVal uriPath As UriPath) As String()
             Dim dirs() As String = FileServer.lfm.GetDirs(uriPath.uriLocalPath)
-            For Each strUri As String In dirs
-                strUri = Me.GetWebPath(New UriPath(strUri))
+            For i As Integer = 0 To dirs.Length - 1
+                dirs(i) = Me.GetWebPath(New UriPath(dirs(i)))
             Next
             Return dirs
         End Function
@@ -860,8 +862,8 @@ Namespace Global.AlleVia
 
         Public Overrides Function GetFiles(ByVal uriPath As UriPath, ByVal strFilter As String) As String()
             Dim files() As String = FileServer.lfm.GetFiles(uriPath.uriLocalPath, strFilter)
-            For Each strUri As String In files
-                strUri = Me.GetWebPath(New UriPath(strUri))
+            For i As Integer = 0 To files.Length - 1
+                files(i) = Me.GetWebPath(New UriPath(files(i)))
             Next
             Return files
         End Function
