@@ -133,8 +133,10 @@ Namespace Global.AlleVia.SMAP.GUIDS
           Next
 
         Catch
-          ' At this point the category row is already inserted. The method returns -1 and writes
-          ' no lngcat row for it.
+          ' The partly written category and its links are removed, so a later call creates them
+          ' again. The method returns -1 and writes no lngcat row.
+          ExecQuery(String.Format("delete from cat_prop where id_cat={0}", id_cat))
+          ExecQuery(String.Format("delete from category where catguid='{0}' and version = {1}", aguid, version))
           Return -1
         End Try
       End If
@@ -519,6 +521,8 @@ Namespace Global.AlleVia.SMAP.GUIDS
             ExecQuery(query)
           Next
         Catch
+          ExecQuery(String.Format("delete from cat_prop where id_cat={0}", id_cat))
+          ExecQuery(String.Format("delete from category where catguid='{0}' and version = {1}", aguid, version))
           Return -1
         End Try
       End If
