@@ -61,7 +61,12 @@ Public MustInherit Class GuidDBClient
 		Port = aPort
 		SID = aSID
         Connect()
-        CheckDBVersion()
+        Try
+            CheckDBVersion()
+        Catch
+            Dispose()
+            Throw
+        End Try
 	End Sub
 #Region "Check version"
     Public Overridable Sub CheckDBVersion()
