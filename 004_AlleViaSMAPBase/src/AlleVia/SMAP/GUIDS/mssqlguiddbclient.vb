@@ -151,6 +151,10 @@ Partial Public Class mssqlguiddbclient
                     ExecQuery(query)
                 Next
             Catch
+                ExecQuery(String.Format("delete from cat_prop where id_cat in (select id_cat from category where catguid='{0}' and version = {1})", _
+                          aguid, version))
+                ExecQuery(String.Format("delete from category where catguid='{0}' and version = {1}", _
+                          aguid, version))
                 Return -1
             End Try
         End If
