@@ -29,7 +29,7 @@ Inherits mssqlguiddbclient
         csb.InitialCatalog = DBName
         csb.DataSource = Server
         csb.PacketSize = 4096
-        csb.IntegratedSecurity = True
+        csb.IntegratedSecurity = String.IsNullOrEmpty(User)
         Dim Connectionstring = csb.ToString
         conn.ConnectionString = Connectionstring
         ' Opening here means an unreachable server or failed login throws out of the constructor.
