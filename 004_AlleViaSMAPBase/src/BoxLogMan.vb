@@ -250,11 +250,14 @@ Public Class SpeedManFix
     End Function
     Public Sub Dump(ByVal filename As String)
         Dim sw As New System.IO.StreamWriter(filename, True, System.Text.Encoding.UTF8)
-        sw.Write(" =============================================================================" & ControlChars.CrLf)
-        sw.Write(Now.ToString & "   " & mainDesc & ControlChars.CrLf)
-        sw.Write(" =============================================================================" & ControlChars.CrLf)
-        sw.Write(Me.ToString())
-        sw.Close()
+        Try
+            sw.Write(" =============================================================================" & ControlChars.CrLf)
+            sw.Write(Now.ToString & "   " & mainDesc & ControlChars.CrLf)
+            sw.Write(" =============================================================================" & ControlChars.CrLf)
+            sw.Write(Me.ToString())
+        Finally
+            sw.Close()
+        End Try
     End Sub
     Public Sub Dump()
         Dump("C:\SpeedX.log")
