@@ -298,17 +298,18 @@ Namespace Cad
             Get
                 ' m_OrigColorFIle doubles as the "already looked up" flag. Once it holds a path,
                 ' the file server is not asked again for the life of this instance, so a colour
-                ' file that is replaced or added later is not seen until a new instance is made.
+                ' file that is replaced later is not seen until a new instance is made.
                 If String.IsNullOrEmpty(m_OrigColorFIle) Then
                     Dim pathSMAP As String = Settings.SMAPFolder
                     ' The name is fixed as colors.txt inside Settings.SMAPFolder. This class has
                     ' no per-CAD colour file.
                     m_OrigColorFIle = FileServer.BuildPath(pathSMAP, "colors.txt")
-                    ' The path is stored before this check. A missing file therefore yields
-                    ' Nothing only on the first read. Every later read skips this block and
-                    ' returns m_sColorFile, which stays an empty string unless a subclass assigns
-                    ' it.
-                    If Not FileServer.FileExists(m_OrigColorFIle) Then Return Nothing
+                    ' A missing file yields Nothing and clears the stored path, so the next read
+                    ' looks the file up again.
+                    If Not FileServer.FileExists(m_OrigColorFIle) Then
+                        m_OrigColorFIle = ""
+                        Return Nothing
+                    End If
                     ' Callers get the value DownloadForRead returned, not the path built from
                     ' SMAPFolder.
                     m_sColorFile = FileServer.DownloadForRead(m_OrigColorFIle)
