@@ -27,7 +27,7 @@ Public Class ChildFinder
     ''' one instance must not serve two threads at once.
     ''' </summary>
     Public Sub New(ByVal relation As DataRelation)
-        drcComparer = New DataRowComparer()
+        drcComparer = New DataRowByColsComparer(relation.ChildKeyConstraint.Columns, relation.ChildKeyConstraint.Columns)
         crcComparer = New ChildRowComparer(relation)
     End Sub
 
