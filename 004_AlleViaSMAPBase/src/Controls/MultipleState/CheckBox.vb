@@ -12,9 +12,9 @@ Namespace Controls.MultipleState
 
 
     Sub New()
-        ' The handler is wired in the constructor so every change of Checked moves the state
+        ' The handler is wired in the constructor so every change of CheckState moves the state
         ' model.
-        AddHandler MyBase.CheckedChanged, AddressOf OnCheckStateChanged
+        AddHandler MyBase.CheckStateChanged, AddressOf OnCheckStateChanged
     End Sub
 
     Protected Sub OnCheckStateChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -35,7 +35,7 @@ Namespace Controls.MultipleState
         ' properties below. The MyBase setters then apply those values to the control.
         MyBase.BackColor = Me.BackColor
         MyBase.Text = Me.Text
-        MyBase.ToolTipText = Me.ToolTipText
+        MyBase.ToolTipText = Me.ToolTip
         MyBase.ImageIndex = Me.ImageIndex
     End Sub
 
