@@ -52,6 +52,7 @@ Public Class CheckBox
         End Get
         Set(ByVal Value As Appearance)
             _Appearance = Value
+            MyBase.Appearance = Value
         End Set
     End Property
 
