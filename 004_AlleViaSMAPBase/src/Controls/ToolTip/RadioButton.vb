@@ -47,9 +47,9 @@ Namespace Controls.ToolTip
     ''' </summary>
     Private Sub RadioButton_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.CheckedChanged
         Dim cc As ButtonC = CType(sender, ButtonC)
-        If cc.Checked Then
-            ' Parent is read only when a button becomes checked, so this runs only while the
-            ' control sits in a container.
+        If cc.Checked AndAlso Me.Parent IsNot Nothing Then
+            ' Parent is read only when a button becomes checked while the control sits in a
+            ' container.
             For Each c As System.Windows.Forms.Control In Me.Parent.Controls
                 If c IsNot cc AndAlso TypeOf c Is RadioButton Then
                     CType(c, RadioButton).Checked = False
