@@ -91,8 +91,7 @@ Public Class PropAttrWrap
 
 End Class
 ''' <summary>
-''' Forwards everything to the wrapped descriptor except the display name and the read-only
-''' flag.
+''' Forwards everything to the wrapped descriptor except the display name.
 ''' </summary>
 Friend Class PropAttrDesc
     Inherits PropertyDescriptor
@@ -143,11 +142,11 @@ Friend Class PropAttrDesc
     End Property
 
     ''' <summary>
-    ''' m_ReadOnly is never changed, so every property is offered as editable.
+    ''' A property is offered as editable unless the wrapped descriptor is read-only.
     ''' </summary>
     Public Overrides ReadOnly Property IsReadOnly() As Boolean
         Get
-            Return m_ReadOnly
+            Return m_ReadOnly OrElse m_PropDesc.IsReadOnly
         End Get
     End Property
 
