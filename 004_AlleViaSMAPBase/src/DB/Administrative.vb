@@ -100,8 +100,8 @@ Public Class Administrative
                                 instance_name = Environment.MachineName & "\" & instance_name
                                 result.Add(New Tuple(Of String, String, String)(instance_name, version, edition))
                             End If
-                            version_registry_key.Close() : version_registry_key.Dispose()
-                            setup_registry_key.Close() : setup_registry_key.Dispose()
+                            If version_registry_key IsNot Nothing Then version_registry_key.Close() : version_registry_key.Dispose()
+                            If setup_registry_key IsNot Nothing Then setup_registry_key.Close() : setup_registry_key.Dispose()
                         End If
                     Next
                 End If
@@ -509,19 +509,23 @@ Public Class Administrative
     End Sub
     Public Shared Sub insertCatIntoDocPropVals(ByVal idCat As Integer)
         Dim tmpDocId As String = CreateNewTempTable("id_doc integer primary key")
+        Try
 
-        Dim str As String = "SELECT id_doc FROM documents WHERE id_cat = " & idCat
-        ' Existing rows for idCat are not removed here; only new rows are inserted.
-        BaseDB.ExecQuery("insert into " & tmpDocId & "  " & str.ToString)
+            Dim str As String = "SELECT id_doc FROM documents WHERE id_cat = " & idCat
+            ' Existing rows for idCat are not removed here; only new rows are inserted.
+            BaseDB.ExecQuery("insert into " & tmpDocId & "  " & str.ToString)
 
-        Dim strSQL As String
-        ' The count is the number of prop_vals rows per property across the category's documents.
-        ' Example: documents 4 and 9 in category 2 both with property 7 give the row (2, 7, 2).
-        strSQL = "SELECT " & idCat & ", prop_vals.id_prop, Count(prop_vals.id_prop) AS CountOfid_prop "
-        strSQL += "FROM prop_vals INNER JOIN " & tmpDocId & " ON prop_vals.id_doc = " & tmpDocId & ".id_doc "
-        strSQL &= "GROUP BY prop_vals.id_prop"
+            Dim strSQL As String
+            ' The count is the number of prop_vals rows per property across the category's documents.
+            ' Example: documents 4 and 9 in category 2 both with property 7 give the row (2, 7, 2).
+            strSQL = "SELECT " & idCat & ", prop_vals.id_prop, Count(prop_vals.id_prop) AS CountOfid_prop "
+            strSQL += "FROM prop_vals INNER JOIN " & tmpDocId & " ON prop_vals.id_doc = " & tmpDocId & ".id_doc "
+            strSQL &= "GROUP BY prop_vals.id_prop"
 
-        BaseDB.ExecQuery("INSERT INTO doc_prop_vals (id_cat, id_prop, ref_count) " & strSQL)
+            BaseDB.ExecQuery("INSERT INTO doc_prop_vals (id_cat, id_prop, ref_count) " & strSQL)
+        Finally
+            DropTempTable(tmpDocId)
+        End Try
     End Sub
 
 
