@@ -22,8 +22,12 @@ Public Class DBCollection
             If cmdCnt.Connection.State = ConnectionState.Closed Then
                 cmdCnt.Connection.Open()
             End If
-            Dim c As Integer = CInt(cmdCnt.ExecuteScalar)
-            cmdCnt.Connection.Close()
+            Dim c As Integer
+            Try
+                c = CInt(cmdCnt.ExecuteScalar)
+            Finally
+                cmdCnt.Connection.Close()
+            End Try
             Return c
         End Get
     End Property
@@ -51,10 +55,19 @@ Public Class DBCollection
         End Function
 
         Public Overridable Sub Reset() Implements System.Collections.IEnumerator.Reset
+            If Not idr Is Nothing Then
+                idr.Dispose()
+                idr = Nothing
+            End If
             If cmd.Connection.State = ConnectionState.Closed Then
                 cmd.Connection.Open()
             End If
-            idr = cmd.ExecuteReader(CommandBehavior.SingleResult)
+            Try
+                idr = cmd.ExecuteReader(CommandBehavior.SingleResult)
+            Catch
+                cmd.Connection.Close()
+                Throw
+            End Try
         End Sub
 
         Public Sub Dispose() Implements System.IDisposable.Dispose
