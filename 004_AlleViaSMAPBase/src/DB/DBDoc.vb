@@ -310,9 +310,12 @@ Namespace DB
             ' The DBProj flag is raised only for the duration of removedoc and cleared right after
             ' SetCatChange.
             DBProj.__RemoveProj_Doc = True
-            BaseDB.removedoc(id, links)
-            Administrative.SetCatChange(cat_id)
-            DBProj.__RemoveProj_Doc = False
+            Try
+                BaseDB.removedoc(id, links)
+                Administrative.SetCatChange(cat_id)
+            Finally
+                DBProj.__RemoveProj_Doc = False
+            End Try
             ' Listeners are notified only after the removal and the category change. If removedoc
             ' throws, no event is raised.
             RaiseEvent DocumentRemoved(id)
@@ -396,7 +399,7 @@ Namespace DB
         End Function
 
         Public Shared Function UpdateStatusBySourceFP(ByVal sourceFP As String, ByVal ActSt As STATUS, ByVal Setst As STATUS) As Integer
-            BaseDB.UpdateStatusBySourceFP(sourceFP, ActSt, Setst)
+            Return BaseDB.UpdateStatusBySourceFP(sourceFP, ActSt, Setst)
         End Function
 
         Public Shared Sub SetDocVersion(ByVal id As Integer, ByVal Ver As SmapVersion)
