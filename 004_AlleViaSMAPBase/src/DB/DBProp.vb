@@ -176,7 +176,7 @@ Namespace DB
         Public Shared Sub UpdateVal(ByVal iddoc As Integer, ByVal PVT As PropValTwin, ByVal idcat As Integer)
             Select Case PVT.SmapTyp
                 Case Common.Streams.PROP_CLASS.SMAP_limit, Common.Streams.PROP_CLASS.SMAP_Ref, Common.Streams.PROP_CLASS.SMAP_sel, Common.Streams.PROP_CLASS.SMAP_table
-                    If PVT.strVal.Trim = "" Then
+                    If PVT.strVal Is Nothing OrElse PVT.strVal.Trim = "" Then
                         BaseDB.remove_doc_value(iddoc, PVT.Id_prop, PVT.SmapTyp, idcat)
                         Exit Sub
                     End If
