@@ -268,7 +268,7 @@ Friend Class Access
             myselect.AddTerm(tbloftype & ".id_prop=" & id_prop)
             myselect.order = tbloftype & ".minval"
         End If
-        strSQL = " insert into " & l_notempty & " " & myselect.ToString
+        strSQL = " insert into " & l_notempty & " (id_doc,sort) " & myselect.ToString
         ex = Nothing
         BaseDB.ExecQuery(strSQL, ex)
         Return l_notempty
