@@ -79,13 +79,13 @@ Namespace DB.Executive
                             Return False
                         End If
                         tpId = GetFirstRCEx("select id_prop from properties where aguid = '" & ResolveStr(prpVal.Item3) & "'")
-                    End If
 
-                    'insert prop lang
-                    For Each l As Language In Settings.SupportedLanguages
-                        Dim sql As String = "INSERT INTO lngProp (id_prop, id_lang, name) VALUES (" & tpId.ToString & ", " & CInt(l).ToString & ",'" & ResolveStr(prpVal.Item1) & "')"
-                        ExecQuery(sql)
-                    Next
+                        'insert prop lang
+                        For Each l As Language In Settings.SupportedLanguages
+                            Dim langSql As String = "INSERT INTO lngProp (id_prop, id_lang, name) VALUES (" & tpId.ToString & ", " & CInt(l).ToString & ",'" & ResolveStr(prpVal.Item1) & "')"
+                            ExecQuery(langSql)
+                        Next
+                    End If
                 End If
 
                 If PropExist = False Then
@@ -136,13 +136,13 @@ Namespace DB.Executive
                             Return False
                         End If
                         tpId = GetFirstRCEx("select id_prop from properties where aguid = '" & ResolveStr(prpVal.Item3) & "'")
-                    End If
 
-                    'insert prop lang
-                    For Each l As Language In Settings.SupportedLanguages
-                        Dim sql As String = "INSERT INTO lngProp (id_prop, id_lang, name) VALUES (" & tpId.ToString & ", " & CInt(l).ToString & ",'" & ResolveStr(prpVal.Item1) & "')"
-                        ExecQuery(sql)
-                    Next
+                        'insert prop lang
+                        For Each l As Language In Settings.SupportedLanguages
+                            Dim langSql As String = "INSERT INTO lngProp (id_prop, id_lang, name) VALUES (" & tpId.ToString & ", " & CInt(l).ToString & ",'" & ResolveStr(prpVal.Item1) & "')"
+                            ExecQuery(langSql)
+                        Next
+                    End If
                 End If
 
                 If PropExist = False Then
@@ -315,7 +315,7 @@ Namespace DB.Executive
                         propid = idr.GetInt32(0)
                         If General.IsFlagHidden(CType(idr.GetInt32(1), PROP_FLAG)) Then
                             If Not vis.ContainsKey(propid) Then
-                                invisib.Add(propid, propid)
+                                invisib(propid) = propid
                             End If
                         Else
                             If invisib.ContainsKey(propid) Then
@@ -341,7 +341,7 @@ Namespace DB.Executive
 
             Dim s As String = "update properties set visible=0 where id_prop=" & id_prop
 
-            ExecQuery(s)
+            Return ExecQuery(s)
 
         End Function
 
