@@ -620,6 +620,8 @@ Namespace DB.Executive
                     Log.LogError("", ex.ToString)
                 End Try
             End While
+            idr.Close()
+            idr.Dispose()
         End Sub
 
         Friend Shared Sub loadcatsdefaults(ByVal ids_cat As IEnumerable(Of Integer), ByVal defs As ValueList, ByVal da As I_SMAPDocArray)
@@ -636,6 +638,8 @@ Namespace DB.Executive
                     Log.LogError("", ex.ToString)
                 End Try
             End While
+            idr.Close()
+            idr.Dispose()
             defs.AddRange(props.Values)
         End Sub
 
