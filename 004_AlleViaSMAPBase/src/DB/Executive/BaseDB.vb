@@ -130,7 +130,7 @@ Namespace DB.Executive
         sqlcmd = String.Format(sqlcmd, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@" & General.RemoveWhiteSpace(ResolveStr(filename), " _"))
       Else
         sqlcmd = sqlcmd & " d.partfile like " & DBUnicodeStr(0)
-        sqlcmd = String.Format(sqlcmd, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@")
+        sqlcmd = String.Format(sqlcmd, General.RemoveWhiteSpace(ResolveStr(partname), " _") & "@%")
       End If
       sqlcmd = sqlcmd & " order by d.version desc"
       RunSQLcmd(sqlcmd, resDS)
@@ -377,6 +377,9 @@ Namespace DB.Executive
       Dim hasrefs As Integer = d.GetVal(DOCATTRIB.hasrefs)
       Dim haslinks As Integer = d.GetVal(DOCATTRIB.haslinks)
       _GetLastrevrefslinks(id_doc, lastrev, hasrefs, haslinks)
+      d.SetVal(DOCATTRIB.Last_rev, lastrev)
+      d.SetVal(DOCATTRIB.hasrefs, hasrefs)
+      d.SetVal(DOCATTRIB.haslinks, haslinks)
     End Sub
 
 
