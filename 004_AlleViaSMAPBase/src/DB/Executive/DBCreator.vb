@@ -38,6 +38,7 @@ Namespace DB.Executive
 			Try
 				mycmd.ExecuteNonQuery()
 			Catch e As Exception
+				Final()
 				errs = e.Message
 				Return False
 			End Try
@@ -51,6 +52,7 @@ Namespace DB.Executive
 				End If
 			Catch e As Exception
 				Final()
+				errs = e.Message
 				Return False
 			End Try
 
@@ -120,12 +122,13 @@ Namespace DB.Executive
 			' just the first match.
 			versions.Remove(BaseDBInfo.GetGuidDbVersionFromName("xCP_localGUIDdb95"))
 			If versions.Count > 0 Then
-				FillGuidFromOld(server, versions)
-				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
+				If FillGuidFromOld(server, versions) Then
+					CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
+				End If
 			End If
 		End Sub
 
-		Public Shared Sub FillGuidFromOld(ByVal server As String, ByVal ver As List(Of Integer))
+		Public Shared Function FillGuidFromOld(ByVal server As String, ByVal ver As List(Of Integer)) As Boolean
 			ver.Sort()
 			' Sorting puts the highest version last, so only the newest older database is carried
 			' over. The list must not be empty, or Item throws.
@@ -141,10 +144,11 @@ Namespace DB.Executive
 				cnGuidDb90.Open()
 				guiddbtransform.ConvertTo90(conOldGuiddb, cnGuidDb90, DBType.MySQL, version)
 				' The second step names 90 as its source version, so it depends on the first step
-				' having filled xCP_localGUIDdb90. Errors are swallowed, and the Finally block
-				' disposes both connections.
-				guiddbtransform.ConvertTo95(conOldGuiddb, cnGuidDb90, DBType.MySQL, 90)
+				' having filled xCP_localGUIDdb90. The Finally block disposes both connections.
+				If guiddbtransform.ConvertTo95(conOldGuiddb, cnGuidDb90, DBType.MySQL, 90) Then Return True
+				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed"), MessageBoxIcon.Exclamation)
 			Catch e As Exception
+				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed") & vbNewLine & "[" & e.Message & "]", MessageBoxIcon.Exclamation)
 			Finally
 				If Not conOldGuiddb Is Nothing Then
 					conOldGuiddb.Dispose()
@@ -153,7 +157,8 @@ Namespace DB.Executive
 					cnGuidDb90.Dispose()
 				End If
 			End Try
-		End Sub
+			Return False
+		End Function
 #End Region
 
 #Region "CREATE DB"
@@ -240,6 +245,7 @@ Namespace DB.Executive
 				Final()
 				Try
 					Connect(server, "mysql", "appuser", "<default-password>")
+					Final()
 					Createprofil(server, "appuser", "<default-password>")
 					' Createprofil calls Final before it returns, so the new standard account
 					' needs a fresh connection.
@@ -258,9 +264,11 @@ Namespace DB.Executive
 				dataread.Close()
 				' Only 4.0, 4.1 and any 5.x pass. For example, "8.0.33" returns UnsupportedServer.
 				If Not (server_version.StartsWith("4.0") Or server_version.StartsWith("4.1") Or server_version.StartsWith("5") Or server_version.Contains("MariaDB")) Then
+					Final()
 					Return Defaultdbcreatorerr.UnsupportedServer
 				End If
 			Catch ex As Exception
+				Final()
 				Return Defaultdbcreatorerr.cannotconnect
 			End Try
 			Dim ds As New DataSet
@@ -436,17 +444,19 @@ Namespace DB.Executive
 					messageShouldBeShow = True
 				End If
 				Dim versions As List(Of Integer) = GetGuidDBVersions(directory)
-				' RecurseTree also returns localGUIDdb90.guid, so a single entry does not start a
-				' conversion.
-				If versions.Count > 1 Then
+				' RecurseTree also returns localGUIDdb90.guid, which is the conversion target, so
+				' its version is taken out of the list. Older files are read only into a 90 file
+				' just copied from the template; an existing 90 file is the newest and is kept.
+				versions.Remove(BaseDBInfo.GetGuidDbVersionFromName("localGUIDdb90.guid"))
+				If messageShouldBeShow AndAlso versions.Count > 0 Then
 					Dim creator As New DB.Executive.Accessdbcreator
 					creator.FillGuidfromOld(directory, versions)
 				End If
 				' Everything here runs only while localGUIDdb95.guid is missing, so later calls do
 				' nothing.
 				FileServer.Move(GuidDb90, MyDb)
-				' When the template has just been copied, there was nothing to upgrade, so no
-				' message is shown.
+				' When the template has just been copied, no upgrade message is shown, also when
+				' an older file was read into it.
 				If Not messageShouldBeShow Then
 					CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
 				End If
