@@ -52,8 +52,9 @@ Namespace DB.Executive
                 command.Parameters.AddWithValue("@dbname", dbName)
                 command.Parameters.AddWithValue("@skipchecks", "true")
                 command.ExecuteNonQuery()
-
+                Return True
             Catch ex As Exception
+                Throw
             End Try
         End Function
 
@@ -103,7 +104,7 @@ Namespace DB.Executive
                     End If
                 Catch ex As Exception
                     ' Any failure in the checks ends in a detach and reattach. An error from the
-                    ' reattach's use statement leaves this method.
+                    ' detach or from the reattach's use statement leaves this method.
                     DetachDatabase(connection, DbName)
                     AttachDatabase(connection)
                 End Try
