@@ -43,14 +43,15 @@ Namespace DB.Executive
             Dim strServerName As String = GetLocalDbServerName()
             ' An empty name means the registry could not be read, and nothing is created then.
             If Not String.IsNullOrEmpty(strServerName) Then
-                Dim proc As Process = New Process()
-                proc.StartInfo = New ProcessStartInfo("SqlLocalDB.exe")
-                proc.StartInfo.Arguments = String.Format("create {0}", strServerName)
-                proc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                proc.Start()
-                ' Returns after at most 20 seconds even if SqlLocalDB is still running, and its
-                ' exit code is not checked.
-                proc.WaitForExit(20000)
+                Using proc As Process = New Process()
+                    proc.StartInfo = New ProcessStartInfo("SqlLocalDB.exe")
+                    proc.StartInfo.Arguments = String.Format("create {0}", strServerName)
+                    proc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    proc.Start()
+                    ' Returns after at most 20 seconds even if SqlLocalDB is still running, and its
+                    ' exit code is not checked.
+                    proc.WaitForExit(20000)
+                End Using
             End If
         End Sub
 
@@ -91,7 +92,7 @@ Namespace DB.Executive
         End Function
 
         Public Shared Function GetLocalDbAttachConnStr(dbName As String) As String
-            Return "Server=" & GetLocalDbServerConnectionStringName() & ";AttachDbFilename=" & GetNormalizedNameFromPath(dbName) & ";Integrated Security=true;Connect Timeout=30;"
+            Return "Server=" & GetLocalDbServerConnectionStringName() & ";AttachDbFilename=" & dbName & ";Integrated Security=true;Connect Timeout=30;"
         End Function
 
         Public Shared Function GetLocalDbMasterConnStr() As String
