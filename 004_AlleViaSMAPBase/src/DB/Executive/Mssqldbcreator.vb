@@ -126,6 +126,8 @@ Namespace DB.Executive
                 End If
             Catch ex As Exception
                 Return False
+            Finally
+                Final()
             End Try
         End Function
 
@@ -181,6 +183,7 @@ Namespace DB.Executive
             Catch ex As Exception
                 Return False
             End Try
+            Final()
             Return True
 
         End Function
@@ -242,6 +245,7 @@ Namespace DB.Executive
                 mycmd.ExecuteNonQuery()
             Catch ex As Exception
                 errs = ex.Message
+                Final()
                 Return False
             End Try
 
@@ -345,12 +349,13 @@ Namespace DB.Executive
             Try
                 ConnectSMAP(server, fullguid9x, isLocalServer, 0)
                 _connFromOld = CType(Me.myconn, SqlConnection)
-                ConnectSMAP(server, "xCP_localGUIDdb90", isLocalServer, 0)
+                ConnectSMAP(server, "xCP_localGUIDdb95", isLocalServer, 0)
                 _connToNew = CType(Me.myconn, SqlConnection)
                 'se 9
                 guiddbtransform.ConvertTo90(_connFromOld, _connToNew, DBType.MSSQL, lastver)
                 'se 9x
-                guiddbtransform.ConvertTo95(_connFromOld, _connToNew, DBType.MSSQL, 90)
+                ' Only a 9.0 source is copied over; an older one was converted straight into 9.5 above.
+                If lastver = 90 Then guiddbtransform.ConvertTo95(_connFromOld, _connToNew, DBType.MSSQL, 90)
             Finally
                 If _connFromOld IsNot Nothing Then
                     _connFromOld.Dispose()
@@ -485,7 +490,10 @@ Namespace DB.Executive
             Try
                 mycmd.CommandText = "select cast(serverproperty('productversion') as varchar)"
                 Dim ver As String = CStr(mycmd.ExecuteScalar).Split("."c)(0)
-                If Not supportedVer.Contains(ver) Then Return Defaultdbcreatorerr.UnsupportedServer
+                If Not supportedVer.Contains(ver) Then
+                    Final()
+                    Return Defaultdbcreatorerr.UnsupportedServer
+                End If
             Catch
             End Try
 
@@ -527,6 +535,7 @@ Namespace DB.Executive
                 Final()
                 Return Defaultdbcreatorerr.cannotconnect
             End Try
+            Final()
             ' check connection
             Try
                 ConnectSMAP(servername, "master", False, 0)
