@@ -158,6 +158,7 @@ Namespace DB.Executive
             ' The current text is copied on every call, so changes made after the first execute
             ' are picked up.
             m_oracleCommand.CommandText = m_commandText
+            SyncOracleCommand()
             Return m_oracleCommand.ExecuteNonQuery()
         End Function
 
@@ -169,6 +170,7 @@ Namespace DB.Executive
                 }
             End If
             m_oracleCommand.CommandText = m_commandText
+            SyncOracleCommand()
             Return m_oracleCommand.ExecuteReader()
         End Function
 
@@ -180,6 +182,7 @@ Namespace DB.Executive
                 }
             End If
             m_oracleCommand.CommandText = m_commandText
+            SyncOracleCommand()
             Return m_oracleCommand.ExecuteReader(behavior)
         End Function
 
@@ -191,8 +194,19 @@ Namespace DB.Executive
                 }
             End If
             m_oracleCommand.CommandText = m_commandText
+            SyncOracleCommand()
             Return m_oracleCommand.ExecuteScalar()
         End Function
+
+        Private Sub SyncOracleCommand()
+            m_oracleCommand.Connection = m_connection
+            m_oracleCommand.Transaction = m_txn
+            m_oracleCommand.CommandTimeout = m_commandTimneout
+            m_oracleCommand.Parameters.Clear()
+            For Each p As OracleParameter In m_parameters
+                m_oracleCommand.Parameters.Add(CType(CType(p, ICloneable).Clone(), OracleParameter))
+            Next
+        End Sub
 
         Public Sub Prepare() Implements IDbCommand.Prepare
             Throw New NotSupportedException()
