@@ -49,6 +49,7 @@ Public Class Oracledbcreator
             mycmd.CommandText = "ALTER USER xCP_localGUIDdb90 QUOTA UNLIMITED ON " + oraSmapTableSpaceName
             mycmd.ExecuteNonQuery()
         Catch ex As Exception
+            Final()
             errs = ex.Message
             Return False
         End Try
@@ -62,6 +63,7 @@ Public Class Oracledbcreator
             End If
         Catch ex As Exception
             Final()
+            errs = ex.Message
             Return False
         End Try
 
@@ -255,6 +257,7 @@ Public Class Oracledbcreator
             val = val.Remove(0, 4)
             val = val.TrimStart()
             If Not (val.StartsWith("10.") OrElse val.StartsWith("11.") OrElse val.StartsWith("12.")) Then
+                Final()
                 Return Defaultdbcreatorerr.UnsupportedServer
             End If
         Catch ex As Exception
@@ -282,10 +285,10 @@ Public Class Oracledbcreator
             Return Defaultdbcreatorerr.cannotconnect
         End Try
 
-        Setup_renvolia_root(server, port, sid, user, passw, oraSmapTableSpaceName, oraSmapTableSpaceScript)
+        Dim setupErr As Defaultdbcreatorerr = Setup_renvolia_root(server, port, sid, user, passw, oraSmapTableSpaceName, oraSmapTableSpaceScript)
 
         Final()
-        Return Defaultdbcreatorerr.noerror
+        Return setupErr
     End Function
 
     Private Function Setup_renvolia_root(ByVal server As String, ByVal port As String, ByVal sid As String, ByVal user As String, ByVal passw As String, ByVal oraSmapTableSpaceName As String, ByVal oraSmapTableSpaceScript As String) As Defaultdbcreatorerr
