@@ -162,7 +162,7 @@ Public Class guiddbtransform
             Do While dr.Read
                 ' Every custom row is written with smap_type 400. Name fills placeholder {0} and
                 ' customguid fills {2}.
-                exec(String.Format(s, dr(0), 400, dr(1)), ncm)
+                exec(String.Format(s, BaseDB.ResolveStr(dr(0)), 400, dr(1)), ncm)
             Loop
         End If
         dr.Dispose()
@@ -228,8 +228,8 @@ Public Class guiddbtransform
                 'add the existing data 
                 delete.Add(String.Format("insert into {0}.dbo.propguid (name, smap_type, aguid) select name, smap_type, aguid from {1}.dbo.propguid", v95DB, v90DB))
 
-                ' Statements run in list order. The first failure ends the loop, and the rest are
-                ' skipped without any error being reported.
+                ' Statements run in list order. The first failure ends the loop, the rest are
+                ' skipped and the function returns False.
                 For Each str As String In delete
                     Dim com As IDbCommand = oldCn.CreateCommand
                     com.CommandText = str
@@ -237,8 +237,9 @@ Public Class guiddbtransform
                 Next
 
             End If
+            Return True
         Catch ex As Exception
-
+            Return False
         End Try
     End Function
 
@@ -290,15 +291,16 @@ Public Class guiddbtransform
             'add the existing data 
             inserts.Add(String.Format("insert into {0}.propguid (name, smap_type, aguid) select name, smap_type, aguid from {1}.propguid", v95DB, v90DB))
 
-            ' As with SQL Server, an error stops the remaining statements silently.
+            ' As with SQL Server, an error stops the remaining statements and returns False.
             For Each InsertText As String In inserts
                 Dim com As IDbCommand = con.CreateCommand
                 com.CommandText = InsertText
                 com.ExecuteNonQuery()
             Next
 
+            Return True
         Catch ex As Exception
-
+            Return False
         End Try
     End Function
     Shared Function Convert70TO90(ByVal oldCn As IDbConnection, ByVal newCn As IDbConnection, ByVal X As DBType) As Boolean
@@ -404,11 +406,12 @@ Public Class guiddbtransform
             Dim i As Integer = CInt(hash(lp.id_prop))
             If i >= 0 Then
                 If Not GuidDBClient.IsStdID(i) Then
-                    ' This pass only checks against names already in the target. A match drops the
-                    ' property, every category linked to it, and those categories' links.
+                    ' This pass only checks against names already in the target. A match on a property
+                    ' added by this run drops the property, every category linked to it, and those
+                    ' categories' links.
                     If ds2.lngProp.Select("Name='" & lp.Name.Replace("'", "''") & "' AND id_lang=" & CStr(lp.id_lang) & _
                                 " AND Smap_type=" & CStr(lp.smap_type) & " AND UnitClass=" & CStr(lp.unitclass) _
-                                    ).Length > 0 Then
+                                    ).Length > 0 AndAlso ds2._property.Select("id_prop=" & CStr(i)).Length = 0 Then
                         exec("DELETE from property WHERE id_prop=" & i, nc)
                         Dim rs As DataRow() = ds.cat_prop.Select("id_prop=" & CStr(lp.id_prop))
                         For Each cp2 As guiddbDS.cat_propRow In rs
@@ -478,17 +481,15 @@ Public Class guiddbtransform
             Case DBType.MySQL
                 Select Case oldver
                     Case 90
-                        ' The result is not used. True is returned whenever oldver is 90.
-                        Convert90TO95MySQL(oldCn)
-                        Return True
+                        ' The result of the copy is returned.
+                        Return Convert90TO95MySQL(oldCn)
                     Case Else
                         Return False
                 End Select
             Case DBType.MSSQL
                 Select Case oldver
                     Case 90
-                        Convert90TO95MSSQL(oldCn, newCn, db)
-                        Return True
+                        Return Convert90TO95MSSQL(oldCn, newCn, db)
                     Case Else
                         Return False
                 End Select
