@@ -68,6 +68,8 @@ Namespace DB.Executive
                     End If
                 End If
                 b_isok = True
+            Catch ex As DBWrongVersionException
+                Throw
             Catch ex As Exception
                 Throw New DBCannotConnectException(ex.Message)
 
@@ -175,11 +177,11 @@ Namespace DB.Executive
             s = "use " & sname
             e = Nothing
             ExecQuery(s, e)
-            createtables(path)
+            Dim created As Boolean = createtables(path)
             s = "use " & Administrative.DBInfo.DBName
             e = Nothing
             ExecQuery(s, e)
-            Return True
+            Return created
         End Function
 
 
@@ -205,8 +207,11 @@ Namespace DB.Executive
             Dim queries() As String = generatecreatedbsrcipt(path)
             For Each s In queries
                 Dim e As System.Exception = Nothing
-                ExecQuery(s, e)
+                If Not ExecQuery(s, e) Then
+                    Return False
+                End If
             Next
+            Return True
         End Function
 
 
