@@ -78,11 +78,14 @@ Friend Class mysql
     Friend Shared Function cleanproperties() As Integer
         Dim ds As New DataSet
         Dim asql As String
+        asql = "create temporary table  if not exists a " &
+                " select distinct id_prop from prop_vals limit 0"
+        ExecQuery(asql)
+
         asql = "truncate table a"
         ExecQuery(asql)
 
-        asql = "create temporary table  if not exists a " &
-                " select distinct id_prop from prop_vals"
+        asql = "insert into a select distinct id_prop from prop_vals"
         ExecQuery(asql)
 
         asql = "insert into a select distinct id_prop from int_vals"
@@ -268,10 +271,10 @@ Friend Class mysql
         Else
             Sql = "use " & sname
             ExecQuery(Sql)
-            createtables(path)
+            Dim ok As Boolean = createtables(path)
             Sql = "use " & Administrative.DBInfo.DBName
             ExecQuery(Sql)
-            Return True
+            Return ok
         End If
     End Function
     Public Shared Function generatecreatedbsrcipt(ByVal path As String) As String()
