@@ -182,6 +182,7 @@ Friend Class oracle
         For Each sql In generatecreatedbsrcipt(path)
             ExecQuery(sql)
         Next
+        Return True
     End Function
 
     Public Shared Function generatecreatedbsrcipt(ByVal path As String) As String()
@@ -564,17 +565,17 @@ Partial Public Class ORASmapDataAdapter
     End Function
 
     Protected Overrides Sub OnRowUpdating(ByVal value As System.Data.Common.RowUpdatingEventArgs)
-        Dim handler As ORASmapRowUpdatingEventHandler = CType(MyBase.Events(EventRowUpdating), ORASmapRowUpdatingEventHandler)
+        Dim handler As ORASmapRowUpdatingEventHandler = RowUpdatingEvent
         If ((Not handler Is Nothing) _
-                    And (value.GetType Is Type.GetType("ORASmapRowUpdatingEventArgs"))) Then
+                    AndAlso (TypeOf value Is ORASmapRowUpdatingEventArgs)) Then
             handler(Me, CType(value, ORASmapRowUpdatingEventArgs))
         End If
     End Sub
 
     Protected Overrides Sub OnRowUpdated(ByVal value As System.Data.Common.RowUpdatedEventArgs)
-        Dim handler As ORASmapRowUpdatedEventHandler = CType(MyBase.Events(EventRowUpdated), ORASmapRowUpdatedEventHandler)
+        Dim handler As ORASmapRowUpdatedEventHandler = RowUpdatedEvent
         If ((Not handler Is Nothing) _
-                    And (value.GetType Is Type.GetType("ORASmapRowUpdatedEventArgs"))) Then
+                    AndAlso (TypeOf value Is ORASmapRowUpdatedEventArgs)) Then
             handler(Me, CType(value, ORASmapRowUpdatedEventArgs))
         End If
     End Sub
