@@ -44,6 +44,7 @@ Friend Class Catresolver
                     End If
                     If chtbr.Contains(path) Then
                         pp = chtbr.Item(path)
+                        ii = pp
                     Else
                         ' A new node starts with ID -1 and an empty GUID as placeholders.
                         ii = New Catitem(-1, System.Guid.Empty.ToString("n"), path, pp)
