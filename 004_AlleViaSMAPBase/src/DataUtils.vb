@@ -107,14 +107,11 @@ Public Class DataUtils
             Catch
             End Try
         Next dc
-        ' AcceptChanges affects only row states; the caption changes are not tracked by it.
-        dt.AcceptChanges()
     End Sub
     Public Shared Sub TranslateDataSet(ByRef ds As DataSet)
         Dim dt As DataTable
         For Each dt In ds.Tables
             TranslateDataTable(dt)
         Next dt
-        ds.AcceptChanges()
     End Sub
 End Class
