@@ -132,7 +132,7 @@ Public Class ExcelMan
         End Function
 
         ''' <summary>
-        ''' Pairs Sheets(i), which indexes Worksheets, with SheetCount, which counts all sheets.
+        ''' Pairs Sheets(i), which indexes Worksheets, with the Worksheets count, so chart sheets are skipped.
         ''' </summary>
         Protected Class SheetEnum
             Implements System.Collections.IEnumerator
@@ -149,7 +149,7 @@ Public Class ExcelMan
             End Property
             Public Function MoveNext() As Boolean Implements System.Collections.IEnumerator.MoveNext
                 i += 1
-                If i > wbk.SheetCount Then Return False
+                If i > wbk.wbk.Worksheets.Count Then Return False
                 Return True
             End Function
             Public Sub Reset() Implements System.Collections.IEnumerator.Reset
@@ -431,7 +431,7 @@ Public Class ExcelMan
                 If ExcelMan.ExcelVersion > 11 Then
                     Return 1048576
                 Else
-                    Return 65535
+                    Return 65536
                 End If
             End Get
         End Property
@@ -441,7 +441,7 @@ Public Class ExcelMan
                 If ExcelMan.ExcelVersion > 11 Then
                     Return 16384
                 Else
-                    Return 255
+                    Return 256
                 End If
             End Get
         End Property
@@ -1077,8 +1077,8 @@ Public Class ExcelMan
                                 For Each itm In CType(ListOfItems, ArrayList)
                                     list1 = String.Concat(list1, CStr(itm), ";")
                                 Next
-                            Case "System.Collections.HashTable"
-                                For Each itm In CType(ListOfItems, Hashtable)
+                            Case "System.Collections.Hashtable"
+                                For Each itm In CType(ListOfItems, Hashtable).Values
                                     list1 = String.Concat(list1, CStr(itm), ";")
                                 Next
                             Case Else
@@ -1672,7 +1672,7 @@ Public Class ExcelMan
     ''' spreadsheet processes still running after Quit.
     ''' </summary>
     Public Shared Sub Kill()
-        If Not xls Is Nothing Then
+        If Not m_xls Is Nothing Then
             Try
                 ExcelMan.BeforeCall()
                 m_xls.DisplayAlerts = True
