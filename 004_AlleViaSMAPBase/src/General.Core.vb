@@ -508,7 +508,10 @@ Partial Public Class General
 
         Public Shared Function GetTransform(ByVal tMatrix() As Double, ByRef X As Double, ByRef Y As Double, ByRef Z As Double, ByRef RX As Double, ByRef RY As Double, ByRef RZ As Double) As Boolean
             Dim srx, sry, srz As Double
-            RY = System.Math.Sin(-tMatrix(2))
+            X = tMatrix(12)
+            Y = tMatrix(13)
+            Z = tMatrix(14)
+            RY = System.Math.Asin(-tMatrix(2))
 
             If RY > 0 Then
                 sry = System.Math.PI - RY
@@ -547,7 +550,7 @@ Partial Public Class General
         ''' Tries the eight combinations of each angle or its alternative (srx, sry, srz), in a
         ''' fixed order. It stops at the first combination whose rebuilt matrix matches.
         ''' </summary>
-        Private Shared Function CompareMatrixs(ByVal tmatrix() As Double, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByVal RX As Double, ByVal RY As Double, ByVal RZ As Double, ByVal srx As Double, ByVal sry As Double, ByVal srz As Double) As Boolean
+        Private Shared Function CompareMatrixs(ByVal tmatrix() As Double, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByRef RX As Double, ByRef RY As Double, ByRef RZ As Double, ByVal srx As Double, ByVal sry As Double, ByVal srz As Double) As Boolean
             Dim res As Boolean = True
             Dim nx, ny, nz As Double
 
@@ -1250,7 +1253,7 @@ Partial Public Class General
                 Else
                     If (n3 * r2 - r3 * n2) = 0 Then
                         u3 = 1
-                        u2 = -r3 * n2 / r2 * n2
+                        u2 = -r3 * n2 / (r2 * n2)
                         Exit Sub
                     Else
                         u3 = 0
@@ -1637,6 +1640,7 @@ Partial Public Class General
             Dim m As Match = Regex.Match(sOrigFullName, "^(?<core>.*)(?<ext>[.].*)$")
             Dim core As String = m.Groups("core").Value
             Dim ext As String = m.Groups("ext").Value
+            If Not m.Success Then core = sOrigFullName
 
             Dim prefix As String = Settings.SeparatorPrefix
             ' Each separator is wrapped in [ ] so a single character such as "(" is matched
