@@ -442,7 +442,7 @@ Public Class OrderedGuidSet
         _AL.Clear()
     End Sub
 
-    Public Overloads Sub Remove(ByVal ID As String)
+    Public Overrides Sub Remove(ByVal ID As String)
         MyBase.Remove(ID)
         _AL.Remove(ID)
     End Sub
@@ -452,6 +452,14 @@ Public Class OrderedGuidSet
     ''' </summary>
     Public Overloads Function GetEnumerator() As IEnumerator
         Return _AL.GetEnumerator()
+    End Function
+
+    Public Overrides Function Clone() As Object
+        Dim c As New OrderedGuidSet()
+        For Each G As String In _AL
+            c.Add(G)
+        Next
+        Return c
     End Function
 End Class
 
