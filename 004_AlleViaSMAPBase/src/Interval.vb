@@ -235,9 +235,12 @@ Public Class SmapInterval
 			SetBounds(CDbl(strArr(0).Trim.Trim(strBrackets)), strArr(0).Trim, _
 			CDbl(strArr(1).Trim.Trim(strBrackets)), strArr(1).Trim)
 		Catch ex As Exception
-			' NaN <= NaN is False, so the texts swap: "abc ; xyz" stores "xyz" as strLower and
-			' "abc" as strUpper.
-			SetBounds(Double.NaN, strArr(0).Trim, Double.NaN, strArr(1).Trim)
+			' NaN <= NaN is False, so SetBounds would swap the texts; they are stored directly so
+			' "abc ; xyz" keeps "abc" as strLower and "xyz" as strUpper.
+			lower = Double.NaN
+			strLower = strArr(0).Trim
+			upper = Double.NaN
+			strUpper = strArr(1).Trim
 		End Try
 	End Sub
 
