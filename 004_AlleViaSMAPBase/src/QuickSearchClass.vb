@@ -26,6 +26,15 @@ Public Class QSearchCollection
 
         End Get
         Set(ByVal Value As QSearchProp)
+            Dim i As Integer = -1
+            If List.Contains(GUIDp) Then
+                i = orderList.IndexOf(List.Item(GUIDp))
+            End If
+            If i >= 0 Then
+                orderList(i) = Value
+            Else
+                orderList.Add(Value)
+            End If
             List.Item(GUIDp) = Value
         End Set
     End Property
