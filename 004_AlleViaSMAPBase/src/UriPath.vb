@@ -288,8 +288,8 @@ Public Class UriPath
 
 
     Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
-        ' Returns 0 for paths that are equal ignoring case and -1 otherwise, never 1. obj must be
-        ' a UriPath.
-        Return CType(IIf(CType(obj, UriPath).strPath.ToUpper = strPath.ToUpper(), 0, -1), Integer)
+        ' Returns 0 for paths that are equal ignoring case, otherwise orders them ignoring case.
+        ' obj must be a UriPath.
+        Return String.Compare(strPath.ToUpper(), CType(obj, UriPath).strPath.ToUpper(), StringComparison.Ordinal)
     End Function
 End Class
