@@ -14,26 +14,30 @@ Public Class VirtualCharacteristicsStorage
 #End Region
     Private Const STORAGE_FILE As String = "VirtualCharStorage.xml"
     Private oXMLDoc As New Xml.XmlDocument
+    Private oLoadError As Exception
     Public ReadOnly Property StorageFile As String
         Get
             Return xStorageFile
         End Get
     End Property
     ''' <summary>
-    ''' Always starts from a new document. A missing or unreadable file leaves it empty and swallows
-    ''' the error, and the next Save then writes only what was added after that.
+    ''' Always starts from a new document. A missing file leaves it empty, and the next Save then
+    ''' writes only what was added after that. An unreadable file leaves it empty too, but Save
+    ''' then raises the error that Load met rather than overwrite the file.
     ''' </summary>
     Public Sub Load()
         oXMLDoc = New Xml.XmlDocument
+        oLoadError = Nothing
         Try
             If FileServer.FileExists(xStorageFile) Then
                 oXMLDoc.Load(xStorageFile)
             End If
         Catch ex As Exception
-
+            oLoadError = ex
         End Try
     End Sub
     Public Sub Save()
+        If Not oLoadError Is Nothing Then Throw oLoadError
         oXMLDoc.Save(xStorageFile)
     End Sub
     <Obsolete("Version is not supported from V9.0 - matis 12131")>
@@ -164,14 +168,19 @@ Public Class VirtualCharacteristicsStorage
             Dim oNode As Xml.XmlNode
             If xNode Is Nothing Or oLangNode Is Nothing Then Return oResult
             ' Returns at most one entry: the first VirtualChar with that name.
-            oNode = oLangNode.SelectSingleNode(XML_VIRTUALCHAR & "[@" & XML_NAME & "=""" & sName & """]")
+            For Each oCandidate As Xml.XmlNode In oLangNode.SelectNodes(XML_VIRTUALCHAR)
+                If oCandidate.Attributes.GetNamedItem(XML_NAME) IsNot Nothing AndAlso oCandidate.Attributes.GetNamedItem(XML_NAME).InnerText = sName Then
+                    oNode = oCandidate
+                    Exit For
+                End If
+            Next
             If Not oNode Is Nothing Then
                 oVirtualChar = New VirtualCharacteristic
                 oVirtualChar.Name = oNode.Attributes.GetNamedItem(XML_NAME).InnerText
                 oVirtualChar.Language = LocalLRS.LangFromSymbol(oLangNode.Attributes.GetNamedItem(XML_LANGUAGE).InnerText)
                 oVirtualChar.IsDefaultlanguage = General.StrToBool(oLangNode.Attributes.GetNamedItem(XML_DEFAULT).InnerText)
                 For Each oValue As Xml.XmlNode In oNode.ChildNodes
-                    oVirtualChar.Values.Add(oValue.InnerXml)
+                    oVirtualChar.Values.Add(oValue.InnerText)
                 Next
                 oResult.Add(oVirtualChar)
             End If
@@ -227,9 +236,16 @@ Public Class VirtualCharacteristicsStorage
             Dim oResult As New List(Of VirtualCharacteristic)
             If xNode Is Nothing Or oLangNode Is Nothing Then Return oResult
             For Each oNode As Xml.XmlNode In oLangNode.ChildNodes
-                ' Each name is looked up again, so when two VirtualChar nodes share a name, for
-                ' example two "Color", both entries are copies of the first.
-                oResult.AddRange(GetVirtualCharsByLangAndName(oLangNode, oNode.Attributes.GetNamedItem(XML_NAME).InnerText))
+                ' Each VirtualChar node is read on its own, so entries that share a name, for
+                ' example two "Color", keep their own values.
+                Dim oVirtualChar As New VirtualCharacteristic
+                oVirtualChar.Name = oNode.Attributes.GetNamedItem(XML_NAME).InnerText
+                oVirtualChar.Language = LocalLRS.LangFromSymbol(oLangNode.Attributes.GetNamedItem(XML_LANGUAGE).InnerText)
+                oVirtualChar.IsDefaultlanguage = General.StrToBool(oLangNode.Attributes.GetNamedItem(XML_DEFAULT).InnerText)
+                For Each oValue As Xml.XmlNode In oNode.ChildNodes
+                    oVirtualChar.Values.Add(oValue.InnerText)
+                Next
+                oResult.Add(oVirtualChar)
             Next
             Return oResult
         End Function
