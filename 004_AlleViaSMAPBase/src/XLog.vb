@@ -264,11 +264,12 @@ Public Class ImageLib
       dib = FILoad(fmt, strImgFile, 0)
 
       ' A zero handle from FreeImage means the load failed.
-      If (dib.ToInt32 = 0) Then
+      If (dib = IntPtr.Zero) Then
         Throw New InvalidOperationException("load failed")
       End If
 
       If Not FISave(FIF.FIF_BMP, dib, strBmpFile, 0) Then
+        FIUnload(dib)
         Throw New InvalidOperationException("save failed")
       End If
 
