@@ -22,6 +22,10 @@ Public Class XLog_Logger : Inherits BaseLogHandler
       ' The extension is compared in upper case, so .html, .HTM and similar choose HTML; every
       ' other extension gives plain text.
       Ext = UCase(FileServer.GetExtensionName(_logpath))
+      If Not _aLog Is Nothing Then
+        _aLog.Dispose()
+        _aLog = Nothing
+      End If
       Try
         If Ext = "HTML" Or Ext = "HTM" Then
           _aLog = New HTMLLogger(Me._logpath, Me._Header)
