@@ -164,13 +164,16 @@ Public Class SpeedMan
     Public Sub Dump(ByVal filename As String)
         ' True opens the file for appending, so each dump adds a block after earlier ones.
         Dim sw As New System.IO.StreamWriter(filename, True, System.Text.Encoding.UTF8)
-        sw.WriteLine(" =============================================================================")
-        sw.WriteLine(Now.ToString & "   " & m_SS)
-        sw.WriteLine(" =============================================================================")
-        For i As Integer = 0 To s.Count - 1
-            sw.WriteLine(s(i))
-        Next
-        sw.Close()
+        Try
+            sw.WriteLine(" =============================================================================")
+            sw.WriteLine(Now.ToString & "   " & m_SS)
+            sw.WriteLine(" =============================================================================")
+            For i As Integer = 0 To s.Count - 1
+                sw.WriteLine(s(i))
+            Next
+        Finally
+            sw.Close()
+        End Try
     End Sub
     Public Sub Dump()
         Dump("C:\Speed.log")
