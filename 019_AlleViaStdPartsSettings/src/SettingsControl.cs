@@ -155,6 +155,8 @@ namespace AlleVia.StdParts.Settings
                 c.TextChanged += (s, a) => _dirty = true;
             foreach (var c in new[] { chkReleaseGenerated, chkAddVersionToGenerated, chkCopyToWrkFolder, chkUseASMFolder })
                 c.CheckedChanged += (s, a) => _dirty = true;
+            foreach (var c in new[] { chkCopyToWrkFolder, chkUseASMFolder })
+                c.CheckStateChanged += (s, a) => _dirty = true;
             AlleVia.Common.UserInterfaces.Controls.HelpSettings hs = SMAP.Base.Settings.CreateHelpSettings(
                 "PMAdmin", "User_Interface.htm");
             helpProvider1.HelpNamespace = hs.ProviderNamespaceOffline;
