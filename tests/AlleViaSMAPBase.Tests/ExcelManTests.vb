@@ -20,4 +20,11 @@ Public Class ExcelManTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub KillAfterQuitDoesNotThrow()
+        Dim xls As New ExcelMan(False, True)
+        ExcelMan.Quit()
+        ExcelMan.Kill()
+    End Sub
+
 End Class

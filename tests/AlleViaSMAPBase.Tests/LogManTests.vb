@@ -34,4 +34,16 @@ Public Class LogManTests
             IO.File.Delete(file)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SafeLoggerWritesItsFirstMessage()
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        Try
+            Dim logger As New XLog_Logger_SAFE(file, "run")
+            logger.OnInformation("src", "first message")
+            Assert.Contains("src" & vbTab & "first message", IO.File.ReadAllText(file))
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
 End Class
