@@ -461,7 +461,12 @@ Namespace DB.Executive
       Dim cmd As String = "update documents set status = " & CInt(setst)
       cmd = cmd & " where sourcefilepath = " & DBUnicodeStr(0) & " and status=" & CInt(actst)
       cmd = String.Format(cmd, ResolveStr(sourcefp))
-      ExecQuery(cmd)
+      Try
+        Return Prepare(cmd, New Object() {}).ExecuteNonQuery()
+      Catch e As Exception
+        Log.LogError("", cmd & vbCrLf & e.Message)
+        Return 0
+      End Try
     End Function
 
 
