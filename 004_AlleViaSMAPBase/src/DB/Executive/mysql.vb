@@ -61,6 +61,8 @@ Friend Class mysql
                 Throw New DBWrongVersionException(ver.ToString())
             End If
             b_isok = True
+        Catch ex As DBWrongVersionException
+            Throw
         Catch ex As Exception
             Throw New DBCannotConnectException(ex.Message)
         End Try
