@@ -62,6 +62,8 @@ Friend Class oracle
                 Throw New DBWrongVersionException(oldver.ToString())
             End If
             b_isok = True
+        Catch ex As DBWrongVersionException
+            Throw
         Catch ex As Exception
             Throw New DBCannotConnectException(ex.Message)
         End Try
