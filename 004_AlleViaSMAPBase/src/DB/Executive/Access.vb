@@ -78,6 +78,8 @@ Friend Class Access
                 Throw New DBWrongVersionException(l_dbver.ToString)
             End If
             b_isok = True
+        Catch ex As DBWrongVersionException
+            Throw
         Catch ex As Exception
             Throw New DBCannotConnectException(ex.Message)
         End Try
