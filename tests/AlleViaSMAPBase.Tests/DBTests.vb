@@ -78,6 +78,42 @@ Public Class DBTests
         Assert.Contains(db, ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub AnUnsupportedDatabaseVersionIsReportedAsSuch()
+        Dim db As String = NewCatalogue()
+        Try
+            Using cmd As IDbCommand = Administrative.Get_Connection().CreateCommand()
+                cmd.CommandText = "update dbconfig set version = 8000"
+                cmd.ExecuteNonQuery()
+            End Using
+            Assert.Throws(Of DBWrongVersionException)(Sub() Administrative.ResetConn())
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A second clean-up in the same session keeps the properties that documents still use.
+    ''' </summary>
+    <Fact>
+    Public Sub CleaningPropertiesTwiceKeepsThoseInUse()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim prop As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(prop)
+            Dim d As New DBDocument With {.FilePath = "/parts/screw m8.par"}
+            DBDoc.WriteDoc(d)
+            DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = prop.ID, .SmapTyp = PROP_CLASS.CUSTOM, .strVal = "M8"}, 0)
+            DBProp.CleanProperties()
+            DBProp.CleanProperties()
+            Dim props As New PropsDict
+            DBProp.ReadAllProperties(props)
+            Assert.NotNull(props(prop.ID))
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' A category, a custom property, a document with a value of it and a project, written and
     ''' read back.
