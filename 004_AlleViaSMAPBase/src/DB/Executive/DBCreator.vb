@@ -136,16 +136,17 @@ Namespace DB.Executive
 			Dim OldGuidDb As String = BaseDBInfo.GetGuidDbName(version, DBType.MySQL)
 			Dim Myconnstring As String = "database=" & OldGuidDb & ";data source=" & server & ";user id=" & Settings.DBServerUser & ";password=" & Settings.DBServerPwd & ";SslMode=None"
 			Dim conOldGuiddb As New Global.MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
-			Myconnstring = "database=xCP_localGUIDdb90;data source=" & server & ";user id=" & Settings.DBServerUser & ";password=" & Settings.DBServerPwd & ";SslMode=None"
-			Dim cnGuidDb90 As New Global.MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
+			Myconnstring = "database=xCP_localGUIDdb95;data source=" & server & ";user id=" & Settings.DBServerUser & ";password=" & Settings.DBServerPwd & ";SslMode=None"
+			Dim cnGuidDb95 As New Global.MySql.Data.MySqlClient.MySqlConnection(Myconnstring)
 
 			Try
 				conOldGuiddb.Open()
-				cnGuidDb90.Open()
-				guiddbtransform.ConvertTo90(conOldGuiddb, cnGuidDb90, DBType.MySQL, version)
-				' The second step names 90 as its source version, so it depends on the first step
-				' having filled xCP_localGUIDdb90. The Finally block disposes both connections.
-				If guiddbtransform.ConvertTo95(conOldGuiddb, cnGuidDb90, DBType.MySQL, 90) Then Return True
+				cnGuidDb95.Open()
+				guiddbtransform.ConvertTo90(conOldGuiddb, cnGuidDb95, DBType.MySQL, version)
+				' Only a 90 source is copied over by the second step; an older one was converted
+				' straight into xCP_localGUIDdb95 by the first. The Finally block disposes both
+				' connections.
+				If version <> 90 OrElse guiddbtransform.ConvertTo95(conOldGuiddb, cnGuidDb95, DBType.MySQL, 90) Then Return True
 				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed"), MessageBoxIcon.Exclamation)
 			Catch e As Exception
 				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed") & vbNewLine & "[" & e.Message & "]", MessageBoxIcon.Exclamation)
@@ -153,8 +154,8 @@ Namespace DB.Executive
 				If Not conOldGuiddb Is Nothing Then
 					conOldGuiddb.Dispose()
 				End If
-				If Not cnGuidDb90 Is Nothing Then
-					cnGuidDb90.Dispose()
+				If Not cnGuidDb95 Is Nothing Then
+					cnGuidDb95.Dispose()
 				End If
 			End Try
 			Return False
