@@ -333,14 +333,17 @@ Namespace DB.Executive
             Dim vers As List(Of Integer) = GetServerGuidVersions(server, isLocalServer)
             vers.Remove(BaseDBInfo.GetGuidDbVersionFromName("xCP_localGUIDdb95"))
             If vers.Count > 0 Then
-                FillGuidFromOld(server, isLocalServer, vers)
                 Dim myMsgBox As IMsgBox = Controls.MsgBox.Create
-                myMsgBox.Show(LocalLRS.GetStr("dbGuidDbUpgrade", Nothing, 0), MessageBoxIcon.Information, "")
+                If FillGuidFromOld(server, isLocalServer, vers) Then
+                    myMsgBox.Show(LocalLRS.GetStr("dbGuidDbUpgrade", Nothing, 0), MessageBoxIcon.Information, "")
+                Else
+                    myMsgBox.Show(LocalLRS.GetStr("dbGuidDbCovertFailed", Nothing, 0), MessageBoxIcon.Exclamation, "")
+                End If
             End If
         End Sub
 
 
-        Public Sub FillGuidFromOld(ByVal server As String, ByVal isLocalServer As Boolean, ByVal ver As List(Of Integer))
+        Public Function FillGuidFromOld(ByVal server As String, ByVal isLocalServer As Boolean, ByVal ver As List(Of Integer)) As Boolean
             ver.Sort()
             Dim lastver As Integer = ver(ver.Count - 1)
             Dim fullguid9x As String = BaseDBInfo.GetGuidDbName(lastver, DBType.MSSQL)
@@ -355,7 +358,7 @@ Namespace DB.Executive
                 guiddbtransform.ConvertTo90(_connFromOld, _connToNew, DBType.MSSQL, lastver)
                 'se 9x
                 ' Only a 9.0 source is copied over; an older one was converted straight into 9.5 above.
-                If lastver = 90 Then guiddbtransform.ConvertTo95(_connFromOld, _connToNew, DBType.MSSQL, 90)
+                If lastver = 90 Then Return guiddbtransform.ConvertTo95(_connFromOld, _connToNew, DBType.MSSQL, 90)
             Finally
                 If _connFromOld IsNot Nothing Then
                     _connFromOld.Dispose()
@@ -364,7 +367,8 @@ Namespace DB.Executive
                     _connToNew.Dispose()
                 End If
             End Try
-        End Sub
+            Return True
+        End Function
 
         ''' <summary>
         ''' Creates Db and its tables from script.
