@@ -84,6 +84,7 @@ Namespace DB.Executive
             ' Waiting only after the output is read to its end means a full output pipe cannot
             ' block the child.
             proc.WaitForExit(20000)
+            proc.Dispose()
             Return arrOutputValues.Any(Function(x) x.ToLower() = strInstanceName.ToLower())
         End Function
 
