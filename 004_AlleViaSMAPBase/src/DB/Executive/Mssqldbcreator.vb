@@ -261,6 +261,7 @@ Namespace DB.Executive
                 End If
             Catch ex As Exception
                 Final()
+                errs = ex.Message
                 Return False
             End Try
 
