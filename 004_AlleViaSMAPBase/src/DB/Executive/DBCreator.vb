@@ -438,18 +438,18 @@ Namespace DB.Executive
 			Dim MyDb As String = FileServer.BuildPath(directory, "localGUIDdb95.guid")
 			Dim GuidDb90 As String = FileServer.BuildPath(directory, "localGUIDdb90.guid")
 			If Not FileServer.FileExists(MyDb) Then
-				Dim messageShouldBeShow As Boolean = False
+				Dim copiedFromTemplate As Boolean = False
 				If Not FileServer.FileExists(GuidDb90) Then
 					FileServer.Copy(FileServer.BuildPath(IO.Directory.GetParent(Reflection.Assembly.GetExecutingAssembly.Location).FullName, "template.guid"), GuidDb90, True)
 					FileServer.ClearReadOnly(GuidDb90)
-					messageShouldBeShow = True
+					copiedFromTemplate = True
 				End If
 				Dim versions As List(Of Integer) = GetGuidDBVersions(directory)
 				' RecurseTree also returns localGUIDdb90.guid, which is the conversion target, so
 				' its version is taken out of the list. Older files are read only into a 90 file
 				' just copied from the template; an existing 90 file is the newest and is kept.
 				versions.Remove(BaseDBInfo.GetGuidDbVersionFromName("localGUIDdb90.guid"))
-				If messageShouldBeShow AndAlso versions.Count > 0 Then
+				If copiedFromTemplate AndAlso versions.Count > 0 Then
 					Dim creator As New DB.Executive.Accessdbcreator
 					creator.FillGuidfromOld(directory, versions)
 				End If
@@ -458,7 +458,7 @@ Namespace DB.Executive
 				FileServer.Move(GuidDb90, MyDb)
 				' When the template has just been copied, no upgrade message is shown, also when
 				' an older file was read into it.
-				If Not messageShouldBeShow Then
+				If Not copiedFromTemplate Then
 					CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
 				End If
 			End If
