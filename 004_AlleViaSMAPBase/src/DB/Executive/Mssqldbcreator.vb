@@ -336,9 +336,9 @@ Namespace DB.Executive
             If vers.Count > 0 Then
                 Dim myMsgBox As IMsgBox = Controls.MsgBox.Create
                 If FillGuidFromOld(server, isLocalServer, vers) Then
-                    myMsgBox.Show(LocalLRS.GetStr("dbGuidDbUpgrade", Nothing, 0), MessageBoxIcon.Information, "")
+                    myMsgBox.Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information, "")
                 Else
-                    myMsgBox.Show(LocalLRS.GetStr("dbGuidDbCovertFailed", Nothing, 0), MessageBoxIcon.Exclamation, "")
+                    myMsgBox.Show(LocalLRS.GetStr("dbGuidDbCovertFailed"), MessageBoxIcon.Exclamation, "")
                 End If
             End If
         End Sub

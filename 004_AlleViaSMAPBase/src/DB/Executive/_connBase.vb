@@ -138,7 +138,7 @@ Namespace DB.Executive
                 ConnectSMAP(server, dbname, isLocalServer)
             Catch ex As Exception
                 Final()
-                Return CType(0, AlleVia.Common.Language)
+                Return AlleVia.Common.Language.Default
             End Try
             Dim mydataSet As New DataSet()
             mycmd.CommandText = "select deflang from dbconfig"
@@ -147,16 +147,16 @@ Namespace DB.Executive
             Try
                 myadapt.Fill(mydataSet)
             Catch ex As Exception
-                Return CType(0, AlleVia.Common.Language)
+                Return AlleVia.Common.Language.Default
             Finally
                 Final()
             End Try
             Try
-                ' With no row or a null deflang the cast throws, and the result falls back to 0 as
-                ' a Language.
+                ' With no row or a null deflang the cast throws, and the result falls back to
+                ' Language.Default.
                 Return CType(mydataSet.Tables(0).Rows(0)(0), Integer)
             Catch ex As Exception
-                Return CType(0, AlleVia.Common.Language)
+                Return AlleVia.Common.Language.Default
             End Try
         End Function
         Public Function GetLanguagesORA(server As String, port As String, sid As String, dbName As String) As ArrSupportedLanguages
@@ -197,7 +197,7 @@ Namespace DB.Executive
                 ConnectORA(server, port, sid, dbName, "<db-password>")
             Catch ex As Exception
                 Final()
-                Return CType(0, AlleVia.Common.Language)
+                Return AlleVia.Common.Language.Default
             End Try
             Dim mydataSet As New DataSet()
             mycmd.CommandText = "select deflang from dbconfig"
@@ -206,14 +206,14 @@ Namespace DB.Executive
             Try
                 myadapt.Fill(mydataSet)
             Catch ex As Exception
-                Return CType(0, AlleVia.Common.Language)
+                Return AlleVia.Common.Language.Default
             Finally
                 Final()
             End Try
             Try
                 Return CType(mydataSet.Tables(0).Rows(0)(0), Integer)
             Catch ex As Exception
-                Return CType(0, AlleVia.Common.Language)
+                Return AlleVia.Common.Language.Default
             End Try
         End Function
         Protected Function Generatecreatedbsrcipt(path As String, fname As String) As String()

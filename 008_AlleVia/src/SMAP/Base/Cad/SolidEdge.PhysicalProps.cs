@@ -203,10 +203,10 @@ namespace AlleVia.SMAP.Base.Cad
 
 		private void ErrorUnauth(string file)
 		{
-			string text = LocalLRS.GetStr("strUnauthorizedAccess", (string)null, (Language)0);
+			string text = LocalLRS.GetStr("strUnauthorizedAccess");
 			text = text + " " + file + "\r\n";
-			text += LocalLRS.GetStr("strUnauthContact", (string)null, (Language)0);
-			((IMsgBox)MsgBox.Create()).Show(text, MessageBoxIcon.Exclamation, LocalLRS.GetStr("strError", (string)null, (Language)0));
+			text += LocalLRS.GetStr("strUnauthContact");
+			((IMsgBox)MsgBox.Create()).Show(text, MessageBoxIcon.Exclamation, LocalLRS.GetStr("strError"));
 		}
 
 		/// <summary>
