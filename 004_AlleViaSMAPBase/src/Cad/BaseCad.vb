@@ -838,7 +838,7 @@ Namespace Cad
         ''' <summary>
         ''' ErrCode is ByVal here, so unlike pf_Place this method cannot report an error code back.
         ''' </summary>
-        Public Overridable Sub pf_PlaceVarPar_to_ASM(ByVal filepath As String, ByVal Variable As String, ByVal Value As String, ByVal Unit As String, ByVal simplify As Boolean, Optional ByVal ErrCode As UNICAD_ADD_DOCUMENT_ERRORS = 0)
+        Public Overridable Sub pf_PlaceVarPar_to_ASM(ByVal filepath As String, ByVal Variable As String, ByVal Value As String, ByVal Unit As String, ByVal simplify As Boolean, Optional ByVal ErrCode As UNICAD_ADD_DOCUMENT_ERRORS = UNICAD_ADD_DOCUMENT_ERRORS.NONE)
         End Sub
 
         Public Overridable Function GetEnvironmentStrings() As String()

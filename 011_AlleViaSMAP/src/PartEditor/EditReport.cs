@@ -795,7 +795,7 @@ namespace AlleVia.SMAP.PartEditor
         /// sonst nur genannte Merkmalsklasse
         /// </summary>
         /// <param name="bcc"></param>
-        public void LoadBC(BCStream.BC_CLASS bcc = 0)
+        public void LoadBC(BCStream.BC_CLASS bcc = BCStream.BC_CLASS.CLASS_NONE)
         {
             data.BC.Clear();
             if (bc == null)

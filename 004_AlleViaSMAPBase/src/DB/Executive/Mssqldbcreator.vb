@@ -48,7 +48,7 @@ Namespace DB.Executive
         Public Sub ConnectDB(ByVal server As String, _
                                    ByVal dbNameWithoutPrefix As String, _
                                    ByVal aSTDProps As I_PropArray, _
-                          Optional ByVal Platform As Settings.ETargetPlatform = 0, _
+                          Optional ByVal Platform As Settings.ETargetPlatform = Settings.ETargetPlatform.ANY, _
                           Optional ByVal bIgnoreTargetPlatform As Boolean = False, Optional ByVal isServerLocal As Boolean = True)
 
             Const guidDbName As String = "xCP_localGUIDdb95"
@@ -76,7 +76,7 @@ Namespace DB.Executive
                         Dim es As String = ""
                         CreateGuidDB(server, isServerLocal, es)
                     Case Else
-                        If Platform <> 0 And Not bsmall And Not bIgnoreTargetPlatform AndAlso Not CorrectPlatform(server, isServerLocal, fullDbName, Platform) Then Throw New DBPlatformPellmell
+                        If Platform <> Settings.ETargetPlatform.ANY And Not bsmall And Not bIgnoreTargetPlatform AndAlso Not CorrectPlatform(server, isServerLocal, fullDbName, Platform) Then Throw New DBPlatformPellmell
                 End Select
                 ' check guid db
                 If Not DBExists(server, isServerLocal, guidDbName) Then Throw New DBMissingGUIDDBException
@@ -112,7 +112,7 @@ Namespace DB.Executive
                 End Try
                 If x IsNot Nothing Then
                     Dim filepath As String = CStr(x)
-                    Dim vPlatform As Settings.ETargetPlatform = 0
+                    Dim vPlatform As Settings.ETargetPlatform = Settings.ETargetPlatform.ANY
                     If filepath.StartsWith("tc://", StringComparison.InvariantCultureIgnoreCase) Then
                         vPlatform = Settings.ETargetPlatform.TeamCenter
                     Else

@@ -226,7 +226,7 @@ namespace AlleVia.SMAP.Base.Cad
             }
         }
 
-        public override void pf_PlaceVarPar_to_ASM(string filepath, string Variable, string Value, string Unit, bool simplify, UNICAD_ADD_DOCUMENT_ERRORS ErrCode = 0)
+        public override void pf_PlaceVarPar_to_ASM(string filepath, string Variable, string Value, string Unit, bool simplify, UNICAD_ADD_DOCUMENT_ERRORS ErrCode = UNICAD_ADD_DOCUMENT_ERRORS.NONE)
         {
             // The variable, value, unit and simplify arguments are not used. Only the file is
             // placed.

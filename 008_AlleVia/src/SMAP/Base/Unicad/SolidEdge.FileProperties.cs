@@ -392,7 +392,7 @@ namespace AlleVia.SMAP.Base.Unicad
           }
         }
 
-        AlleVia.Common.Streams.CAD_ID eCAD = (AlleVia.Common.Streams.CAD_ID)0;
+        AlleVia.Common.Streams.CAD_ID eCAD = AlleVia.Common.Streams.CAD_ID.CID_NONE;
         // CAD IDs run from 1 up to one below GetCadIDMaximum.
         for (int i = 1; i <= GetCadIDMaximum() - 1; i++)
         {
