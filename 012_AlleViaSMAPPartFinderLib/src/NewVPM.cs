@@ -129,7 +129,7 @@ namespace AlleVia.SMAP.PartFinderLib
 		protected override DataColumn GetNum0Col(int propID) => mReport.IsSortDouble(propID) ? mReport.DataNum0Column(propID) : null;
 
 		/// <summary>Only the characteristics of the parts (SMAP properties, type below 300) are offered.</summary>
-		protected override bool IsValidProp(int propID) => propID > 0 && mReport.ContainsProp(propID) && (int)DBCache.Properties[propID].SmapType < 300;
+		protected override bool IsValidProp(int propID) => propID > 0 && mReport.ContainsProp(propID) && DBCache.Properties[propID].SmapType < AlleVia.Common.Streams.PROP_CLASS.STANDARD;
 
 		protected override void OnSetAllowance(DataRow row, bool allow) => DocGroupReport.SetDocVisible(row, allow);
 

@@ -812,7 +812,7 @@ namespace AlleVia.SMAP.Controls
 			if (propId <= 0) return;
 			
 			var prop = AlleVia.SMAP.Document.DBCache.Properties[propId];
-			if ((int)prop.SmapType < 300 || (int)prop.SmapType > 400) return;
+			if (prop.SmapType < Common.Streams.PROP_CLASS.STANDARD || prop.SmapType > Common.Streams.PROP_CLASS.CUSTOM) return;
 			
 			int docId = Convert.ToInt32( erc.TargetGrid[gridRow, erc.TargetGrid.IDColumnName] );
 			if (!mDocChars.ContainsKey(docId) || !mDocChars[docId].ContainsKey(prop.Name)) return;

@@ -200,7 +200,7 @@ namespace AlleVia.SMAP.Document
                                 I_Property p = DBCache.Properties[propID];
                                 // The sort column is kept even when it is empty, so the current
                                 // sort stays valid.
-                                if (RemoveEmptyCols == ColumnGroupEnum.ALL || ((int)p.SmapType) < 300)
+                                if (RemoveEmptyCols == ColumnGroupEnum.ALL || p.SmapType < PROP_CLASS.STANDARD)
                                 {
                                     if (!(GetDisplayColName(SortPropID) == cName))
                                     {

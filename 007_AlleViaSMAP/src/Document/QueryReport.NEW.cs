@@ -126,7 +126,7 @@ namespace AlleVia.SMAP.Document
                 PropDef pd = (PropDef)de.Value;
                 // Types 300 and above are not tied to a category and are matched with unit 1, the
                 // same unit LoadFromDB gives them.
-                if ((short)pd.SmapType >= 300)
+                if (pd.SmapType >= PROP_CLASS.STANDARD)
                 {
                     ReportQuerySet.PropRow pr = rqDS.Prop.FindByNameSMAP_TypenUnitClassnUnitCustomUnit(pd.Name, (short)pd.SmapType,
                         (int)GetPropUnitClass(pd), 1, GetPropCustomUnit(pd));
@@ -171,7 +171,7 @@ namespace AlleVia.SMAP.Document
 
                     // Types below 300 get one row per distinct category definition, so one
                     // property with different units in two categories appears twice.
-                    if ((short)pd.SmapType < 300)
+                    if (pd.SmapType < PROP_CLASS.STANDARD)
                     {
                         foreach (int i_cat in catIDList)
                         {

@@ -76,8 +76,8 @@ Namespace DB.Executive
 				fillprops(idr, p)
 				If cat = CAD_TYPE.BENT Then
 
-					If Not (CType(p.SmapType, Streams.PROP_CLASS) = 350) _
-						AndAlso Not (CType(p.SmapType, Streams.PROP_CLASS) = 300 And (p.ID >= 6 And p.ID <= 8)) Then
+					If Not (p.SmapType = Streams.PROP_CLASS.CAD) _
+						AndAlso Not (p.SmapType = Streams.PROP_CLASS.STANDARD And (p.ID >= 6 And p.ID <= 8)) Then
                         pa.Add(p)
                     End If
                 Else
@@ -164,7 +164,7 @@ Namespace DB.Executive
             Dim res As Integer
 
             Dim cmd As String = "select l.id_prop from lngprop l, properties p where "
-            cmd &= "p.smap_type=" & CStr(400)
+            cmd &= "p.smap_type=" & CInt(Streams.PROP_CLASS.CUSTOM)
             cmd &= " and l.name=" & BaseDB.DBUnicodeStr(0)
             cmd &= " and p.id_prop=l.id_prop"
 

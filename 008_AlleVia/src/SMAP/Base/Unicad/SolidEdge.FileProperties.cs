@@ -419,7 +419,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
         foreach (PropValTwin pvt in (System.Collections.IEnumerable)oPropMan)
         {
-          if ((int)oPropMan.GetPropDef(pvt.Id_prop).SmapType == 400)
+          if (oPropMan.GetPropDef(pvt.Id_prop).SmapType == PROP_CLASS.CUSTOM)
           {
             // Dictionary.Add throws on a custom name that repeats ignoring case, which aborts the
             // whole write and returns false before saving.
