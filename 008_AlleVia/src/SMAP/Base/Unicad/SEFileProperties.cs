@@ -168,7 +168,7 @@ namespace AlleVia.SMAP.Base.Unicad
                     try
                     {
                         itemp = propType.Item(i);
-                        CADProperty oProperty = new CADProperty() { PropClass = 400, Name = itemp.Name, EnumNumber = i, Value = Convert.ToString(itemp.Value) };
+                        CADProperty oProperty = new CADProperty() { PropClass = (int)AlleVia.SMAP.Base.CAD_PropClass.CAD_PRCLS_USER, Name = itemp.Name, EnumNumber = i, Value = Convert.ToString(itemp.Value) };
 
                         lstProperties.Add(oProperty);
 
@@ -216,12 +216,12 @@ namespace AlleVia.SMAP.Base.Unicad
                 lstProperties = new List<CADProperty>();
                 for (int i = 1; i <= 8; i++)
                 {
-                    oProperty = new CADProperty() { Name = "", PropClass = 300, EnumNumber = i, Value = (string)GetProperty((FILE_ID)i) };
+                    oProperty = new CADProperty() { Name = "", PropClass = (int)AlleVia.SMAP.Base.CAD_PropClass.CAD_PRCLS_STANDART, EnumNumber = i, Value = (string)GetProperty((FILE_ID)i) };
                     lstProperties.Add(oProperty);
                 }
                 for (int i = 1; i <= SolidEdge.CAD_ID_MAX - 1; i++)
                 {
-                    oProperty = new CADProperty() { Name = "", PropClass = 350, EnumNumber = i, Value = (string)GetProperty((CAD_ID)i) };
+                    oProperty = new CADProperty() { Name = "", PropClass = (int)AlleVia.SMAP.Base.CAD_PropClass.CAD_PRCLS_EXTRA, EnumNumber = i, Value = (string)GetProperty((CAD_ID)i) };
                     lstProperties.Add(oProperty);
                 }
             }
