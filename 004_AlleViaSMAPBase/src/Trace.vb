@@ -195,7 +195,7 @@ Public Class Trace
             WriteTraceTextLine("-------------------------------------------------------------------------------")
             WriteTraceTextLine("")
         Catch ex As Exception
-            CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show("Tracelog file: " & sLogFile & ControlChars.Lf & ControlChars.Lf & ex.Message, MessageBoxIcon.Error, Nothing)
+            Controls.MsgBox.Create().Show("Tracelog file: " & sLogFile & ControlChars.Lf & ControlChars.Lf & ex.Message, MessageBoxIcon.Error, Nothing)
         End Try
     End Sub
     Public Shared Sub DeleteOldLogs(ByVal sFolder As String, ByVal sFileMask As String)

@@ -51,7 +51,7 @@ namespace AlleVia.SMAP
 						FindFirst?.Invoke(this, fea);
 						if (fea.resultsFound == 0)
 						{
-							((AlleVia.SMAP.Base.Controls.IMsgBox)AlleVia.SMAP.Base.Controls.MsgBox.Create()).Show(AlleVia.SMAP.Base.LocalLRS.GetStr("FindDocNotFound", "#No matching document found.") + "\r\n\r\n" + "'" + this.txtFind.Text + "'", MessageBoxIcon.Exclamation, this.txtFind.Text);
+							AlleVia.SMAP.Base.Controls.MsgBox.Create().Show(AlleVia.SMAP.Base.LocalLRS.GetStr("FindDocNotFound", "#No matching document found.") + "\r\n\r\n" + "'" + this.txtFind.Text + "'", MessageBoxIcon.Exclamation, this.txtFind.Text);
 						}
 						else
 						{

@@ -1635,7 +1635,7 @@ namespace AlleVia.SMAP.Controls
                             }
                             else
                             {
-                                ((IMsgBox)MsgBox.Create()).Show(LocalLRS.GetStr("strInvalidCategoryVarsionAlias", "#<strInvalidCategoryVarsionAlias>") + "\r\n\r\n'" + e.Label + "'", System.Windows.Forms.MessageBoxIcon.Warning, LogMan.strApp);
+                                MsgBox.Create().Show(LocalLRS.GetStr("strInvalidCategoryVarsionAlias", "#<strInvalidCategoryVarsionAlias>") + "\r\n\r\n'" + e.Label + "'", System.Windows.Forms.MessageBoxIcon.Warning, LogMan.strApp);
                                 e.CancelEdit = true;
                                 e.Node.Text = prevAlias;
                             }

@@ -209,7 +209,7 @@ namespace AlleVia.SMAP.Controls
             }
             catch (Exception ex)
             {
-                ((IMsgBox)MsgBox.Create()).Show(ex.ToString(), MessageBoxIcon.Warning, FindForm()?.Text);
+                MsgBox.Create().Show(ex.ToString(), MessageBoxIcon.Warning, FindForm()?.Text);
             }
         }
 

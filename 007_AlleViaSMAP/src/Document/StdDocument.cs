@@ -165,7 +165,7 @@ namespace AlleVia.SMAP.Document
 			}
 			else
 			{
-				((IMsgBox)MsgBox.Create()).Show(LocalLRS.GetStr("strGenerateError") + FileServer.GetErrorMessages(), System.Windows.Forms.MessageBoxIcon.Exclamation, "");
+				MsgBox.Create().Show(LocalLRS.GetStr("strGenerateError") + FileServer.GetErrorMessages(), System.Windows.Forms.MessageBoxIcon.Exclamation, "");
 			}
 		}
 

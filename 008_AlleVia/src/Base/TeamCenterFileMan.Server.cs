@@ -120,7 +120,7 @@ namespace AlleVia.Base
 						+ "\r\n\r\n" + strErr);
 					// Yes returns false so the caller retries the check-in, Cancel aborts with the
 					// abort flag set, and No rethrows as an ordinary upload failure.
-					DialogResult dr = ((IMsgBox)MsgBox.Create()).Show(str, LogMan.strApp,
+					DialogResult dr = MsgBox.Create().Show(str, LogMan.strApp,
 						MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning);
 
 					//abort engineering change

@@ -399,7 +399,7 @@ namespace AlleVia.Base
                 msg = msg + "\r\n" + Singleton<LRS>.Instance["tcMultiGenAbort", "#<tcMultiGenAbort>"];
             }
 
-            return ((IMsgBox)MsgBox.Create()).Show(msg, LogMan.strApp, btns, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly, null, HelpNavigator.Index, true, null);
+            return MsgBox.Create().Show(msg, LogMan.strApp, btns, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly, null, HelpNavigator.Index, true, null);
         }
 
         public override int GetMaxLength(UID_FIELD f)

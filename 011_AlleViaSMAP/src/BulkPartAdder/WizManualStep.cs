@@ -76,7 +76,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             // message box directly instead of a log entry.
             if (DataSource.VarCount == 0)
             {
-                ((IMsgBox)MsgBox.Create()).Show(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaNoBulkFile", "#<bpaNoBulkFile>"], 
+                MsgBox.Create().Show(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaNoBulkFile", "#<bpaNoBulkFile>"], 
                     System.Windows.Forms.MessageBoxIcon.Exclamation, LogMan.strApp);
                 return false;
             }

@@ -56,7 +56,7 @@ namespace AlleVia.SMAP.BulkPartAdder
             // returns null and the user stays on this step.
             if(Report.Mapping == InputMappingType.ExtendExisting)
             {
-                if(((IMsgBox)MsgBox.Create()).Show(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaConfirmGoBack", "#<bpaConfirmGoBack>"],
+                if(MsgBox.Create().Show(Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaConfirmGoBack", "#<bpaConfirmGoBack>"],
                     MessageBoxButtons.YesNo, MessageBoxIcon.Warning, LogMan.strApp) != DialogResult.Yes)
                     return null;
 

@@ -319,7 +319,7 @@ namespace AlleVia.SMAP.EditControls
                         }
                     if (!flag)
                     {
-                        ((IMsgBox) MsgBox.Create()).Show(Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor", "peInvalidCategoryName", "#<peInvalidCategoryName>"] + "\r\n\r\n'" + e.Label + "'", MessageBoxIcon.Exclamation, AlleVia.SMAP.Base.LogMan.strApp);
+                        MsgBox.Create().Show(Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor", "peInvalidCategoryName", "#<peInvalidCategoryName>"] + "\r\n\r\n'" + e.Label + "'", MessageBoxIcon.Exclamation, AlleVia.SMAP.Base.LogMan.strApp);
                         // Cancelling keeps the old text on the node after the message is shown.
                         e.CancelEdit = true;
                     }

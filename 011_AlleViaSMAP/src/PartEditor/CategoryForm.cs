@@ -961,7 +961,7 @@ namespace AlleVia.SMAP.PartEditor
 
 				if (! bOK)
 				{
-					((Base.Controls.IMsgBox) Base.Controls.MsgBox.Create()).Show(Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor","peInvalidCategoryName","#<peInvalidCategoryName>"] + "\r\n\r\n" + "'" + e.Label + "'", System.Windows.Forms.MessageBoxIcon.Exclamation, LogMan.strApp);
+					Base.Controls.MsgBox.Create().Show(Singleton<LRS>.Instance["AlleVia.SMAP.PartEditor","peInvalidCategoryName","#<peInvalidCategoryName>"] + "\r\n\r\n" + "'" + e.Label + "'", System.Windows.Forms.MessageBoxIcon.Exclamation, LogMan.strApp);
 					e.CancelEdit = true;
 					return ;
 				}

@@ -979,7 +979,7 @@ namespace AlleVia.SMAP.PartEditor
             {
                 // If the user declines, the box is re-checked under the guard flag, so this
                 // handler does not run again and open the category dialog.
-                if (((IMsgBox)MsgBox.Create()).Show(LRS.Instance["AlleVia.SMAP.PartEditor", "peConfirmRemoveSmapInfo", "#<peConfirmRemoveSmapInfo>"],
+                if (MsgBox.Create().Show(LRS.Instance["AlleVia.SMAP.PartEditor", "peConfirmRemoveSmapInfo", "#<peConfirmRemoveSmapInfo>"],
                     MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, LogMan.strApp) != DialogResult.Yes)
                 {
                     bCodeChange = true;
@@ -1010,7 +1010,7 @@ namespace AlleVia.SMAP.PartEditor
                     // code "A12" gives "A12_1.dxf". Overwriting an existing file requires
                     // confirmation.
                     dest = FileServer.BuildPath(dest, txtPreviewCode.Text + "_1.dxf");
-                    if (FileServer.FileExists(dest) && ((IMsgBox)MsgBox.Create()).Show(LRS.Instance["AlleVia.SMAP.PartEditor", "pePreviewOverwrite", "#<pePreviewOverwrite>"], MessageBoxButtons.YesNo, MessageBoxIcon.Question, LogMan.strApp) != DialogResult.Yes)
+                    if (FileServer.FileExists(dest) && MsgBox.Create().Show(LRS.Instance["AlleVia.SMAP.PartEditor", "pePreviewOverwrite", "#<pePreviewOverwrite>"], MessageBoxButtons.YesNo, MessageBoxIcon.Question, LogMan.strApp) != DialogResult.Yes)
                         return;
                     FileServer.Copy(bd.FileName, dest, true);
                 }

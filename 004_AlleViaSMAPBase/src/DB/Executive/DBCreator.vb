@@ -123,7 +123,7 @@ Namespace DB.Executive
 			versions.Remove(BaseDBInfo.GetGuidDbVersionFromName("xCP_localGUIDdb95"))
 			If versions.Count > 0 Then
 				If FillGuidFromOld(server, versions) Then
-					CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
+					Controls.MsgBox.Create().Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
 				End If
 			End If
 		End Sub
@@ -147,9 +147,9 @@ Namespace DB.Executive
 				' straight into xCP_localGUIDdb95 by the first. The Finally block disposes both
 				' connections.
 				If version <> 90 OrElse guiddbtransform.ConvertTo95(conOldGuiddb, cnGuidDb95, DBType.MySQL, 90) Then Return True
-				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed"), MessageBoxIcon.Exclamation)
+				Controls.MsgBox.Create().Show(LocalLRS.GetStr("dbGuidDbCovertFailed"), MessageBoxIcon.Exclamation)
 			Catch e As Exception
-				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed") & vbNewLine & "[" & e.Message & "]", MessageBoxIcon.Exclamation)
+				Controls.MsgBox.Create().Show(LocalLRS.GetStr("dbGuidDbCovertFailed") & vbNewLine & "[" & e.Message & "]", MessageBoxIcon.Exclamation)
 			Finally
 				If Not conOldGuiddb Is Nothing Then
 					conOldGuiddb.Dispose()
@@ -407,10 +407,10 @@ Namespace DB.Executive
 				' Unlike the MySQL path, only the conversion to 90 runs here. The 90 file is then
 				' renamed to the 95 name.
 				If Not guiddbtransform.ConvertTo90(conOldGuiddb, cnGuidDb90, DBType.ACCESS, version) Then
-					CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed"), MessageBoxIcon.Exclamation)
+					Controls.MsgBox.Create().Show(LocalLRS.GetStr("dbGuidDbCovertFailed"), MessageBoxIcon.Exclamation)
 				End If
 			Catch e As Exception
-				CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbCovertFailed") & vbNewLine & "[" & e.Message & "]", MessageBoxIcon.Exclamation)
+				Controls.MsgBox.Create().Show(LocalLRS.GetStr("dbGuidDbCovertFailed") & vbNewLine & "[" & e.Message & "]", MessageBoxIcon.Exclamation)
 			Finally
 				If Not conOldGuiddb Is Nothing Then
 					conOldGuiddb.Dispose()
@@ -459,7 +459,7 @@ Namespace DB.Executive
 				' When the template has just been copied, no upgrade message is shown, also when
 				' an older file was read into it.
 				If Not copiedFromTemplate Then
-					CType(Controls.MsgBox.Create(), Controls.IMsgBox).Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
+					Controls.MsgBox.Create().Show(LocalLRS.GetStr("dbGuidDbUpgrade"), MessageBoxIcon.Information)
 				End If
 			End If
 		End Sub

@@ -312,12 +312,12 @@ Public Class Oracledbcreator
                 Call GetOraSmapTableSpaceName(oraSmapTableSpaceName, tableSpaceErrs)
 
                 If String.IsNullOrEmpty(oraSmapTableSpaceName) Then
-                    Call CType(AlleVia.SMAP.Base.Controls.MsgBox.Create(), AlleVia.SMAP.Base.Controls.IMsgBox).Show(LocalLRS.GetStr("strOraTableSpaceCreationFailed", Nothing, Nothing), System.Windows.Forms.MessageBoxIcon.Exclamation, "")
+                    Call AlleVia.SMAP.Base.Controls.MsgBox.Create().Show(LocalLRS.GetStr("strOraTableSpaceCreationFailed", Nothing, Nothing), System.Windows.Forms.MessageBoxIcon.Exclamation, "")
                     Return Defaultdbcreatorerr.cannotadduserrenvolia
                 End If
             End If
         Catch ex As Exception
-            Call CType(AlleVia.SMAP.Base.Controls.MsgBox.Create(), AlleVia.SMAP.Base.Controls.IMsgBox).Show(LocalLRS.GetStr("strOraTableSpaceCreationFailed", Nothing, Nothing) & Environment.NewLine & ex.Message, System.Windows.Forms.MessageBoxIcon.Exclamation, "")
+            Call AlleVia.SMAP.Base.Controls.MsgBox.Create().Show(LocalLRS.GetStr("strOraTableSpaceCreationFailed", Nothing, Nothing) & Environment.NewLine & ex.Message, System.Windows.Forms.MessageBoxIcon.Exclamation, "")
             Return Defaultdbcreatorerr.cannotadduserrenvolia
         Finally
             If (cmd IsNot Nothing) Then

@@ -206,7 +206,7 @@ namespace AlleVia.SMAP.Base.Cad
 			string text = LocalLRS.GetStr("strUnauthorizedAccess");
 			text = text + " " + file + "\r\n";
 			text += LocalLRS.GetStr("strUnauthContact");
-			((IMsgBox)MsgBox.Create()).Show(text, MessageBoxIcon.Exclamation, LocalLRS.GetStr("strError"));
+			MsgBox.Create().Show(text, MessageBoxIcon.Exclamation, LocalLRS.GetStr("strError"));
 		}
 
 		/// <summary>
