@@ -391,8 +391,7 @@ Namespace DB.Executive
       sqlcmd = String.Format(sqlcmd, fp)
       Try
         Dim ret As Integer = -1
-        Dim val As Boolean = GetFirstRc(sqlcmd, ret)
-        If val = True Then
+        If GetFirstRc(sqlcmd, ret) Then
           Return ret
         Else
           Return -1

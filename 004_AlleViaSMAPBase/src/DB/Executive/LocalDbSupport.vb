@@ -62,7 +62,6 @@ Namespace DB.Executive
         End Function
 
         Private Shared Function IsLocalInstanceExists(instanceName As String) As Boolean
-            Dim strInstanceName As String = instanceName
             Dim proc As Process = New Process()
             proc.StartInfo = New ProcessStartInfo("SqlLocalDB.exe")
             ' i lists the instance names one per line. The match below ignores case.
@@ -85,7 +84,7 @@ Namespace DB.Executive
             ' block the child.
             proc.WaitForExit(20000)
             proc.Dispose()
-            Return arrOutputValues.Any(Function(x) x.ToLower() = strInstanceName.ToLower())
+            Return arrOutputValues.Any(Function(x) x.ToLower() = instanceName.ToLower())
         End Function
 
         Public Shared Function GetLocalDbConnStr(dbname As String) As String

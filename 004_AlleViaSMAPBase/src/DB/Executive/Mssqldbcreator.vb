@@ -482,10 +482,8 @@ Namespace DB.Executive
                                   Optional ByVal password As String = "", _
                                   Optional ByVal isServerLocal As Boolean = False) As Defaultdbcreatorerr
 
-            Dim isLocal As Boolean = isServerLocal
-
             Try
-                ConnectSMAP(server, "master", isLocal, 0)
+                ConnectSMAP(server, "master", isServerLocal, 0)
             Catch ex As Exception
                 Final()
                 Return Defaultdbcreatorerr.cannotconnect

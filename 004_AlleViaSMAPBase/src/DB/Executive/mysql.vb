@@ -294,8 +294,7 @@ Friend Class mysql
     Private Shared Function removeComments(ByVal s As String) As String
         Dim pattern1 As String = "/\*(.*?)\*/"
         Dim pattern2 As String = "//(.*?)\r?\n"
-        Dim test As String = s
-        Return System.Text.RegularExpressions.Regex.Replace(test, (pattern1 + ("|" + pattern2)), Function(x)
+        Return System.Text.RegularExpressions.Regex.Replace(s, (pattern1 + ("|" + pattern2)), Function(x)
                                                                                                      If (x.Value.StartsWith("/*") Or x.Value.StartsWith("//")) Then
                                                                                                          Return If(x.Value.StartsWith("//"), Environment.NewLine, "")
                                                                                                      Else
