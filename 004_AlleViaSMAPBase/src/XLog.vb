@@ -335,13 +335,13 @@ Public Class Log
 
   Public Shared Sub RegisterErrorHND(ByVal funct As LogEventDelegate)
     If _Exc Is Nothing Then _Exc = New Hashtable
-    _Exc.Add(CObj(funct), CObj(funct))
+    _Exc.Add(funct, funct)
   End Sub
 
   Public Shared Sub DeRegisterErrorHND(ByVal funct As LogEventDelegate)
     If Not (_Exc Is Nothing) Then
       ' Removing a handler that is not registered does nothing.
-      _Exc.Remove(CObj(funct))
+      _Exc.Remove(funct)
     End If
   End Sub
 

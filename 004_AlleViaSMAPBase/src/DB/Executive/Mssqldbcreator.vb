@@ -512,7 +512,7 @@ Namespace DB.Executive
                 Final()
             End Try
 
-            dblist = CType(ds.Tables(0), DataTable)
+            dblist = ds.Tables(0)
 
             Return Defaultdbcreatorerr.noerror
         End Function
