@@ -325,10 +325,10 @@ Public Class Log
     If _Exc Is Nothing Then
       Return (False)
     End If
-    Dim xx As LogEventDelegate
+    Dim handler As LogEventDelegate
     ' Hashtable order is unspecified, and a handler that throws stops the ones after it.
-    For Each xx In _Exc.Values
-      xx(source, message)
+    For Each handler In _Exc.Values
+      handler(source, message)
     Next
     Return (True)
   End Function
