@@ -1,8 +1,6 @@
 Option Explicit On
 Option Strict Off
 Imports System.Runtime.InteropServices
-Imports AlleVia.Base.Streams
-Imports AlleVia.Base
 Imports AlleVia.Common
 
 Public Class EmptyLogMan

@@ -1,5 +1,4 @@
 Imports AlleVia.Common.Streams
-Imports AlleVia.SMAP.Base.Net
 
 '---------------------------------------------------------------------------------
 ' CatNode - node of tree with CatGUID tag

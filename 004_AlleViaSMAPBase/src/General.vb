@@ -1,7 +1,6 @@
 Imports System.Collections.ObjectModel
 Imports System.Collections.Specialized
 Imports AlleVia.Common.Streams
-Imports AlleVia.SMAP.Base.Net
 
 ''' <summary>
 ''' Enumerates a grid row's node and all its siblings, from the first sibling onward in grid order.

@@ -2,7 +2,6 @@ Option Strict Off
 
 Imports AlleVia.Common
 Imports System.IO
-Imports AlleVia.UserInterfaces
 
 #Region " Common Exceptions "
 

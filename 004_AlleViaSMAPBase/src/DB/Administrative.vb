@@ -2,7 +2,6 @@ Imports System.Collections.Generic
 Imports AlleVia.SMAP.Base.DB.Executive
 Imports AlleVia.Common
 Imports System.Data.OleDb
-Imports AlleVia.CORE
 Imports AlleVia
 Imports System
 Imports Microsoft.Win32

@@ -4,7 +4,6 @@ Imports AlleVia.Common
 Imports AlleVia.Common.Streams
 Imports AlleVia.SMAP.Base.DB.Executive
 Imports AlleVia.SMAP.Base.DB.Filter
-Imports AlleVia.LinkType
 
 
 Namespace DB

@@ -1,4 +1,3 @@
-Imports AlleVia.Base
 Imports System.Data.OleDb
 Imports System.IO
 

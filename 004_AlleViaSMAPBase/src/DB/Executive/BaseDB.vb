@@ -1,13 +1,7 @@
 Imports System
-Imports AlleVia.Base
-Imports AlleVia.BaseC
 Imports AlleVia.Common
 Imports AlleVia.SMAP.Base.DB.Executive
 Imports AlleVia.SMAP.Base.DB.Administrative
-Imports AlleVia.SMAP.Base.DB.Config
-Imports AlleVia.SMAP.Base.DB.Actions
-Imports AlleVia.SMAP.Base.Documents
-Imports AlleVia.UserManagement
 
 Namespace DB.Executive
   Partial Public Class BaseDB

@@ -1,8 +1,6 @@
 Option Explicit On 
 Option Strict On
 
-Imports AlleVia.Base
-Imports CORE.Global
 Imports System.Windows.Forms
 Imports System.ComponentModel
 

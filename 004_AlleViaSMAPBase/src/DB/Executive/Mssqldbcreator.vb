@@ -1,7 +1,5 @@
 Imports System.Reflection
-Imports AlleVia.SMAP.Common.Lang
 Imports AlleVia.SMAP.Base.Controls
-Imports AlleVia.SMAP.Base.DB.ST5
 Imports System.Data.SqlClient
 
 

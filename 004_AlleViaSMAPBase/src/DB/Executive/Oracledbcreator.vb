@@ -1,8 +1,3 @@
-Imports AlleVia.SMAP.Base.Db.DBObjects
-Imports AlleVia.SMAP.Base.Db.DBObjects.DBSynonyms
-Imports AlleVia.Licensing
-
-
 Namespace DB.Executive
 <CLSCompliant(False)>
 Public Class Oracledbcreator

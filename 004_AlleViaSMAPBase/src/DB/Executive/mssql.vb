@@ -1,4 +1,3 @@
-Imports AlleVia.SMAP.Base.UI.Dirs
 Imports System.IO
 Imports System.Text.RegularExpressions
 

@@ -1,4 +1,3 @@
-Imports AlleVia.SMAP.I_SMAP.I_SMAPClass
 Namespace DB.Executive
 Friend Class oracle
 

@@ -2,9 +2,7 @@ Imports AlleVia.Common
 Imports AlleVia.SMAP.Base.DB
 Imports AlleVia.SMAP.Base.DB.Executive
 Imports AlleVia.SMAP.Base.DB.Filter
-Imports AlleVia.Base.General
 Imports System.Runtime.CompilerServices
-Imports AlleVia.Base
 Imports AlleVia.Common.Streams
 
 Namespace DB.Filter

@@ -10,9 +10,6 @@ Imports MySql.Data.MySqlClient
 
 
 Imports AlleVia.SMAP.Base.DB
-Imports AlleVia.SMAP.Base.DB.Server
-Imports AlleVia.SMAP.Base.DB.Client
-Imports AlleVia.SMAP.Base.CacheUnit_ID
 Imports AlleVia.Common
 Namespace Global.AlleVia.SMAP.GUIDS
   ''' <summary>
