@@ -19,17 +19,17 @@ namespace AlleVia.SMAP.Base.Cad
 		/// </summary>
 		private void locGetPhProps(object oDoc, int IndexModel, ref double Density, ref double Accuracy, ref double Volume, ref double Area, ref double Mass, ref Array aCenterOfGravity, ref Array aCenterOfVolume, ref Array aGlobalMomentsofInertia, Array aPrincipalMomentsofInertia, ref Array aPrincipalAxes, ref Array aRadiiOfGyration, ref double RelativeAccuracyAchieved, ref int Status)
 		{
-			dynamic val = null;
+			dynamic document = null;
 			try
 			{
-				val = Unicad.SEObjectFunctions.GetObjectDocument(oDoc);
+				document = Unicad.SEObjectFunctions.GetObjectDocument(oDoc);
 			}
 			catch (Exception)
 			{
 			}
 			// A null here covers both a failed lookup and an object with no document; either way
 			// nothing is written.
-			if (val != null)
+			if (document != null)
 			{
 				// User-defined values take precedence: when the document has them, the computed
 				// properties are never requested and Status, Density, Accuracy and
@@ -44,16 +44,16 @@ namespace AlleVia.SMAP.Base.Cad
 					// Weldment documents expose their models through WeldmentModels, and that
 					// overload takes every output by ref with no density or accuracy, so Density
 					// and Accuracy keep the caller's values on this path.
-					if (val is WeldmentDocument)
+					if (document is WeldmentDocument)
 					{
-						((WeldmentDocument)val).WeldmentModels.Item(IndexModel).GetPhysicalProperties(ref Status, ref Volume, ref Area, ref Mass, ref aCenterOfGravity, ref aCenterOfVolume, ref aGlobalMomentsofInertia, ref aPrincipalMomentsofInertia, ref aPrincipalAxes, ref aRadiiOfGyration, ref RelativeAccuracyAchieved);
+						((WeldmentDocument)document).WeldmentModels.Item(IndexModel).GetPhysicalProperties(ref Status, ref Volume, ref Area, ref Mass, ref aCenterOfGravity, ref aCenterOfVolume, ref aGlobalMomentsofInertia, ref aPrincipalMomentsofInertia, ref aPrincipalAxes, ref aRadiiOfGyration, ref RelativeAccuracyAchieved);
 					}
 					else
 					{
 						// Late-bound call on the dynamic document, so any document type with a
 						// Models collection works here; IndexModel is passed straight to Item, and
 						// a bad index throws and is swallowed below.
-						val.Models.Item(IndexModel).GetPhysicalProperties(out Status, out Density, out Accuracy, out Volume, out Area, out Mass, ref aCenterOfGravity, ref aCenterOfVolume, ref aGlobalMomentsofInertia, ref aPrincipalMomentsofInertia, ref aPrincipalAxes, ref aRadiiOfGyration, out RelativeAccuracyAchieved);
+						document.Models.Item(IndexModel).GetPhysicalProperties(out Status, out Density, out Accuracy, out Volume, out Area, out Mass, ref aCenterOfGravity, ref aCenterOfVolume, ref aGlobalMomentsofInertia, ref aPrincipalMomentsofInertia, ref aPrincipalAxes, ref aRadiiOfGyration, out RelativeAccuracyAchieved);
 					}
 				}
 				catch (Exception)
@@ -68,19 +68,19 @@ namespace AlleVia.SMAP.Base.Cad
 		/// </summary>
 		private void locGetUserPhProps(object oDoc, ref double Volume, ref double Area, ref double Mass, ref Array aCenterOfGravity, ref Array aCenterOfVolume, ref Array aGlobalMomentsofInertia, Array aPrincipalMomentsofInertia, ref Array aPrincipalAxes, ref Array aRadiiOfGyration)
 		{
-			dynamic val = null;
+			dynamic document = null;
 			try
 			{
-				val = Unicad.SEObjectFunctions.GetObjectDocument(oDoc);
+				document = Unicad.SEObjectFunctions.GetObjectDocument(oDoc);
 			}
 			catch (Exception)
 			{
 			}
-			if (val != null)
+			if (document != null)
 			{
 				try
 				{
-					val.GetUserPhysicalProperties(out Volume, out Area, out Mass, out aCenterOfGravity, out aCenterOfVolume, out aGlobalMomentsofInertia, out aPrincipalMomentsofInertia, out aPrincipalAxes, out aRadiiOfGyration);
+					document.GetUserPhysicalProperties(out Volume, out Area, out Mass, out aCenterOfGravity, out aCenterOfVolume, out aGlobalMomentsofInertia, out aPrincipalMomentsofInertia, out aPrincipalAxes, out aRadiiOfGyration);
 				}
 				catch (Exception)
 				{
@@ -120,17 +120,17 @@ namespace AlleVia.SMAP.Base.Cad
 		/// </summary>
 		public override void SelectSetComputePHProps(int SelSetINdex, int IndexModel, double Density, double Accuracy, double Volume, double Area, double Mass, Array CenterOfGravity, Array CenterOfVolume, Array GlobalMomentsofInertia, Array PrincipalMomentsofInertia, Array PrincipalAxes, Array RadiiOfGyration, double RelativeAccuracyAchieved, int status)
 		{
-			object val = null;
+			object document = null;
 			try
 			{
-				val = Unicad.SEObjectFunctions.GetObjectDocument(((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
+				document = Unicad.SEObjectFunctions.GetObjectDocument(((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
 			}
 			catch (Exception)
 			{
 			}
-			if (val != null)
+			if (document != null)
 			{
-				locComputePhProps(val, IndexModel, Density, Accuracy, ref Volume, ref Area, ref Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, ref RelativeAccuracyAchieved, ref status, 0.0);
+				locComputePhProps(document, IndexModel, Density, Accuracy, ref Volume, ref Area, ref Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, ref PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, ref RelativeAccuracyAchieved, ref status, 0.0);
 			}
 		}
 
@@ -145,17 +145,17 @@ namespace AlleVia.SMAP.Base.Cad
 		/// </summary>
 		public override void SelectSetDocGetPhProps(int SelSetINdex, int IndexModel, ref double Density, ref double Accuracy, ref double Volume, ref double Area, ref double Mass, ref Array CenterOfGravity, ref Array CenterOfVolume, ref Array GlobalMomentsofInertia, Array PrincipalMomentsofInertia, ref Array PrincipalAxes, ref Array RadiiOfGyration, ref double RelativeAccuracyAchieved, ref int Status)
 		{
-			object val = null;
+			object document = null;
 			try
 			{
-				val = Unicad.SEObjectFunctions.GetObjectDocument(((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
+				document = Unicad.SEObjectFunctions.GetObjectDocument(((global::SolidEdge.Framework.Interop.SolidEdgeDocument)oUnicad.ActiveDocument).SelectSet.Item(SelSetINdex));
 			}
 			catch (Exception)
 			{
 			}
-			if (val != null)
+			if (document != null)
 			{
-				locGetPhProps(val, IndexModel, ref Density, ref Accuracy, ref Volume, ref Area, ref Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, ref RelativeAccuracyAchieved, ref Status);
+				locGetPhProps(document, IndexModel, ref Density, ref Accuracy, ref Volume, ref Area, ref Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsofInertia, PrincipalMomentsofInertia, ref PrincipalAxes, ref RadiiOfGyration, ref RelativeAccuracyAchieved, ref Status);
 			}
 		}
 

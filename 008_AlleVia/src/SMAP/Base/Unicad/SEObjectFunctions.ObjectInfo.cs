@@ -97,16 +97,15 @@ public partial class SEObjectFunctions
 	{
 		try
 		{
-			dynamic val = oSEObject;
-			dynamic val2 = val.Parent;
+			dynamic obj = oSEObject;
+			dynamic parent = obj.Parent;
 			// A Sketch3D parent is skipped two levels further up, so callers receive the owner
 			// above the sketch rather than the sketch itself.
-			if (val2 is global::SolidEdge.Part.Interop.Sketch3D)
+			if (parent is global::SolidEdge.Part.Interop.Sketch3D)
 			{
-				dynamic val3 = val2;
-				return val3.Parent.Parent;
+				return parent.Parent.Parent;
 			}
-			return val.Parent;
+			return obj.Parent;
 		}
 		catch (Exception ex)
 		{
@@ -122,11 +121,11 @@ public partial class SEObjectFunctions
 			// OccurrenceFileName rather than FileName or FullName.
 			if (oSEObject is global::SolidEdge.Assembly.Interop.Occurrence)
 			{
-				global::SolidEdge.Assembly.Interop.Occurrence val = (global::SolidEdge.Assembly.Interop.Occurrence)oSEObject;
-				return val.OccurrenceFileName;
+				global::SolidEdge.Assembly.Interop.Occurrence occurrence = (global::SolidEdge.Assembly.Interop.Occurrence)oSEObject;
+				return occurrence.OccurrenceFileName;
 			}
-			dynamic val2 = oSEObject;
-			int objectType = GetObjectType(val2);
+			dynamic obj = oSEObject;
+			int objectType = GetObjectType(obj);
 			switch (objectType)
 			{
 			// These object types are read through FileName directly; every other type tries
@@ -134,15 +133,15 @@ public partial class SEObjectFunctions
 			case 1752082343:
 			case 96955616:
 			case -1871757644:
-				return val2.FileName;
+				return obj.FileName;
 			default:
 				try
 				{
-					return val2.FullName;
+					return obj.FullName;
 				}
 				catch (Exception ex)
 				{
-					return val2.FileName;
+					return obj.FileName;
 				}
 			}
 		}
