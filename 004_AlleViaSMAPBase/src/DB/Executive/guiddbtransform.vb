@@ -183,56 +183,56 @@ Public Class guiddbtransform
                 Dim v90DB As String = "xCP_localGUIDdb90"
                 Dim v95DB As String = "xCP_localGUIDdb95"
 
-                Dim delete As List(Of String) = New List(Of String)
+                Dim statements As List(Of String) = New List(Of String)
                 'Clean out the existing data
-                delete.Add(String.Format("delete {0}.dbo.cat_prop", v95DB))
+                statements.Add(String.Format("delete {0}.dbo.cat_prop", v95DB))
                 'add the existing data
-                delete.Add(String.Format("insert into {0}.dbo.cat_prop (id_cat, id_prop) select id_cat, id_prop from {1}.dbo.cat_prop", v95DB, v90DB))
+                statements.Add(String.Format("insert into {0}.dbo.cat_prop (id_cat, id_prop) select id_cat, id_prop from {1}.dbo.cat_prop", v95DB, v90DB))
                 'Clean out the existing data
-                delete.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.category ON", v95DB))
+                statements.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.category ON", v95DB))
                 ' Each target table is emptied before the copy, so running this again replaces the
                 ' data rather than duplicating it.
-                delete.Add(String.Format("delete {0}.dbo.category", v95DB))
+                statements.Add(String.Format("delete {0}.dbo.category", v95DB))
                 'add the existing data
-                delete.Add(String.Format("insert into {0}.dbo.category (id_cat, catguid, version) select id_cat, catguid, version from {1}.dbo.category", v95DB, v90DB))
-                delete.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.category OFF", v95DB))
+                statements.Add(String.Format("insert into {0}.dbo.category (id_cat, catguid, version) select id_cat, catguid, version from {1}.dbo.category", v95DB, v90DB))
+                statements.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.category OFF", v95DB))
 
                 'Clean out the existing data
-                delete.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.document ON", v95DB))
-                delete.Add(String.Format("delete {0}.dbo.document", v95DB))
+                statements.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.document ON", v95DB))
+                statements.Add(String.Format("delete {0}.dbo.document", v95DB))
                 'add the existing data
-                delete.Add(String.Format("insert into {0}.dbo.document (id_doc, id_cat, docguid) select id_doc, id_cat, docguid from {1}.dbo.document", v95DB, v90DB))
-                delete.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.document OFF", v95DB))
+                statements.Add(String.Format("insert into {0}.dbo.document (id_doc, id_cat, docguid) select id_doc, id_cat, docguid from {1}.dbo.document", v95DB, v90DB))
+                statements.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.document OFF", v95DB))
 
                 'Clean out the existing data
-                delete.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.property ON", v95DB))
-                delete.Add(String.Format("delete {0}.dbo.property", v95DB))
+                statements.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.property ON", v95DB))
+                statements.Add(String.Format("delete {0}.dbo.property", v95DB))
                 'add the existing data
-                delete.Add(String.Format("insert into {0}.dbo.property (id_prop, propguid) select id_prop, propguid from {1}.dbo.property", v95DB, v90DB))
-                delete.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.property OFF", v95DB))
+                statements.Add(String.Format("insert into {0}.dbo.property (id_prop, propguid) select id_prop, propguid from {1}.dbo.property", v95DB, v90DB))
+                statements.Add(String.Format("SET IDENTITY_INSERT {0}.dbo.property OFF", v95DB))
 
                 'Clean out the existing data
-                delete.Add(String.Format("delete {0}.dbo.lngcat", v95DB))
+                statements.Add(String.Format("delete {0}.dbo.lngcat", v95DB))
                 'add the existing data
-                delete.Add(String.Format("insert into {0}.dbo.lngcat (id_cat, branch, id_lang) select id_cat, branch, id_lang from {1}.dbo.lngcat", v95DB, v90DB))
-
-
-                'Clean out the existing data
-                delete.Add(String.Format("delete {0}.dbo.lngprop", v95DB))
-                'add the existing data
-                delete.Add(String.Format("insert into {0}.dbo.lngprop (name, id_lang, id_prop, smap_type, unitclass) select name, id_lang, id_prop, smap_type, unitclass from {1}.dbo.lngprop", v95DB, v90DB))
+                statements.Add(String.Format("insert into {0}.dbo.lngcat (id_cat, branch, id_lang) select id_cat, branch, id_lang from {1}.dbo.lngcat", v95DB, v90DB))
 
 
                 'Clean out the existing data
-                delete.Add(String.Format("delete {0}.dbo.propguid", v95DB))
+                statements.Add(String.Format("delete {0}.dbo.lngprop", v95DB))
+                'add the existing data
+                statements.Add(String.Format("insert into {0}.dbo.lngprop (name, id_lang, id_prop, smap_type, unitclass) select name, id_lang, id_prop, smap_type, unitclass from {1}.dbo.lngprop", v95DB, v90DB))
+
+
+                'Clean out the existing data
+                statements.Add(String.Format("delete {0}.dbo.propguid", v95DB))
                 'add the existing data 
-                delete.Add(String.Format("insert into {0}.dbo.propguid (name, smap_type, aguid) select name, smap_type, aguid from {1}.dbo.propguid", v95DB, v90DB))
+                statements.Add(String.Format("insert into {0}.dbo.propguid (name, smap_type, aguid) select name, smap_type, aguid from {1}.dbo.propguid", v95DB, v90DB))
 
                 ' Statements run in list order. The first failure ends the loop, the rest are
                 ' skipped and the function returns False.
-                For Each str As String In delete
+                For Each statement As String In statements
                     Dim com As IDbCommand = oldCn.CreateCommand
-                    com.CommandText = str
+                    com.CommandText = statement
                     com.ExecuteNonQuery()
                 Next
 
@@ -251,50 +251,50 @@ Public Class guiddbtransform
             Dim v90DB As String = "xCP_localGUIDdb90"
             Dim v95DB As String = "xCP_localGUIDdb95"
 
-            Dim inserts As New List(Of String)
+            Dim statements As New List(Of String)
 
             'Clean out the existing data
-            inserts.Add(String.Format("delete from {0}.cat_prop", v95DB))
+            statements.Add(String.Format("delete from {0}.cat_prop", v95DB))
             'add the existing data
-            inserts.Add(String.Format("insert into {0}.cat_prop (id_cat, id_prop) select id_cat, id_prop from {1}.cat_prop", v95DB, v90DB))
+            statements.Add(String.Format("insert into {0}.cat_prop (id_cat, id_prop) select id_cat, id_prop from {1}.cat_prop", v95DB, v90DB))
 
             'Clean out the existing data
-            inserts.Add(String.Format("delete from {0}.category", v95DB))
+            statements.Add(String.Format("delete from {0}.category", v95DB))
             'add the existing data
-            inserts.Add(String.Format("insert into {0}.category (id_cat, catguid, version) select id_cat, catguid, version from {1}.category", v95DB, v90DB))
+            statements.Add(String.Format("insert into {0}.category (id_cat, catguid, version) select id_cat, catguid, version from {1}.category", v95DB, v90DB))
 
 
             'Clean out the existing data
-            inserts.Add(String.Format("delete from {0}.document", v95DB))
+            statements.Add(String.Format("delete from {0}.document", v95DB))
             'add the existing data
-            inserts.Add(String.Format("insert into {0}.document (id_doc, id_cat, docguid) select id_doc, id_cat, docguid from {1}.document", v95DB, v90DB))
+            statements.Add(String.Format("insert into {0}.document (id_doc, id_cat, docguid) select id_doc, id_cat, docguid from {1}.document", v95DB, v90DB))
 
             'Clean out the existing data
-            inserts.Add(String.Format("delete from {0}.property", v95DB))
+            statements.Add(String.Format("delete from {0}.property", v95DB))
             'add the existing data
-            inserts.Add(String.Format("insert into {0}.property (id_prop, propguid) select id_prop, propguid from {1}.property", v95DB, v90DB))
+            statements.Add(String.Format("insert into {0}.property (id_prop, propguid) select id_prop, propguid from {1}.property", v95DB, v90DB))
 
             'Clean out the existing data
-            inserts.Add(String.Format("delete from {0}.lngcat", v95DB))
+            statements.Add(String.Format("delete from {0}.lngcat", v95DB))
             'add the existing data
-            inserts.Add(String.Format("insert into {0}.lngcat (id_cat, branch, id_lang) select id_cat, branch, id_lang from {1}.lngcat", v95DB, v90DB))
+            statements.Add(String.Format("insert into {0}.lngcat (id_cat, branch, id_lang) select id_cat, branch, id_lang from {1}.lngcat", v95DB, v90DB))
 
 
             'Clean out the existing data
-            inserts.Add(String.Format("delete from {0}.lngprop", v95DB))
+            statements.Add(String.Format("delete from {0}.lngprop", v95DB))
             'add the existing data
-            inserts.Add(String.Format("insert into {0}.lngprop (name, id_lang, id_prop, smap_type, unitclass) select name, id_lang, id_prop, smap_type, unitclass from {1}.lngprop", v95DB, v90DB))
+            statements.Add(String.Format("insert into {0}.lngprop (name, id_lang, id_prop, smap_type, unitclass) select name, id_lang, id_prop, smap_type, unitclass from {1}.lngprop", v95DB, v90DB))
 
 
             'Clean out the existing data
-            inserts.Add(String.Format("delete from {0}.propguid", v95DB))
+            statements.Add(String.Format("delete from {0}.propguid", v95DB))
             'add the existing data 
-            inserts.Add(String.Format("insert into {0}.propguid (name, smap_type, aguid) select name, smap_type, aguid from {1}.propguid", v95DB, v90DB))
+            statements.Add(String.Format("insert into {0}.propguid (name, smap_type, aguid) select name, smap_type, aguid from {1}.propguid", v95DB, v90DB))
 
             ' As with SQL Server, an error stops the remaining statements and returns False.
-            For Each InsertText As String In inserts
+            For Each statement As String In statements
                 Dim com As IDbCommand = con.CreateCommand
-                com.CommandText = InsertText
+                com.CommandText = statement
                 com.ExecuteNonQuery()
             Next
 
