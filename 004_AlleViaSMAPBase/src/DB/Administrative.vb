@@ -88,8 +88,8 @@ Public Class Administrative
                     For Each instance_name As String In instance_names_registry_key.GetValueNames()
                         Dim instance_id As String = If(instance_names_registry_key.GetValue(instance_name) IsNot Nothing, CStr(instance_names_registry_key.GetValue(instance_name)), Nothing)
                         If Not String.IsNullOrWhiteSpace(instance_id) Then
-                            version_registry_key = root_registry_key.OpenSubKey(Convert.ToString("SOFTWARE\Microsoft\Microsoft SQL Server\") + instance_id + "\MSSQLSERVER\CurrentVersion", False)
-                            setup_registry_key = root_registry_key.OpenSubKey(Convert.ToString("SOFTWARE\Microsoft\Microsoft SQL Server\") + instance_id + "\Setup", False)
+                            version_registry_key = root_registry_key.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\" + instance_id + "\MSSQLSERVER\CurrentVersion", False)
+                            setup_registry_key = root_registry_key.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\" + instance_id + "\Setup", False)
                             If version_registry_key IsNot Nothing AndAlso setup_registry_key IsNot Nothing Then
                                 Dim version As String = If(version_registry_key.GetValue("CurrentVersion") IsNot Nothing, CStr(version_registry_key.GetValue("CurrentVersion")), Nothing)
                                 Dim edition As String = If(setup_registry_key.GetValue("Edition") IsNot Nothing, CStr(setup_registry_key.GetValue("Edition")), Nothing)

@@ -147,12 +147,12 @@ namespace AlleVia.SMAP.Base.Unicad
               {
                 // Since "*" is prepended, sLink can only be empty if GetFileNameWithoutFamily
                 // returns an empty string.
-                sLink = GetFileNameWithoutFamily(Convert.ToString("*" + oLink.FullName));
+                sLink = GetFileNameWithoutFamily("*" + oLink.FullName);
 
               }
               else
               {
-                sLink = GetFileNameWithoutFamily(Convert.ToString("*" + oLink.AbsolutePath));
+                sLink = GetFileNameWithoutFamily("*" + oLink.AbsolutePath);
               }
               if (string.IsNullOrEmpty(sLink) == true)
               {
