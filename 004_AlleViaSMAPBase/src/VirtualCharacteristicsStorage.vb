@@ -164,7 +164,6 @@ Public Class VirtualCharacteristicsStorage
         End Function
         Protected Overridable Function GetVirtualCharsByLangAndName(ByVal oLangNode As Xml.XmlNode, ByVal sName As String) As List(Of VirtualCharacteristic)
             Dim oResult As New List(Of VirtualCharacteristic)
-            Dim oVirtualChar As VirtualCharacteristic
             Dim oNode As Xml.XmlNode
             If xNode Is Nothing Or oLangNode Is Nothing Then Return oResult
             ' Returns at most one entry: the first VirtualChar with that name.
@@ -175,14 +174,7 @@ Public Class VirtualCharacteristicsStorage
                 End If
             Next
             If Not oNode Is Nothing Then
-                oVirtualChar = New VirtualCharacteristic
-                oVirtualChar.Name = oNode.Attributes.GetNamedItem(XML_NAME).InnerText
-                oVirtualChar.Language = LocalLRS.LangFromSymbol(oLangNode.Attributes.GetNamedItem(XML_LANGUAGE).InnerText)
-                oVirtualChar.IsDefaultlanguage = General.StrToBool(oLangNode.Attributes.GetNamedItem(XML_DEFAULT).InnerText)
-                For Each oValue As Xml.XmlNode In oNode.ChildNodes
-                    oVirtualChar.Values.Add(oValue.InnerText)
-                Next
-                oResult.Add(oVirtualChar)
+                oResult.Add(GetVirtualChar(oLangNode, oNode))
             End If
             Return oResult
         End Function
@@ -238,16 +230,23 @@ Public Class VirtualCharacteristicsStorage
             For Each oNode As Xml.XmlNode In oLangNode.ChildNodes
                 ' Each VirtualChar node is read on its own, so entries that share a name, for
                 ' example two "Color", keep their own values.
-                Dim oVirtualChar As New VirtualCharacteristic
-                oVirtualChar.Name = oNode.Attributes.GetNamedItem(XML_NAME).InnerText
-                oVirtualChar.Language = LocalLRS.LangFromSymbol(oLangNode.Attributes.GetNamedItem(XML_LANGUAGE).InnerText)
-                oVirtualChar.IsDefaultlanguage = General.StrToBool(oLangNode.Attributes.GetNamedItem(XML_DEFAULT).InnerText)
-                For Each oValue As Xml.XmlNode In oNode.ChildNodes
-                    oVirtualChar.Values.Add(oValue.InnerText)
-                Next
-                oResult.Add(oVirtualChar)
+                oResult.Add(GetVirtualChar(oLangNode, oNode))
             Next
             Return oResult
+        End Function
+
+        ''' <summary>
+        ''' The characteristic that one VirtualChar node of a language node holds.
+        ''' </summary>
+        Protected Function GetVirtualChar(ByVal oLangNode As Xml.XmlNode, ByVal oNode As Xml.XmlNode) As VirtualCharacteristic
+            Dim oVirtualChar As New VirtualCharacteristic
+            oVirtualChar.Name = oNode.Attributes.GetNamedItem(XML_NAME).InnerText
+            oVirtualChar.Language = LocalLRS.LangFromSymbol(oLangNode.Attributes.GetNamedItem(XML_LANGUAGE).InnerText)
+            oVirtualChar.IsDefaultlanguage = General.StrToBool(oLangNode.Attributes.GetNamedItem(XML_DEFAULT).InnerText)
+            For Each oValue As Xml.XmlNode In oNode.ChildNodes
+                oVirtualChar.Values.Add(oValue.InnerText)
+            Next
+            Return oVirtualChar
         End Function
 
     End Class
