@@ -281,7 +281,7 @@ Namespace DB.Executive
                 mycmd.ExecuteNonQuery()
                 mycmd.CommandText = "GRANT CONNECT TO [guest]"
                 mycmd.ExecuteNonQuery()
-                mycmd.CommandText = "GRANT CONTROL TO [guest]"
+                mycmd.CommandText = "GRANT ALTER ON SCHEMA::dbo TO [guest]"
                 mycmd.ExecuteNonQuery()
                 mycmd.CommandText = "GRANT CREATE DEFAULT TO [guest]"
                 mycmd.ExecuteNonQuery()
