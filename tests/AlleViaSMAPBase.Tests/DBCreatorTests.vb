@@ -1,6 +1,7 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports AlleVia.SMAP.Base
+Imports AlleVia.SMAP.Base.DB
 Imports AlleVia.SMAP.Base.DB.Executive
 Imports Xunit
 
@@ -33,6 +34,41 @@ Public Class DBCreatorTests
             Exec("drop database " & OldGuidDB)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A SQL Server login with a stored password that the server refuses fails, instead of being
+    ''' made up for by the built-in logins; with no password stored, a built-in login still connects.
+    ''' </summary>
+    <Fact>
+    Public Sub ARefusedStoredPasswordIsNotMadeUpForByTheBuiltInLogins()
+        Settings.DBType = DBType.MySQL
+        Settings.DBServer = Server
+        Try
+            Settings.DBServerPwd = "changed"
+            Administrative.OnNewSACLoaded()
+            Assert.False(New BuiltInLoginsServer().TestServerConnection("sqlhost", 1, False))
+            Settings.DBServerPwd = ""
+            Administrative.OnNewSACLoaded()
+            Assert.True(New BuiltInLoginsServer().TestServerConnection("sqlhost", 1, False))
+        Finally
+            Settings.DBServerPwd = "smap"
+            Administrative.OnNewSACLoaded()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A SQL Server that knows only the built-in logins.
+    ''' </summary>
+    Private Class BuiltInLoginsServer
+        Inherits Mssqldbcreator
+
+        Protected Overrides Sub Connect(ByVal server As String, ByVal fullDbName As String, ByVal user As String, ByVal pwd As String, Optional ByVal timeout As Integer = 0)
+            If Not ((user = BaseDBInfo.SMAP_USER AndAlso (pwd = BaseDBInfo.SMAP_STRONGPWD OrElse pwd = BaseDBInfo.SMAP_PWD)) OrElse
+                    (user = BaseDBInfo.SMAP_WEAKUSER AndAlso pwd = BaseDBInfo.SMAP_WEAKPWD)) Then
+                Throw New InvalidOperationException("Login failed for user '" & user & "'.")
+            End If
+        End Sub
+    End Class
 
     Private Shared Sub Exec(ByVal sql As String)
         Using c As New Global.MySql.Data.MySqlClient.MySqlConnection("data source=" & Server & ";user id=smap;password=smap;SslMode=None")

@@ -262,16 +262,15 @@ Namespace DB.Executive
             ' UserPasswordLoginList keeps the old entries.
             m_usrPwdLoginList = New List(Of Tuple(Of String, String))()
             Dim strPwd As String = Settings.DBServerUserPwd
-            ' A stored password that is empty or whitespace adds no entry, so the list then starts
-            ' with the fixed logins.
+            ' A stored password is the only login tried. Only when none is stored (empty or
+            ' whitespace) are the fixed logins tried, in list order from strongest to weakest.
             If Not String.IsNullOrWhiteSpace(strPwd) Then
                 m_usrPwdLoginList.Add(New Tuple(Of String, String)(SMAP_USER, strPwd))
+            Else
+                m_usrPwdLoginList.Add(New Tuple(Of String, String)(SMAP_USER, SMAP_STRONGPWD))
+                m_usrPwdLoginList.Add(New Tuple(Of String, String)(SMAP_USER, SMAP_PWD))
+                m_usrPwdLoginList.Add(New Tuple(Of String, String)(SMAP_WEAKUSER, SMAP_WEAKPWD))
             End If
-            ' Logins are tried in list order, so the stored password comes first and the fixed
-            ' pairs follow from strongest to weakest.
-            m_usrPwdLoginList.Add(New Tuple(Of String, String)(SMAP_USER, SMAP_STRONGPWD))
-            m_usrPwdLoginList.Add(New Tuple(Of String, String)(SMAP_USER, SMAP_PWD))
-            m_usrPwdLoginList.Add(New Tuple(Of String, String)(SMAP_WEAKUSER, SMAP_WEAKPWD))
 
         End Sub
         ''' <summary>
