@@ -111,6 +111,21 @@ public class CadJobsTests : IDisposable
     }
 
     [Fact]
+    public void PlacingAtAPositionMarksTheSubassemblyDirty()
+    {
+        CADMaster master = PDMCad.CADMaster;
+        Assert.True(master.CreateCADApplication());
+        string bolt = NewFile("bolt.par");
+        var asm = (CADAsmDocument)master.OpenTopLevelDocument(NewFile("frame.asm"));
+        var err = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
+        CADOccurrence sub = asm.AddOccurrence(NewFile("clamp.asm"), false, ref err);
+        Assert.False(sub.Dirty);
+
+        Assert.NotNull(sub.AddOccurrenceToPosition(bolt, 10, 0, 0, 0, 0, 90, false, ref err));
+        Assert.True(sub.Dirty);
+    }
+
+    [Fact]
     public void CoordinateSystemStreamSavedAndLoaded()
     {
         CADMaster master = PDMCad.CADMaster;

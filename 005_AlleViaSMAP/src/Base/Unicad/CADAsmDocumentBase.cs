@@ -73,15 +73,14 @@ namespace AlleVia.SMAP.Base.Unicad
             CADOccurrence occObject = null;
             try
             {
-                // Unlike AddOccurrence, the dirty flag is set only when nothing was placed.
                 newOccurrence = (CADSlave.ASM_AddOccurrenceToPosition(xCADObject, OccFileName, X, Y, Z, RX, RY, RZ, PreferOpenedDocForPlace, ref ErrCode));
                 if (newOccurrence != null)
                 {
+                    xDirty = true;
                     occObject = CADMaster.ASM_GetOccurrence(this, newOccurrence);
                     xCADMaster.OnPlace(occObject);
                     return occObject;
                 }
-                xDirty = true;
                 return (null);
             }
             catch (Exception)
