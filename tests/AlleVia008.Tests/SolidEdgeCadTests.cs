@@ -42,6 +42,22 @@ public class SolidEdgeCadTests : IDisposable
     }
 
     [Fact]
+    public void ComponentVisibilityEventTellsWhetherTheComponentIsNowVisible()
+    {
+        cad.DocumentOpen(NewFile("frame.asm"), false, 0);
+        var err = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
+        Assert.Equal(1, cad.pf_Place(NewFile("nut.par"), false, false, ref err));
+        object occ = ((SolidEdge.Assembly.Interop.AssemblyDocument)AlleVia.SMAP.Base.Unicad.SolidEdge.Instance.ActiveDocument).Occurrences.Item(1);
+
+        var sink = new SEServerEmulator();
+        var seen = new System.Collections.Generic.List<bool>();
+        sink.evAfterComponentVisibilityChanged += (o, visible) => seen.Add(visible);
+        sink.AfterChange(null, occ, default(SolidEdge.Framework.Interop.ObjectType), SolidEdge.Framework.Interop.seAssemblyChangeEventsConstants.seAssemblyComponentHide);
+        sink.AfterChange(null, occ, default(SolidEdge.Framework.Interop.ObjectType), SolidEdge.Framework.Interop.seAssemblyChangeEventsConstants.seAssemblyComponentShow);
+        Assert.Equal(new[] { false, true }, seen);
+    }
+
+    [Fact]
     public void OpeningAMissingFileOpensNothingAndKeepsTheActiveDocument()
     {
         string part = NewFile("washer.par");

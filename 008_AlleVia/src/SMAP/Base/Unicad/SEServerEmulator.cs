@@ -489,11 +489,11 @@ namespace AlleVia.SMAP.Base.Unicad
         public void AfterChange(object theDocument, object Object, SEApp.ObjectType Type, SEApp.seAssemblyChangeEventsConstants ChangeType)
         {
             // Hide is reported for any object, but Show only for occurrences. The bool passed on
-            // is true for hide and false for show.
+            // is true for show and false for hide.
             if (Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyComponentHide ||
                 (Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyComponentShow && Object is SEAsm.Occurrence)) 
             {
-                evAfterComponentVisibilityChanged?.Invoke(Object, Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyComponentHide);
+                evAfterComponentVisibilityChanged?.Invoke(Object, Convert.ToInt32(ChangeType) == (int)SEApp.seAssemblyChangeEventsConstants.seAssemblyComponentShow);
             }
         }
 
