@@ -126,6 +126,32 @@ public class CadJobsTests : IDisposable
     }
 
     [Fact]
+    public void OccurrencePlacedSimplifiedByGuiAsksTheCadForTheSimplifiedDesign()
+    {
+        CADMaster master = PDMCad.CADMaster;
+        Assert.True(master.CreateCADApplication());
+        string bolt = NewFile("bolt.par");
+        var asm = (CADAsmDocument)master.OpenTopLevelDocument(NewFile("frame.asm"));
+        var commands = new System.Collections.Generic.List<int>();
+        OnPlacePartUIEventHandler pick = (ref string file, ref string title) => file = bolt;
+        AfterCommandRunEventHandler ran = id => commands.Add(id);
+        var slave = (AlleVia.SMAP.Base.Unicad.SolidEdge)master.CADSlave;
+        slave.OnPlacePartUI += pick; // the file the user picks in the place dialog
+        master.CADSlave.AfterCommandRun += ran;
+        try
+        {
+            var err = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
+            Assert.NotNull(asm.AddOccurrenceByGUI(bolt, true, false, ref err));
+        }
+        finally
+        {
+            slave.OnPlacePartUI -= pick;
+            master.CADSlave.AfterCommandRun -= ran;
+        }
+        Assert.Contains(33140, commands); // the command that switches a part occurrence to its simplified design
+    }
+
+    [Fact]
     public void CoordinateSystemStreamSavedAndLoaded()
     {
         CADMaster master = PDMCad.CADMaster;

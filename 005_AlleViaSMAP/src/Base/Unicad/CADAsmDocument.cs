@@ -296,10 +296,8 @@ namespace AlleVia.SMAP.Base.Unicad
 
 					if (AddedOCC != null)
 					{
-						// Only false is written back, so a simplified request keeps whatever
-						// design state the host applied on insertion.
-						if (!bSimplified)
-							AddedOCC.Simplified = bSimplified;
+						// The requested design state is written back, simplified or not.
+						AddedOCC.Simplified = bSimplified;
 
 						return AddedOCC;
 					}
