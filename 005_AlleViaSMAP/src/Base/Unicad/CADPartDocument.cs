@@ -7,8 +7,8 @@ using HostCom = System.Runtime.InteropServices;
 namespace AlleVia.SMAP.Base.Unicad
 {
 	/// <summary>
-	/// Wraps a host part document. Its type is set to DRAWING, not a part type, and it keeps the
-	/// models found in it keyed by their host object.
+	/// Wraps a host part document. Its type is set to uPART, and it keeps the models found in it
+	/// keyed by their host object.
 	/// </summary>
 	public class CADPartDocument : AlleVia.SMAP.Base.Unicad.CADDocumentBase
 	{
