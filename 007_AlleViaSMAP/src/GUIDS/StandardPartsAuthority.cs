@@ -18,6 +18,8 @@ namespace AlleVia.SMAP.GUIDS
     {
        
         dynamic pfc;
+        // The server processes that creating pfc started; Dispose ends only these.
+        int[] startedServers;
         public override AlleVia.SMAP.Base.GUID_AUTHORITY Type
         {
             get { return GUID_AUTHORITY.STANDARD_PART_SERVER_AUTHORITY; }
@@ -26,8 +28,10 @@ namespace AlleVia.SMAP.GUIDS
 
         public StandardPartsAuthority()
         {
+            int[] running = Array.ConvertAll(Process.GetProcessesByName("PFCOMServer"), p => p.Id);
             // If the server does not initialise, construction fails.
             pfc = Interaction.CreateObject("AlleVia.SMAP.PFCOM.PFCOM");
+            startedServers = Array.FindAll(Array.ConvertAll(Process.GetProcessesByName("PFCOMServer"), p => p.Id), id => Array.IndexOf(running, id) < 0);
             if (!pfc.Init(false))
             {
                 throw new NotSupportedException("PFCOM");
@@ -214,11 +218,13 @@ namespace AlleVia.SMAP.GUIDS
                 Utils.MagicWait();
                 try
                 {
-                    // Ends every process named PFCOMServer on the machine, not only one started by
-                    // this instance. Failures are ignored.
+                    // Ends only the PFCOMServer processes that creating this instance's server object
+                    // started; those that were running before, such as other programs' servers, keep
+                    // running. Failures are ignored.
                     Process[] ps = Process.GetProcessesByName("PFCOMServer");
                     foreach (Process p in ps)
-                        p.Kill();
+                        if (Array.IndexOf(startedServers, p.Id) >= 0)
+                            p.Kill();
                 }
                 catch (Exception)
                 {
