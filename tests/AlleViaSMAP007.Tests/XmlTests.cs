@@ -48,5 +48,26 @@ namespace AlleVia.SMAP.Document.Tests
                 Assert.True(ps2.GetPropList().Contains(material));
             }
         }
+
+        /// <summary>A bookmark array that was disposed no longer reloads when another one saves the same file.</summary>
+        [Fact]
+        public void DisposedBookmarksNoLongerFollowSaves()
+        {
+            string name = System.Guid.NewGuid().ToString("N") + ".bmk";
+            BookmarkArray saver = new BookmarkArray { SourceFileName = name };
+            BookmarkArray gone = new BookmarkArray { SourceFileName = name };
+            int reloads = 0;
+            gone.DataChange += (s, e) => reloads++;
+            gone.Dispose();
+            try
+            {
+                saver.SaveFile(null, true);
+                Assert.Equal(0, reloads);
+            }
+            finally
+            {
+                File.Delete(Path.Combine(Path.GetTempPath(), name));
+            }
+        }
     }
 }

@@ -21,7 +21,7 @@ namespace AlleVia.SMAP.Document
 
         /// <summary>
         /// Static, so every instance in the process hears every save; each constructor subscribes
-        /// and nothing unsubscribes, which keeps instances referenced by the event.
+        /// and Dispose unsubscribes, so the event keeps an instance referenced until it is disposed.
         /// </summary>
         protected static event FileSyncEventHandler FileSync;
 
@@ -67,6 +67,14 @@ namespace AlleVia.SMAP.Document
             : base(online)
         {
             FileSync += new FileSyncEventHandler(BookmarkArray_FileSync);
+        }
+        /// <summary>
+        /// Unhooks from the static save event, so a disposed instance no longer reloads on others' saves
+        /// </summary>
+        protected override void Dispose(bool disposing)
+        {
+            FileSync -= new FileSyncEventHandler(BookmarkArray_FileSync);
+            base.Dispose(disposing);
         }
         #endregion
 
