@@ -170,5 +170,17 @@ namespace AlleVia.SMAP.Document.Tests
                 Assert.Equal("0", pm.GetCustom(UserDocument.strRevision));
             }
         }
+
+        /// <summary>A refresh tells its listeners before it reloads, so they still see the data as it was.</summary>
+        [Fact]
+        public void RefreshWarnsBeforeItReloads()
+        {
+            VisNavReport report = new VisNavReport();
+            VisNavSet.VisualNodeRow root = report.RootVisualNode, seen = null;
+            report.BeforeReportDataChanged += (s, e) => seen = report.RootVisualNode;
+            report.Refresh();
+            Assert.Same(root, seen);
+            Assert.NotSame(root, report.RootVisualNode);
+        }
     }
 }

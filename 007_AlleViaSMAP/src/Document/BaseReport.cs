@@ -77,8 +77,8 @@ namespace AlleVia.SMAP.Document
 		/// </summary>
 		public void Refresh()
 		{
-			Load();
 			NotifyBeforeDataChange();
+			Load();
 			NotifyAfterDataChange();
 		}
 
