@@ -462,7 +462,7 @@ namespace AlleVia.SMAP.Controls
 		public override eDBtestResult TestDB(string aserver, string aFullDbName)
 		{
 			Mssqldbcreator m_db = new Mssqldbcreator();
-			var result = m_db.Testdb(Server, cbLocal.Checked, aFullDbName);
+			var result = m_db.Testdb(aserver, cbLocal.Checked, aFullDbName);
 
 			// Only a database that tests fine is connected, using its name without the prefix.
 			if (result == eDBtestResult.Noerror)
