@@ -302,7 +302,7 @@ namespace AlleVia.SMAP.Controls
 		{
 			eDBtestResult rc = eDBtestResult.Noerror;
 			MySQLDBCreator dc = new MySQLDBCreator();
-			rc = dc.Testdb(Server, false,aName);
+			rc = dc.Testdb(aserver, false,aName);
 			return rc;
 		}
 		
