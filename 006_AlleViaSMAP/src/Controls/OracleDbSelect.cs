@@ -294,7 +294,7 @@ namespace AlleVia.SMAP.Controls
 		public override eDBtestResult TestDB(string aserver, string aName)
 		{
 			Oracledbcreator OracleCreator = new Oracledbcreator();
-			return OracleCreator.TestdbORA(Server, Port, SID, aName);
+			return OracleCreator.TestdbORA(aserver, Port, SID, aName);
 		}
 
 		protected override bool DropDB(string aserver, string aName, ref string errs)
