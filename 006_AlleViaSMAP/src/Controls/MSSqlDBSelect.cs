@@ -278,11 +278,14 @@ namespace AlleVia.SMAP.Controls
 				return;
 			}
 			Defaultdbcreatorerr Dberr = m_db.GetDBList(Server, ref tt, true, "", "", cbLocal.Checked);
-			if (Dberr == Defaultdbcreatorerr.noerror)
+			if (Dberr == Defaultdbcreatorerr.noerror || Dberr == Defaultdbcreatorerr.UnsupportedServer)
 			{
+				// An unsupported server gives no list: the notice, and the error in the grid.
 				if (Dberr == Defaultdbcreatorerr.UnsupportedServer)
 				{
 					MsgBox.Create().Show(LocalLRS.GetStr("db.UnsupportedServer"), MessageBoxIcon.Information, FindForm()?.Text);
+					SetErrGrid(Dberr);
+					return;
 				}
 				SetUpGridSQL(tt, cbLocal.Checked);
 				tbNew.Enabled = true;
