@@ -69,12 +69,15 @@ namespace AlleVia.SMAP.Controls
 			OraSmapTableSpace = default_tablespace;
 			// On failure, a quiet call shows the error in the grid; a verbose call first tries to
 			// prepare the server.
-			if (result == Defaultdbcreatorerr.noerror)
+			if (result == Defaultdbcreatorerr.noerror || result == Defaultdbcreatorerr.UnsupportedServer)
 			{
+				// An unsupported server gives no list: the notice, and the error in the grid.
 				if (result == Defaultdbcreatorerr.UnsupportedServer)
 				{
 					IMsgBox msg = MsgBox.Create();
 					msg.Show(GetStr("db.UnsupportedServer"), MessageBoxIcon.Error);
+					SetErrGrid(result);
+					return;
 				}
 				SetUpGridSQL(table, false);
 
