@@ -62,17 +62,26 @@ namespace AlleVia.Common.UserInterfaces.Tests
 			Assert.False(Directory.Exists(Path.Combine(target, "Previews")));
 		}
 
+		[Fact]
+		public void CatalogueWithoutPreviewsStillGetsItsNavigation()
+		{
+			WriteCatalogue(source, Password, false);
+
+			Assert.Equal(new[] { "#Finished" }, Install());
+			Assert.Equal(new[] { "001.xml" }, Directory.GetFiles(Path.Combine(target, "Navigation")).Select(Path.GetFileName));
+		}
+
 		/// <summary>
 		/// A catalogue as the control expects it: the list of parts (.lis), the parts, and inner
 		/// archives with the previews and the navigation.
 		/// </summary>
-		private static string WriteCatalogue(string folder, string password)
+		private static string WriteCatalogue(string folder, string password, bool previews = true)
 		{
 			string path = Path.Combine(folder, Catalogue + ".zip");
 			File.WriteAllBytes(path, Zip(password,
 				Catalogue + ".lis", "<files><file><f1>part1.par</f1><f2>part2.par</f2></file></files>",
 				"parts/part1.par", "1", "parts/part2.par", "2",
-				"previews.zip", Zip(null, "part1.jpg", "jpg", "PrevUpList.xml", "<list />"),
+				previews ? "previews.zip" : "other.zip", Zip(null, "part1.jpg", "jpg", "PrevUpList.xml", "<list />"),
 				"navigation.zip", Zip(null, "nav/001.xml", "<nav />")));
 			return path;
 		}

@@ -850,7 +850,7 @@ namespace AlleVia.Common.UserInterfaces.Administrator.Library
                                 objZip.FilesToProcess = "previews2.zip";
                                 if (objZip.Unzip() != 0)
                                 {
-                                    break;
+                                    goto previewsDone;
                                 }
                                 objZip.ZipFilename = Path.Combine(Path.Combine(StandardFolder, Path.Combine(strWiz3DStandardParts + "_V" + getVersionOnly(cllCatalogName[i]), strWizParentParts)), "previews2.zip");
                                 objZip.FilesToProcess = "*.*";
@@ -874,6 +874,7 @@ namespace AlleVia.Common.UserInterfaces.Administrator.Library
                         }
                         catch { }
                         //delete List from standard (LIS)
+                        previewsDone:
                         try
                         {
                             // The .lis list is removed once its files have been extracted.
