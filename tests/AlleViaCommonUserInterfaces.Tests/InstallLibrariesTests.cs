@@ -71,18 +71,28 @@ namespace AlleVia.Common.UserInterfaces.Tests
 			Assert.Equal(new[] { "001.xml" }, Directory.GetFiles(Path.Combine(target, "Navigation")).Select(Path.GetFileName));
 		}
 
+		[Fact]
+		public void CatalogueWithoutNavigationLeavesTheNextCatalogueInstalled()
+		{
+			WriteCatalogue(source, Password, true, Catalogue, false);
+			WriteCatalogue(source, Password, true, "002-Bearings-DIN-V2.80");
+
+			Assert.Equal(new[] { "#Finished" }, Install("chk002Bearings"));
+			Assert.Equal(new[] { "002.xml" }, Directory.GetFiles(Path.Combine(target, "Navigation")).Select(Path.GetFileName));
+		}
+
 		/// <summary>
 		/// A catalogue as the control expects it: the list of parts (.lis), the parts, and inner
 		/// archives with the previews and the navigation.
 		/// </summary>
-		private static string WriteCatalogue(string folder, string password, bool previews = true)
+		private static string WriteCatalogue(string folder, string password, bool previews = true, string name = Catalogue, bool navigation = true)
 		{
-			string path = Path.Combine(folder, Catalogue + ".zip");
+			string path = Path.Combine(folder, name + ".zip");
 			File.WriteAllBytes(path, Zip(password,
-				Catalogue + ".lis", "<files><file><f1>part1.par</f1><f2>part2.par</f2></file></files>",
+				name + ".lis", "<files><file><f1>part1.par</f1><f2>part2.par</f2></file></files>",
 				"parts/part1.par", "1", "parts/part2.par", "2",
 				previews ? "previews.zip" : "other.zip", Zip(null, "part1.jpg", "jpg", "PrevUpList.xml", "<list />"),
-				"navigation.zip", Zip(null, "nav/001.xml", "<nav />")));
+				navigation ? "navigation.zip" : "other2.zip", Zip(null, "nav/" + name.Substring(0, 3) + ".xml", "<nav />")));
 			return path;
 		}
 
@@ -99,10 +109,10 @@ namespace AlleVia.Common.UserInterfaces.Tests
 		}
 
 		/// <summary>
-		/// Installs DIN fasteners from source into target as a user does, and returns the texts of
-		/// the message boxes the control shows, closing each one.
+		/// Installs DIN fasteners, and the other libraries given, from source into target as a user
+		/// does, and returns the texts of the message boxes the control shows, closing each one.
 		/// </summary>
-		private List<string> Install()
+		private List<string> Install(params string[] libraries)
 		{
 			List<string> texts = new List<string>();
 			HashSet<Form> answered = new HashSet<Form>();
@@ -115,7 +125,7 @@ namespace AlleVia.Common.UserInterfaces.Tests
 				((FolderBrowser)control.Controls["flbBrowseSource"]).Folder = source;
 				((FolderBrowser)control.Controls["flbBrowseTarget"]).Folder = target;
 				SubItemsCollection library = ((ItemPanel)control.Controls["ipnlLibrary"]).Items;
-				foreach (string other in new[] { "chk002Bearings", "chk003Pins", "chk004Profiles", "chk009PlantDesing" })
+				foreach (string other in new[] { "chk002Bearings", "chk003Pins", "chk004Profiles", "chk009PlantDesing" }.Except(libraries))
 					((CheckBoxItem)library[other]).Checked = false;
 				((CheckBoxItem)((ItemPanel)control.Controls["ipnlStandards"]).Items["chkDIN"]).Checked = true;
 				SubItemsCollection bar = ((Bar)control.Controls["barLibrary"]).Items;

@@ -922,7 +922,7 @@ namespace AlleVia.Common.UserInterfaces.Administrator.Library
                             UnzipResult = objZip.Unzip();
                             if (UnzipResult != 0)
                             {
-                                break;
+                                continue;
                             }
                             // UnzipToFolder still points at the navigation folder here, so this
                             // names the inner archive just extracted.
