@@ -186,6 +186,35 @@ namespace AlleVia.SMAP.Tests
             }
         }
 
+        /// <summary>A characteristic whose shortcut key is put into the header of the extend pattern takes the key's place there.</summary>
+        [Fact]
+        public void ShortcutKeyInTheExtendPatternPlacesItsCharacteristic()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                AlleVia.Common.Language l = Settings.DefaultLanguage;
+                var er = new SingleLangEditReport(l) { DataSource = new MultiInfo(), SourceFiles = new System.Collections.SortedList() };
+                er.ext = new ExtPropSet();
+                MultiInfoSet.PropDefRow pd = er.DataSource.AddChar(UnitMan.UnitClassToString(UNIT_CLASS.uccDistance), "", "", true);
+                string name = er.DataSource.PropNames.FindByidPropidLang(pd.idProp, (int)l).strName;
+                er.ext.Props.AddPropsRow(pd.idProp, pd.nPropClass, name, 1, true, "", pd.strUnitClass, "");
+                var prp = DefCharSet.merk.prp.Rows.Add(90001, "SD", "SD", "", (int)PROP_CLASS.SMAP, (int)UNIT_CLASS.uccDistance, 0);
+                var lname = DefCharSet.merk.name.Rows.Add(90001, (int)l, name);
+                try
+                {
+                    string original = "[" + MultiInfo.OriginalPartnameWildcard + "]";
+                    er.ext.Header.AddHeaderRow(er.DataSource.CatGUID, er.DataSource.PartVersion, "M%SD% " + original, false);
+                    new WizExtValueStep { Report = er }.UpdateReport(false);
+                    Assert.Equal("M [" + name + "] " + original, er.DataSource.LangDef.FindByidLang((int)l).extCommonPattern);
+                }
+                finally
+                {
+                    DefCharSet.merk.name.Rows.Remove(lname);
+                    DefCharSet.merk.prp.Rows.Remove(prp);
+                }
+            }
+        }
+
         /// <summary>The active sheet's rows become the parts and its columns their input values.</summary>
         [Fact]
         public void ExcelInputReadsTheSheet()

@@ -59,9 +59,12 @@ namespace AlleVia.SMAP.BulkPartAdder
 
             foreach (Language language in DataSource.Langs)
             {
-                // The common pattern starts from the original part-name wildcard. Each property
-                // with bAddToPartName is appended as a placeholder.
-                string strME = "[" + MultiInfo.OriginalPartnameWildcard + "]";
+                // The common pattern starts from the one in the header when shortcut keys were put
+                // into it, else from the original part-name wildcard. Each property with
+                // bAddToPartName whose key is not in it is appended as a placeholder.
+                string strME = DataSource.LangDef.FindByidLang((int)language).extCommonPattern;
+                if (DefCharSet.RemoveShortcuts(strME) == strME)
+                    strME = "[" + MultiInfo.OriginalPartnameWildcard + "]";
 
                 // check for shortcuts which were put into the header of the extend pattern via double-click from property list
                 foreach (ExtPropSet.PropsRow prop in Report.ext.Props.Select(@"bAddToPartName=True"))
