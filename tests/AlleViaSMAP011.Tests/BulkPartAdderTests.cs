@@ -186,6 +186,53 @@ namespace AlleVia.SMAP.Tests
             }
         }
 
+        /// <summary>Extending, with German the only language and so the report's, writes each part under the file name the extend steps gave it.</summary>
+        [Fact]
+        public void ExtendWritesTheFileNameOfTheReportLanguage()
+        {
+            AlleVia.Common.Language ui = LocalLRS.Lang, defaultLanguage = Settings.DefaultLanguage;
+            object[] languages = Settings.SupportedLanguages.ToArray();
+            Settings.SupportedLanguages.Clear();
+            Settings.SupportedLanguages.Add(Settings.DefaultLanguage = LocalLRS.Lang = AlleVia.Common.Language.German);
+            try
+            {
+                using (Catalogue c = new Catalogue())
+                {
+                    c.Pins();
+                    string file = c.PartFile("pin a.par");
+                    SingleLangEditReport er = null;
+                    Dialogs.On<AdderForm>(f =>
+                    {
+                        Dialogs.Find<RadioButtonC>(f, "rdbManual").Checked = true;
+                        Next(f);
+                        var manual = (ManualOptions)Step(f);
+                        manual.Report.DataSource.LoadVars(new[] { file });
+                        manual.RebindReport();
+                        Next(f);
+                        er = ((CatPropEditor)Step(f)).Report;
+                        Dialogs.Find<CatTreeEditor>(f, "ctrCatEdit").SelectNode(@"Fasteners\Pins");
+                        Next(f);
+                        er.PartVal.FindBy_idPart(0)["Length"] = "10";
+                        // A file name as the extend steps make it.
+                        er.PartVal.FindBy_idPart(0).strFileName = "stift a.par";
+                        ((I_SingleLangConsumer)Step(f)).UpdateReport(false);
+                    }, () => new BulkPartApp(null).AddParts());
+                    er.ext = new ExtPropSet();
+                    er.Mapping = InputMappingType.ExtendExisting;
+                    er.SourceFiles = new System.Collections.SortedList { { file, new StdDocument() } };
+                    Assert.True(new WriteLog { Report = er }.Process());
+                    Assert.True(File.Exists(Path.Combine(c.Folder, "stift a.par")));
+                }
+            }
+            finally
+            {
+                Settings.SupportedLanguages.Clear();
+                Settings.SupportedLanguages.AddRange(languages);
+                Settings.DefaultLanguage = defaultLanguage;
+                LocalLRS.Lang = ui;
+            }
+        }
+
         /// <summary>A characteristic whose shortcut key is put into the header of the extend pattern takes the key's place there.</summary>
         [Fact]
         public void ShortcutKeyInTheExtendPatternPlacesItsCharacteristic()

@@ -113,7 +113,7 @@ namespace AlleVia.SMAP.BulkPartAdder
                             ret = false;
                         }
                     }
-                    else if (er.DataSource.WriteSingle(er.SourceFiles, er.TargetFiles, log, !BulkPartApp.EditMode, Language.English))
+                    else if (er.DataSource.WriteSingle(er.SourceFiles, er.TargetFiles, log, !BulkPartApp.EditMode, er.Lang))
                     {
                         log.Log(Common.Singleton<LRS>.Instance["AlleVia.SMAP.BulkPartAdder", "bpaWriteFinish", "#<bpaWriteFinish>"], MsgBoxStyle.Information, LogMan.LOG_MODE.FILE | LogMan.LOG_MODE.MSG | LogMan.LOG_MODE.BOX | LogMan.LOG_MODE.MEM);
                         ret = true;
