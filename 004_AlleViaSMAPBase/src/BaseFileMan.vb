@@ -86,13 +86,13 @@ Public MustInherit Class BaseFileMan
     End Function
 
     ''' <summary>
-    ''' Unlike GetFileNameWithoutExtension, this searches the whole path for the dot, so a dot in a
-    ''' folder name counts. "C:\v1.2\readme" gives "C:\v1".
+    ''' Unlike GetFileNameWithoutExtension, this keeps the folders. A dot counts only after the last
+    ''' delimiter, so "C:\v1.2\readme" comes back unchanged.
     ''' </summary>
     Public Function GetFilePathWithoutExtension(ByVal strFilePath As String) As String
         Dim i As Integer
         i = InStrRev(strFilePath, strDot)
-        If i < 1 Then
+        If i < 1 Or i < InStrRev(strFilePath, Delimiter) Then
             GetFilePathWithoutExtension = strFilePath
         Else
             GetFilePathWithoutExtension = strFilePath.Substring(0, i - 1)

@@ -18,6 +18,12 @@ Public Class FileServerTests
     End Sub
 
     <Fact>
+    Public Sub ADotInAFolderNameIsNoExtension()
+        Assert.Equal("a.b" & S & "file", FileServer.lfm.GetFilePathWithoutExtension("a.b" & S & "file"))
+        Assert.Equal("a.b" & S & "file", FileServer.lfm.GetFilePathWithoutExtension("a.b" & S & "file.txt"))
+    End Sub
+
+    <Fact>
     Public Sub InclusionNeedsAWholeFolderName()
         Assert.True(FileServer.PathInclusionPath("A\B\c.par", "a\b"))
         Assert.True(FileServer.PathInclusionPath("A\B\", "a\b"))
