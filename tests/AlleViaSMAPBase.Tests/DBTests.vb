@@ -200,6 +200,22 @@ Public Class DBTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A file name reserved with its extension is free again once released.
+    ''' </summary>
+    <Fact>
+    Public Sub AReleasedFilenameCanBeReservedAgain()
+        Dim db As String = NewCatalogue()
+        Try
+            Assert.Equal(DBDoc.DBBlock.Ok, DBDoc.BlockFilename("screw m8.par"))
+            Assert.Equal(DBDoc.DBBlock.FilenameExists, DBDoc.BlockFilename("screw m8.par"))
+            DBDoc.ReleaseFilename("screw m8.par")
+            Assert.Equal(DBDoc.DBBlock.Ok, DBDoc.BlockFilename("screw m8.par"))
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub GuidsAreSetAndGotInTheGuidDatabase()
         Const GuidDB As String = "xCP_localGUIDdb95"

@@ -780,9 +780,7 @@ Namespace DB
         ''' </summary>
         ''' <param name="filename">The filename to be released.</param>
         Public Shared Sub ReleaseFilename(ByVal filename As String)
-            ' The extension is stripped before the delete. A name reserved with its extension
-            ' through BlockFilename is therefore never matched and stays reserved.
-            filename = FileServer.GetFileNameWithoutExtension(filename)
+            ' The name is deleted just as BlockFilename stored it, extension included.
             Dim sql As String = String.Format("delete from reservednames where filename='{0}'", _
                 BaseDB.ResolveStr(filename))
             BaseDB.ExecQuery(sql)
