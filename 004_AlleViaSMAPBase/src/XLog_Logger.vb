@@ -69,12 +69,13 @@ Public Class XLog_Logger : Inherits BaseLogHandler
   End Sub
 
   ' close
-  Public Sub Close()
+  Public Sub Close(Optional ByVal bDeRegister As Boolean = True)
     ' Close never throws and always clears _aLog. After it, the base On handlers fail until
-    ' CreateLog runs again.
+    ' CreateLog runs again. With bDeRegister False only the file is closed and the messages keep
+    ' coming.
     Try
       ' stop event handling, 
-      Me.DeRegister()
+      If bDeRegister Then Me.DeRegister()
       ' close file
       _aLog.Dispose()
       _aLog = Nothing
@@ -99,37 +100,37 @@ Public Class XLog_Logger_SAFE : Inherits XLog_Logger
   Public Overrides Sub OnAppFunctionality(ByVal source As String, ByVal message As String)
     CreateLog()
     MyBase.OnAppFunctionality(source, message)
-    Me.Close()
+    Me.Close(False)
   End Sub
 
   Public Overrides Sub OnInformation(ByVal source As String, ByVal message As String)
     CreateLog()
     MyBase.OnInformation(source, message)
-    Me.Close()
+    Me.Close(False)
   End Sub
 
   Public Overrides Sub OnWarning(ByVal source As String, ByVal message As String)
     CreateLog()
     MyBase.OnWarning(source, message)
-    Me.Close()
+    Me.Close(False)
   End Sub
 
   Public Overrides Sub OnError(ByVal source As String, ByVal message As String)
     CreateLog()
     MyBase.OnError(source, message)
-    Me.Close()
+    Me.Close(False)
   End Sub
 
   Public Overrides Sub OnException(ByVal source As String, ByVal message As String)
     CreateLog()
     MyBase.OnException(source, message)
-    Me.Close()
+    Me.Close(False)
   End Sub
 
   Public Overrides Sub OnDebug(ByVal source As String, ByVal message As String)
     CreateLog()
     MyBase.OnDebug(source, message)
-    Me.Close()
+    Me.Close(False)
   End Sub
 End Class
 

@@ -46,4 +46,20 @@ Public Class LogManTests
             IO.File.Delete(file)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SafeLoggerKeepsLoggingAfterItsFirstMessage()
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        Dim logger As New XLog_Logger_SAFE(file, "run")
+        Try
+            Log.LogInformation("src", "first message")
+            Log.LogWarning("src", "second message")
+            Dim text As String = IO.File.ReadAllText(file)
+            Assert.Contains("src" & vbTab & "first message", text)
+            Assert.Contains("src" & vbTab & "second message", text)
+        Finally
+            logger.DeRegister()
+            IO.File.Delete(file)
+        End Try
+    End Sub
 End Class
