@@ -201,6 +201,40 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' The simple OR term narrows the value filter even when one document matches it through both a
+    ''' string clause and an integer clause.
+    ''' </summary>
+    <Fact>
+    Public Sub SimpleTermMatchedTwiceStillNarrowsTheValueFilter()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(size)
+            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(len)
+            Dim both As New DBDocument With {.FilePath = "/parts/screw m8.par"}
+            DBDoc.WriteDoc(both)
+            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, 0)
+            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
+            Dim other As New DBDocument With {.FilePath = "/parts/screw m10.par"}
+            DBDoc.WriteDoc(other)
+            DBProp.WriteVal(other.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
+
+            Dim term As New DNFFilterTerm(New CatListID)
+            term.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M10"))
+            Dim f As New DBFilter With {.ValFilter = New DNFFilter, .SimpleValTerm = New CNFFilterTerm(New CatListID)}
+            f.ValFilter.Add(term)
+            f.SimpleValTerm.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
+            f.SimpleValTerm.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
+            Dim pager As New TPager
+            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+            Assert.Equal(0, pager.Count)
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

@@ -470,7 +470,7 @@ Friend Class SQLFactory
                 If s0 = "" Then
                     Return s2
                 Else
-                    Dim sqls As String = String.Format(" insert into {0} select id_doc from {1}", s0, s2)
+                    Dim sqls As String = String.Format(" insert into {0} select distinct id_doc from {1}", s0, s2)
                     AlleVia.SMAP.Base.DB.Executive.BaseDB.ExecQuery(sqls, Nothing)
                 End If
                 s1 = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable(" id_doc integer ")
