@@ -243,8 +243,8 @@ Partial Public Class General
         ''' </summary>
         Const EPS As Byte = 12
         ''' <summary>
-        ''' This absolute per-element tolerance is used when angles are compared against a
-        ''' 16-element transform.
+        ''' This absolute tolerance decides in GetTransform whether cos RY is zero and whether an
+        ''' angle is π.
         ''' </summary>
         Const Zero As Double = 0.000000000000001
 
@@ -634,14 +634,15 @@ Partial Public Class General
         End Function
 
         ''' <summary>
-        ''' All 16 elements, translation included, must agree within MatrixOp.Zero (1e-15).
+        ''' All 16 elements, translation included, must agree within 1e-6, as in MCompare: the angles
+        ''' come from Asin and Acos, whose rounding alone can exceed 1e-15.
         ''' </summary>
         Private Shared Function CompareMatrix(ByVal tmatrix() As Double, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByVal RX As Double, ByVal RY As Double, ByVal RZ As Double) As Boolean
             Dim cmatrix() As Double
             cmatrix = GetMatrix(X, Y, Z, RX, RY, RZ)
             Dim i As Integer
             For i = 0 To 15
-                If System.Math.Abs(cmatrix(i) - tmatrix(i)) > MatrixOp.Zero Then Return False
+                If System.Math.Abs(cmatrix(i) - tmatrix(i)) > 0.000001 Then Return False
             Next
             Return True
         End Function

@@ -15,6 +15,15 @@ Public Class GeneralTests
     End Sub
 
     <Fact>
+    Public Sub TransformAnglesAreFoundDespiteRounding()
+        Dim x, y, z, rx, ry, rz As Double
+        Assert.True(General.MatrixOp.GetTransform(General.MatrixOp.GetMatrix(10, 20, 30, -0.7, -1.2, 0.3), x, y, z, rx, ry, rz))
+        Assert.Equal(-0.7, rx, 9)
+        Assert.Equal(-1.2, ry, 9)
+        Assert.Equal(0.3, rz, 9)
+    End Sub
+
+    <Fact>
     Public Sub OrderedGuidSetKeepsItsOrderWhenRemovedFromAndCloned()
         Dim s As GUIDSet = New OrderedGuidSet()
         s.AddFrom({"a", "b", "c"})
