@@ -235,6 +235,34 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' A simple OR term finds what its string clause matches even when its integer clause matches
+    ''' nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub SimpleOrTermFindsAStringMatchBesideAnUnmatchedIntegerClause()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(size)
+            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(len)
+            Dim d As New DBDocument With {.FilePath = "/parts/screw m10.par"}
+            DBDoc.WriteDoc(d)
+            DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
+            DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
+
+            Dim f As New DBFilter With {.SimpleValTerm = New CNFFilterTerm(New CatListID)}
+            f.SimpleValTerm.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M10"))
+            f.SimpleValTerm.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 99))
+            Dim pager As New TPager
+            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+            Assert.Equal(1, pager.Count)
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

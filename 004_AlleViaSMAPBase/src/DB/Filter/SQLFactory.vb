@@ -361,7 +361,11 @@ Friend Class SQLFactory
             s3pe = "( " & s3pe & " )"
             sTmp = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
             temptables.Add(sTmp)
-            Termexec(sqlTmp, s3pe, TBLNames.int_vals, sTmp)
+            ' The integer clauses go on a copy, so they do not also bind the string clauses below.
+            Dim sqlint As New SQLSelect
+            sqlint.header.AddFrom(sqlTmp)
+            sqlint.AddTermFrom(sqlTmp)
+            Termexec(sqlint, s3pe, TBLNames.int_vals, sTmp)
         End If
 
         If s1pn <> "" Then
