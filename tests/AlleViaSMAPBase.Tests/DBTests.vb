@@ -263,6 +263,40 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' An AND term with a string clause and an integer clause finds only documents that match both.
+    ''' </summary>
+    <Fact>
+    Public Sub AndTermNeedsBothItsStringAndItsIntegerClause()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(size)
+            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(len)
+            Dim both As New DBDocument With {.FilePath = "/parts/screw m8.par"}
+            DBDoc.WriteDoc(both)
+            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, 0)
+            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
+            Dim other As New DBDocument With {.FilePath = "/parts/screw m10.par"}
+            DBDoc.WriteDoc(other)
+            DBProp.WriteVal(other.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
+
+            Dim pager As New TPager
+            For Each c As KeyValuePair(Of String, Integer) In {New KeyValuePair(Of String, Integer)("M8", 1), New KeyValuePair(Of String, Integer)("M10", 0)}
+                Dim term As New DNFFilterTerm(New CatListID)
+                term.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, c.Key))
+                term.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
+                Dim f As New DBFilter With {.ValFilter = New DNFFilter}
+                f.ValFilter.Add(term)
+                DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+                Assert.Equal(c.Value, pager.Count)
+            Next
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

@@ -108,14 +108,25 @@ Friend Class SQLFactory
                 sHavingClause = ""
             End If
 
-            Termexec(sqlTmp, s2pn, TBLNames.int_vals, sTmp, sGrpby, sHavingClause)
+            ' The integer clauses go on a copy, so they do not also bind the string clauses below.
+            Dim sqlint As New SQLSelect
+            sqlint.header.AddFrom(sqlTmp)
+            sqlint.AddTermFrom(sqlTmp)
+            Termexec(sqlint, s2pn, TBLNames.int_vals, sTmp, sGrpby, sHavingClause)
             ' sTmp obsahuje id_doc co splnuji podminku z prvku termu
 
         End If
         If s1pn <> "" Then
+            Dim stable1tmp As String = sTmp
             If sTmp = "" Then
                 sTmp = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
                 temptables.Add(sTmp)
+                stable1tmp = sTmp
+            ElseIf s2pn <> "" Then
+                ' The string result must narrow the integer result, so it goes to its own table
+                ' and is joined below, as the link-integer result is.
+                stable1tmp = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
+                temptables.Add(stable1tmp)
             End If
 
             s1pn = "( " & s1pn & " )"
@@ -127,8 +138,15 @@ Friend Class SQLFactory
                 sHavingClause = ""
             End If
 
-            Termexec(sqlTmp, s1pn, TBLNames.prop_vals, sTmp, sGrpby, sHavingClause)
+            Termexec(sqlTmp, s1pn, TBLNames.prop_vals, stable1tmp, sGrpby, sHavingClause)
             ' sTmp obsahuje id_doc co splnuji podminku z prvku termu
+            If stable1tmp <> sTmp Then
+                Dim sT1 As String = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
+                temptables.Add(sT1)
+                Dim sqls As String = String.Format("INSERT INTO {2} SELECT tmp1.id_doc FROM {0} tmp1, {1} tmp2 WHERE tmp1.id_doc = tmp2.id_doc", sTmp, stable1tmp, sT1)
+                AlleVia.SMAP.Base.DB.Executive.BaseDB.ExecQuery(sqls, Nothing)
+                sTmp = sT1
+            End If
 
         End If
         If s3pe <> "" Then
