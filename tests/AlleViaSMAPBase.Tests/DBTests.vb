@@ -297,6 +297,37 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' An AND term with string clauses on two properties finds the document that has both values.
+    ''' </summary>
+    <Fact>
+    Public Sub AndTermOfTwoStringPropertiesFindsTheDocumentWithBoth()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(size)
+            Dim mat As I_Property = New PropDef With {.ID = -1, .Name = "Material", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(mat)
+            For Each v As String() In {New String() {"M8", "steel"}, New String() {"M8", "brass"}}
+                Dim d As New DBDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
+                DBDoc.WriteDoc(d)
+                DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = v(0)}, 0)
+                DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = mat.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = v(1)}, 0)
+            Next
+
+            Dim term As New DNFFilterTerm(New CatListID)
+            term.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
+            term.Add(New FilterClause(mat.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "steel"))
+            Dim f As New DBFilter With {.ValFilter = New DNFFilter}
+            f.ValFilter.Add(term)
+            Dim pager As New TPager
+            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+            Assert.Equal(1, pager.Count)
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

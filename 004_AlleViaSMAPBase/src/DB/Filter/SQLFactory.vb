@@ -910,6 +910,8 @@ Friend Class SQLFactory
         Preparesqlselect(sql)
 
         sql.header.Add(fromtable)
+        ' A group names the document table, which must then be in the query.
+        If grp <> "" Then sql.header.Add(TBLNames.documents)
         ' The document table's id_doc is chosen first. The value tables serve only when the
         ' document table is not in the query.
         If sql.header.ContainsKey(TBLNames.documents) Then
