@@ -328,6 +328,38 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' A simple OR term with an empty-value clause and an integer clause finds the documents of both.
+    ''' </summary>
+    <Fact>
+    Public Sub SimpleOrTermKeepsItsEmptyValueMatchesBesideAnIntegerClause()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(size)
+            Dim mat As I_Property = New PropDef With {.ID = -1, .Name = "Material", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(mat)
+            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(len)
+            Dim withLength As New DBDocument With {.FilePath = "/parts/screw m8.par"}
+            DBDoc.WriteDoc(withLength)
+            DBProp.WriteVal(withLength.ID, New PropValTwin With {.Id_prop = mat.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "steel"}, 0)
+            DBProp.WriteVal(withLength.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
+            Dim noMaterial As New DBDocument With {.FilePath = "/parts/screw m10.par"}
+            DBDoc.WriteDoc(noMaterial)
+            DBProp.WriteVal(noMaterial.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
+
+            Dim f As New DBFilter With {.SimpleValTerm = New CNFFilterTerm(New CatListID)}
+            f.SimpleValTerm.Add(New FilterClause(mat.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EMPTY, ""))
+            f.SimpleValTerm.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
+            Dim pager As New TPager
+            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+            Assert.Equal(2, pager.Count)
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

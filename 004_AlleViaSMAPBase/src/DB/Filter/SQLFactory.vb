@@ -377,8 +377,10 @@ Friend Class SQLFactory
 
         If s3pe <> "" Then
             s3pe = "( " & s3pe & " )"
-            sTmp = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
-            temptables.Add(sTmp)
+            If sTmp = "" Then
+                sTmp = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
+                temptables.Add(sTmp)
+            End If
             ' The integer clauses go on a copy, so they do not also bind the string clauses below.
             Dim sqlint As New SQLSelect
             sqlint.header.AddFrom(sqlTmp)
