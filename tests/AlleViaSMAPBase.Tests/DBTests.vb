@@ -360,6 +360,37 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' A value filter on a project property finds the documents with the value, through an OR term
+    ''' and through an AND term.
+    ''' </summary>
+    <Fact>
+    Public Sub ProjectValueClausesFindTheirDocuments()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim stage As I_Property = New PropDef With {.ID = -1, .Name = "Stage", .SmapType = PROP_CLASS.PROCESS}
+            DBProp.Synchronize(stage)
+            For Each v As String In {"welded", "welded", "bolted"}
+                Dim d As New DBDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
+                DBDoc.WriteDoc(d)
+                Using cmd As IDbCommand = Administrative.Get_Connection().CreateCommand()
+                    cmd.CommandText = String.Format("insert into pc_prop_val (id_doc, id_proj, id_prop, numval, strval) values ({0}, 1, {1}, 0, '{2}')", d.ID, stage.ID, v)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+
+            Dim pager As New TPager
+            For Each t As FilterTerm In {CType(New CNFFilterTerm(New CatListID), FilterTerm), New DNFFilterTerm(New CatListID)}
+                t.Add(New FilterClause(stage.ID, PROP_CLASS.PROCESS, Comparation.C_LIKE, "welded"))
+                Dim f As New DBFilter With {.SimpleValTerm = t}
+                DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+                Assert.Equal(2, pager.Count)
+            Next
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

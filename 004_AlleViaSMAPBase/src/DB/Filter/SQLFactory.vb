@@ -922,6 +922,8 @@ Friend Class SQLFactory
             sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.prop_vals) & ".id_doc"
         ElseIf sql.header.ContainsKey(TBLNames.int_vals) Then
             sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.int_vals) & ".id_doc"
+        ElseIf sql.header.ContainsKey(TBLNames.CatsMltlignPrpVal) Then
+            sql.sel = " distinct " & General.GetTblPrefixStr(TBLNames.CatsMltlignPrpVal) & ".id_doc"
         End If
 
         sql.AddTerm(innerquery)
