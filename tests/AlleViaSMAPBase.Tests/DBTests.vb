@@ -391,6 +391,48 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' A simple OR term limited to a category finds project values only in that category, also when
+    ''' it has a string clause too.
+    ''' </summary>
+    <Fact>
+    Public Sub SimpleOrTermKeepsItsCategoryForProjectValues()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
+            DBProp.Synchronize(size)
+            Dim stage As I_Property = New PropDef With {.ID = -1, .Name = "Stage", .SmapType = PROP_CLASS.PROCESS}
+            DBProp.Synchronize(stage)
+            Dim cats As New List(Of Category)
+            Dim docs As New List(Of StdDocument)
+            For Each branch As String In {"Fasteners\Screws", "Fasteners\Nuts"}
+                Dim cat As New Category With {.Branch = branch, .Specification = "ISO", .GUIDVer = New GUIDVer(Guid.NewGuid().ToString("N"), 1)}
+                Assert.True(DBCat.WriteCat(cat))
+                cats.Add(cat)
+                Dim d As New StdDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par", .StatusID = STATUS.OK}
+                d.SetVal(DOCATTRIB.ID_CAT, cat.ID)
+                DBDoc.WriteDoc(d)
+                docs.Add(d)
+                Using cmd As IDbCommand = Administrative.Get_Connection().CreateCommand()
+                    cmd.CommandText = String.Format("insert into pc_prop_val (id_doc, id_proj, id_prop, numval, strval) values ({0}, 1, {1}, 0, 'welded')", d.ID, stage.ID)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+            DBProp.WriteVal(docs(0).ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, cats(0).ID)
+
+            Dim catList As New CatListID
+            catList.Add(cats(0).ID)
+            Dim f As New DBFilter With {.SimpleValTerm = New CNFFilterTerm(catList)}
+            f.SimpleValTerm.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
+            f.SimpleValTerm.Add(New FilterClause(stage.ID, PROP_CLASS.PROCESS, Comparation.C_LIKE, "welded"))
+            Dim pager As New TPager
+            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+            Assert.Equal(1, pager.Count)
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

@@ -405,8 +405,12 @@ Friend Class SQLFactory
                 temptables.Add(sTmp)
             Else
                 ' A fresh SQLSelect keeps the terms and tables that earlier Termexec calls added
-                ' to sqlTmp out of this query.
+                ' to sqlTmp out of this query. The categories are put back.
                 sqlTmp = New SQLSelect
+                If sCatsTable <> "" Then
+                    sqlTmp.header.Add("cattmp", sCatsTable)
+                    sqlTmp.AddTerm("cattmp.id_cat = " & General.GetTblPrefixStr(TBLNames.documents) & ".id_cat")
+                End If
             End If
 
 
