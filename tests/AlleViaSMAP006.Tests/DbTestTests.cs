@@ -20,19 +20,7 @@ namespace AlleVia.SMAP.Controls.Tests
 				form.Show();
 				sel.SetUp(Catalogue.Server, DBType.MySQL, "", null);
 				Assert.Equal(Administrative.eDBtestResult.Noerror, sel.TestDB(Catalogue.Server, c.Name));
-			}
-		}
-
-		/// <summary>The database is tested on the server passed in, not on the one the control shows.</summary>
-		[Fact]
-		public void CatalogueIsTestedOnTheServerPassedIn()
-		{
-			using (var c = new Catalogue())
-			using (var form = new Form())
-			{
-				var sel = new MysqlDbSelect();
-				form.Controls.Add(sel);
-				form.Show();
+				// The database is tested on the server passed in, not on the one the control shows.
 				sel.SetUp("nosuchserver", DBType.MySQL, "", null);
 				Assert.Equal(Administrative.eDBtestResult.Noerror, sel.TestDB(Catalogue.Server, c.Name));
 			}

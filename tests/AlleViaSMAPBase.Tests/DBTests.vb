@@ -200,6 +200,54 @@ Public Class DBTests
         End Try
     End Sub
 
+    ''' <summary>A property of the given class, written to the catalogue.</summary>
+    Private Shared Function NewProp(ByVal name As String, Optional ByVal cls As PROP_CLASS = PROP_CLASS.CUSTOM) As I_Property
+        Dim p As I_Property = New PropDef With {.ID = -1, .Name = name, .SmapType = cls}
+        DBProp.Synchronize(p)
+        Return p
+    End Function
+
+    ''' <summary>A new document with the given string values (property, value, property, value ...).</summary>
+    Private Shared Function NewDoc(ParamArray ByVal vals() As Object) As DBDocument
+        Dim d As New DBDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
+        DBDoc.WriteDoc(d)
+        For i As Integer = 0 To vals.Length - 1 Step 2
+            DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = CType(vals(i), I_Property).ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = CStr(vals(i + 1))}, 0)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>Gives the document the integer interval 10..20 of the property.</summary>
+    Private Shared Sub WriteInterval(ByVal d As DBDocument, ByVal prop As I_Property)
+        DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = prop.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
+    End Sub
+
+    ''' <summary>A project value of the property for the document.</summary>
+    Private Shared Sub WriteProjectVal(ByVal d As DBDocument, ByVal prop As I_Property, ByVal v As String)
+        Using cmd As IDbCommand = Administrative.Get_Connection().CreateCommand()
+            cmd.CommandText = String.Format("insert into pc_prop_val (id_doc, id_proj, id_prop, numval, strval) values ({0}, 1, {1}, 0, '{2}')", d.ID, prop.ID, v)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>How many documents the filter finds.</summary>
+    Private Shared Function Found(ByVal f As DBFilter) As Integer
+        Dim pager As New TPager
+        DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
+        Return pager.Count
+    End Function
+
+    ''' <summary>A value filter of one AND term with the given clauses.</summary>
+    Private Shared Function AndFilter(ParamArray ByVal clauses() As FilterClause) As DBFilter
+        Dim term As New DNFFilterTerm(New CatListID)
+        For Each c As FilterClause In clauses
+            term.Add(c)
+        Next
+        Dim f As New DBFilter With {.ValFilter = New DNFFilter}
+        f.ValFilter.Add(term)
+        Return f
+    End Function
+
     ''' <summary>
     ''' The simple OR term narrows the value filter even when one document matches it through both a
     ''' string clause and an integer clause.
@@ -208,152 +256,65 @@ Public Class DBTests
     Public Sub SimpleTermMatchedTwiceStillNarrowsTheValueFilter()
         Dim db As String = NewCatalogue()
         Try
-            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(size)
-            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(len)
-            Dim both As New DBDocument With {.FilePath = "/parts/screw m8.par"}
-            DBDoc.WriteDoc(both)
-            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, 0)
-            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
-            Dim other As New DBDocument With {.FilePath = "/parts/screw m10.par"}
-            DBDoc.WriteDoc(other)
-            DBProp.WriteVal(other.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
+            Dim size As I_Property = NewProp("Size"), len As I_Property = NewProp("Length")
+            WriteInterval(NewDoc(size, "M8"), len)
+            NewDoc(size, "M10")
 
-            Dim term As New DNFFilterTerm(New CatListID)
-            term.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M10"))
-            Dim f As New DBFilter With {.ValFilter = New DNFFilter, .SimpleValTerm = New CNFFilterTerm(New CatListID)}
-            f.ValFilter.Add(term)
+            Dim f As DBFilter = AndFilter(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M10"))
+            f.SimpleValTerm = New CNFFilterTerm(New CatListID)
             f.SimpleValTerm.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
             f.SimpleValTerm.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
-            Dim pager As New TPager
-            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
-            Assert.Equal(0, pager.Count)
+            Assert.Equal(0, Found(f))
         Finally
             Drop(db)
         End Try
     End Sub
 
     ''' <summary>
-    ''' A simple OR term finds what its string clause matches even when its integer clause matches
-    ''' nothing.
+    ''' A simple OR term with a string and an integer clause finds what either matches: the string
+    ''' match beside an integer clause that matches nothing, and the documents without a value beside
+    ''' an integer match.
     ''' </summary>
     <Fact>
-    Public Sub SimpleOrTermFindsAStringMatchBesideAnUnmatchedIntegerClause()
+    Public Sub SimpleOrTermFindsWhatEachOfItsClausesMatches()
         Dim db As String = NewCatalogue()
         Try
-            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(size)
-            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(len)
-            Dim d As New DBDocument With {.FilePath = "/parts/screw m10.par"}
-            DBDoc.WriteDoc(d)
-            DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
-            DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
+            Dim size As I_Property = NewProp("Size"), mat As I_Property = NewProp("Material"), len As I_Property = NewProp("Length")
+            WriteInterval(NewDoc(mat, "steel"), len)
+            NewDoc(size, "M10")
 
             Dim f As New DBFilter With {.SimpleValTerm = New CNFFilterTerm(New CatListID)}
             f.SimpleValTerm.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M10"))
             f.SimpleValTerm.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 99))
-            Dim pager As New TPager
-            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
-            Assert.Equal(1, pager.Count)
-        Finally
-            Drop(db)
-        End Try
-    End Sub
+            Assert.Equal(1, Found(f))
 
-    ''' <summary>
-    ''' An AND term with a string clause and an integer clause finds only documents that match both.
-    ''' </summary>
-    <Fact>
-    Public Sub AndTermNeedsBothItsStringAndItsIntegerClause()
-        Dim db As String = NewCatalogue()
-        Try
-            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(size)
-            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(len)
-            Dim both As New DBDocument With {.FilePath = "/parts/screw m8.par"}
-            DBDoc.WriteDoc(both)
-            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, 0)
-            DBProp.WriteVal(both.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
-            Dim other As New DBDocument With {.FilePath = "/parts/screw m10.par"}
-            DBDoc.WriteDoc(other)
-            DBProp.WriteVal(other.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
-
-            Dim pager As New TPager
-            For Each c As KeyValuePair(Of String, Integer) In {New KeyValuePair(Of String, Integer)("M8", 1), New KeyValuePair(Of String, Integer)("M10", 0)}
-                Dim term As New DNFFilterTerm(New CatListID)
-                term.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, c.Key))
-                term.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
-                Dim f As New DBFilter With {.ValFilter = New DNFFilter}
-                f.ValFilter.Add(term)
-                DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
-                Assert.Equal(c.Value, pager.Count)
-            Next
-        Finally
-            Drop(db)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' An AND term with string clauses on two properties finds the document that has both values.
-    ''' </summary>
-    <Fact>
-    Public Sub AndTermOfTwoStringPropertiesFindsTheDocumentWithBoth()
-        Dim db As String = NewCatalogue()
-        Try
-            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(size)
-            Dim mat As I_Property = New PropDef With {.ID = -1, .Name = "Material", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(mat)
-            For Each v As String() In {New String() {"M8", "steel"}, New String() {"M8", "brass"}}
-                Dim d As New DBDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
-                DBDoc.WriteDoc(d)
-                DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = v(0)}, 0)
-                DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = mat.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = v(1)}, 0)
-            Next
-
-            Dim term As New DNFFilterTerm(New CatListID)
-            term.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
-            term.Add(New FilterClause(mat.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "steel"))
-            Dim f As New DBFilter With {.ValFilter = New DNFFilter}
-            f.ValFilter.Add(term)
-            Dim pager As New TPager
-            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
-            Assert.Equal(1, pager.Count)
-        Finally
-            Drop(db)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' A simple OR term with an empty-value clause and an integer clause finds the documents of both.
-    ''' </summary>
-    <Fact>
-    Public Sub SimpleOrTermKeepsItsEmptyValueMatchesBesideAnIntegerClause()
-        Dim db As String = NewCatalogue()
-        Try
-            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(size)
-            Dim mat As I_Property = New PropDef With {.ID = -1, .Name = "Material", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(mat)
-            Dim len As I_Property = New PropDef With {.ID = -1, .Name = "Length", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(len)
-            Dim withLength As New DBDocument With {.FilePath = "/parts/screw m8.par"}
-            DBDoc.WriteDoc(withLength)
-            DBProp.WriteVal(withLength.ID, New PropValTwin With {.Id_prop = mat.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "steel"}, 0)
-            DBProp.WriteVal(withLength.ID, New PropValTwin With {.Id_prop = len.ID, .SmapTyp = PROP_CLASS.PROP_INTEGERVAL, .numVal = {10, 20}}, 0)
-            Dim noMaterial As New DBDocument With {.FilePath = "/parts/screw m10.par"}
-            DBDoc.WriteDoc(noMaterial)
-            DBProp.WriteVal(noMaterial.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M10"}, 0)
-
-            Dim f As New DBFilter With {.SimpleValTerm = New CNFFilterTerm(New CatListID)}
+            f = New DBFilter With {.SimpleValTerm = New CNFFilterTerm(New CatListID)}
             f.SimpleValTerm.Add(New FilterClause(mat.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EMPTY, ""))
             f.SimpleValTerm.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
-            Dim pager As New TPager
-            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
-            Assert.Equal(2, pager.Count)
+            Assert.Equal(2, Found(f))
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An AND term finds only the documents that match all its clauses: a string and an integer
+    ''' clause, and string clauses on two properties.
+    ''' </summary>
+    <Fact>
+    Public Sub AndTermNeedsAllItsClauses()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = NewProp("Size"), mat As I_Property = NewProp("Material"), len As I_Property = NewProp("Length")
+            WriteInterval(NewDoc(size, "M8", mat, "steel"), len)
+            NewDoc(size, "M8", mat, "brass")
+            NewDoc(size, "M10")
+
+            Dim length15 As New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15)
+            Assert.Equal(1, Found(AndFilter(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"), length15)))
+            Assert.Equal(0, Found(AndFilter(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M10"), length15)))
+            Assert.Equal(1, Found(AndFilter(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"),
+                                            New FilterClause(mat.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "steel"))))
         Finally
             Drop(db)
         End Try
@@ -361,47 +322,23 @@ Public Class DBTests
 
     ''' <summary>
     ''' A value filter on a project property finds the documents with the value, through an OR term
-    ''' and through an AND term.
+    ''' and through an AND term; an OR term limited to a category finds them only in that category,
+    ''' also beside a string clause.
     ''' </summary>
     <Fact>
     Public Sub ProjectValueClausesFindTheirDocuments()
         Dim db As String = NewCatalogue()
         Try
-            Dim stage As I_Property = New PropDef With {.ID = -1, .Name = "Stage", .SmapType = PROP_CLASS.PROCESS}
-            DBProp.Synchronize(stage)
+            Dim stage As I_Property = NewProp("Stage", PROP_CLASS.PROCESS)
             For Each v As String In {"welded", "welded", "bolted"}
-                Dim d As New DBDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par"}
-                DBDoc.WriteDoc(d)
-                Using cmd As IDbCommand = Administrative.Get_Connection().CreateCommand()
-                    cmd.CommandText = String.Format("insert into pc_prop_val (id_doc, id_proj, id_prop, numval, strval) values ({0}, 1, {1}, 0, '{2}')", d.ID, stage.ID, v)
-                    cmd.ExecuteNonQuery()
-                End Using
+                WriteProjectVal(NewDoc(), stage, v)
             Next
-
-            Dim pager As New TPager
             For Each t As FilterTerm In {CType(New CNFFilterTerm(New CatListID), FilterTerm), New DNFFilterTerm(New CatListID)}
                 t.Add(New FilterClause(stage.ID, PROP_CLASS.PROCESS, Comparation.C_LIKE, "welded"))
-                Dim f As New DBFilter With {.SimpleValTerm = t}
-                DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
-                Assert.Equal(2, pager.Count)
+                Assert.Equal(2, Found(New DBFilter With {.SimpleValTerm = t}))
             Next
-        Finally
-            Drop(db)
-        End Try
-    End Sub
 
-    ''' <summary>
-    ''' A simple OR term limited to a category finds project values only in that category, also when
-    ''' it has a string clause too.
-    ''' </summary>
-    <Fact>
-    Public Sub SimpleOrTermKeepsItsCategoryForProjectValues()
-        Dim db As String = NewCatalogue()
-        Try
-            Dim size As I_Property = New PropDef With {.ID = -1, .Name = "Size", .SmapType = PROP_CLASS.CUSTOM}
-            DBProp.Synchronize(size)
-            Dim stage As I_Property = New PropDef With {.ID = -1, .Name = "Stage", .SmapType = PROP_CLASS.PROCESS}
-            DBProp.Synchronize(stage)
+            Dim size As I_Property = NewProp("Size")
             Dim cats As New List(Of Category)
             Dim docs As New List(Of StdDocument)
             For Each branch As String In {"Fasteners\Screws", "Fasteners\Nuts"}
@@ -412,10 +349,7 @@ Public Class DBTests
                 d.SetVal(DOCATTRIB.ID_CAT, cat.ID)
                 DBDoc.WriteDoc(d)
                 docs.Add(d)
-                Using cmd As IDbCommand = Administrative.Get_Connection().CreateCommand()
-                    cmd.CommandText = String.Format("insert into pc_prop_val (id_doc, id_proj, id_prop, numval, strval) values ({0}, 1, {1}, 0, 'welded')", d.ID, stage.ID)
-                    cmd.ExecuteNonQuery()
-                End Using
+                WriteProjectVal(d, stage, "welded")
             Next
             DBProp.WriteVal(docs(0).ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, cats(0).ID)
 
@@ -424,9 +358,7 @@ Public Class DBTests
             Dim f As New DBFilter With {.SimpleValTerm = New CNFFilterTerm(catList)}
             f.SimpleValTerm.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
             f.SimpleValTerm.Add(New FilterClause(stage.ID, PROP_CLASS.PROCESS, Comparation.C_LIKE, "welded"))
-            Dim pager As New TPager
-            DBDoc.Loadpager(pager, DBDoc.ProcessFilter(f))
-            Assert.Equal(1, pager.Count)
+            Assert.Equal(1, Found(f))
         Finally
             Drop(db)
         End Try

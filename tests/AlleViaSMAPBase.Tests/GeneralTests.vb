@@ -12,15 +12,9 @@ Public Class GeneralTests
         Assert.Equal(-0.5, rx, 12)
         Assert.Equal(0.25, ry, 12)
         Assert.Equal(1.0, rz, 12)
-    End Sub
-
-    <Fact>
-    Public Sub TransformAnglesAreFoundDespiteRounding()
-        Dim x, y, z, rx, ry, rz As Double
+        ' Found also where the rebuilt matrix differs from the given one by rounding alone.
         Assert.True(General.MatrixOp.GetTransform(General.MatrixOp.GetMatrix(10, 20, 30, -0.7, -1.2, 0.3), x, y, z, rx, ry, rz))
-        Assert.Equal(-0.7, rx, 9)
-        Assert.Equal(-1.2, ry, 9)
-        Assert.Equal(0.3, rz, 9)
+        Assert.Equal({-0.7, -1.2, 0.3}, {Math.Round(rx, 9), Math.Round(ry, 9), Math.Round(rz, 9)})
     End Sub
 
     <Fact>

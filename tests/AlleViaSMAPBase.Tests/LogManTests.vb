@@ -42,23 +42,11 @@ Public Class LogManTests
             Dim logger As New XLog_Logger_SAFE(file, "run")
             logger.OnInformation("src", "first message")
             Assert.Contains("src" & vbTab & "first message", IO.File.ReadAllText(file))
-        Finally
-            IO.File.Delete(file)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub SafeLoggerKeepsLoggingAfterItsFirstMessage()
-        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
-        Dim logger As New XLog_Logger_SAFE(file, "run")
-        Try
-            Log.LogInformation("src", "first message")
+            ' It stays registered, so a later message still reaches it.
             Log.LogWarning("src", "second message")
-            Dim text As String = IO.File.ReadAllText(file)
-            Assert.Contains("src" & vbTab & "first message", text)
-            Assert.Contains("src" & vbTab & "second message", text)
-        Finally
+            Assert.Contains("src" & vbTab & "second message", IO.File.ReadAllText(file))
             logger.DeRegister()
+        Finally
             IO.File.Delete(file)
         End Try
     End Sub
