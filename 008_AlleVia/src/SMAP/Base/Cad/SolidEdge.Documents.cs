@@ -399,9 +399,8 @@ namespace AlleVia.SMAP.Base.Cad
                 {
 					case CheckSelectSetMode.Captures:
 						cnt = pDoc.CapturedRelationshipCount;
-						// Only more than one captured relation counts as a pass, so a count of
-						// exactly 1 returns false while cnt still holds 1.
-						if (cnt > 1)
+						// Any captured relation counts as a pass; cnt holds the count.
+						if (cnt > 0)
 							return true;
 						else
 							return false;
