@@ -42,6 +42,16 @@ public class SolidEdgeCadTests : IDisposable
     }
 
     [Fact]
+    public void ReplacingByAnIndexWithNoOccurrenceReportsAnError()
+    {
+        cad.DocumentOpen(NewFile("frame.asm"), false, 0);
+        var err = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
+        Assert.Equal(1, cad.pf_Place(NewFile("nut.par"), false, false, ref err));
+        cad.ActDocOccurrenceReplace(2, NewFile("bolt.par"), false, false, ref err);
+        Assert.NotEqual(UNICAD_ADD_DOCUMENT_ERRORS.NONE, err);
+    }
+
+    [Fact]
     public void ComponentVisibilityEventTellsWhetherTheComponentIsNowVisible()
     {
         cad.DocumentOpen(NewFile("frame.asm"), false, 0);

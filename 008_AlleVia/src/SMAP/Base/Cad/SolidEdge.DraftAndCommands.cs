@@ -754,15 +754,21 @@ namespace AlleVia.SMAP.Base.Cad
                 if (oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument || oUnicad.ActiveDocument is global::SolidEdge.Assembly.Interop.AssemblyDocument)
                 {
                     string sCADNewOccFileName = FileServer.GetCADPath(sNewOccFileName);
-                    // The colour flag passed in is not used; true is always passed for it, and any
-                    // exception is swallowed, leaving err as the only report.
-                    oUnicad.ASM_ReplaceOccurrence(oUnicad.ASM_GetOccurrenceByIndex(oUnicad.ActiveDocument, OccIndex), sCADNewOccFileName, bReplaceAll, true, err);
+                    // The colour flag passed in is not used; true is always passed for it. A
+                    // replacement that fails (no occurrence at the index, a missing file) gives
+                    // null and is reported through err, as an exception is.
+                    if (oUnicad.ASM_ReplaceOccurrence(oUnicad.ASM_GetOccurrenceByIndex(oUnicad.ActiveDocument, OccIndex), sCADNewOccFileName, bReplaceAll, true, err) == null)
+                        err = ReplaceFailed;
                 }
             }
             catch (Exception)
             {
+                err = ReplaceFailed;
             }
         }
+
+        /// <summary>The general replace error: code 4, after file not found, already opened and CAD busy.</summary>
+        private const UNICAD_ADD_DOCUMENT_ERRORS ReplaceFailed = (UNICAD_ADD_DOCUMENT_ERRORS)4;
 
         /// <summary>
         /// replace the occurrence (occurrence name known)
