@@ -52,6 +52,15 @@ public class SolidEdgeCadTests : IDisposable
     }
 
     [Fact]
+    public void ReplacingByAnUnknownNameThrows()
+    {
+        cad.DocumentOpen(NewFile("frame.asm"), false, 0);
+        var err = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
+        Assert.Equal(1, cad.pf_Place(NewFile("nut.par"), false, false, ref err));
+        Assert.ThrowsAny<Exception>(() => cad.ActDocOccurrenceReplace("washer.par:1", NewFile("bolt.par"), false, false));
+    }
+
+    [Fact]
     public void ComponentVisibilityEventTellsWhetherTheComponentIsNowVisible()
     {
         cad.DocumentOpen(NewFile("frame.asm"), false, 0);

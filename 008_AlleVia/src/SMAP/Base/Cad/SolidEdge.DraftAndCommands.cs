@@ -781,13 +781,16 @@ namespace AlleVia.SMAP.Base.Cad
                 {
                     var vErr = UNICAD_ADD_DOCUMENT_ERRORS.NONE;
                     string sCADNewOccFileName = FileServer.GetCADPath(sNewOccFileName);
-                    // The local error value is passed but not returned, so the caller of this
-                    // overload gets no error report.
-                    oUnicad.ASM_ReplaceOccurrence(oUnicad.ASM_GetOccurrenceByName(oUnicad.ActiveDocument, sOccName), sCADNewOccFileName, bReplaceAll, true, vErr);
+                    // This overload has no error output: a replacement that fails (no occurrence
+                    // of that name, a missing file) gives null and is thrown to the caller, as an
+                    // exception is.
+                    if (oUnicad.ASM_ReplaceOccurrence(oUnicad.ASM_GetOccurrenceByName(oUnicad.ActiveDocument, sOccName), sCADNewOccFileName, bReplaceAll, true, vErr) == null)
+                        throw new CADException("Occurrence '" + sOccName + "' was not replaced by '" + sNewOccFileName + "'");
                 }
             }
             catch (Exception)
             {
+                throw;
             }
         }
 
