@@ -100,9 +100,8 @@ namespace AlleVia.SMAP.Base.Unicad
                 return colPathArray;
             }
 
-            // This cast is outside any try, so a start object that is not an AssemblyDocument
-            // throws to the caller.
-            var oPaths = locGetDocumentPath((Assembly.Interop.AssemblyDocument)oStartDoc);
+            // The start document may be a part or an assembly document.
+            var oPaths = locGetDocumentPath(oStartDoc);
             // A document with no container gives an empty list, not the document itself.
             if (oPaths.Count > 1)
             {
@@ -113,7 +112,9 @@ namespace AlleVia.SMAP.Base.Unicad
                     var sFileName = ((Framework.Interop.SolidEdgeDocument)oPaths[i]).FullName;
                     foreach (Assembly.Interop.Occurrence itmChild in ((Assembly.Interop.AssemblyDocument)oPaths[i + 1]).Occurrences)
                     {
-                        if (itmChild.Subassembly)
+                        // The start document may be held by a part occurrence; every container
+                        // above it is held by a subassembly occurrence.
+                        if (i == 0 || itmChild.Subassembly)
                         {
                             if (((object)itmChild.OccurrenceDocument).Equals(oPaths[i]))
                             {
@@ -132,7 +133,7 @@ namespace AlleVia.SMAP.Base.Unicad
             return colPathArray;
         }
 
-        private static ArrayList locGetDocumentPath(Assembly.Interop.AssemblyDocument oStartDoc)
+        private static ArrayList locGetDocumentPath(object oStartDoc)
         {
             // returns an arraylist containing parts documents to top most AssemblyDocument
             // index 0 is the IPADoc
@@ -149,7 +150,7 @@ namespace AlleVia.SMAP.Base.Unicad
                 while (oDoc != null)
                 {
                     colPathArray.Add(oDoc);
-                    ((Assembly.Interop.AssemblyDocument)oDoc).GetContainerDocumentAndMatrixOfIPADoc(ref oDoc, ref Matrix);
+                    ((dynamic)oDoc).GetContainerDocumentAndMatrixOfIPADoc(ref oDoc, ref Matrix);
                 }
             }
             catch (Exception)
