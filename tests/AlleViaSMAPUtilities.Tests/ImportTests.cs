@@ -37,6 +37,17 @@ namespace AlleVia.SMAP.Utilities.Tests
                 Assert.Equal(3, c.Count("select count(*) from documents where id_cat > 0"));
                 Assert.Equal(2, c.Count("select count(*) from categories"));
                 Assert.Equal(links, c.Count("select count(*) from cats_prop"));
+
+                // A part the database refuses (priority 0) is reported and not registered.
+                string refused = c.StdPart(@"Washers/washer 6.par", @"Fasteners\Washers", "Washer 6", "6 mm");
+                SMAPInfo si = new SMAPInfo();
+                si.Read(refused);
+                si.ss.SD.nPriority = 0;
+                si.Write(refused);
+                List<string> errors = Catalogue.ImportStd(c.Folder);
+                Assert.Single(errors);
+                Assert.StartsWith(refused + ": ", errors[0]);
+                Assert.Equal(3, c.Count("select count(*) from documents where id_cat > 0"));
             }
         }
 

@@ -326,10 +326,11 @@ namespace AlleVia.SMAP.Utilities.Importing
 
 
         /// <summary>
-        /// Returns null on abort, on a missing file or container, or on a read failure that gives
-        /// no replacement. A category that is flagged as an error but not null is returned without
-        /// Synchronize: this covers the IgnoreOnDBImport flag, every document removed as a
-        /// duplicate, or a category supplied by OnPartEditNeeded.
+        /// Returns null on abort, on a missing file or container, on a read failure that gives
+        /// no replacement, or on a Synchronize failure, which is reported. A category that is
+        /// flagged as an error but not null is returned without Synchronize: this covers the
+        /// IgnoreOnDBImport flag, every document removed as a duplicate, or a category supplied by
+        /// OnPartEditNeeded.
         /// </summary>
         private Category RegisterCat(string sPath, bool checkVer, bool log, bool MULTIpart)
         {//set checkversion here instead of product
@@ -472,6 +473,10 @@ namespace AlleVia.SMAP.Utilities.Importing
                             }
                             catch (Exception e) //in NewRSColector application  exception  is throwm from clsResources component  
                             {
+                                OnErrorOccurred(sPath, e.Message);
+                                RemoveCatHandlers(tAenc);
+                                tAenc = null;
+                                error = true;
                             }
                         }
 
@@ -530,7 +535,8 @@ namespace AlleVia.SMAP.Utilities.Importing
 
         /// <summary>
         /// Like RegisterCat, but it synchronizes with the given GUIDs, has no managed-platform or
-        /// IgnoreOnDBImport checks, and records an absent file only outside update mode.
+        /// IgnoreOnDBImport checks, records an absent file only outside update mode, and still
+        /// returns the category after a Synchronize failure.
         /// </summary>
         private Category RegisterCatSmart(string sPath, Dictionary<string, string> Guids, bool checkVer, bool log)
         {
