@@ -91,6 +91,23 @@ namespace AlleVia.SMAP.Utilities.Tests
                 new Import(false).Import_Smart(sets, true, "test");
                 Assert.Equal(0, DBDoc.Get_DocIDs_By_GUID(g1).Length);
                 Assert.Equal(1, DBDoc.Get_DocIDs_By_GUID(g2).Length);
+
+                // A part file without parts data, and a part the database refuses (priority 0), are reported.
+                string plain = c.PartFile(@"Nuts/plain.par");
+                SMAPInfo si = new SMAPInfo();
+                si.Read(file);
+                si.ms.SD(0).nPriority = 0;
+                si.Write(file);
+                List<string> errors = new List<string>();
+                Import import = new Import(false);
+                import.ErrorOccurred += (f, message) => errors.Add(f);
+                import.Import_Smart(plain, new Dictionary<string, string>(), true, "test");
+                import.Import_Smart(plain, new Dictionary<string, string>(), true, "test", new PropsDict(), false);
+                import.Import_Smart(file, new Dictionary<string, string> { { g1, g1 } }, true, "test");
+                Assert.Equal(3, errors.Count);
+                Assert.Equal(plain, errors[0]);
+                Assert.Equal(plain, errors[1]);
+                Assert.Equal(0, DBDoc.Get_DocIDs_By_GUID(g1).Length);
             }
         }
 

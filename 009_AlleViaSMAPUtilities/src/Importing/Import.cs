@@ -536,7 +536,7 @@ namespace AlleVia.SMAP.Utilities.Importing
         /// <summary>
         /// Like RegisterCat, but it synchronizes with the given GUIDs, has no managed-platform or
         /// IgnoreOnDBImport checks, records an absent file only outside update mode, and still
-        /// returns the category after a Synchronize failure.
+        /// returns the category after a reported Synchronize failure.
         /// </summary>
         private Category RegisterCatSmart(string sPath, Dictionary<string, string> Guids, bool checkVer, bool log)
         {
@@ -575,6 +575,7 @@ namespace AlleVia.SMAP.Utilities.Importing
                 }
                 catch (Exception ef)
                 {
+                    OnErrorOccurred(sPath, ef.Message);
                     tAenc = null;
                     error = true;
                 }
@@ -591,8 +592,9 @@ namespace AlleVia.SMAP.Utilities.Importing
                     {
                         tAenc.Synchronize(ref xAbortReg, Guids);
                     }
-                    catch (Exception) //in NewRSColector application  exception  is throwm from clsResources component  
+                    catch (Exception ex) //in NewRSColector application  exception  is throwm from clsResources component  
                     {
+                        OnErrorOccurred(string.Format("Sync category ({0})",tAenc.ID), ex.ToString());
                     }
                 }
 
@@ -669,6 +671,7 @@ namespace AlleVia.SMAP.Utilities.Importing
                 }
                 catch (Exception ef)
                 {
+                    OnErrorOccurred(sPath, ef.Message);
                     tAenc = null;
                     error = true;
                 }
