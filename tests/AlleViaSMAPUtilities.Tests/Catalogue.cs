@@ -56,13 +56,13 @@ namespace AlleVia.SMAP
             return path;
         }
 
-        /// <summary>Registers the standard parts of the folder as a program does; returns the errors reported.</summary>
-        public static List<string> ImportStd(string folder)
+        /// <summary>Registers the standard parts of the folder as a program does, with their links if asked; returns the errors reported.</summary>
+        public static List<string> ImportStd(string folder, bool links = false)
         {
             Import import = new Import(false);
             List<string> errors = new List<string>();
             import.ErrorOccurred += (file, message) => errors.Add(file + ": " + message);
-            import.Import_STD(new CountableWrapStringDict(import.LoadFiles(folder, true, "PAR", ImportMode.STD)), true, false, "test", false);
+            import.Import_STD(new CountableWrapStringDict(import.LoadFiles(folder, true, "PAR", ImportMode.STD)), true, links, "test", false);
             return errors;
         }
 

@@ -38,6 +38,11 @@ namespace AlleVia.SMAP.Utilities.Tests
                 Assert.Equal(2, c.Count("select count(*) from categories"));
                 Assert.Equal(links, c.Count("select count(*) from cats_prop"));
 
+                // A part added later, with the links of the parts gathered too.
+                c.StdPart(@"Screws/screw m10.par", @"Fasteners\Screws", "Screw M10", "10 mm");
+                Assert.Empty(Catalogue.ImportStd(c.Folder, true));
+                Assert.Equal(4, c.Count("select count(*) from documents where id_cat > 0"));
+
                 // A part the database refuses (priority 0) is reported and not registered.
                 string refused = c.StdPart(@"Washers/washer 6.par", @"Fasteners\Washers", "Washer 6", "6 mm");
                 SMAPInfo si = new SMAPInfo();
@@ -47,7 +52,7 @@ namespace AlleVia.SMAP.Utilities.Tests
                 List<string> errors = Catalogue.ImportStd(c.Folder);
                 Assert.Single(errors);
                 Assert.StartsWith(refused + ": ", errors[0]);
-                Assert.Equal(3, c.Count("select count(*) from documents where id_cat > 0"));
+                Assert.Equal(4, c.Count("select count(*) from documents where id_cat > 0"));
             }
         }
 

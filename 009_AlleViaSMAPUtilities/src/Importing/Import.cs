@@ -94,9 +94,9 @@ namespace AlleVia.SMAP.Utilities.Importing
                 tAenc = RegisterCat(sPath, bCheckVersion, true,MULTIpart);
                 if (tAenc != null)
                 {
-                    // The entry at key -2 is read as a DBDocument. Its links are gathered only
-                    // when its status is MISSING.
-                    if (bWithLInks && tAenc[-2].StatusID == STATUS.MISSING) //It has to be done for missing file only - to find possible links and get desired status
+                    // The entry at key -2, when the category still holds one, is read as a
+                    // DBDocument. Its links are gathered only when its status is MISSING.
+                    if (bWithLInks && tAenc.Contains(-2) && tAenc[-2].StatusID == STATUS.MISSING) //It has to be done for missing file only - to find possible links and get desired status
                     {
                         OnSubItemTextChange(lng_strReadingFiles);
                         DBDocument pDoc = tAenc[-2] as DBDocument;
