@@ -137,6 +137,20 @@ public class SEholeTxtTests
             "A:3 B:Tapered Pipe Thread C:Rc I:9.728 J:6.5 K:8.4 L:6.5 M:0.581 N:R1/8 Rc O:R1/8 Rc" }, Rows(Path.Combine(dir, "out", "holes_DIN.xlsx"), "Threaded"));
     }
 
+    [Fact]
+    public void HoleTextWithABlankLineBetweenSectionsIsConvertedWhole()
+    {
+        string dir = NewDir(), txt = Path.Combine(dir, "holes.txt");
+        File.WriteAllLines(txt, new[] { "BeginMetric", "10.000;\t\t8.376;\t\t8.160;\t\tM10x1.5;\t\tM", "EndMetric", "",
+            "BeginMetric", "BeginStraightPipe", "EndStraightPipe", "BeginTaperPipe",
+            "9.728;\t\t6.5;\t\t8.4;\t\t6.5;\t\t0.581;\t\tR1/8 Rc;\t\tR1/8 Rc;\t\tRc", "EndTaperPipe", "EndMetric" });
+        var args = new object[] { txt, "DIN", Path.Combine(dir, "out"), "holes" };
+        typeof(HoleMappingUI).Assembly.GetType("SEholeTxt.TxtToXlsxConv").GetMethod("ConvertHolestxtToXlsxFile").Invoke(null, args);
+        Assert.Equal(new[] {
+            "A:1 B:Standard Thread C:M D:M10x1.5 E:10 G:8.376 H:8.16",
+            "A:3 B:Tapered Pipe Thread C:Rc I:9.728 J:6.5 K:8.4 L:6.5 M:0.581 N:R1/8 Rc O:R1/8 Rc" }, Rows(Path.Combine(dir, "out", "holes_DIN.xlsx"), "Threaded"));
+    }
+
     [Theory]
     [InlineData("/?", "out", "Usage: SEholeTxt")]
     [InlineData("GB", "out", "GB standard is not supported")]

@@ -88,7 +88,7 @@ namespace SEholeTxt
                 {
                     reader = new StreamReader(outFile, Encoding.Default);
                     sInputLine = reader.ReadLine();
-                    while (!String.IsNullOrEmpty(sInputLine))
+                    while (sInputLine != null)
                     {
                         if (bParseInput)
                         {
