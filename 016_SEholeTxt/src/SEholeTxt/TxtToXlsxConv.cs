@@ -2166,6 +2166,15 @@ namespace SEholeTxt
 
                 if (result == System.Windows.Forms.DialogResult.Yes)//we pressed YES so the existing file is overwritten
                 {
+                    try
+                    {
+                        File.Delete(stemp2 + ".xlsx");
+                    }
+                    catch (Exception ex)
+                    {
+                        bFailure = true;
+                        return;
+                    }
                     nSheet = 3;
                     for (nCount = 0; nCount < aData.Count; nCount++)
                     {
