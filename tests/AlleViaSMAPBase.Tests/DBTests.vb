@@ -365,6 +365,37 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' An OR term and an AND term that leave out properties hidden in the document's category, and
+    ''' name no categories, find the documents whose category shows the property.
+    ''' </summary>
+    <Fact>
+    Public Sub TermWithoutCategoriesLeavesOutHiddenProperties()
+        Dim db As String = NewCatalogue()
+        Try
+            Dim size As I_Property = NewProp("Size")
+            For Each flags As Integer In {0, 2}
+                Dim cat As New Category With {.Branch = "Fasteners\Screws" & flags, .Specification = "ISO", .GUIDVer = New GUIDVer(Guid.NewGuid().ToString("N"), 1)}
+                Assert.True(DBCat.WriteCat(cat))
+                Using cmd As IDbCommand = Administrative.Get_Connection().CreateCommand()
+                    cmd.CommandText = String.Format("insert into cats_prop(id_cat, id_prop, svariable, nunit, porder, pflags, custunit, label) values ({0}, {1}, '#', 1, 0, {2}, '#', '#')", cat.ID, size.ID, flags)
+                    cmd.ExecuteNonQuery()
+                End Using
+                Dim d As New StdDocument With {.FilePath = "/parts/" & Guid.NewGuid().ToString("N") & ".par", .StatusID = STATUS.OK}
+                d.SetVal(DOCATTRIB.ID_CAT, cat.ID)
+                DBDoc.WriteDoc(d)
+                DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, cat.ID)
+            Next
+            For Each t As FilterTerm In {CType(New CNFFilterTerm(New CatListID), FilterTerm), New DNFFilterTerm(New CatListID)}
+                t.ExcludeInvisibleChars = True
+                t.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
+                Assert.Equal(1, Found(New DBFilter With {.SimpleValTerm = t}))
+            Next
+        Finally
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A file name reserved with its extension is free again once released.
     ''' </summary>
     <Fact>

@@ -77,9 +77,9 @@ Friend Class SQLFactory
         CreateInnerClauseQueries(t, s1pn, s2pn, s3pe, bdeleteinvisibleprops)
 
         If bdeleteinvisibleprops Then
-            ' cats_prop joins only when categories are given, because the added condition refers
-            ' to cattmp, which exists only in that case.
-            If t.ExcludeInvisibleChars AndAlso t.Cats.Count > 0 Then
+            ' cats_prop joins whether or not categories are given: the added condition matches it
+            ' to the document's own category.
+            If t.ExcludeInvisibleChars Then
                 sqlTmp.header.Add(TBLNames.cats_prop)
             End If
         End If
@@ -262,7 +262,7 @@ Friend Class SQLFactory
                             ' define the property at all.
                             If T.ExcludeInvisibleChars AndAlso T(j).Smap_type < PROP_CLASS.PROP_FLTVAL Then
                                 baddcatsprop = True
-                                Dim spf As String = "AND ((cp.id_prop={0} AND cp.pflags<2 AND cp.id_cat = cattmp.id_cat) OR "
+                                Dim spf As String = "AND ((cp.id_prop={0} AND cp.pflags<2 AND cp.id_cat = doc.id_cat) OR "
                                 spf &= "(NOT EXISTS (SELECT cats_prop.id_prop FROM cats_prop WHERE cats_prop.id_prop = {0} AND doc.id_cat = cats_prop.id_cat))))"
                                 spf = String.Format(spf, T(j).Prop)
                                 Dim tmp As String = T(j).ToSQL(Me)
@@ -357,7 +357,7 @@ Friend Class SQLFactory
                     End If
                     If t.ExcludeInvisibleChars AndAlso t(j).Smap_type < PROP_CLASS.PROP_FLTVAL Then
                         bdeleteinvisibleprops = True
-                        Dim spf As String = "AND ((cp.id_prop={0} AND cp.pflags<2 AND cp.id_cat = cattmp.id_cat) OR "
+                        Dim spf As String = "AND ((cp.id_prop={0} AND cp.pflags<2 AND cp.id_cat = doc.id_cat) OR "
                         spf &= "(NOT EXISTS (SELECT cats_prop.id_prop FROM cats_prop WHERE cats_prop.id_prop = {0} AND doc.id_cat = cats_prop.id_cat))))"
                         spf = String.Format(spf, t(j).Prop)
                         Dim tmp As String = t(j).ToSQL(Me)
@@ -371,7 +371,7 @@ Friend Class SQLFactory
 
         Next
 
-        If bdeleteinvisibleprops AndAlso t.ExcludeInvisibleChars AndAlso t.Cats.Count > 0 Then
+        If bdeleteinvisibleprops AndAlso t.ExcludeInvisibleChars Then
             sqlTmp.header.Add(TBLNames.cats_prop)
         End If
 
