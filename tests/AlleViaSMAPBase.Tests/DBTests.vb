@@ -366,13 +366,14 @@ Public Class DBTests
 
     ''' <summary>
     ''' An OR term and an AND term that leave out properties hidden in the document's category, and
-    ''' name no categories, find the documents whose category shows the property.
+    ''' name no categories, find the documents whose category shows the property, the AND term also
+    ''' beside clauses on two integer properties.
     ''' </summary>
     <Fact>
     Public Sub TermWithoutCategoriesLeavesOutHiddenProperties()
         Dim db As String = NewCatalogue()
         Try
-            Dim size As I_Property = NewProp("Size")
+            Dim size As I_Property = NewProp("Size"), len As I_Property = NewProp("Length"), wid As I_Property = NewProp("Width")
             For Each flags As Integer In {0, 2}
                 Dim cat As New Category With {.Branch = "Fasteners\Screws" & flags, .Specification = "ISO", .GUIDVer = New GUIDVer(Guid.NewGuid().ToString("N"), 1)}
                 Assert.True(DBCat.WriteCat(cat))
@@ -384,12 +385,19 @@ Public Class DBTests
                 d.SetVal(DOCATTRIB.ID_CAT, cat.ID)
                 DBDoc.WriteDoc(d)
                 DBProp.WriteVal(d.ID, New PropValTwin With {.Id_prop = size.ID, .SmapTyp = PROP_CLASS.PROP_DESCR, .strVal = "M8"}, cat.ID)
+                WriteInterval(d, len)
+                WriteInterval(d, wid)
             Next
             For Each t As FilterTerm In {CType(New CNFFilterTerm(New CatListID), FilterTerm), New DNFFilterTerm(New CatListID)}
                 t.ExcludeInvisibleChars = True
                 t.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
                 Assert.Equal(1, Found(New DBFilter With {.SimpleValTerm = t}))
             Next
+            Dim andTerm As New DNFFilterTerm(New CatListID) With {.ExcludeInvisibleChars = True}
+            andTerm.Add(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
+            andTerm.Add(New FilterClause(len.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
+            andTerm.Add(New FilterClause(wid.ID, PROP_CLASS.PROP_INTEGERVAL, Comparation.C_EQUAL, 15))
+            Assert.Equal(1, Found(New DBFilter With {.SimpleValTerm = andTerm}))
         Finally
             Drop(db)
         End Try

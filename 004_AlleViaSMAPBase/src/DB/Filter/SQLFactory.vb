@@ -76,14 +76,6 @@ Friend Class SQLFactory
 
         CreateInnerClauseQueries(t, s1pn, s2pn, s3pe, bdeleteinvisibleprops)
 
-        If bdeleteinvisibleprops Then
-            ' cats_prop joins whether or not categories are given: the added condition matches it
-            ' to the document's own category.
-            If t.ExcludeInvisibleChars Then
-                sqlTmp.header.Add(TBLNames.cats_prop)
-            End If
-        End If
-
         ivcount = t.GetUniquePropsCount(PROP_CLASS.PROP_INTEGERVAL, True)
         isvcount = t.GetUniquePropsCount(PROP_CLASS.PROCESS, True)
         imvcount = t.GetUniquePropsCount(PROP_CLASS.PROJECT, True)
@@ -130,6 +122,14 @@ Friend Class SQLFactory
             End If
 
             s1pn = "( " & s1pn & " )"
+            If bdeleteinvisibleprops Then
+                ' cats_prop joins whether or not categories are given: the added condition matches
+                ' it to the document's own category. It joins here and not before the integer
+                ' query, which counts its rows per document.
+                If t.ExcludeInvisibleChars Then
+                    sqlTmp.header.Add(TBLNames.cats_prop)
+                End If
+            End If
             If isecount > 1 Then
                 sGrpby = String.Format("{0}.id_doc", General.GetTblPrefixStr(TBLNames.documents))
                 sHavingClause = String.Format("count({0}.id_doc)={1}", General.GetTblPrefixStr(TBLNames.documents), isecount)
