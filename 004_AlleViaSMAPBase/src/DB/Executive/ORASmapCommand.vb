@@ -3,8 +3,8 @@ Imports System.Data.OracleClient
 Namespace DB.Executive
 
     ''' <summary>
-    ''' IDbCommand over OracleCommand that runs three ALTER SESSION statements each time Connection
-    ''' is assigned. Only CommandType.Text is supported, and Cancel and Prepare throw.
+    ''' IDbCommand over OracleCommand that runs three ALTER SESSION statements each time an open
+    ''' Connection is assigned. Only CommandType.Text is supported, and Cancel and Prepare throw.
     ''' </summary>
     Public Class ORASmapCommand
         Implements IDbCommand
@@ -88,15 +88,16 @@ Namespace DB.Executive
                     Me.Transaction = Nothing
                 End If
                 ' CType throws InvalidCastException for a non-Oracle connection. Nothing passes
-                ' the cast, but then the first ALTER throws InvalidOperationException.
+                ' the cast and detaches the command. The session is set up only on a connection
+                ' that is already open, so a closed one is kept without the ALTERs.
                 Me.m_connection = CType(value, OracleConnection)
+                If Me.m_connection Is Nothing OrElse Me.m_connection.State <> ConnectionState.Open Then Return
 
                 ' The caller's CommandText is saved and restored around the ALTERs. There is no
                 ' Try, so if one throws, CommandText is left holding that ALTER.
                 Dim previousText As String = m_commandText
                 'Must be set when we connect to oracle!!!'
                 m_commandText = "alter session set optimizer_dynamic_sampling=0"
-                ' The connection must already be open, or ExecuteNonQuery throws.
                 ExecuteNonQuery()
 
                 ' Together with nls_sort=binary_ci, this makes string comparisons and sorts in
