@@ -479,6 +479,9 @@ namespace AlleVia.StdParts.Settings
         {
             try
             {
+                // On Teamcenter the working folder is derived from the configuration folder and
+                // its box is hidden, so it counts as valid.
+                if (SelectedPlatform == Base.Settings.ETargetPlatform.Teamcenter) return true;
                 HighlightControlClear(txtWorkingFolder);
                 string path = txtWorkingFolder.Text;
                 if (string.IsNullOrEmpty(path))

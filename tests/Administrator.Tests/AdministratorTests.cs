@@ -100,6 +100,17 @@ namespace AlleVia.PartsManagement.Administrator.Tests
 			Assert.Equal(parts, Text(panel, "txtPartsFolder"));
 		}
 
+		[Fact]
+		public void TeamcenterLeavesTheHiddenWorkingFolderUnchecked()
+		{
+			BaseSettings.InititializeSettings();
+			BaseSettings.ConfigFolder = root;
+			Control panel = new StdPartsAdminPlugin().UserControl;
+			panel.GetType().GetProperty("SelectedPlatform", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(panel, Settings.ETargetPlatform.Teamcenter);
+			Find(panel, "txtWorkingFolder").Text = "";
+			Assert.True((bool)Call(panel, "ValidateWorkingFolder"));
+		}
+
 		private static Control Find(Control panel, string name) => panel.Controls.Find(name, true).Single();
 
 		private static string Text(Control panel, string name) => Find(panel, name).Text;
