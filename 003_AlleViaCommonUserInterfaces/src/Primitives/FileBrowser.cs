@@ -147,9 +147,9 @@ namespace AlleVia.Common.UserInterfaces.Primitives {
 					txtFilename.ReadOnly = false;
 				} else {
 					// Several names are shown joined and read-only, since an edited display list
-					// cannot map back to paths.
+					// cannot map back to paths. No names leave an empty box the user can type in.
 					txtFilename.Text = GetMultiselectNames(value, MAX_SIZE_TO_DISPLAY);
-					txtFilename.ReadOnly = true;
+					txtFilename.ReadOnly = value.Length > 1;
 				}
 				SetTooltip();
 			}
