@@ -38,5 +38,18 @@ namespace AlleVia.SMAP.Controls.Tests
 				Assert.Equal(ColourAt(start + 5).ToArgb(), ColourAt(start).ToArgb());
 			}
 		}
+
+		/// <summary>A fixed board whose window the user closed opens again as a fixed board with the next message.</summary>
+		[Fact]
+		public void ClosedFixedBoardShowsTheNextMessage()
+		{
+			using (var msg = new MsgClass(MSGBOARD_CLASSTYPE.FIXED_MSGBOARD))
+			{
+				msg.ShowMessage("Part saved", MSGBOARD_TEXTFORMAT.MSGBRD_TEXT_MAIN, "Editor");
+				Application.OpenForms.OfType<frmMsgFixed>().Last().Close();
+				msg.ShowMessage("File missing", MSGBOARD_TEXTFORMAT.MSGBRD_TEXT_ERROR, "Editor");
+				Assert.Contains("File missing", Application.OpenForms.OfType<frmMsgFixed>().Last().Controls[0].Text);
+			}
+		}
 	}
 }

@@ -86,11 +86,12 @@ namespace AlleVia.SMAP.UI
             {
                 if (value == true)
                 {
-                    // A form the user closed is replaced by a fresh, empty one. Earlier text and
-                    // the key-press subscription made in the constructor are not carried over.
+                    // A form the user closed is replaced by a fresh, empty one of the same type, so
+                    // a fixed board stays fixed. Earlier text and the subscriptions made in the
+                    // constructor are not carried over.
                     if (Form.IsDisposed == true)
                     {
-                        Form = new frmMsgFloating();
+                        Form = (Control)System.Activator.CreateInstance(Form.GetType());
                     }
 
                     Form.Visible = true;
