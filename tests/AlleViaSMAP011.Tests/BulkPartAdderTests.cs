@@ -332,5 +332,22 @@ namespace AlleVia.SMAP.Tests
             var e = Assert.Throws<EmptyValueException>(() => mi.ToBC(0));
             Assert.Contains("LENGTH", e.Message);
         }
+
+        /// <summary>A user category renamed in the category tree keeps its own data, under the trimmed name.</summary>
+        [Fact]
+        public void RenamedCategoryKeepsItsData()
+        {
+            using (var tree = new CatTreeEditor())
+            {
+                string guid = Guid.NewGuid().ToString();
+                var node = new CatNode("New category 1", "Spec", 7, guid, NORM_ID.DIN, CATALOG_ID.PIPING, 3) { Tag = "my", VNC = "nav" };
+                tree.Nodes.Add(node);
+                typeof(TreeView).GetMethod("OnAfterLabelEdit", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                    .Invoke(tree, new object[] { new NodeLabelEditEventArgs(node, " Bolts ") });
+                var renamed = (CatNode)tree.Nodes[0];
+                Assert.Equal(new object[] { "Bolts", "Spec", 7, guid, NORM_ID.DIN, CATALOG_ID.PIPING, 3, "my", "nav" },
+                    new object[] { renamed.Text, renamed.Specification, renamed.ID, renamed.catGUID, renamed.Norm, renamed.Catalog, renamed.nPartVersion, renamed.Tag, renamed.VNC });
+            }
+        }
     }
 }

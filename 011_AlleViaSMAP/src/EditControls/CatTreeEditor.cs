@@ -330,8 +330,10 @@ namespace AlleVia.SMAP.EditControls
                         // exception is thrown here.
                         this.bLoading = true;
                         nodes.Remove(e.Node);
-                        CatNode item = new CatNode(e.Label, "", -1, Guids.EMPTY_GUID, default(NORM_ID), default(CATALOG_ID), 0) {
-                            Tag = e.Node.Tag
+                        // The new node takes the trimmed label and keeps the category's own data.
+                        CatNode old = (CatNode)e.Node;
+                        CatNode item = new CatNode(Strings.Trim(e.Label), old.Specification, old.ID, old.catGUID, old.Norm, old.Catalog, old.nPartVersion) {
+                            Tag = e.Node.Tag, Ids = old.Ids, TopBranch = old.TopBranch, VNC = old.VNC, IsVersionNode = old.IsVersionNode, DocCount = old.DocCount
                         };
                         // Runs after the node was removed and always finds e.Node.Nodes empty,
                         // because only leaves reach this branch.
