@@ -75,6 +75,28 @@ namespace AlleVia.SMAP.Document.Tests
             }
         }
 
+        /// <summary>A generation that fails after opening the template closes it unsaved and turns the CAD alerts back on.</summary>
+        [Fact]
+        public void FailedGenerationClosesTheTemplate()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                string mother = c.PartFile("stud.par");
+                SMAPInfo si = GuidTests.NewInfo(@"Fasteners\Studs", "Length");
+                si.gs = new GenStream();
+                si.gs.gds.Vars.AddVarsRow("Length", 0, 2, "cm");
+                Base.Cad.CADClient cm = Base.Cad.CadServer.CADMan;
+                Assert.True(cm.IsConnected() || cm.Connect(false));
+                int open = cm.DocumentsCount;
+                bool alerts = cm.DisplayAlerts;
+
+                Assert.Throws<GenCADFailedException>(() => StdGen.GenerateFromSMAPInfo(new StdGenOptions(), new PropMan(), null, si, 0, mother, Path.Combine(c.Folder, "stud 20.par"), null, false));
+
+                Assert.Equal(open, cm.DocumentsCount);
+                Assert.Equal(alerts, cm.DisplayAlerts);
+            }
+        }
+
         /// <summary>A family member other than the first is generated with its own value from the database.</summary>
         [Fact]
         public void FamilyMemberIsGeneratedWithItsOwnValue()

@@ -22,6 +22,7 @@ namespace AlleVia.SMAP.Document
 		protected static void GenerateInCAD(GenerateOptions go, PropMan pm, LogMan lm, SMAPInfo si, GenStream gs, int idVariant, string strMotherName, string strFinalName, CADClient cm, GenProgressForm genf)
 		{
 			var cad_delay_state = false;
+			bool? cdi = null;
 			try
 			{
 				genf.Advance("CAD");
@@ -45,7 +46,7 @@ namespace AlleVia.SMAP.Document
 				FileServer.CreateDirIfNotExist(FileServer.GetParentFolderName(strFinalName));
 
 				// Open Mother
-				var cdi = cm.DisplayAlerts;
+				cdi = cm.DisplayAlerts;
 				cm.DisplayAlerts = false;
 
 				genf.Advance(strMotherName);
@@ -184,7 +185,7 @@ namespace AlleVia.SMAP.Document
 
 				// Close Mother
 				cm.g_DocClose(strFinalName);
-				cm.DisplayAlerts = cdi;
+				cm.DisplayAlerts = (bool)cdi;
 
 				Utils.MagicWait(5);
 
@@ -201,6 +202,14 @@ namespace AlleVia.SMAP.Document
 			}
 			catch (Exception cc)
 			{
+				// A step that failed after the mother was opened would leave it open with its
+				// changes for the next variant: it is closed without saving and the alerts are
+				// restored.
+				if (cdi != null)
+				{
+					cm.g_DocClose();
+					cm.DisplayAlerts = (bool)cdi;
+				}
 				// Every other failure is wrapped with its full text so callers only have to catch
 				// one exception type.
 				throw new GenCADFailedException(cc.ToString());
