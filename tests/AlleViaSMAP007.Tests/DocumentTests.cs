@@ -32,6 +32,26 @@ namespace AlleVia.SMAP.Document.Tests
             }
         }
 
+        /// <summary>A database error while the property values are written fails the synchronization instead of passing for done.</summary>
+        [Fact]
+        public void FailedPropertyValueWriteFailsTheSynchronization()
+        {
+            using (Catalogue c = new Catalogue())
+            {
+                StdDocument doc = new StdDocument(c.PartFile("nut m6.par", "Norm", "ISO 4032")) { PriorityID = 1 };
+                using (var cn = new MySql.Data.MySqlClient.MySqlConnection("server=" + Catalogue.Server + ";user id=smap;password=smap;SslMode=None;database=" + c.Name))
+                {
+                    cn.Open();
+                    new MySql.Data.MySqlClient.MySqlCommand("drop table doc_prop_vals", cn).ExecuteNonQuery();
+                }
+                bool registered = false;
+                doc.AfterRegistrate += d => registered = true;
+
+                Assert.ThrowsAny<Exception>(() => doc.Synchronize());
+                Assert.False(registered);
+            }
+        }
+
         /// <summary>A generation from a template that is gone only records MissingSource, in the document and in the database.</summary>
         [Fact]
         public void GeneratingFromAMissingTemplateMarksTheDocument()

@@ -470,7 +470,7 @@ namespace AlleVia.SMAP.Document
             {
                 // A DuplicityException from the property write is held back so that the loaded
                 // flag, the AfterRegistrate event and the added/updated notice all happen first.
-                // It is rethrown at the end.
+                // It is rethrown at the end. Any other failure is logged and rethrown at once.
                 DuplicityException dbExpt = null;
                 try
                 {
@@ -486,6 +486,7 @@ namespace AlleVia.SMAP.Document
                 catch (Exception e)
                 {
                     SMAP.Base.Log.LogDebug("dbdocument.synchronize", e.Message);
+                    throw;
                 }
                 this.m_dbloaded = true;
                 if (AfterRegistrate != null)
