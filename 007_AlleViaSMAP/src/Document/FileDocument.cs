@@ -929,7 +929,7 @@ namespace AlleVia.SMAP.Document
 
 			AlleVia.SMAP.Base.Unicad.UNICAD_ADD_DOCUMENT_ERRORS err = default(AlleVia.SMAP.Base.Unicad.UNICAD_ADD_DOCUMENT_ERRORS);
 			Cad.CadServer.CADMan.Pf_Place(FilePath, embed, simplify, Settings.SMAPFolder, ref err);
-			return true;
+			return err == AlleVia.SMAP.Base.Unicad.UNICAD_ADD_DOCUMENT_ERRORS.NONE;
 		}
 		public class CannotReadPropertiesException : Common.MultiLangException
 		{
