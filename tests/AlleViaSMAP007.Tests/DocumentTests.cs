@@ -195,7 +195,7 @@ namespace AlleVia.SMAP.Document.Tests
             }
         }
 
-        /// <summary>Changing the status writes the managed properties into the file and makes it read-only.</summary>
+        /// <summary>Changing the status writes the managed properties into the file and makes it read-only; a destination gets the changed file.</summary>
         [Fact]
         public void UserFileStatusIsChanged()
         {
@@ -210,6 +210,14 @@ namespace AlleVia.SMAP.Document.Tests
                 pm.ReadFile(file);
                 Assert.Equal(StatusResolver.GetStatus(STATUS.NEW), pm.GetCustom(UserDocument.strStatus));
                 Assert.Equal("0", pm.GetCustom(UserDocument.strRevision));
+
+                string released = Path.Combine(c.Folder, "bracket released.par");
+                UserDocument other = new UserDocument(c.PartFile("bracket.par"));
+                Assert.True(other.ChangeStatus(released, new SmapManagProperties(FunctionTypes.NewDoc), false, false, FileServer.FILE_ATTRIBUTE.ReadOnly, ref err), err);
+                Assert.True(File.Exists(released));
+                pm = new PropMan();
+                pm.ReadFile(released);
+                Assert.Equal(StatusResolver.GetStatus(STATUS.NEW), pm.GetCustom(UserDocument.strStatus));
             }
         }
 

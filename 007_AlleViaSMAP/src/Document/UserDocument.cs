@@ -791,6 +791,11 @@ namespace AlleVia.SMAP.Document
             {
                 FileServer.SetFileAttribute(DisplayPath(), eFileAttribute);
             }
+            // A destination other than the file itself receives a copy of the changed file.
+            if (!string.Equals(sDestinationFileName, FilePath, StringComparison.OrdinalIgnoreCase))
+            {
+                Copy(sDestinationFileName, false);
+            }
         }
 
         #endregion
