@@ -87,8 +87,13 @@ Namespace Unicad
         UNICAD_OP_PARAM_EXCL_AUTOMATIC_OPENING = 262144
     End Enum
 
+    ''' <summary>
+    ''' A placement's or replacement's error; the value indexes the Part Finder's replace messages,
+    ''' 4 being the general replace error.
+    ''' </summary>
     Public Enum UNICAD_ADD_DOCUMENT_ERRORS
         NONE
+        REPLACE_FAILED = 4
     End Enum
 
     Public Enum AccessRight

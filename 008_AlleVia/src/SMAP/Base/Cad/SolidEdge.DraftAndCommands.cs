@@ -758,17 +758,14 @@ namespace AlleVia.SMAP.Base.Cad
                     // replacement that fails (no occurrence at the index, a missing file) gives
                     // null and is reported through err, as an exception is.
                     if (oUnicad.ASM_ReplaceOccurrence(oUnicad.ASM_GetOccurrenceByIndex(oUnicad.ActiveDocument, OccIndex), sCADNewOccFileName, bReplaceAll, true, err) == null)
-                        err = ReplaceFailed;
+                        err = UNICAD_ADD_DOCUMENT_ERRORS.REPLACE_FAILED;
                 }
             }
             catch (Exception)
             {
-                err = ReplaceFailed;
+                err = UNICAD_ADD_DOCUMENT_ERRORS.REPLACE_FAILED;
             }
         }
-
-        /// <summary>The general replace error: code 4, after file not found, already opened and CAD busy.</summary>
-        private const UNICAD_ADD_DOCUMENT_ERRORS ReplaceFailed = (UNICAD_ADD_DOCUMENT_ERRORS)4;
 
         /// <summary>
         /// replace the occurrence (occurrence name known)
