@@ -321,6 +321,33 @@ Public Class DBTests
     End Sub
 
     ''' <summary>
+    ''' An AND term with a property that must be empty, beside a further term, finds the documents of
+    ''' each and reports no failed query on the way.
+    ''' </summary>
+    <Fact>
+    Public Sub AndTermWithAnEmptyPropertyBesideAnotherTermReportsNoFailure()
+        Dim db As String = NewCatalogue()
+        Dim errors As New List(Of String)
+        Dim onError As Log.LogEventDelegate = Sub(source, message) errors.Add(message)
+        AddHandler Log.Error, onError
+        Try
+            Dim size As I_Property = NewProp("Size"), mat As I_Property = NewProp("Material")
+            NewDoc(size, "M8")
+            NewDoc(size, "M8", mat, "steel")
+            NewDoc(size, "M10")
+
+            Dim f As DBFilter = AndFilter(New FilterClause(mat.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EMPTY, ""),
+                                          New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M8"))
+            f.ValFilter.Add(AndFilter(New FilterClause(size.ID, PROP_CLASS.PROP_DESCR, Comparation.C_EQUAL, "M10")).ValFilter(0))
+            Assert.Equal(2, Found(f))
+            Assert.Empty(errors)
+        Finally
+            RemoveHandler Log.Error, onError
+            Drop(db)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A value filter on a project property finds the documents with the value, through an OR term
     ''' and through an AND term; an OR term limited to a category finds them only in that category,
     ''' also beside a string clause.

@@ -203,8 +203,11 @@ Friend Class SQLFactory
         If eprops.Count > 0 And liprop > 0 Then
             ' we must resolve links
             Dim strs As String = Administrative.CreateNewTempTable("id_doc integer")
+            temptables.Add(strs)
             Dim sqls As String = String.Format("INSERT INTO {0} SELECT id_doc FROM {1} GROUP BY id_doc HAVING COUNT(id_doc) ={2}", strs, sTmp, 2)
             AlleVia.SMAP.Base.DB.Executive.BaseDB.ExecQuery(sqls, Nothing)
+            ' Dropped here, so it leaves the list that ProcessFilter drops.
+            temptables.Remove(sTmp)
             AlleVia.SMAP.Base.DB.Administrative.DropTempTable(sTmp)
             sResultTable = strs
         Else
