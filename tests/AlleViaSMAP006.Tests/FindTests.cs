@@ -6,7 +6,7 @@ namespace AlleVia.SMAP.Controls.Tests
 {
 	public class FindTests
 	{
-		/// <summary>The part-name search of the Part Finder: a substring, with or without case, or a whole word.</summary>
+		/// <summary>The part-name search of the Part Finder: a substring, with or without case, or a whole word, also one with braces.</summary>
 		[Fact]
 		public void FindsDocumentsByPartNameWithAPattern()
 		{
@@ -15,6 +15,7 @@ namespace AlleVia.SMAP.Controls.Tests
 				c.Part(@"Fasteners\Screws", "Hex bolt M8");
 				c.Part(@"Fasteners\Screws", "Hex bolts M10");
 				c.Part(@"Fasteners\Nuts", "Nut M8");
+				c.Part(@"Fasteners\Nuts", "Nut {0}");
 				string[] Found(string q, bool whole, bool cases) =>
 					FindManagerItem.FindDocumentsInDB(q, whole, cases).Keys.Select(d => Path.GetFileNameWithoutExtension(d.FilePath)).OrderBy(n => n).ToArray();
 
@@ -23,6 +24,7 @@ namespace AlleVia.SMAP.Controls.Tests
 				Assert.Empty(Found("BOLT", false, true));
 				Assert.Empty(Found("bol", true, false));
 				Assert.Equal(new[] { "Hex bolt M8" }, Found("bolt", true, false));
+				Assert.Equal(new[] { "Nut {0}" }, Found("{0}", false, false));
 			}
 		}
 	}

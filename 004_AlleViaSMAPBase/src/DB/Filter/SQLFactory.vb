@@ -540,7 +540,7 @@ Friend Class SQLFactory
         sqldc.sel = "distinct " & General.GetTblPrefixStr(TBLNames.documents) & ".id_doc"
         Dim sdc As String = AlleVia.SMAP.Base.DB.Administrative.CreateNewTempTable("id_doc integer")
         temptables.Add(sdc)
-        Dim sqls As String = String.Format("insert into {0} " & sqldc.ToString, sdc)
+        Dim sqls As String = String.Format("insert into {0} {1}", sdc, sqldc.ToString)
 
         If AlleVia.SMAP.Base.DB.Executive.BaseDB.ExecQuery(sqls, Nothing) Then
             Return sdc
