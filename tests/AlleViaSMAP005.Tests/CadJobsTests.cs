@@ -152,6 +152,27 @@ public class CadJobsTests : IDisposable
     }
 
     [Fact]
+    public void AssemblyWithEventsHandlingReportsADeleteInTheHost()
+    {
+        CADMaster master = PDMCad.CADMaster;
+        Assert.True(master.CreateCADApplication());
+        var asm = (CADAsmDocument)master.OpenTopLevelDocument(NewFile("frame.asm"));
+        string deleted = null;
+        asm.BeforeDelete += (doc, name, type) => deleted = name;
+        asm.EventsHandling = true;
+        try
+        {
+            // as the host's delete sink reaches the slave: document file, object name, object type
+            ((AlleVia.SMAP.Base.Unicad.SolidEdge)master.CADSlave).SEBeforeDelete(asm.FullName, "bolt.par:1", -1879909117);
+        }
+        finally
+        {
+            asm.EventsHandling = false;
+        }
+        Assert.Equal("bolt.par:1", deleted);
+    }
+
+    [Fact]
     public void CoordinateSystemStreamSavedAndLoaded()
     {
         CADMaster master = PDMCad.CADMaster;

@@ -18,6 +18,7 @@ Namespace Unicad
         Event BeforeApplicationQuit As BeforeApplicationQuitEventHandler
         Event BeforeEnvironmentDeactivate As BeforeEnvironmentDeactivateEventHandler
         Event NoCADApplication As NoCADApplicationEventHandler
+        Event BeforeDelete As BeforeDeleteEventHandler
 
         Function ASM_ActivateOccurrence(ByVal oOcc As Object, ByVal Value As Boolean) As Boolean
         Function ASM_AddOccurrence(ByVal oDocOrOcc As Object, ByVal sOccFile As String, ByVal PreferOpenedDocForPlac As Boolean, ByRef ErrCode As UNICAD_ADD_DOCUMENT_ERRORS) As Object

@@ -146,6 +146,8 @@ namespace AlleVia.SMAP.Base.Unicad
 						// handler cannot fire twice for one change.
 						CADSlave.SelectSetChanged -= new AlleVia.SMAP.Base.Unicad.SelectSetChangedEventHandler (SelectSetChangedHandler);
 						CADSlave.SelectSetChanged += new AlleVia.SMAP.Base.Unicad.SelectSetChangedEventHandler (SelectSetChangedHandler);
+						CADSlave.BeforeDelete -= new AlleVia.SMAP.Base.Unicad.BeforeDeleteEventHandler (BeforeDeleteHandler);
+						CADSlave.BeforeDelete += new AlleVia.SMAP.Base.Unicad.BeforeDeleteEventHandler (BeforeDeleteHandler);
 					}
 				}
 				else
@@ -153,6 +155,7 @@ namespace AlleVia.SMAP.Base.Unicad
 					// Unsubscribing is harmless when no handler is attached, so turning this off
 					// twice is fine.
 					CADSlave.SelectSetChanged -= new AlleVia.SMAP.Base.Unicad.SelectSetChangedEventHandler (SelectSetChangedHandler);
+					CADSlave.BeforeDelete -= new AlleVia.SMAP.Base.Unicad.BeforeDeleteEventHandler (BeforeDeleteHandler);
 				}
 				// Stored after the subscription changes, so the getter reports the state actually
 				// set up.

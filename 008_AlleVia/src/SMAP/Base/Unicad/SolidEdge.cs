@@ -40,7 +40,7 @@ namespace AlleVia.SMAP.Base.Unicad
 
 		public event OnFileOpenUIEventHandler OnFileOpenUI;
 
-		public event BeforeDeleteEventHandler BeforeDelete;
+		public event AlleVia.SMAP.Base.Unicad.BeforeDeleteEventHandler BeforeDelete;
 
 		public const char OCC_EDGEBAR_SEPARATOR = ':';
 
