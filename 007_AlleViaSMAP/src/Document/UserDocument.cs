@@ -792,7 +792,7 @@ namespace AlleVia.SMAP.Document
                 FileServer.SetFileAttribute(DisplayPath(), eFileAttribute);
             }
             // A destination other than the file itself receives a copy of the changed file.
-            if (!string.Equals(sDestinationFileName, FilePath, StringComparison.OrdinalIgnoreCase))
+            if (!FileServer.CompareFileNames(sDestinationFileName, FilePath))
             {
                 Copy(sDestinationFileName, false);
             }
